@@ -1,0 +1,1237 @@
+using System;
+using System.Collections;
+using System.Drawing;
+using System.Windows.Forms;
+using Localization;
+namespace DataDynamics.SharpUI.Toolbars
+{
+	internal partial class BandLayoutManager : CollectionBase
+	{
+		/// <summary>
+		/// Both menubars must be non-null; unlike the toolbar and popup merges, mbParent is
+		/// dereferenced at once with no check.
+		/// </summary>
+		private void MergeMenubarTools(Menubar mbParent, Menubar mbChild)
+		{
+			mbParent.MergedTools.Clear();
+			mbParent.isLocked = true;
+			Band ownerBand = mbParent.MergedTools.OwnerBand;
+			// MergedTools receives the parent's tools in reverse index order, before any are
+			// removed or inserted.
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				mbParent.MergedTools.Add(mbParent.Tools[i]);
+			}
+			Menubar menubar = new Menubar(mbChild);
+			for (int i = menubar.Tools.Count - 1; i >= 0; i--)
+			{
+				if (menubar.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					menubar.Tools.RemoveAt(i);
+				}
+			}
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				if (mbParent.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					mbParent.Tools.RemoveAt(i);
+				}
+			}
+			// A child Replace tool drops the first parent tool, searching from the end, that has
+			// equal Text and MergeOrder. This pass runs before the parent-side one, so when both
+			// sides are Replace the child tool survives.
+			for (int i = menubar.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = menubar.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							mbParent.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			// A parent Replace tool that is still present drops the matching child tool, so the
+			// parent version is kept.
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = mbParent.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = menubar.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = menubar.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							menubar.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			// A matching MergeItems pair (both MergeItems, same MergeOrder and Text) is not
+			// inserted side by side. The child tool leaves the list and its sub band's tools are
+			// merged recursively into the parent tool's sub band. That call returns at once when
+			// either sub band is null.
+			for (int i = menubar.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = menubar.Tools[i];
+				if (tool.MergeType == MergeTypes.MergeItems)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						{
+							menubar.Tools.RemoveAt(i);
+							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							break;
+						}
+					}
+				}
+			}
+			// Child tools are inserted level by level. On pass num, every remaining child tool
+			// with MergeOrder <= num goes right after the last parent tool whose MergeOrder <=
+			// num. Example: parent orders [0,0,2] and child orders [1,1] give [0,0,c,c,2]. There
+			// is one pass per level up to the highest child MergeOrder, and negative orders are
+			// placed on the first pass.
+			int num = 0;
+			ToolCollection toolCollection = menubar.Tools;
+			ToolCollection tools = mbParent.Tools;
+			while (toolCollection.Count > 0)
+			{
+				bool flag = false;
+				int count = tools.Count;
+				int num2 = 0;
+				for (int i = 0; i < count; i++)
+				{
+					if (tools[i].MergeOrder <= num)
+					{
+						flag = true;
+						num2 = i;
+					}
+				}
+				flag = false;
+				count = toolCollection.Count;
+				for (int i = 0; i < count; i++)
+				{
+					if (toolCollection[i].MergeOrder <= num)
+					{
+						flag = true;
+						// num2 grows with each insert, so child tools of one level keep their own
+						// relative order. With no parent tool at or below the level, num2 stays 0
+						// and the first insert lands at index 1.
+						if (++num2 >= mbParent.Tools.Count)
+						{
+							mbParent.Tools.Add(toolCollection[i]);
+						}
+						else
+						{
+							mbParent.Tools.Insert(num2, toolCollection[i]);
+						}
+						toolCollection[i].InvokeResetImageReload();
+						// Sub bands of each inserted tool are marked pinned and added to the
+						// manager's Bands.
+						BandCollection bandCollection = new BandCollection();
+						this.CollectSubBands(toolCollection[i], bandCollection);
+						foreach (Band band in bandCollection)
+						{
+							band.isPinned = true;
+							this.toolbarManager.Bands.Add(band);
+						}
+					}
+				}
+				if (flag)
+				{
+					// Inserted tools leave the child list so later passes do not add them again.
+					// Walking backwards keeps the unvisited indices stable while removing.
+					for (int i = count - 1; i >= 0; i--)
+					{
+						if (toolCollection[i].MergeOrder <= num)
+						{
+							toolCollection.Remove(toolCollection[i]);
+						}
+					}
+				}
+				num++;
+			}
+		}
+		private void MergeToolbarTools(Toolbar mbParent, Toolbar mbChild)
+		{
+			if (mbParent == null || mbChild == null)
+			{
+				return;
+			}
+			mbParent.isLocked = true;
+			mbParent.MergedTools.Clear();
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				mbParent.MergedTools.Add(mbParent.Tools[i]);
+			}
+			Toolbar toolbar = new Toolbar(mbChild);
+			for (int i = toolbar.Tools.Count - 1; i >= 0; i--)
+			{
+				if (toolbar.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					toolbar.Tools.RemoveAt(i);
+				}
+			}
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				if (mbParent.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					mbParent.Tools.RemoveAt(i);
+				}
+			}
+			for (int i = toolbar.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = toolbar.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							mbParent.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = mbParent.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = toolbar.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = toolbar.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							toolbar.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			for (int i = toolbar.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = toolbar.Tools[i];
+				if (tool.MergeType == MergeTypes.MergeItems)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						{
+							toolbar.Tools.RemoveAt(i);
+							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							break;
+						}
+					}
+				}
+			}
+			int num = 0;
+			ToolCollection toolCollection = toolbar.Tools;
+			ToolCollection tools = mbParent.Tools;
+			while (toolCollection.Count > 0)
+			{
+				bool flag = false;
+				int count = tools.Count;
+				int num2 = 0;
+				for (int i = 0; i < count; i++)
+				{
+					if (tools[i].MergeOrder <= num)
+					{
+						flag = true;
+						num2 = i;
+					}
+				}
+				flag = false;
+				count = toolCollection.Count;
+				for (int i = 0; i < count; i++)
+				{
+					if (toolCollection[i].MergeOrder <= num)
+					{
+						flag = true;
+						if (++num2 >= mbParent.Tools.Count)
+						{
+							mbParent.Tools.Add(toolCollection[i]);
+						}
+						else
+						{
+							mbParent.Tools.Insert(num2, toolCollection[i]);
+						}
+						toolCollection[i].InvokeResetImageReload();
+						BandCollection bandCollection = new BandCollection();
+						this.CollectSubBands(toolCollection[i], bandCollection);
+						foreach (Band band in bandCollection)
+						{
+							band.isPinned = true;
+							this.toolbarManager.Bands.Add(band);
+						}
+					}
+				}
+				if (flag)
+				{
+					Tool tool = null;
+					for (int i = count - 1; i >= 0; i--)
+					{
+						if (toolCollection[i].MergeOrder <= num)
+						{
+							tool = toolCollection[i];
+							toolCollection.Remove(toolCollection[i]);
+							tool.Tools = mbParent.Tools;
+						}
+					}
+				}
+				num++;
+			}
+		}
+		private void MergePopupBandTools(PopupBand mbParent, PopupBand mbChild)
+		{
+			if (mbParent == null || mbChild == null)
+			{
+				return;
+			}
+			mbParent.isLocked = true;
+			mbParent.MergedTools.Clear();
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				mbParent.MergedTools.Add(mbParent.Tools[i]);
+			}
+			PopupBand popupBand;
+			// The band built from mbChild takes its type from the parent: PopupMenu for a
+			// PopupMenu parent, PopupToolbar otherwise.
+			if (mbParent is PopupMenu)
+			{
+				popupBand = new PopupMenu(mbChild as PopupMenu);
+			}
+			else
+			{
+				popupBand = new PopupToolbar(mbChild as PopupToolbar);
+			}
+			for (int i = popupBand.Tools.Count - 1; i >= 0; i--)
+			{
+				if (popupBand.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					popupBand.Tools.RemoveAt(i);
+				}
+			}
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				if (mbParent.Tools[i].MergeType == MergeTypes.Remove)
+				{
+					mbParent.Tools.RemoveAt(i);
+				}
+			}
+			for (int i = popupBand.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = popupBand.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							mbParent.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = mbParent.Tools[i];
+				if (tool.MergeType == MergeTypes.Replace)
+				{
+					for (int j = popupBand.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = popupBand.Tools[j];
+						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						{
+							popupBand.Tools.RemoveAt(j);
+							break;
+						}
+					}
+				}
+			}
+			for (int i = popupBand.Tools.Count - 1; i >= 0; i--)
+			{
+				Tool tool = popupBand.Tools[i];
+				if (tool.MergeType == MergeTypes.MergeItems)
+				{
+					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
+					{
+						Tool tool2 = mbParent.Tools[j];
+						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						{
+							popupBand.Tools.RemoveAt(i);
+							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							break;
+						}
+					}
+				}
+			}
+			int num = 0;
+			ToolCollection toolCollection = popupBand.Tools;
+			ToolCollection tools = mbParent.Tools;
+			while (toolCollection.Count > 0)
+			{
+				bool flag = false;
+				int count = tools.Count;
+				int num2 = 0;
+				for (int i = 0; i < count; i++)
+				{
+					if (tools[i].MergeOrder <= num)
+					{
+						flag = true;
+						num2 = i;
+					}
+				}
+				flag = false;
+				count = toolCollection.Count;
+				for (int i = 0; i < count; i++)
+				{
+					if (toolCollection[i].MergeOrder <= num)
+					{
+						flag = true;
+						if (++num2 >= mbParent.Tools.Count)
+						{
+							mbParent.Tools.Add(toolCollection[i]);
+						}
+						else
+						{
+							mbParent.Tools.Insert(num2, toolCollection[i]);
+						}
+						toolCollection[i].InvokeResetImageReload();
+						BandCollection bandCollection = new BandCollection();
+						this.CollectSubBands(toolCollection[i], bandCollection);
+						foreach (Band band in bandCollection)
+						{
+							if (band is Menubar)
+							{
+								((Menubar)band).isPinned = true;
+							}
+							else if (band is PopupBand)
+							{
+								((PopupBand)band).isPinned = true;
+							}
+							this.toolbarManager.Bands.Add(band);
+						}
+					}
+				}
+				if (flag)
+				{
+					for (int i = count - 1; i >= 0; i--)
+					{
+						if (toolCollection[i].MergeOrder <= num)
+						{
+							toolCollection.Remove(toolCollection[i]);
+						}
+					}
+				}
+				num++;
+			}
+		}
+		internal bool CanNavigate()
+		{
+			return false;
+		}
+		internal bool CanRestoreFocus()
+		{
+			return false;
+		}
+		/// <summary>
+		/// Returns the first band that is both a Menubar and a DockableBand, or null if there is
+		/// none.
+		/// </summary>
+		internal Menubar FindMenubar()
+		{
+			Menubar result = null;
+			for (int i = this.toolbarManager.Bands.Count, j = 0; j < i; j++)
+			{
+				Band band = this.toolbarManager.Bands[j];
+				if (band is Menubar && band is DockableBand)
+				{
+					result = (band as Menubar);
+					break;
+				}
+			}
+			return result;
+		}
+		internal void ShowSystemMenu(DockableBand bndCaller)
+		{
+			// A visible system menu is left as it is, so a second call does not stack another set
+			// of tools.
+			if (this.shortcutMenu != null && this.shortcutMenu.Visible)
+			{
+				return;
+			}
+			// The menu opens in screen coordinates, just below the MDI icon area of the calling
+			// band.
+			Point point = this.GetDockedBandLocation(bndCaller.MdiIconArea.Location, bndCaller);
+			point.Y += bndCaller.MdiIconArea.Height;
+			// Layout stays suspended while the six tools are added and the band is registered, and
+			// is resumed before Show.
+			this.ToolbarManager.SuspendLayout();
+			if (this.shortcutMenu == null)
+			{
+				this.shortcutMenu = new PopupMenu();
+				this.shortcutMenu.suppressLayout = true;
+				this.shortcutMenu.Close += new ToolbarManagerEventHandler(this.OnSystemMenuClosed);
+				this.shortcutMenu.UiToolbarManager = this.ToolbarManager;
+				this.shortcutMenu.Name = "SystemMenuPopup";
+			}
+			this.shortcutMenu.Refresh();
+			EventHandler value = new EventHandler(this.OnSystemCommandClick);
+			ButtonTool buttonTool = new ButtonTool();
+			buttonTool.AdaptiveUICounter = 100;
+			buttonTool.Command = new Command();
+			buttonTool.Command.Name = "DDCommand_Restore";
+			buttonTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuRestore", "&Restore");
+			this.shortcutMenu.Tools.Add(buttonTool);
+			buttonTool.Image = Dock.MaxRestoreImage;
+			buttonTool.Click += value;
+			ButtonTool buttonTool2 = new ButtonTool();
+			buttonTool2.AdaptiveUICounter = 100;
+			buttonTool2.Command = new Command();
+			// Move, Size and Maximize are shown disabled and get no click handler. Only Restore,
+			// Minimize and Close reach OnSystemCommandClick.
+			buttonTool2.Command.Enabled = false;
+			buttonTool2.Text = ResourceStrings.GetStringOrDefault("SystemMenuMove", "&Move");
+			buttonTool2.Command.Name = "DDCommand_Move";
+			this.shortcutMenu.Tools.Add(buttonTool2);
+			ButtonTool buttonTool3 = new ButtonTool();
+			buttonTool3.AdaptiveUICounter = 100;
+			buttonTool3.Command = new Command();
+			buttonTool3.Command.Enabled = false;
+			buttonTool3.Text = ResourceStrings.GetStringOrDefault("SystemMenuSize", "&Size");
+			buttonTool3.Command.Name = "DDCommand_Size";
+			this.shortcutMenu.Tools.Add(buttonTool3);
+			ButtonTool buttonTool4 = new ButtonTool();
+			buttonTool4.AdaptiveUICounter = 100;
+			buttonTool4.Command = new Command();
+			buttonTool4.Command.Enabled = false;
+			buttonTool4.Text = ResourceStrings.GetStringOrDefault("SystemMenuMaximize", "&Maximize");
+			buttonTool4.Command.Name = "DDCommand_Maximize";
+			this.shortcutMenu.Tools.Add(buttonTool4);
+			ButtonTool buttonTool5 = new ButtonTool();
+			buttonTool5.AdaptiveUICounter = 100;
+			buttonTool5.Command = new Command();
+			buttonTool5.Command.Name = "DDCommand_Minimize";
+			this.shortcutMenu.Tools.Add(buttonTool5);
+			buttonTool5.Text = ResourceStrings.GetStringOrDefault("SystemMenuMinimize", "&Minimize");
+			buttonTool5.Image = Dock.MinimizeImage;
+			buttonTool5.Click += value;
+			ButtonTool buttonTool6 = new ButtonTool();
+			// BeginGroup starts a new group before Close.
+			buttonTool6.BeginGroup = true;
+			buttonTool6.AdaptiveUICounter = 100;
+			buttonTool6.Command = new Command();
+			buttonTool6.Command.Shortcuts.Add(new ShortcutKey("W", "", false, false, true));
+			buttonTool6.Command.Name = "DDCommand_Close";
+			buttonTool6.Text = ResourceStrings.GetStringOrDefault("SystemMenuClose", "&Close");
+			this.shortcutMenu.Tools.Add(buttonTool6);
+			buttonTool6.Image = Dock.CloseImage;
+			buttonTool6.Click += value;
+			this.ToolbarManager.Bands.Add(this.shortcutMenu);
+			this.shortcutMenu.FullMenu = true;
+			this.shortcutMenu.FloatLocation = point;
+			this.ToolbarManager.ResumeLayout(false);
+			this.shortcutMenu.Show(point);
+		}
+		internal void OnSystemCommandClick(object sender, EventArgs e)
+		{
+			string text = null;
+			if (sender is Command)
+			{
+				text = ((Command)sender).Name;
+			}
+			else if (sender is Tool && ((Tool)sender).Command != null)
+			{
+				text = ((Tool)sender).Command.Name;
+			}
+			if (text == null)
+			{
+				return;
+			}
+			string a;
+			// These names must match the Command.Name values set in ShowSystemMenu. A sender with
+			// no command name is ignored.
+			if ((a = text) != null)
+			{
+				a = String.IsInterned(a);
+				if (a == "DDCommand_Close")
+				{
+					this.CloseActiveMdiChild();
+					return;
+				}
+				if (a == "DDCommand_Minimize")
+				{
+					this.MaximizeActiveMdiChild();
+					return;
+				}
+				if (!(a == "DDCommand_Restore"))
+				{
+					return;
+				}
+				this.RestoreActiveMdiChild();
+				return;
+			}
+		}
+		internal void OnSystemMenuClosed(object sender, ToolbarManagerEventArgs e)
+		{
+			this.toolbarManager.SuspendLayout();
+			ToolCollection tools = this.shortcutMenu.Tools;
+			// Every tool is disposed and the band is removed and disposed. The field is nulled so
+			// the next ShowSystemMenu builds a new menu.
+			for (int i = tools.Count, j = 0; j < i; j++)
+			{
+				Tool tool = tools[j];
+				tool.Dispose();
+			}
+			this.toolbarManager.Bands.Remove(this.shortcutMenu);
+			this.shortcutMenu.Dispose();
+			this.shortcutMenu = null;
+			this.toolbarManager.ResumeLayout(false);
+		}
+		internal void CloseActiveMdiChild()
+		{
+			if (this.toolbarManager == null || this.toolbarManager.Parent == null)
+			{
+				return;
+			}
+			if (this.toolbarManager.Parent is Form)
+			{
+				Form form = this.toolbarManager.Parent as Form;
+				Form form2 = form.ActiveMdiChild;
+				if (form2 != null)
+				{
+					form2.Close();
+				}
+			}
+		}
+		internal void MaximizeActiveMdiChild()
+		{
+			if (this.toolbarManager == null || this.toolbarManager.Parent == null)
+			{
+				return;
+			}
+			if (this.toolbarManager.Parent is Form)
+			{
+				Form form = this.toolbarManager.Parent as Form;
+				Form form2 = form.ActiveMdiChild;
+				if (form2 == null)
+				{
+					return;
+				}
+				form2.WindowState = FormWindowState.Minimized;
+			}
+		}
+		internal void RestoreActiveMdiChild()
+		{
+			if (this.toolbarManager == null || this.toolbarManager.Parent == null)
+			{
+				return;
+			}
+			if (this.toolbarManager.Parent is Form)
+			{
+				Form form = this.toolbarManager.Parent as Form;
+				Form form2 = form.ActiveMdiChild;
+				if (form2 == null)
+				{
+					return;
+				}
+				form2.WindowState = FormWindowState.Normal;
+			}
+		}
+		internal void ResetNavigation()
+		{
+			// This only acts while IsCustomizing2 is set, and clears it first.
+			if (!this.IsCustomizing2)
+			{
+				return;
+			}
+			this.IsCustomizing2 = false;
+			switch (this.menuState)
+			{
+			case ToolbarDisplayMode.Edit:
+				this.CancelToolOpen();
+				if (this.DropdownTool != null)
+				{
+					if (this.DropdownTool.ToolSubBandDisplayed)
+					{
+						this.DropdownTool.HideDropdown();
+					}
+					this.DropdownTool.State = ToolState.Normal;
+				}
+				else if (this.DockedBand != null)
+				{
+					this.HideOptionsPopup();
+					if (this.DockedBand.DockingArea == DockAreaTypes.Floating)
+					{
+						FloatingWindow floatingWindow = this.FindFloatingForm(this.DockedBand);
+						if (floatingWindow != null)
+						{
+							floatingWindow.AlignMode = ToolbarAlignMode.Normal;
+							floatingWindow.ToolWindowState = ToolWindowState.Normal;
+						}
+					}
+				}
+				break;
+			case ToolbarDisplayMode.Button:
+				if (this.DockedBand != null)
+				{
+					this.HideOptionsPopup();
+					if (this.DockedBand.DockingArea == DockAreaTypes.Floating)
+					{
+						FloatingWindow floatingWindow2 = this.FindFloatingForm(this.DockedBand);
+						if (floatingWindow2 != null)
+						{
+							floatingWindow2.AlignMode = ToolbarAlignMode.Normal;
+							floatingWindow2.ToolWindowState = ToolWindowState.Normal;
+						}
+					}
+				}
+				break;
+			case ToolbarDisplayMode.Menubar:
+				if (this.activeBand != null)
+				{
+					// This is worked out before HideOpenPopups, while activeBand still reflects
+					// the open popup.
+					bool flag = this.activeBand == this.popupMenu || this.activeBand == this.popupToolbar;
+					this.HideOpenPopups();
+					if (flag && this.activeTool != null && this.activeTool.ParentBand != null && this.activeTool.ParentBand is PopupBand)
+					{
+						// Returning here skips the reset of DropdownTool, DockedBand and menuState
+						// below.
+						this.BeginToolDragCore(this.GetRootTool(this.activeTool), null, false);
+						return;
+					}
+				}
+				break;
+			case ToolbarDisplayMode.ComboBox:
+				if (this.DropdownTool != null && this.DropdownTool is EditTool)
+				{
+					EditTool editTool = this.DropdownTool as EditTool;
+					if (editTool.ComboDropdown != null)
+					{
+						editTool.ComboDropdown.Visible = false;
+					}
+				}
+				break;
+			}
+			this.DropdownTool = null;
+			this.DockedBand = null;
+			this.menuState = ToolbarDisplayMode.None;
+			// While keyboard navigation (IsCustomizing3) is still active, the active tool, capture
+			// and popups are left for LeaveNavigation.
+			if (this.IsCustomizing3)
+			{
+				return;
+			}
+			this.ToolbarManager.ActiveToolInternal = null;
+			this.SetCapture(false);
+			this.HideOpenPopups();
+		}
+		internal void HideFloatingBands()
+		{
+			// If any form owned by the host has focus, nothing is hidden.
+			if (this.hostControl is Form)
+			{
+				for (int i = ((Form)this.hostControl).OwnedForms.Length, j = 0; j < i; j++)
+				{
+					if (((Form)this.hostControl).OwnedForms[j].ContainsFocus)
+					{
+						return;
+					}
+				}
+			}
+			for (int i = this.ToolbarManager.Bands.Count, j = 0; j < i; j++)
+			{
+				Band band = this.ToolbarManager.Bands[j];
+				if (band.Visible && band is DockableBand && ((DockableBand)band).DockingArea == DockAreaTypes.Floating)
+				{
+					// Names are recorded so RestoreHiddenBands can show the same bands again. Only
+					// visible floating bands are added.
+					this.hiddenBandNames.Add(band.Name);
+					band.Visible = false;
+				}
+			}
+		}
+		internal void RestoreHiddenBands()
+		{
+			for (int i = this.hiddenBandNames.Count, j = 0; j < i; j++)
+			{
+				// A band removed since it was hidden looks up as null and is skipped. The list is
+				// cleared afterwards in every case.
+				Band band = this.ToolbarManager.Bands[this.hiddenBandNames[j].ToString()];
+				if (band != null)
+				{
+					band.Visible = true;
+				}
+			}
+			this.hiddenBandNames.Clear();
+		}
+		internal void HideOpenPopups()
+		{
+			bool flag = true;
+			while (flag)
+			{
+				// The scan restarts after each hide instead of continuing. Each pass hides one
+				// visible popup band, and the loop ends when a full pass finds none.
+				flag = false;
+				int i = this.toolbarManager.Bands.Count;
+				for (int j = 0; j < i; j++)
+				{
+					Band band = this.toolbarManager.Bands[j];
+					if (band.Visible && band is PopupBand)
+					{
+						int count = band.Tools.Count;
+						for (int k = 0; k < count; k++)
+						{
+							Tool tool = band.Tools[k];
+							tool.HideDropdown();
+							tool.State = ToolState.Normal;
+						}
+						band.Visible = false;
+						flag = true;
+						break;
+					}
+				}
+			}
+		}
+		/// <summary>
+		/// Climbs through ParentBand.OwnerTool until a band without an owner tool is reached; the
+		/// recursion depth equals the nesting depth.
+		/// </summary>
+		internal Tool GetRootTool(Tool tlReference)
+		{
+			if (tlReference.ParentBand == null)
+			{
+				return tlReference;
+			}
+			if (tlReference.ParentBand.OwnerTool == null)
+			{
+				return tlReference;
+			}
+			return this.GetRootTool(tlReference.ParentBand.OwnerTool);
+		}
+		internal void EnterNavigation(Band band)
+		{
+			// Only the first entry records the focused control, so re-entering keeps the control
+			// that had focus before navigation began.
+			if (this.lastHostControl == null)
+			{
+				this.lastHostControl = this.GetFocusedControl();
+			}
+			this.IsCustomizing3 = true;
+			if (band == null)
+			{
+				// With no band given, Bands must not be empty.
+				this.activeBand = this.ToolbarManager.Bands[0];
+			}
+			else
+			{
+				this.activeBand = band;
+			}
+			// A band with no tools cancels navigation before any state is touched.
+			if (this.activeBand.Tools.Count <= 0)
+			{
+				this.IsCustomizing3 = false;
+				return;
+			}
+			if (this.activeTool == null)
+			{
+				// In any other band state no tool is activated, and activeTool stays null.
+				if (this.activeBand.State == PaneContentKind.Normal)
+				{
+					this.activeTool = this.activeBand.Tools[0];
+					this.activeTool.State = ToolState.Raised;
+					this.ToolbarManager.ActiveToolInternal = this.activeTool;
+					this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
+				}
+			}
+			else
+			{
+				if (this.activeTool.ParentBand != this.activeBand)
+				{
+					// A tool whose sub band is open keeps its state when it stops being the active
+					// tool.
+					if (!this.activeTool.ToolSubBandDisplayed)
+					{
+						this.activeTool.State = ToolState.Normal;
+					}
+					this.activeTool = this.activeBand.Tools[0];
+				}
+				this.ToolbarManager.ActiveToolInternal = this.activeTool;
+				this.activeTool.State = ToolState.Raised;
+				this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
+			}
+			this.activeBand.hasFocus = true;
+			this.activeBand.RaiseGotFocus();
+			if (this.activeTool != null)
+			{
+				this.activeTool.InvokeGotFocus();
+			}
+			this.SetCapture(true);
+		}
+		internal void LeaveNavigation()
+		{
+			this.IsCustomizing3 = false;
+			if (this.activeTool != null)
+			{
+				this.activeTool.State = ToolState.Normal;
+				this.activeTool.InvokeLostFocus();
+				this.activeTool = null;
+			}
+			if (this.activeBand != null)
+			{
+				this.activeBand.hasFocus = false;
+				this.activeBand.State = PaneContentKind.Normal;
+				this.activeBand.RaiseLostFocus();
+				this.activeBand = null;
+			}
+			// While IsCustomizing2 is set, the active tool, capture and popups are left for
+			// ResetNavigation.
+			if (this.IsCustomizing2)
+			{
+				return;
+			}
+			this.ToolbarManager.ActiveToolInternal = null;
+			this.SetCapture(false);
+			this.HideOpenPopups();
+		}
+		internal void SaveFocus()
+		{
+			this.lastHostControl = this.GetFocusedControl();
+		}
+		internal void RestoreFocus()
+		{
+			// Focus falls back in order: the saved control, then a visible customization form,
+			// then the next tab stop in the host. If none of these works, focus is cleared with a
+			// null window handle.
+			bool flag = false;
+			if (this.lastHostControl != null && !this.lastHostControl.IsDisposed && !this.lastHostControl.Disposing)
+			{
+				flag = this.lastHostControl.Focus();
+			}
+			if (!flag)
+			{
+				if (this.toolbarManager.CustomizationForm != null && this.toolbarManager.CustomizationForm.Visible)
+				{
+					((Control)this.toolbarManager.CustomizationForm).Focus();
+				}
+				else if (this.hostControl != null && !flag)
+				{
+					flag = this.hostControl.SelectNextControl(this.hostControl, true, false, true, true);
+					if (!flag)
+					{
+						NativeMethods2.SetFocus(IntPtr.Zero);
+					}
+				}
+			}
+			// The saved control is always dropped so a stale one is never refocused.
+			this.lastHostControl = null;
+		}
+		internal Point GetDockedBandLocation(Point pt, DockableBand band)
+		{
+			Point empty = Point.Empty;
+			if (band == null)
+			{
+				return empty;
+			}
+			// num is the width of one side border and num2 is the caption plus top border.
+			// Example: Width 816, ClientSize.Width 800, Height 639, ClientSize.Height 600 give num
+			// 8 and num2 39-8 = 31.
+			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
+			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
+			Point point;
+			// A control with no parent already has its Location in screen coordinates.
+			if (this.hostControl.Parent == null)
+			{
+				point = this.hostControl.Location;
+			}
+			else if (this.hostControl is Form)
+			{
+				point = this.hostControl.Parent.PointToScreen(Point.Empty);
+				point.X += this.hostControl.Location.X;
+				point.Y += this.hostControl.Location.Y;
+			}
+			else if (this.hostControl.TopLevelControl != null)
+			{
+				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
+				// Walks up to the top-level control, adding each control's location and borders;
+				// the top-level control itself is excluded because PointToScreen already covers
+				// it.
+				for (Control control = this.hostControl; control != null; control = control.Parent)
+				{
+					if (control == this.hostControl.TopLevelControl)
+					{
+						break;
+					}
+					point.X += control.Location.X;
+					point.Y += control.Location.Y;
+					num += (control.Width - control.ClientSize.Width) / 2;
+					num2 += control.Height - control.ClientSize.Height - (control.Width - control.ClientSize.Width) / 2;
+				}
+			}
+			else
+			{
+				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
+			}
+			switch (band.DockingArea)
+			{
+			// A floating window's Location is already on screen, so only pt is added. An unknown
+			// docking area, a missing window or a missing dock all return Point.Empty.
+			case DockAreaTypes.Floating:
+			{
+				FloatingWindow floatingWindow = this.FindFloatingForm(band);
+				if (floatingWindow != null)
+				{
+					empty.X = floatingWindow.Location.X + pt.X;
+					empty.Y = floatingWindow.Location.Y + pt.Y;
+				}
+				break;
+			}
+			case DockAreaTypes.Top:
+			case DockAreaTypes.Right:
+			case DockAreaTypes.Bottom:
+			case DockAreaTypes.Left:
+			{
+				Dock dock = this.GetDock(band.DockingArea);
+				if (dock != null)
+				{
+					empty.X = dock.Location.X + pt.X + point.X + num;
+					empty.Y = dock.Location.Y + pt.Y + point.Y + num2;
+				}
+				break;
+			}
+			}
+			return empty;
+		}
+		internal Point GetPopupBandLocation(Point pt, PopupBand band)
+		{
+			Point empty = Point.Empty;
+			if (band == null)
+			{
+				return empty;
+			}
+			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
+			Point point;
+			if (this.hostControl.Parent == null)
+			{
+				point = this.hostControl.Location;
+			}
+			else if (this.hostControl is Form)
+			{
+				point = this.hostControl.Parent.PointToScreen(Point.Empty);
+				point.X += this.hostControl.Location.X;
+				point.Y += this.hostControl.Location.Y;
+			}
+			else if (this.hostControl.TopLevelControl != null)
+			{
+				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
+				for (Control control = this.hostControl; control != null; control = control.Parent)
+				{
+					if (control == this.hostControl.TopLevelControl)
+					{
+						break;
+					}
+					point.X += control.Location.X;
+					point.Y += control.Location.Y;
+				}
+			}
+			else
+			{
+				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
+			}
+			// The result uses only the popup form's screen location plus pt; it is Point.Empty
+			// when no form is found for the band.
+			PopupForm popupForm = this.FindPopupForm(band);
+			if (popupForm != null)
+			{
+				empty.X = popupForm.Location.X + pt.X;
+				empty.Y = popupForm.Location.Y + pt.Y;
+			}
+			return empty;
+		}
+		internal Point GetDockedBandOffset(Point pt, DockableBand band)
+		{
+			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
+			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
+			Point empty = Point.Empty;
+			if (band == null)
+			{
+				return empty;
+			}
+			Point point;
+			if (this.hostControl.Parent == null)
+			{
+				point = this.hostControl.Location;
+			}
+			else if (this.hostControl.TopLevelControl != null)
+			{
+				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
+				for (Control control = this.hostControl; control != null; control = control.Parent)
+				{
+					if (control == this.hostControl.TopLevelControl)
+					{
+						break;
+					}
+					point.X += control.Location.X;
+					point.Y += control.Location.Y;
+				}
+			}
+			else
+			{
+				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
+			}
+			switch (band.DockingArea)
+			{
+			case DockAreaTypes.Floating:
+			{
+				FloatingWindow floatingWindow = this.FindFloatingForm(band);
+				if (floatingWindow != null)
+				{
+					// Converts pt into host-relative coordinates by removing the host's screen
+					// origin and border sizes.
+					empty.X = pt.X + floatingWindow.Location.X - point.X - num;
+					empty.Y = pt.Y + floatingWindow.Location.Y - point.Y - num2;
+				}
+				break;
+			}
+			case DockAreaTypes.Top:
+			case DockAreaTypes.Right:
+			case DockAreaTypes.Bottom:
+			case DockAreaTypes.Left:
+			{
+				Dock dock = this.GetDock(band.DockingArea);
+				if (dock != null)
+				{
+					empty.X = pt.X + dock.Location.X;
+					empty.Y = pt.Y + dock.Location.Y;
+				}
+				break;
+			}
+			}
+			return empty;
+		}
+		internal Point GetPopupBandOffset(Point pt, PopupBand band)
+		{
+			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
+			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
+			Point empty = Point.Empty;
+			if (band == null)
+			{
+				return empty;
+			}
+			Point point;
+			if (this.hostControl.Parent == null)
+			{
+				point = this.hostControl.Location;
+			}
+			else if (this.hostControl.TopLevelControl != null)
+			{
+				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
+				for (Control control = this.hostControl; control != null; control = control.Parent)
+				{
+					if (control == this.hostControl.TopLevelControl)
+					{
+						break;
+					}
+					point.X += control.Location.X;
+					point.Y += control.Location.Y;
+				}
+			}
+			else
+			{
+				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
+			}
+			PopupForm popupForm = this.FindPopupForm(band);
+			if (popupForm != null)
+			{
+				empty.X = pt.X + popupForm.Location.X - point.X - num;
+				empty.Y = pt.Y + popupForm.Location.Y - point.Y - num2;
+			}
+			return empty;
+		}
+		internal Point GetDockedBandReverseOffset(Point pt, DockableBand band)
+		{
+			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
+			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
+			Point empty = Point.Empty;
+			if (band == null)
+			{
+				return empty;
+			}
+			Point point;
+			if (this.hostControl.Parent == null)
+			{
+				point = this.hostControl.Location;
+			}
+			else if (this.hostControl is Form)
+			{
+				point = this.hostControl.Parent.PointToScreen(Point.Empty);
+				point.X += this.hostControl.Location.X;
+				point.Y += this.hostControl.Location.Y;
+			}
+			else if (this.hostControl.TopLevelControl != null)
+			{
+				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
+				for (Control control = this.hostControl; control != null; control = control.Parent)
+				{
+					if (control == this.hostControl.TopLevelControl)
+					{
+						break;
+					}
+					point.X += control.Location.X;
+					point.Y += control.Location.Y;
+				}
+			}
+			else
+			{
+				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
+			}
+			switch (band.DockingArea)
+			{
+			case DockAreaTypes.Floating:
+			{
+				FloatingWindow floatingWindow = this.FindFloatingForm(band);
+				if (floatingWindow != null)
+				{
+					// This is the exact inverse of the floating case in GetDockedBandOffset.
+					// Example: window X 300, host origin X 100, border 8; an offset of 10 becomes
+					// 10+300-100-8 = 202, and 202 reverses to 202-300+100+8 = 10.
+					empty.X = pt.X - (floatingWindow.Location.X - point.X) + num;
+					empty.Y = pt.Y - (floatingWindow.Location.Y - point.Y) + num2;
+				}
+				break;
+			}
+			case DockAreaTypes.Top:
+			case DockAreaTypes.Right:
+			case DockAreaTypes.Bottom:
+			case DockAreaTypes.Left:
+			{
+				Dock dock = this.GetDock(band.DockingArea);
+				if (dock != null)
+				{
+					// Subtracting the dock location undoes the docked case of GetDockedBandOffset.
+					empty.X = pt.X - dock.Location.X;
+					empty.Y = pt.Y - dock.Location.Y;
+				}
+				break;
+			}
+			}
+			return empty;
+		}
+	}
+}

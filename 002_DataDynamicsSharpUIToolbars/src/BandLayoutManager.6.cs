@@ -1,0 +1,1218 @@
+using System.Drawing;
+using System.Windows.Forms;
+using System.ComponentModel.Design;
+using System.Collections;
+using Dock = DataDynamics.SharpUI.Toolbars.Dock;
+using DataDynamics.SharpUI;
+using System.Security.Permissions;
+
+namespace DataDynamics.SharpUI.Toolbars
+{
+	internal partial class BandLayoutManager : CollectionBase
+	{
+		/// <summary>
+		/// Processes one mouse move over a band or its host control. ptParentCoord is compared with
+		/// dragStartPoint, and ptHitTest is in band coordinates. It returns true when a band or
+		/// tool state changed and needs repainting, and also after a tool drag completes. The early
+		/// exits return false and skip the mouse-move dispatch and the cursor update at the end.
+		/// </summary>
+		internal bool ProcessHitTest(Band band, Point ptParentCoord, Control ctrl, Point ptHitTest)
+		{
+			if (SkipNextHitTest)
+			{
+				SkipNextHitTest = false;
+				return false;
+			}
+			// With tracking off, only popup bands and a drag already in progress are still
+			// processed.
+			if (!IsTrackingEnabled)
+			{
+				if (!(band is PopupBand) && !isDragging2)
+					return false;
+			}
+			// A tool that holds input focus keeps the mouse, so no hot-tracking or enter and leave
+			// events are raised.
+			if (activeTool != null && activeTool.HasInputFocusTool)
+				return false;
+			Cursor c = Cursor.Current;
+			// savedCursor is updated only when switching to the help cursor. This keeps it from
+			// being overwritten with the help cursor itself.
+			if (toolbarManager.CurrentMode == CurrentModeTypes.WhatsThisHelp && c != Cursors.Help)
+			{
+				savedCursor = c;
+				c = Cursors.Help;
+			}
+			bool add;
+			// In design or customize mode, moves over the visible popup menu or popup toolbar
+			// still hot-track as normal. Any other band is handled as a drag target, in which case
+			// add is true.
+			if (IsDesignTime || IsCustomizing)
+			{
+				if (popupMenu != null && popupMenu.Visible && band == popupMenu)
+					add = false;
+				else if (popupToolbar != null && popupToolbar.Visible)
+					add = !(band == popupToolbar);
+				else
+					add = true;
+			}
+			else
+				add = false;
+			bool bAdd = add;
+			// Indicates the mouse is pressed.
+			bool bPressed = dropIndicatorVisible;
+			// Indicates whether state changed at all.
+			bool bStateChanged = false;
+			// The tool that mouse is over.
+			Tool curtl = null;
+			// Hit test results from the toolbar.
+			BandHitTestValues whatHit = BandHitTestValues.Nothing;
+
+			if (band != null)
+			{
+				bool bbandok = false;
+				// While IsCustomizing3 is set with an active tool, only the tool's own band, or a
+				// band reached by walking OwnerTool.ParentBand upward, is hit-tested. Other bands
+				// leave the open menu chain alone. The walk stops at a band with no OwnerTool.
+				if (IsCustomizing3 && activeTool != null)
+				{
+					if (activeTool.ParentBand == band)
+						bbandok = true;
+					else
+					{
+						Band Ban2 = null;
+						if (activeTool.ParentBand.OwnerTool != null)
+							Ban2 = activeTool.ParentBand.OwnerTool.ParentBand;
+						while (Ban2 != null)
+						{
+							if (Ban2 == band)
+							{
+								bbandok = true;
+								break;
+							}
+							else if (Ban2.OwnerTool != null)
+								Ban2 = Ban2.OwnerTool.ParentBand;
+							else
+								break;
+						}
+					}
+				}
+				else
+					bbandok = true;
+				if (bbandok)
+				{
+					// On moving to another band, the previous band loses any transient hot or
+					// pressed state. Normal, Selected and the more-tools pressed or dropped states
+					// are kept so that an open dropdown survives.
+					if (activeBand2 != null && band != activeBand2)
+					{
+						if (activeBand2.State != PaneContentKind.Normal &&
+							activeBand2.State != PaneContentKind.MoreToolsPressed &&
+							activeBand2.State != PaneContentKind.MoreToolsDropped &&
+							activeBand2.State != PaneContentKind.Selected)
+							activeBand2.State = PaneContentKind.Normal;
+					}
+
+					// See what the toolbar is reporting that it is over.
+					whatHit = band.HitTestInternal(ptHitTest, ref curtl);
+					// Enter and leave events fire before any state changes below. activeTool is
+					// not cleared here.
+					if (curtl == null)
+					{
+						if (activeTool != null)
+							activeTool.InvokeMouseLeave();
+					}
+					else if (curtl != activeTool)
+					{
+						if (activeTool != null)
+							activeTool.InvokeMouseLeave();
+						curtl.InvokeMouseEnter();
+					}
+
+					if (!bAdd)
+					{
+						// While pressed, a pressed MDI button reverts to hot when the pointer
+						// leaves it and is pressed again when the pointer returns. These paths
+						// return false at once, skipping the cursor update and the mouse-move
+						// dispatch.
+						if (bPressed)
+						{
+							if (band.State == PaneContentKind.MdiClosePressed && whatHit != BandHitTestValues.MdiClose)
+							{
+								band.State = PaneContentKind.MdiCloseHot;
+								return false;
+							}
+							if (whatHit == BandHitTestValues.MdiClose && band.State == PaneContentKind.MdiCloseHot)
+							{
+								band.State = PaneContentKind.MdiClosePressed;
+								return false;
+							}
+							if (band.State == PaneContentKind.MdiRestorePressed && whatHit != BandHitTestValues.MdiMaxRestore)
+							{
+								band.State = PaneContentKind.MdiRestoreHot;
+								return false;
+							}
+							if (whatHit == BandHitTestValues.MdiMaxRestore && band.State == PaneContentKind.MdiRestoreHot)
+							{
+								band.State = PaneContentKind.MdiRestorePressed;
+								return false;
+							}
+							if (band.State == PaneContentKind.MdiMinimizePressed && whatHit != BandHitTestValues.MdiMinimize)
+							{
+								band.State = PaneContentKind.MdiMinimizeHot;
+								return false;
+							}
+							if (whatHit == BandHitTestValues.MdiMinimize && band.State == PaneContentKind.MdiMinimizeHot)
+							{
+								band.State = PaneContentKind.MdiMinimizePressed;
+								return false;
+							}
+							if (whatHit == BandHitTestValues.ExpandMenu)
+							{
+								if (band.State != PaneContentKind.ExpandMenuPressed)
+								{
+									ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("ExpandMenu", "Expand"), "");
+									band.State = PaneContentKind.ExpandMenuPressed;
+									bStateChanged = true;
+								}
+							}
+							else if (band.State == PaneContentKind.ExpandMenuPressed)
+							{
+								band.State = PaneContentKind.Normal;
+								bStateChanged = true;
+							}
+						}
+						else
+						{
+							switch (whatHit)
+							{
+								case BandHitTestValues.MoreTools:
+									if (band.State != PaneContentKind.MoreToolsHot)
+									{
+										if (IsCustomizing2)
+										{
+											// With a dropdown open from this band, hovering the
+											// more-tools area swaps that dropdown for the band's
+											// full options menu, and menuState becomes FullMenu.
+											if (menuState == ToolbarDisplayMode.Dropdown && DropdownTool != null && DropdownTool.ParentBand == band)
+											{
+												BeginDropdown(DropdownTool, null);
+												activeTool = null;
+												band.State = PaneContentKind.MoreToolsDropped;
+												BeginToolOpen(null, band.MoreToolsArea);
+												menuState = ToolbarDisplayMode.FullMenu;
+												return bStateChanged;
+											}
+											break;
+										}
+										ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("ToolbarOptions", "Toolbar Options"), "");
+										// Outside IsCustomizing3 the area hot-tracks with a hover
+										// timer. Inside it, only the active band turns hot and
+										// releases its active tool.
+										if (!IsCustomizing3)
+										{
+											band.State = PaneContentKind.MoreToolsHot;
+											EndBandHover();
+											BeginBandHover(band, ctrl.RectangleToScreen(band.MoreToolsArea));
+										}
+										else if (activeBand == band)
+										{
+											band.State = PaneContentKind.MoreToolsHot;
+											if (activeTool != null)
+											{
+												activeTool.State = ToolState.Normal;
+												activeTool = null;
+											}
+										}
+										bStateChanged = true;
+									}
+									else if (!IsCustomizing3)
+									{
+										EndBandHover();
+										BeginBandHover(band, ctrl.RectangleToScreen(band.MoreToolsArea));
+									}
+									break;
+								case BandHitTestValues.MdiClose:
+									// The MDI buttons ignore hovering while IsCustomizing2 is set.
+									if (band.State != PaneContentKind.MdiCloseHot && band.State != PaneContentKind.MdiClosePressed)
+									{
+										if (!IsCustomizing2)
+										{
+											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("CloseMdiChild", "Close Window"), "");
+											band.State = PaneContentKind.MdiCloseHot;
+											if (!IsCustomizing3)
+												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiCloseArea));
+											bStateChanged = true;
+										}
+									}
+									else if (!IsCustomizing3)
+									{
+										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiCloseArea));
+									}
+									break;
+								case BandHitTestValues.MdiMaxRestore:
+									if (band.State != PaneContentKind.MdiRestoreHot && band.State != PaneContentKind.MdiRestorePressed)
+									{
+										if (!IsCustomizing2)
+										{
+											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("RestoreMdiChild", "Restore Window"), "");
+											band.State = PaneContentKind.MdiRestoreHot;
+											if (!IsCustomizing3)
+												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiRestoreArea));
+											bStateChanged = true;
+										}
+									}
+									else if (!IsCustomizing3)
+									{
+										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiRestoreArea));
+									}
+									break;
+								case BandHitTestValues.MdiMinimize:
+									if (band.State != PaneContentKind.MdiMinimizeHot && band.State != PaneContentKind.MdiMinimizePressed)
+									{
+										if (!IsCustomizing2)
+										{
+											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("MinimizeMdiChild", "Minimize Window"), "");
+											band.State = PaneContentKind.MdiMinimizeHot;
+											if (!IsCustomizing3)
+												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiMinArea));
+											bStateChanged = true;
+										}
+									}
+									else if (!IsCustomizing3)
+									{
+										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiMinArea));
+									}
+									break;
+								case BandHitTestValues.GrabHandle:
+									if (band.State != PaneContentKind.GrabHandleHot)
+									{
+										band.State = PaneContentKind.GrabHandleHot;
+										bStateChanged = true;
+										BeginBandHover(band, ctrl.RectangleToScreen(band.GrabHandleArea));
+									}
+									break;
+								case BandHitTestValues.ExpandMenu:
+									if (band.State != PaneContentKind.ExpandMenuHot)
+									{
+										ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("ExpandMenu", "Expand"), "");
+										band.State = PaneContentKind.ExpandMenuHot;
+										bStateChanged = true;
+										BeginBandHover(band, ctrl.RectangleToScreen(band.MoreToolsArea));
+									}
+									break;
+								case BandHitTestValues.Border:
+								case BandHitTestValues.Nothing:
+									// `band as DockableBand` gives null for other band types.
+									if (band.State == PaneContentKind.MoreToolsDropped)
+										BeginDropdown(null, band as DockableBand);
+									break;
+								case BandHitTestValues.ScrollUp:
+								case BandHitTestValues.ScrollDown:
+									// Scrolling starts only when the timer is idle, so repeated
+									// moves over the arrow do not restart it.
+									if (!scrollTimer.Enabled)
+										BeginMenuScroll(band as PopupMenu, whatHit == BandHitTestValues.ScrollUp);
+									break;
+								default:
+									if (band.State == PaneContentKind.MoreToolsPressed || band.State == PaneContentKind.MoreToolsDropped)
+									{
+										BeginDropdown(null, band as DockableBand);
+									}
+									else if (band.State != PaneContentKind.Normal)
+									{
+										band.State = PaneContentKind.Normal;
+										bStateChanged = true;
+									}
+									break;
+							}
+						}
+					}
+				}
+			}
+			else if (activeTool != null)
+			{
+				activeTool.InvokeMouseLeave();
+			}
+
+			if (bPressed)
+			{
+				if (bAdd)
+				{
+					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (IsCustomizing2 && isDragging2))
+					{
+						// A drag starts only once the pointer has moved from dragStartPoint, and
+						// even one pixel is enough. For example, a start of (10,5) and a current
+						// point of (10,5) give offsets (0,0) and return false, while (11,5) gives
+						// (-1,0) and starts the drag.
+						if (!isDragging2)
+						{
+							int num1 = (dragStartPoint.X - ptParentCoord.X);
+							int num2 = (dragStartPoint.Y - ptParentCoord.Y);
+							if ((num1 == 0) && (num2 == 0))
+								return false;
+							isDragging2 = true;
+							dragCommitted = true;
+						}
+						// The drag object is created once per drag and cleared when the drag ends.
+						if (dragObject == null)
+							dragObject = new TbmDragObject(activeTool);
+						// Control.MousePosition is in screen coordinates, unlike ptParentCoord.
+						Point p = Control.MousePosition;
+
+						IToolDragHandler i = null;
+						if (ctrl != null && ctrl is IToolDragHandler)
+						{
+							i = ctrl as IToolDragHandler;
+						}
+						DragDropEffects fx = HandleDragOver(p, dragObject, i);
+						Cursor obj1;
+						// The cursor comes from the drag handler when the host provides one. A
+						// null cursor keeps the current one.
+						if (isDragging2)
+						{
+							if (i != null)
+								obj1 = i.GetDragCursor(fx);
+							else
+								obj1 = Dock.ToolDropCursor;
+						}
+						else
+						{
+							obj1 = savedCursor;
+						}
+
+						if (obj1 != null)
+						{
+							c = obj1;
+						}
+					}
+					else if (!isDragging2)
+					{
+						// Outside the customization form, the host control runs the tool drag
+						// itself, and the resulting effects decide whether the tool is removed.
+						int num1 = (dragStartPoint.X - ptParentCoord.X);
+						int num2 = (dragStartPoint.Y - ptParentCoord.Y);
+						if ((num1 == 0) && (num2 == 0))
+							return false;
+						isDragging2 = true;
+
+						if (activeTool != null)
+						{
+							Band band3 = activeTool.ParentBand;
+							DragDropEffects dragDropEffects1 = DragDropEffects.Move;
+							dragDropEffects1 |= DragDropEffects.Copy | DragDropEffects.Scroll;
+
+							if (ctrl is Dock)
+							{
+								dragDropEffects1 = ((Dock)ctrl).DoDragTool(activeTool);
+							}
+							else if (ctrl is PopupForm)
+							{
+								dragDropEffects1 = ((PopupForm)ctrl).cqg(activeTool);
+							}
+							else if (ctrl is FloatingWindow)
+							{
+								dragDropEffects1 = ((FloatingWindow)ctrl).bmn(activeTool);
+							}
+							else
+								return false;
+
+							if (Control.MouseButtons != MouseButtons.None)
+								isDragging2 = false;
+
+							// A tool dropped nowhere without the Ctrl key is removed.
+							if ((dragDropEffects1 == DragDropEffects.None) && ((Control.ModifierKeys & Keys.Control) == 0))
+							{
+								Tool tool1 = activeTool;
+								if (tool1 != null)
+								{
+									Band band4 = tool1.ParentBand;
+									// The tool is removed only if it is still in band3, the band
+									// captured before the drag ran. A drop that moved it elsewhere
+									// leaves it alone. The removal is grouped in a designer
+									// transaction when one is returned, and still happens when
+									// none is.
+									if (band4 != null && band3.Tools.Contains(tool1))
+									{
+										DesignerTransaction dt1 = BeginDesignerTransaction();
+										NotifyBandChanging(band4);
+										band3.Tools.Remove(tool1);
+										band3.Invalidate();
+										toolbarManager.DestroyDesignComponent(tool1);
+										NotifyBandChanged(band4);
+
+										if (dt1 != null)
+										{
+											dt1.Commit();
+											dt1 = null;
+										}
+										// An empty target and index -1 record the move as a
+										// removal.
+										toolbarManager.RecordToolMove(tool1.Name, "", -1, ToolbarFeature.SubBand);
+									}
+								}
+							}
+
+							// Drag teardown hides the drop indicator, clears both drag flags and
+							// restores the saved cursor.
+							ShowDropIndicator(ctrl as IToolDragHandler, null, null, false);
+							((IToolDragHandler)ctrl).IsDragging = false;
+							c = savedCursor;
+							dragObject = null;
+							dropIndicatorVisible = false;
+							isDragging2 = false;
+
+							// At run time, customize mode ends after a single drag. At design time
+							// it stays active.
+							if (!IsDesignTime)
+							{
+								toolbarManager.CurrentMode = CurrentModeTypes.Normal;
+							}
+							// This returns true even when bStateChanged was never set, because the
+							// drag itself changed the layout.
+							return true;
+						}
+					}
+				}
+				else if (IsCustomizing2)
+				{
+					// While a button is held in menu mode, moving off any tool closes a hot tool
+					// that has no open sub band. Moving over the expand area of a band whose
+					// active tool has its sub band displayed closes that sub band.
+					if (curtl == null || DropdownTool == curtl)
+					{
+						if (band == null)
+						{
+							if (activeTool != null && !activeTool.ToolSubBandDisplayed && activeTool.State != ToolState.Normal)
+							{
+								activeTool.State = ToolState.Normal;
+								activeTool = null;
+								bStateChanged = true;
+							}
+						}
+						else if (whatHit == BandHitTestValues.ExpandMenu && activeTool != null &&
+							activeTool.ParentBand == band && activeTool.ToolSubBandDisplayed)
+						{
+							BeginDropdown(activeTool, null);
+							if (activeTool.State != ToolState.Normal)
+							{
+								activeTool.State = ToolState.Normal;
+								activeTool = null;
+								bStateChanged = true;
+							}
+						}
+					}
+					else if (curtl.ParentBand == DockedBand)
+					{
+						// On the docked menu bar, a tool without a sub band only turns raised. A
+						// tool with one replaces the current dropdown and opens its own.
+						if (!curtl.ToolHasSubBand)
+						{
+							ResetNavigation();
+							if (dismissTimer.Enabled)
+							{
+								dismissTimer.Stop();
+							}
+							if (curtl.Enabled)
+							{
+								activeTool = curtl;
+								activeTool.State = ToolState.Raised;
+							}
+							dropIndicatorVisible = false;
+						}
+						else
+						{
+							if (band is DockableBand)
+							{
+								if (DropdownTool != null)
+									DropdownTool.HideDropdown();
+							}
+							else if (DropdownTool != null)
+							{
+								BeginDropdown(DropdownTool, null);
+							}
+							DropdownTool = curtl;
+							DockedBand = curtl.ParentBand as DockableBand;
+							activeTool = curtl;
+							activeTool.State = ToolState.SubBandDisplayed;
+							// With adaptive menus, the sub menu opens in full only when the
+							// dismiss timer is not running.
+							if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
+							{
+								((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+							}
+							activeTool.ShowDropdownAnimated(false);
+							menuState = ToolbarDisplayMode.Dropdown;
+							bStateChanged = true;
+						}
+					}
+					else if (curtl.ParentBand is PopupBand)
+					{
+						// Only the first tool found with its sub band open is handled. If it is
+						// another tool, its sub band is closed. If it is this tool, its state is
+						// made SubBandDisplayed.
+						for (int num3 = curtl.ParentBand.Tools.Count, num4 = 0; num4 < num3; num4++)
+						{
+							Tool tlInc = curtl.ParentBand.Tools[num4];
+							if (tlInc.ToolSubBandDisplayed == true)
+							{
+								if (tlInc != curtl)
+								{
+									BeginDropdown(tlInc, null);
+									tlInc.State = ToolState.Normal;
+									break;
+								}
+								else
+								{
+									if (tlInc.State == ToolState.SubBandDisplayed)
+										break;
+									tlInc.State = ToolState.SubBandDisplayed;
+									break;
+								}
+							}
+						}
+						if (activeTool != null && curtl != activeTool && !activeTool.ToolSubBandDisplayed)
+						{
+							activeTool.State = ToolState.Normal;
+							bStateChanged = true;
+						}
+						if (activeTool != curtl)
+						{
+							activeTool = curtl;
+						}
+						if (activeTool.Enabled)
+						{
+							if (activeTool.ToolHasSubBand)
+							{
+								// A pending open for a different tool is cancelled, except for
+								// doubleClickTool. A new open is started only when the timer is
+								// idle.
+								if (hoverTimer2.Enabled && activeTool != doubleClickTool)
+								{
+									CancelToolOpen();
+								}
+								if (!hoverTimer2.Enabled)
+								{
+									Rectangle rc = Rectangle.Empty;
+									rc.Location = activeTool.Location;
+									rc.Size = activeTool.Size;
+									rc = ctrl.RectangleToScreen(rc);
+									BeginToolOpen(activeTool, rc);
+								}
+							}
+							activeTool.State = ToolState.Raised;
+							bStateChanged = true;
+						}
+					}
+				}
+				else if (activeTool != null)
+				{
+					// A pressed tool shows Sunken while the pointer is over it and SunkenAway once
+					// the pointer moves off it.
+					if (curtl == activeTool)
+						activeTool.State = ToolState.Sunken;
+					else
+						activeTool.State = ToolState.SunkenAway;
+					bStateChanged = true;
+				}
+			}
+			else if (!bAdd)
+			{
+				if (IsCustomizing2)
+				{
+					if (curtl == null)
+					{
+						if (band == null)
+						{
+							if (IsCustomizing3 == false && activeTool != null)
+							{
+								if (this.activeTool.ToolSubBandDisplayed == false)
+								{
+									if (this.activeTool.State != ToolState.Normal)
+									{
+										this.activeTool.State = ToolState.Normal;
+										activeTool = null;
+										bStateChanged = true;
+									}
+								}
+							}
+							// The cursor is not restored in What's This help mode.
+							if (c != Cursors.Default && toolbarManager.CurrentMode != CurrentModeTypes.WhatsThisHelp)
+							{
+								c = savedCursor;
+							}
+						}
+						else
+						{
+							if (IsCustomizing3 == false)
+							{
+								if (this.activeTool != null && activeTool.ParentBand == band)
+								{
+									if (this.activeTool.ToolSubBandDisplayed == true)
+									{
+										BeginDropdown(activeTool, null);
+										if (whatHit == BandHitTestValues.ExpandMenu)
+										{
+											if (this.activeTool.State != ToolState.Normal)
+											{
+												this.activeTool.State = ToolState.Normal;
+												activeTool = null;
+												bStateChanged = true;
+											}
+										}
+									}
+									else
+									{
+										if (this.activeTool.State != ToolState.Normal)
+										{
+											this.activeTool.State = ToolState.Normal;
+											activeTool = null;
+											bStateChanged = true;
+										}
+									}
+								}
+
+								if (whatHit == BandHitTestValues.GrabHandle)
+								{
+									// savedCursor is updated only when switching to SizeAll. This
+									// keeps it from being overwritten with SizeAll itself.
+									if (c != Cursors.SizeAll)
+									{
+										savedCursor = c;
+										c = Cursors.SizeAll;
+									}
+								}
+								else
+								{
+									if (c != Cursors.Default && toolbarManager.CurrentMode != CurrentModeTypes.WhatsThisHelp)
+									{
+										c = savedCursor;
+									}
+								}
+							}
+						}
+					}
+					else if (DropdownTool == curtl)
+					{
+						if (this.activeTool != null && this.activeTool != this.DropdownTool)
+						{
+							if (activeTool.State == ToolState.SubBandDisplayed)
+								BeginDropdown(activeTool, null);
+							else
+							{
+								activeTool.State = ToolState.Normal;
+								activeTool = null;
+								bStateChanged = true;
+							}
+						}
+					}
+					else if (DropdownTool != null && curtl.ParentBand == DropdownTool.ParentBand)
+					{
+						// Hovering a sibling of the open dropdown tool moves the menu to it,
+						// unless the active tool holds input focus.
+						if (curtl.Enabled == true && !(activeTool != null && activeTool.HasInputFocusTool))
+						{
+							if (curtl.ToolHasSubBand == false)
+							{
+								if (DropdownTool.ToolSubBandDisplayed)
+								{
+									BeginDropdown(DropdownTool, null);
+								}
+								else
+								{
+									ResetNavigation();
+									if (dismissTimer.Enabled == true)
+									{
+										dismissTimer.Stop();
+									}
+								}
+								if (activeTool != curtl)
+								{
+									if (DropdownTool != activeTool)
+									{
+										if (activeTool != null)
+											activeTool.State = ToolState.Normal;
+									}
+									activeTool = curtl;
+								}
+								if (activeTool.State != ToolState.Raised)
+								{
+									activeTool.State = ToolState.Raised;
+								}
+
+								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								{
+									Rectangle rc2 = Rectangle.Empty;
+									rc2.Location = curtl.Location;
+									rc2.Size = curtl.Size;
+									// A spring-sized tool uses its minimum size for the hover
+									// rectangle rather than its stretched size.
+									if (curtl is ISpringSizable)
+									{
+										ISpringSizable dext = (ISpringSizable)curtl;
+										if(dext.IsSpring == true)
+											rc2.Size = dext.MinimumSize;
+									}
+									rc2 = ctrl.RectangleToScreen(rc2);
+									BeginToolHover(curtl, rc2, ctrl);
+								}
+								dropIndicatorVisible = false;
+							}
+							else if (curtl.ParentBand is PopupBand)
+							{
+								BeginDropdown(curtl, null);
+								activeTool = curtl;
+								activeTool.State = ToolState.SubBandDisplayed;
+								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								{
+									Rectangle rc3 = Rectangle.Empty;
+									rc3.Location = curtl.Location;
+									rc3.Size = curtl.Size;
+									if (curtl is ISpringSizable)
+									{
+										ISpringSizable dext = (ISpringSizable)curtl;
+										if(dext.IsSpring == true)
+											rc3.Size = dext.MinimumSize;
+									}
+									rc3 = ctrl.RectangleToScreen(rc3);
+									BeginToolHover(curtl, rc3, ctrl);
+								}
+								if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
+								{
+									((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+								}
+								// The open rectangle uses the tool's full size even for spring
+								// tools.
+								Rectangle rc = Rectangle.Empty;
+								rc.Location = activeTool.Location; 
+								rc.Size = activeTool.Size;
+								rc = ctrl.RectangleToScreen(rc);
+								BeginToolOpen(activeTool, rc);
+							}
+							else
+							{
+								Rectangle rc = Rectangle.Empty;
+								rc.Location = curtl.Location;
+								rc.Size = curtl.Size;
+								if (curtl is ISpringSizable)
+								{
+									ISpringSizable dext = (ISpringSizable)curtl;
+									if(dext.IsSpring == true)
+										rc.Size = dext.MinimumSize;
+								}
+								rc = ctrl.RectangleToScreen(rc);
+
+								// The old dropdown is hidden and reset before the new tool becomes
+								// DropdownTool.
+								DropdownTool.HideDropdown();
+								DropdownTool.State = ToolState.Normal;
+								DropdownTool = curtl;
+								if (activeTool != null && activeTool != curtl)
+								{
+									activeTool.State = ToolState.Normal;
+								}
+								activeTool = curtl;
+								activeTool.State = ToolState.SubBandDisplayed;
+								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								{
+									BeginToolHover(curtl, rc, ctrl);
+								}
+								if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
+								{
+									((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+								}
+								activeTool.ShowDropdownAnimated(false);
+								activeBand = activeTool.SubBand;
+							}
+							bStateChanged = true;
+						}
+					}
+					else if (menuState == ToolbarDisplayMode.FullMenu && DockedBand == curtl.ParentBand)
+					{
+						if (curtl.Enabled == false)
+						{
+							ResetNavigation();
+						}
+						else if (curtl.ToolHasSubBand == true)
+						{
+							activeTool = curtl;
+							DropdownTool = curtl;
+							activeTool.State = ToolState.SubBandDisplayed;
+							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							{
+								Rectangle rc4 = Rectangle.Empty;
+								rc4.Location = curtl.Location;
+								rc4.Size = curtl.Size;
+								if (curtl is ISpringSizable)
+								{
+									ISpringSizable dext = (ISpringSizable)curtl;
+									if(dext.IsSpring == true)
+										rc4.Size = dext.MinimumSize;
+								}
+								rc4 = ctrl.RectangleToScreen(rc4);
+								BeginToolHover(curtl, rc4, ctrl);
+							}
+							Rectangle rc5 = Rectangle.Empty;
+							rc5.Location = curtl.Location;
+							rc5.Size = curtl.Size;
+							rc5 = ctrl.RectangleToScreen(rc5);
+							BeginToolOpen(curtl, rc5);
+							menuState = ToolbarDisplayMode.Dropdown;
+						}
+						else 
+						{
+							if (this.activeTool != curtl)
+							{
+								if (this.activeTool != null)
+									this.activeTool.State = ToolState.Normal;
+								this.activeTool = curtl;
+							}
+							if (this.activeTool.State != ToolState.Raised)
+							{
+								this.activeTool.State = ToolState.Raised;
+							}					
+							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							{
+								Rectangle rc6 = Rectangle.Empty;
+								rc6.Location = curtl.Location;
+								rc6.Size = curtl.Size;
+								if (curtl is ISpringSizable)
+								{
+									ISpringSizable dext = (ISpringSizable)curtl;
+									if(dext.IsSpring == true)
+										rc6.Size = dext.MinimumSize;
+								}
+								rc6 = ctrl.RectangleToScreen(rc6);
+								BeginToolHover(curtl, rc6, ctrl);
+							}
+						}
+					}
+					else if (curtl.ParentBand is PopupBand)
+					{
+						// Reset all other menu tools by traversing
+						// the ToolCollection.
+						for (int num3 = curtl.ParentBand.Tools.Count, num4 = 0; num4 < num3; num4++)
+						{
+							Tool tlInc = curtl.ParentBand.Tools[num4];
+							if (tlInc.ToolSubBandDisplayed == true)
+							{
+								if (tlInc != curtl)
+								{
+									BeginDropdown(tlInc, null);
+									tlInc.State = ToolState.Normal;
+									break;
+								}
+								else
+								{
+									if (tlInc.State == ToolState.SubBandDisplayed)
+										break;
+									tlInc.State = ToolState.SubBandDisplayed;
+									break;
+								}
+							}
+						}
+						if (activeTool != null)
+						{
+							if (curtl != activeTool)
+							{
+								if (!activeTool.ToolSubBandDisplayed)
+								{
+									activeTool.State = ToolState.Normal;
+									bStateChanged = true;
+								}
+							}
+						}
+						if (this.activeTool != curtl)
+						{
+							activeTool = curtl;
+							activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
+						}
+						if (this.activeTool.Enabled)
+						{
+							// Control tools never open their sub band on hover.
+							if (activeTool is ControlTool == false)
+							{
+								if (this.activeTool.ToolHasSubBand && activeTool.ToolSubBandDisplayed == false)
+								{
+									if (hoverTimer2.Enabled == true && activeTool != doubleClickTool)
+									{
+										CancelToolOpen();
+									}
+									if (hoverTimer2.Enabled == false)
+									{
+										Rectangle rc = Rectangle.Empty;
+										rc.Location = activeTool.Location;
+										rc.Size = activeTool.Size;
+										rc = ctrl.RectangleToScreen(rc);
+										BeginToolOpen(activeTool, rc);
+									}
+								}
+							}
+							if (activeTool.ToolSubBandDisplayed == false)
+							{
+								activeTool.State = ToolState.Raised;
+								if (IsCustomizing3 == false && activeTool.HasInputFocusTool == false)
+								{
+									Rectangle rc = Rectangle.Empty;
+									rc.Location = activeTool.Location;
+									rc.Size = activeTool.Size;
+									if (curtl is ISpringSizable)
+									{
+										ISpringSizable dext = (ISpringSizable)curtl;
+										if(dext.IsSpring == true)
+											rc.Size = dext.MinimumSize;
+									}
+									rc = ctrl.RectangleToScreen(rc);
+									BeginToolHover(activeTool, rc, ctrl);
+								}
+								bStateChanged = true;
+							}
+						}
+					}
+				}
+				else
+				{
+					if (curtl == null)
+					{
+						// Leaving all tools ends hover tracking. Leaving the band also hides the
+						// tooltip and releases the active tool.
+						if (IsCustomizing3 == false)
+						{
+							this.EndToolHover();
+							if (band == null)
+							{
+								ToolbarManager.HideToolTip();
+								if (toolbarManager.CurrentMode == CurrentModeTypes.Normal && c != Cursors.Default)
+								{
+									c = savedCursor;
+								}
+								if (activeTool != null)
+								{
+									activeTool.State = ToolState.Normal;
+									activeTool = null;
+									bStateChanged = true;
+								}
+							}
+							else
+							{
+								if (activeTool != null)
+								{
+									activeTool.State = ToolState.Normal;
+									activeTool = null;
+									bStateChanged = true;
+								}
+								// Over the grab handle, the tooltip is hidden and the size-all
+								// cursor is shown.
+								if (whatHit == BandHitTestValues.GrabHandle)
+								{
+									ToolbarManager.HideToolTip();
+									// save savedCursor
+									savedCursor = c;
+									c = Cursors.SizeAll;
+								}
+								else if (whatHit == BandHitTestValues.MoreTools ||
+									whatHit == BandHitTestValues.MdiClose ||
+									whatHit == BandHitTestValues.MdiMaxRestore ||
+									whatHit == BandHitTestValues.MdiMinimize)
+								{
+									if (toolbarManager.CurrentMode == CurrentModeTypes.Normal &&
+										c != Cursors.Default)
+									{
+										c = savedCursor;
+									}
+								}
+								else
+								{
+									ToolbarManager.HideToolTip();
+									if (toolbarManager.CurrentMode == CurrentModeTypes.Normal &&
+										c != Cursors.Default)
+									{
+										c = savedCursor;
+									}
+								}
+							}
+						}
+					}
+					else if (curtl == activeTool)
+					{
+						EndToolHover();
+						if (toolbarManager.CurrentMode == CurrentModeTypes.Normal)
+						{
+							// An edit tool shows its text box cursor, except over its dropdown
+							// part, where the saved cursor is restored.
+							if (curtl is EditTool)
+							{
+								EditTool ht = (EditTool)curtl;
+								if (ht.InvokeHitTest(ptHitTest) == ToolHitTestValues.SubBandArea)
+								{
+									if (c != Cursors.Default)
+									{
+										c = savedCursor;
+									}
+								}
+								else if (c != (ht.TextBoxControl).Cursor)
+								{
+									c = (ht.TextBoxControl).Cursor;
+								}
+							}
+							else if (curtl is ControlTool)
+							{
+								ControlTool ct = (ControlTool)curtl;
+
+								// Use the cursor of the control hosted by the tool.
+								Control cp = ct.Control;
+								if (cp != null && c != cp.Cursor)
+								{
+									c = cp.Cursor;
+								}
+							}
+							else if (c != Cursors.Default)
+							{
+								c = savedCursor;
+							}
+						}
+						if (activeTool.ToolSubBandDisplayed == false)
+						{
+							curtl.State = ToolState.Raised;
+							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							{
+								Rectangle rc7 = Rectangle.Empty;
+								rc7.Location = curtl.Location;
+								rc7.Size = curtl.Size;
+								if (curtl is ISpringSizable)
+								{
+									ISpringSizable dext = (ISpringSizable)curtl;
+									if(dext.IsSpring == true)
+										rc7.Size = dext.MinimumSize;
+								}
+								rc7 = ctrl.RectangleToScreen(rc7);
+								BeginToolHover(curtl, rc7, ctrl);
+							}
+						}
+					}
+					else if (curtl != activeTool)
+					{
+						if (toolbarManager.CurrentMode == CurrentModeTypes.Normal &&
+							c != Cursors.Default)
+						{
+							c = savedCursor;
+						}
+						EndToolHover();
+						if (activeTool != null)
+						{
+							if (activeTool.ToolSubBandDisplayed == true)
+							{
+								BeginDropdown(activeTool, null);
+							}
+						}
+						// Under IsCustomizing3, hot-tracking is limited to tools on activeBand.
+						if (IsCustomizing3 == false || curtl.ParentBand == activeBand)
+						{
+							curtl.State = ToolState.Raised;
+							if (activeTool != null)
+							{
+								activeTool.State = ToolState.Normal;
+							}
+							activeTool = curtl;
+							if (curtl.Command != null)
+							{
+								// The hosted control gets the same tooltip as the toolbar control,
+								// since the pointer can be over either.
+								if (curtl is ControlTool && ((ControlTool)curtl).Control != null)
+								{
+									ToolbarManager.SetToolTipText(((ControlTool)curtl).Control, curtl.Command.Tooltip,
+										curtl.Command.ShortcutDisplayText);
+								}
+								ToolbarManager.SetToolTipText(ctrl, curtl.Command.Tooltip,
+									curtl.Command.ShortcutDisplayText);
+							}
+							else
+							{
+								ToolbarManager.HideToolTip();
+							}
+							bStateChanged = true;
+							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							{
+								Rectangle rc8 = Rectangle.Empty;
+								rc8.Location = curtl.Location;
+								rc8.Size = curtl.Size;
+								if (curtl is ISpringSizable)
+								{
+									ISpringSizable dext = (ISpringSizable)curtl;
+									if(dext.IsSpring == true)
+										rc8.Size = dext.MinimumSize;
+								}
+								rc8 = ctrl.RectangleToScreen(rc8);
+								BeginToolHover(curtl, rc8, ctrl);
+							}
+							else
+							{
+								// When no hover timer is started, the active tool is published
+								// straight away.
+								ToolbarManager.ActiveToolInternal = activeTool;
+							}
+						}
+					}
+				}
+			}
+			else if (whatHit == BandHitTestValues.GrabHandle)
+			{
+				// Save Cursor c in another variable and change c the cursor to SizeAll
+				savedCursor = c;
+				c = Cursors.SizeAll;
+			}
+			else if (toolbarManager.CurrentMode == CurrentModeTypes.Normal)
+			{
+				if (curtl is EditTool)
+				{
+					EditTool ht = (EditTool)curtl;
+					if (ht.InvokeHitTest(ptHitTest) == ToolHitTestValues.SubBandArea)
+					{
+						if (c != Cursors.Default)
+						{
+							c = savedCursor;
+						}
+					}
+					else if (c != (ht.TextBoxControl).Cursor)
+					{
+						c = (ht.TextBoxControl).Cursor;
+					}
+				}
+				else if (curtl is ControlTool)
+				{
+					ControlTool ct = (ControlTool)curtl;
+					Control cp = ct.Control;
+					if (cp != null && c != cp.Cursor)
+					{
+						c = cp.Cursor;
+					}
+				}
+				else if (c != Cursors.Default)
+				{
+					c = savedCursor;
+				}
+			}
+			// Dispatch mouse move messages to the band and the active tool.
+			//
+			if (band != null)
+			{
+				// The click count is 1 and the wheel delta is 0. Tool coordinates are relative to
+				// the tool's location. For example, a point of (50,8) with the tool at (40,2) is
+				// passed as (10,6).
+				band.RaiseMouseMove(Control.MouseButtons, 1, ptHitTest.X, ptHitTest.Y, 0);
+
+				if (activeTool != null)
+				{
+					activeTool.InvokeMouseMove(Control.MouseButtons, 1,
+						ptHitTest.X - activeTool.Location.X,
+						ptHitTest.Y - activeTool.Location.Y, 0);
+				}
+			}
+			// The cursor is assigned only when it differs, so an unchanged move does not reset it.
+			if (c != Cursor.Current)
+			{
+				System.Windows.Forms.Cursor.Current = c;
+			}
+			return bStateChanged;
+		}
+	}
+}

@@ -1,0 +1,16 @@
+using System.Windows.Forms;
+
+namespace DataDynamics.SharpUI.Input
+{
+    #region ProgressCellEditor
+
+    public class ProgressBarCellEditor  
+    {
+        public ProgressBarCellEditor()
+        {
+            
+        }
+    }
+
+    #endregion
+}

@@ -1,0 +1,250 @@
+using System.Drawing;
+using System.Drawing.Drawing2D;
+using System.Drawing.Imaging;
+using System.Drawing;
+using System.Windows.Forms;
+using DataDynamics.InternalClasses;
+using DataDynamics.Shared;
+using DataDynamics.Shared.Native;
+using StringFormat = System.Drawing.StringFormat;
+using BorderStyle = DataDynamics.Shared.BorderStyle;
+
+namespace DataDynamics.SharpUI.Panels
+{
+	#region Class ClassicPanelDrawer
+
+	/// <summary>
+	/// Paints the task pane from the control's style sheets and system colors, with no dependence
+	/// on the operating system theme.
+	/// </summary>
+	internal class ClassicPanelDrawer : ITaskBarPainter
+	{
+		private UiTaskBar _taskBar;
+		/// <summary>
+		/// Shared by every Drawing helper this painter creates, so brushes and pens are reused
+		/// across paints.
+		/// </summary>
+		private GDIObjectCache _gdiCache;
+
+		internal ClassicPanelDrawer(UiTaskBar taskBar)
+		{			
+			_taskBar = taskBar;
+			_gdiCache = new GDIObjectCache();
+		}
+
+		public void DrawBackground(Graphics g, Rectangle rc,
+			string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		{
+			// A disabled task bar forces the disabled style no matter which state the caller
+			// passed in.
+			if (!_taskBar.Enabled)
+			{
+				drawState = DrawState2.Disabled;
+			}
+
+			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
+
+			// Style colors left empty fall back to the window color and the task bar's own fore
+			// color.
+			Color clrBack = style.BackColor == Color.Empty ? SystemColors.Window : style.BackColor;
+			Color clrFore = style.ForeColor == Color.Empty ? _taskBar.ForeColor : style.ForeColor;
+			g.FillRectangle(new SolidBrush(clrBack), rc);
+
+			Drawing dr = new Drawing(_gdiCache);
+
+			dr.DrawBackground(g, style, rc);
+
+			//Override Style for drawing solid border
+			UiStyle style2 = (UiStyle) style.Clone();
+			style2.Border.Width = 1;
+			style2.Border.Style = BorderStyle.Solid;
+			style2.Border.Color = clrFore;
+
+			dr.DrawBorders(g, style, rc);
+		} //func DrawBackground()
+
+		/// <summary>
+		/// Paints the group body first and the header on top, so the header always covers the body
+		/// where they overlap.
+		/// </summary>
+		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, 
+			UiPanelStyle buttonStyleSheet, DrawState2 drawState, Rectangle rcClip)
+		{
+			if (!_taskBar.Enabled)
+			{
+				drawState = DrawState2.Disabled;
+			}
+
+			UiStyle gs = TabPainter.SelectStyle(styleSheet, drawState);
+			UiStyle bs = TabPainter.SelectStyle(buttonStyleSheet, drawState);
+			Drawing dr = new Drawing(_gdiCache);
+
+			// Special groups take the active caption colors and ordinary groups the control
+			// colors, both for fills and for glyphs and text.
+			Color back = (group.Special) ? SystemColors.ActiveCaption : SystemColors.Control;
+			Color fore = (group.Special) ? SystemColors.ActiveCaptionText : SystemColors.ControlText;
+
+			//style for clearing area under header
+			UiStyle style1 = (UiStyle)gs.Clone();
+			style1.BackColor = back;
+			style1.BackOptions.Style = FillStyle.Solid;
+
+			// Clear the area under header
+			dr.DrawBackground(g, style1, group.ClientBounds);
+			// The clone belongs to this method, so it is released as soon as it has been drawn.
+			style1.Dispose();
+
+			dr.DrawBackground(g, gs, group.ClientBounds);
+			dr.DrawBorders(g, gs, group.ClientBounds);
+
+			// Skips all header work when the header lies outside the clip region of this paint.
+			if (group.ShowHeader && g.IsVisible(group.HeaderBounds))
+			{
+				back = (group.Special) ? SystemColors.ActiveCaption : SystemColors.Control;
+				fore = (group.Special) ? SystemColors.ActiveCaptionText : SystemColors.ControlText;
+
+				//style for header
+				UiStyle style2 = (UiStyle)gs.Clone();
+				style2.BackColor = back;
+				style2.BackOptions.Style = FillStyle.Solid;
+				style2.ForeColor = fore;
+
+				dr.DrawBackground(g, style2, group.HeaderBounds);
+				style2.Dispose();
+
+				dr.DrawBackground(g, gs, group.HeaderBounds);
+				dr.DrawBorders(g, gs, group.HeaderBounds);
+
+				if (group.AllowExpandCollapse && group.ShowExpandCollapseButton)
+				{
+					if (group.Expanded)
+					{
+						Image img = _taskBar.GetExpandImage(drawState);
+						if (img != null)
+						{
+							g.DrawImageUnscaled(img, group.ButtonBounds);
+						}
+						else
+						{
+							// With no theme image, the button is drawn from the button style, with
+							// a solid fill in the header color underneath.
+							UiStyle bs2 = (UiStyle)bs.Clone();
+							bs2.Border.Style = BorderStyle.Custom;
+							bs2.Border.Width = 1;
+							bs2.Border.Color = back;
+							bs2.BackColor= back;
+							bs2.BackOptions.Style = FillStyle.Solid;
+
+							dr.DrawBackground(g, bs2, group.ButtonBounds);
+
+							dr.DrawBackground(g, bs, group.ButtonBounds);
+
+							// The border appears only while the button is hovered or pressed, so
+							// at rest the button blends into the header.
+							if (drawState == DrawState2.Hovered ||
+								drawState == DrawState2.Pressed)
+							{
+								dr.DrawBorders(g, bs2, group.ButtonBounds);
+							}
+
+							// An expanded group shows an up chevron that offers collapse, and a
+							// collapsed group shows a down chevron.
+							ArrowGlyphs.DrawUpChevron(g, group.ButtonBounds, fore);
+							bs2.Dispose();
+						}
+					}
+					else
+					{
+						Image img = _taskBar.GetCollapseImage(drawState);
+						if (img != null)
+						{
+							g.DrawImageUnscaled(img, group.ButtonBounds);
+						}
+						else
+						{
+							UiStyle bs2 = (UiStyle)bs.Clone();
+							bs2.Border.Style = BorderStyle.Custom;
+							bs2.Border.Width = 1;
+							bs2.Border.Color = back;
+							bs2.BackColor= back;
+							bs2.BackOptions.Style = FillStyle.Solid;
+
+							dr.DrawBackground(g, bs2, group.ButtonBounds);
+
+							dr.DrawBackground(g, bs, group.ButtonBounds);
+
+							if (drawState == DrawState2.Hovered ||
+								drawState == DrawState2.Pressed)
+							{
+								dr.DrawBorders(g, bs2, group.ButtonBounds);
+							}
+
+							ArrowGlyphs.DrawDownChevron(g, group.ButtonBounds, fore);
+							bs2.Dispose();
+						}
+					}
+				}
+
+				if (group.ShowCloseButton)
+				{
+					// The close button uses its own draw state, so it can light up apart from the
+					// rest of the header.
+					UiStyle cs = TabPainter.SelectStyle(buttonStyleSheet, group.CloseButtonDrawState);
+					UiStyle bs2 = (UiStyle)cs.Clone();
+					bs2.Border.Style = BorderStyle.Custom;
+					bs2.Border.Width = 1;
+					bs2.Border.Color = back;
+					bs2.BackColor= back;
+					bs2.BackOptions.Style = FillStyle.Solid;
+
+					dr.DrawBackground(g, bs2, group.CloseButtonBounds);
+					
+					dr.DrawBackground(g, cs, group.CloseButtonBounds);
+
+					if (group.CloseButtonDrawState == DrawState2.Hovered ||
+						group.CloseButtonDrawState == DrawState2.Pressed)
+					{
+						dr.DrawBorders(g, bs2, group.CloseButtonBounds);
+					}
+
+					ArrowGlyphs.DrawCloseXRaised(g, group.CloseButtonBounds, fore, cs);
+					bs2.Dispose();
+					cs.Dispose();
+				}
+
+				if ((group.Text != null) && (group.Text.Length > 0))
+				{
+					Font font = _taskBar.Font;
+					if (gs.FontData != null)
+						font = TabPainter.ToFont(gs.FontData);
+					// Falls back to the task bar font when the style's font data yields no font.
+					if (font == null)
+						font = _taskBar.Font;
+					// Header text is always bold, and a bold copy is made only when the chosen
+					// font is not bold already.
+					if (!font.Bold)
+						font = new Font(font, FontStyle.Bold);
+
+					g.DrawString(group.Text, font, new SolidBrush(fore), group.TextBounds);
+				}
+
+				if (group.Image != null)
+				{
+					g.DrawImageUnscaled(group.Image, group.ImageBounds);
+				}
+
+				if (group == _taskBar.FocusedGroup && _taskBar.Focused)
+				{
+					Rectangle rc3 = group.HeaderBounds;
+					// Shrinks the rectangle by 2 pixels at each side and 1 at top and bottom, then
+					// moves it down 1. A 100x24 header at y=0 gives a 96x22 focus box at y=2.
+					rc3.Inflate(-2, -1);
+					rc3.Y += 1;
+					ControlPaint.DrawBorder(g, rc3, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+				}
+			} //if header
+		} //func DrawGroup()
+	} //class ClassicPanelDrawer
+
+	#endregion
+} //namespace DataDynamics.SharpUI.Panels

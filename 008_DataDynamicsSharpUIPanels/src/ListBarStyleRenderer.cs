@@ -1,0 +1,453 @@
+using System.Drawing;
+using System.Windows.Forms;
+using System.Drawing.Drawing2D;
+
+using DataDynamics.Shared;
+using DataDynamics.InternalClasses;
+using BorderStyle = DataDynamics.Shared.BorderStyle;
+
+namespace DataDynamics.SharpUI.Panels
+{
+    /// <summary>
+    /// Basic style: draws the style sheet's background, borders and foreground with no colors of
+    /// its own.
+    /// </summary>
+    internal class ListBarBasicRenderer : IListBarPainter
+    {
+        UiListBar m_listbar;
+        GDIObjectCache m_cache;
+
+        internal ListBarBasicRenderer(UiListBar listbar)
+        {
+            m_listbar = listbar;
+            m_cache = new GDIObjectCache();
+        }
+
+        public void DrawBackground(
+            Graphics g, Rectangle rc, 
+            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        {
+            // A disabled list bar always paints with the Disable style, whatever state the caller
+            // passes in.
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+
+            Drawing render = new Drawing(m_cache);
+
+            render.DrawBackground(g, ps, rc);
+            render.DrawBorders(g, ps, rc);
+            render.DrawForeground(g, ps, rc);
+        }
+
+        public void DrawGroup(
+            Graphics g, UiListBarGroup group,
+            Rectangle rc, UiPanelStyle styleSheet,
+            DrawState2 drawState, Rectangle rcClip)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+            Drawing render = new Drawing (m_cache);
+
+            render.DrawBackground(
+                g, ps, group.HeaderBounds);
+            render.DrawBorders(
+                g, ps, group.HeaderBounds);
+            if (group.Text != null && group.Text.Length > 0)
+            {
+                render.DrawText(
+                    g, ps, group.TextBounds, group.Text, 
+                    m_listbar.Orientation == ButtonBarOrientation.Horizontal);
+            }
+            if (group.Image != null)
+            {
+                g.DrawImageUnscaled(group.Image, group.ImageBounds);
+            }
+
+            // A dotted focus rectangle is drawn around the whole group rectangle only when the bar
+            // has focus and this group is the focused one.
+            if (m_listbar.Focused && (m_listbar.FocusedGroup == group))
+ 			{
+				ControlPaint.DrawBorder(g, rc, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+			}
+        }
+    }
+
+    /// <summary>
+    /// Flat style: one-pixel solid outlines in the list bar's fore color or in a darkened back
+    /// color.
+    /// </summary>
+    internal class ListBarFlatRenderer : IListBarPainter
+    {
+        UiListBar m_listbar;
+        GDIObjectCache m_cache;
+
+        internal ListBarFlatRenderer(UiListBar listbar)
+        {
+            m_listbar = listbar;
+            m_cache = new GDIObjectCache();
+        }
+
+        public void DrawBackground(
+            Graphics g, Rectangle rc, 
+            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+
+            Drawing render = new Drawing(m_cache);
+
+            // An empty style back color falls back to the control's BackColor.
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+            Color surfaceColor = m_listbar.ForeColor;
+
+            // The rectangle is filled first so that a transparent or partly filled style
+            // background still sits on a solid color.
+            g.FillRectangle(new SolidBrush(backColor), rc);
+
+            render.DrawBackground(g, ps, rc);
+            // Borders are changed on a clone, so the shared style sheet's own style is left
+            // unchanged.
+            UiStyle ptemp = (UiStyle) ps.Clone();
+            ptemp.Border.Width = 1;
+            ptemp.Border.Color = surfaceColor;
+            ptemp.Border.Style = BorderStyle.Solid;
+            render.DrawBorders(g, ptemp, rc);
+            ptemp.Dispose();
+        }
+
+        public void DrawGroup(
+            Graphics g, UiListBarGroup group,
+            Rectangle rc, UiPanelStyle styleSheet,
+            DrawState2 drawState, Rectangle rcClip)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+            Drawing render = new Drawing (m_cache);
+
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+            Color foreColor = (ps.ForeColor == Color.Empty) ? m_listbar.ForeColor : ps.ForeColor;
+            // When the style gave no fore color, the control's ForeColor is written into the style
+            // returned by SelectStyle.
+            if (foreColor==m_listbar.ForeColor)
+                ps.ForeColor= foreColor;
+            Color outterColor = ControlPaint.DarkDark(backColor);
+
+            // Headers outside the clip region are skipped entirely, including their text and focus
+            // rectangle.
+            if (g.IsVisible(group.HeaderBounds))
+            {
+                UiStyle p1 = (UiStyle) ps.Clone();
+                p1.BackColor = backColor;
+                // A vertical gradient is painted in the resolved back color first, and then the
+                // style's own background is painted over it.
+                p1.BackOptions.Style = FillStyle.GradientVertical;
+                render.DrawBackground(g, p1, group.HeaderBounds);
+
+                render.DrawBackground(g, ps, group.HeaderBounds);
+
+                p1.Border.Width = 1;
+                p1.Border.Style = BorderStyle.Solid;
+                p1.Border.Color = outterColor;
+                render.DrawBorders(g, p1, group.HeaderBounds);
+                p1.Dispose();
+
+                if (group.Text != null && group.Text.Length > 0)
+                {
+                    render.DrawText(
+                        g, ps, group.TextBounds, group.Text,
+                        m_listbar.Orientation == ButtonBarOrientation.Horizontal);
+                }
+                if (group.Image != null)
+                {
+                    g.DrawImageUnscaled(group.Image, group.ImageBounds);
+                }
+
+                if (m_listbar.Focused && (m_listbar.FocusedGroup == group))
+                {
+                    ControlPaint.DrawBorder(g, rc, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+                }
+            }
+        }
+    }
+
+    /// <summary>
+    /// Shaded style: 3D-looking edges in which the top and left edges take one shade and the bottom
+    /// and right edges take another.
+    /// </summary>
+    internal class ListBarShadedRenderer : IListBarPainter
+    {
+        UiListBar m_listbar;
+        GDIObjectCache m_cache;
+
+        internal ListBarShadedRenderer(UiListBar listbar)
+        {
+            m_listbar = listbar;
+            m_cache = new GDIObjectCache();
+        }
+
+        public void DrawBackground(
+            Graphics g, Rectangle rc, 
+            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+
+            Drawing render = new Drawing(m_cache);
+
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+
+            g.FillRectangle(new SolidBrush(backColor), rc);
+
+            render.DrawBackground(g, ps, rc);
+
+            // Despite its name, light holds a darker shade. Top and left take this darker shade,
+            // while bottom and right take the lighter one.
+            Color light = ControlPaint.Dark(backColor);
+            Color lightlight = ControlPaint.LightLight(backColor);
+            if (drawState == DrawState2.Disable)
+            {
+                lightlight = ControlPaint.LightLight(backColor);
+                // When disabled, both shades become pale so the edges look flat.
+                light = ControlPaint.LightLight(ControlPaint.Dark(backColor));
+            }
+
+            UiStyle ps1 = (UiStyle) ps.Clone();
+            ps1.Border.Width = 1;
+            ps1.Border.Color = light;
+            ps1.Border.Style = BorderStyle.Solid;
+
+            ps1.BorderBottom.Color = lightlight;
+            ps1.BorderRight.Color = lightlight;
+
+            render.DrawBorders(g, ps1, rc);
+
+            ps1.Dispose();
+        }
+
+        public void DrawGroup(
+            Graphics g, UiListBarGroup group,
+            Rectangle rc, UiPanelStyle styleSheet,
+            DrawState2 drawState, Rectangle rcClip)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+            Drawing render = new Drawing (m_cache);
+
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+            Color foreColor = (ps.ForeColor == Color.Empty) ? m_listbar.ForeColor : ps.ForeColor;
+            if (foreColor==m_listbar.ForeColor)
+                ps.ForeColor= foreColor;
+
+            Color light2 = Color.Empty;
+            Color dark2 = Color.Empty;
+            Color light;
+            Color lightlight;
+
+            // Normal and Disable states draw only the one-pixel edge; other states add an outer
+            // two-pixel edge.
+            int bottomLeftWidth = 1;
+
+            switch(drawState)
+            {
+                case DrawState2.Normal:
+                {
+                    light = ControlPaint.Dark(backColor);
+                    lightlight = ControlPaint.LightLight(backColor);
+                    bottomLeftWidth = 0;
+                }
+                    break;
+                case DrawState2.Disable:
+                {
+                    light = ControlPaint.LightLight(backColor);
+                    lightlight = ControlPaint.LightLight(backColor);
+                    bottomLeftWidth = 0;
+                }
+                    break;
+                case DrawState2.Popup:
+                {
+                    light = ControlPaint.DarkDark(backColor);
+                    dark2 = ControlPaint.Dark(backColor);
+                    lightlight = ControlPaint.LightLight(backColor);
+                    light2 = ControlPaint.Light(backColor);
+                }
+                    break;
+                case DrawState2.Selected:
+                {
+                    // Selected swaps the shades relative to Popup so that the header looks
+                    // pressed.
+                    lightlight = ControlPaint.DarkDark(backColor);
+                    light2 = ControlPaint.Dark(backColor);
+                    dark2 = ControlPaint.LightLight(backColor);
+                    light = ControlPaint.Light(backColor);
+                }
+                    break;
+                default:
+                {
+                    light = ControlPaint.Dark(backColor);
+                    lightlight = ControlPaint.LightLight(backColor);
+                }
+                    break;
+            }
+
+            if (g.IsVisible(group.HeaderBounds))
+            {
+                UiStyle ps1 = (UiStyle) ps.Clone();
+                ps1.BackColor = backColor;
+                ps1.BackOptions.Style = FillStyle.GradientVertical;
+                ps1.Border.Style = BorderStyle.Solid;
+                render.DrawBackground(g, ps1, group.HeaderBounds);
+
+                render.DrawBackground(g, ps, group.HeaderBounds);
+
+                Rectangle rcPs = group.HeaderBounds;
+
+                // The two-pixel edge is drawn first and the one-pixel edge over it, so the inner
+                // line stays visible.
+                if (bottomLeftWidth > 0)
+                {
+                    ps1.Border.Width = 2;
+                    ps1.Border.Color = light2;
+                
+                    ps1.BorderBottom.Color = dark2;
+                    ps1.BorderRight.Color = dark2;
+
+                    render.DrawBorders(g, ps1, rcPs);
+                }
+
+                // The same clone is reused, so every border field set earlier is overwritten here.
+                ps1.Border.Width = 1;
+                ps1.Border.Color = lightlight;
+
+                ps1.BorderBottom.Color = light;
+                ps1.BorderRight.Color = light;
+
+                render.DrawBorders(g, ps1, rcPs);
+
+                if (group.Text != null && group.Text.Length > 0)
+                {
+                    render.DrawText(
+                        g, ps, group.TextBounds, group.Text,
+                        m_listbar.Orientation == ButtonBarOrientation.Horizontal);
+                }
+                if (group.Image != null)
+                {
+                    g.DrawImageUnscaled(group.Image, group.ImageBounds);
+                }
+
+                if (m_listbar.Focused && (m_listbar.FocusedGroup == group))
+ 			    {
+				    ControlPaint.DrawBorder(g, rc, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+			    }
+                ps1.Dispose();
+            }
+        }
+    }
+
+    /// <summary>
+    /// Outline style: a solid black frame around the background, and dark outlines around group
+    /// headers.
+    /// </summary>
+    internal class ListBarOutlineRenderer : IListBarPainter
+    {
+        UiListBar m_listbar;
+        GDIObjectCache m_cache;
+
+        internal ListBarOutlineRenderer(UiListBar listbar)
+        {
+            m_listbar = listbar;
+            m_cache = new GDIObjectCache();
+        }
+
+        public void DrawBackground(
+            Graphics g, Rectangle rc, 
+            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+
+            Drawing render = new Drawing(m_cache);
+
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+
+            g.FillRectangle(new SolidBrush(backColor), rc);
+
+            render.DrawBackground(g, ps, rc);
+            UiStyle ps1 = (UiStyle) ps.Clone();
+            ps1.Border.Width = 1;
+            ps1.Border.Color = Color.Black;
+            ps1.Border.Style = BorderStyle.Solid;
+            render.DrawBorders(g, ps1, rc);
+            ps1.Dispose();
+        }
+
+        public void DrawGroup(
+            Graphics g, UiListBarGroup group,
+            Rectangle rc, UiPanelStyle styleSheet,
+            DrawState2 drawState, Rectangle rcClip)
+        {
+            if (!m_listbar.Enabled)
+                drawState = DrawState2.Disable;
+
+            UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
+            Drawing render = new Drawing (m_cache);
+
+            Color backColor = (ps.BackColor ==Color.Empty ? m_listbar.BackColor:ps.BackColor);
+            Color foreColor = (ps.ForeColor == Color.Empty) ? m_listbar.ForeColor : ps.ForeColor;
+            if (foreColor==m_listbar.ForeColor)
+                ps.ForeColor= foreColor;
+
+            Color darkdark = ControlPaint.DarkDark(backColor);
+
+            if (g.IsVisible(group.HeaderBounds))
+            {
+                UiStyle ps1 = (UiStyle) ps.Clone();
+                ps1.BackColor = backColor;
+                ps1.BackOptions.Style = FillStyle.GradientVertical;
+                render.DrawBackground(g, ps1, group.HeaderBounds);
+
+                render.DrawBackground(g, ps, group.HeaderBounds);
+
+                ps1.Border.Width = 1;
+                ps1.Border.Color = darkdark;
+                // Only the Popup state gets a double inset border; every other state gets a single
+                // solid line.
+                if (drawState==DrawState2.Popup)
+                    ps1.Border.Style = BorderStyle.InsetDouble;
+                else
+                    ps1.Border.Style = BorderStyle.Solid;
+                render.DrawBorders(g, ps1, group.HeaderBounds);
+                ps1.Dispose();
+
+                if (group.Text != null && group.Text.Length > 0)
+                {
+                    render.DrawText(
+                        g, ps, group.TextBounds, group.Text,
+                        m_listbar.Orientation == ButtonBarOrientation.Horizontal);
+                }
+                if (group.Image != null)
+                {
+                    g.DrawImageUnscaled(group.Image, group.ImageBounds);
+                }
+
+                if (m_listbar.Focused && (m_listbar.FocusedGroup == group))
+ 			    {
+				    ControlPaint.DrawBorder(g, rc, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+			    }
+            }
+        }
+    }
+}
