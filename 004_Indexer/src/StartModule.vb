@@ -10,9 +10,13 @@ Option Strict On
 #End Region
 
 ''' <summary>
-''' Has no members, so nothing here runs at startup.
+''' The program's start: the splash screen, then the main window.
 ''' </summary>
 Public Module StartModule
 
+    Public Sub Main()
+        Application.EnableVisualStyles()
+        Application.Run(New Splash())
+    End Sub
 
 End Module
