@@ -574,7 +574,16 @@ namespace DataDynamics.InternalClasses
 				//=====================================================================
 				public void RemoveFont(FontRef fontRef)
 				{
-						m_fonts.Remove(fontRef.Font.Name);
+						// Entries are keyed by the requested name, which differs from Font.Name
+						// when the system substitutes another family, so the key is looked up.
+						foreach(DictionaryEntry entry in m_fonts)
+						{
+								if (entry.Value == fontRef)
+								{
+										m_fonts.Remove(entry.Key);
+										return;
+								}
+						}
 				}
 
 				public int EntryCount

@@ -29,7 +29,7 @@ namespace DataDynamics.Shared
         /// Builds a new list on every read, so changes to the style list show up on the next read.
         /// A null style list yields an empty collection, not null.
         /// </summary>
-        public System.Collections.ICollection StyleNodes
+        public System.Collections.ICollection RootNodes
         {
             get
             {
@@ -601,6 +601,11 @@ namespace DataDynamics.Shared
         {
             get{ return behaviors; }
             set{ behaviors = value; }
+        }
+
+        NodeBehaviors IuiStyleHierarchyNode.Behavior
+        {
+            get{ return behaviors; }
         }
 
         #endregion

@@ -26,7 +26,7 @@ namespace DataDynamics.Shared
 				// Properties
 				//===========================================================================
 				[LocalizedDescription("DESC_FONTDATA_NAME")]
-				[Editor(typeof(FontListDropDownUITypeEditor), typeof(UITypeEditor))]
+				[Editor(typeof(FontNameEditor), typeof(UITypeEditor))]
 				public string Name
 				{
 						get { return m_styleData.FontName; }

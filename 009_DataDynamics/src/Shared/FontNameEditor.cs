@@ -78,7 +78,7 @@ namespace DataDynamics.Shared
 				{
 					listBox.Height = 160;
 					listBox.IntegralHeight=true;
-					listBox.BorderStyle = BorderStyle.None;
+					listBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 					// Removing before adding keeps a reused list box from firing OnFontSelected
 					// twice when the drop-down was closed without a click.
 					listBox.Click -= new EventHandler(OnFontSelected);

@@ -1188,12 +1188,12 @@ namespace DataDynamics.Shared
 
 		/// <summary>
 		/// Combines both inherited sets into one 64-bit value. Example: low 0x5 with high 0x1 gives
-		/// 0x0000_0001_0000_0005. The mask removes the sign extension that a negative int would
-		/// otherwise carry into the high half.
+		/// 0x0000_0001_0000_0005. The low set is read unsigned, so a set top bit does not
+		/// sign-extend into the high half.
 		/// </summary>
 		public StyleProperties GetInheritedProperties()
 		{
-			ulong c = (ulong) inheritedLow.Data;
+			ulong c = (uint) inheritedLow.Data;
 			ulong e = (ulong) inheritedHigh.Data;
 			c |= (e << 32) & 0xffffffff00000000;
 			return (StyleProperties) c;

@@ -486,7 +486,7 @@ namespace DataDynamics.Shared
         }
         public bool ShouldSerializeRadiusX()
         {
-            return _data.IsAssignedLow(StyleProperties.RadiusX);
+            return _data.IsAssignedHigh(StyleProperties.RadiusX);
         }
 
         [LocalizedDescription("DESC_CORNERINFO_RADIUSY"), RefreshProperties(RefreshProperties.Repaint)]
@@ -509,7 +509,7 @@ namespace DataDynamics.Shared
         }
         public bool ShouldSerializeRadiusY()
         {
-            return _data.IsAssignedLow(StyleProperties.RadiusY);
+            return _data.IsAssignedHigh(StyleProperties.RadiusY);
         }
 
         [LocalizedDescription("DESC_CORNERINFO_ROUNDEDCORNERS"), 
@@ -518,7 +518,7 @@ namespace DataDynamics.Shared
         {
             get
             {
-                return _data.RoundedCornerFlags;
+                return _data.RoundedCorners;
             }
             set
             {
@@ -538,19 +538,19 @@ namespace DataDynamics.Shared
         public override string ToString()
         {
             string corners = "";
-            if (_data.RoundedCornerFlags == RoundedCornerFlags.None)
+            if (_data.RoundedCorners == RoundedCornerFlags.None)
             {
                 corners = "No Rounded Corners";
             }
             else
             {
-                if ((_data.RoundedCornerFlags & RoundedCornerFlags.TopLeft) != 0)
+                if ((_data.RoundedCorners & RoundedCornerFlags.TopLeft) != 0)
                     corners += "TopLeft" + ";";
-                if ((_data.RoundedCornerFlags & RoundedCornerFlags.TopRight) != 0)
+                if ((_data.RoundedCorners & RoundedCornerFlags.TopRight) != 0)
                     corners += "TopRight" + ";";
-                if ((_data.RoundedCornerFlags & RoundedCornerFlags.BottomLeft) != 0)
+                if ((_data.RoundedCorners & RoundedCornerFlags.BottomLeft) != 0)
                     corners += "BottomLeft" + ";";
-                if ((_data.RoundedCornerFlags & RoundedCornerFlags.BottomRight) != 0)
+                if ((_data.RoundedCorners & RoundedCornerFlags.BottomRight) != 0)
                     corners += "BottomRight" + ";";
                 corners += " RadiusX:" + _data.RadiusX.ToString() +
                     " RadiusY:" + _data.RadiusY.ToString();
@@ -580,7 +580,7 @@ namespace DataDynamics.Shared
         {
             get
             {
-                return _data.BackGradient.GradientStyle;
+                return _data.BackGradient.Gradient;
             }
             set
             {
@@ -603,7 +603,7 @@ namespace DataDynamics.Shared
         {
             get
             {
-                return _data.BackGradient.StartColor;
+                return _data.BackGradient.FirstColor;
             }
             set
             {
@@ -626,7 +626,7 @@ namespace DataDynamics.Shared
         {
             get
             {
-                return _data.BackGradient.MiddleColor;
+                return _data.BackGradient.SecondColor;
             }
             set
             {
@@ -649,7 +649,7 @@ namespace DataDynamics.Shared
         {
             get
             {
-                return _data.BackGradient.EndColor;
+                return _data.BackGradient.ThirdColor;
             }
             set
             {

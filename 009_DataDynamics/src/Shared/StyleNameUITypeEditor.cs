@@ -71,7 +71,7 @@ namespace DataDynamics.Shared
 					{
 						_lbox.Height = 160;
 						_lbox.IntegralHeight = true;
-						_lbox.BorderStyle = BorderStyle.None;
+						_lbox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 						// This handler is added again on each EditValue call to the same list box.
 						_lbox.Click += new System.EventHandler(this.ListBoxClick);
 					

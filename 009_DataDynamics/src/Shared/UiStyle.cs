@@ -251,14 +251,12 @@ namespace DataDynamics.Shared
 					ThrowDisposedException();
 
 				// The assigned-property mask spans 64 bits kept as two 32-bit words; the high word
-				// is shifted up and added to the low word. Because lower is a signed int, a low
-				// word with its top bit set sign-extends to a negative long and borrows one from
-				// the high half: low 0x80000000 with high 0 yields 0xFFFFFFFF80000000 rather than
-				// 0x80000000.
+				// is shifted up and added to the low word. The low word is taken unsigned, so a
+				// set top bit stays 0x80000000 and does not sign-extend into the high half.
 				int lower = Attributes.AssignedLow.Data;
 				int upper = Attributes.AssignedHigh.Data;
 				long hi = (long)upper << 32;
-				long lo = lower;
+				long lo = (uint)lower;
 
 				return (StyleProperties)(hi + lo);
 			}
@@ -510,13 +508,13 @@ namespace DataDynamics.Shared
 
 				// Background Gradients
 				if (rhsData.IsAssignedHigh(StyleProperties.BackGradientStyle))
-					Attributes.SetBackGradientStyle(rhsData.BackGradient.Style);
+					Attributes.SetBackGradientStyle(rhsData.BackGradient.Gradient);
 				if (rhsData.IsAssignedHigh(StyleProperties.BackGradientStartColor))
-					Attributes.SetBackGradientStartColor(rhsData.BackGradient.StartColor);
+					Attributes.SetBackGradientStartColor(rhsData.BackGradient.FirstColor);
 				if (rhsData.IsAssignedHigh(StyleProperties.BackGradientMiddleColor))
-					Attributes.SetBackGradientMiddleColor(rhsData.BackGradient.MiddleColor);
+					Attributes.SetBackGradientMiddleColor(rhsData.BackGradient.SecondColor);
 				if (rhsData.IsAssignedHigh(StyleProperties.BackGradientEndColor))
-					Attributes.SetBackGradientEndColor(rhsData.BackGradient.EndColor);
+					Attributes.SetBackGradientEndColor(rhsData.BackGradient.ThirdColor);
 
 				// Margins
 				if (rhsData.IsAssignedLow(StyleProperties.MarginLeftWidth))
@@ -793,7 +791,7 @@ namespace DataDynamics.Shared
 
 		/// <summary>Font aggregation of properties and behaviors</summary>
 		[LocalizedDescription("DESC_STYLE_FONTDATA"), LocalizedCategory("CAT_TEXT"), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		[Editor(typeof(FontDataUITypeEditor), typeof(UITypeEditor))]
+		[Editor(typeof(FontDataEditor), typeof(UITypeEditor))]
 		public FontData FontData
 		{
 			get
@@ -1295,7 +1293,7 @@ namespace DataDynamics.Shared
 			// It's possible for us to clone a style that is doing a update/begin.
 			// Most likely, this would be an error or be done on accident, but
 			// anyway, it should be reset to 0.
-			_beginEndUpdateCnt = 0;
+			UiStyle._beginEndUpdateCnt = 0;
 
 			// Checks the tag and tries to ICloneable
 			if (_tag != null)
@@ -1584,7 +1582,7 @@ namespace DataDynamics.Shared
 
 			writer.WriteStartElement("UiStyle");
 			// The name is passed through EncodeName so any character not allowed in an XML name is
-			// escaped; FromXml reads it back without decoding.
+			// escaped; FromXml decodes it again.
 			writer.WriteAttributeString("Name", System.Xml.XmlConvert.EncodeName(_name));
 
 			// Write out the changed attributes only
@@ -1709,7 +1707,7 @@ namespace DataDynamics.Shared
 		{
 			if (reader.Name == "UiStyle")
 			{
-				string name = reader.GetAttribute("Name");
+				string name = System.Xml.XmlConvert.DecodeName(reader.GetAttribute("Name"));
 				// The name is assigned to the field directly, bypassing the Name setter, so no
 				// NameChanging or NameChanged event fires and no manager hears of it.
 				_name = name;

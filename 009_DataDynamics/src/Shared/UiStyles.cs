@@ -572,8 +572,8 @@ namespace DataDynamics.Shared
 		}
 		
 		/// <summary>
-		/// Each link is written as &lt;Inhrt Name='x' Base='y'/&gt;. Names are inserted without
-		/// escaping, so a name containing an apostrophe breaks the XML.
+		/// Each link is written as &lt;Inhrt Name='x' Base='y'/&gt;, with the names escaped for the
+		/// attribute values.
 		/// </summary>
 		private void WriteStylesInheritance(UiXmlWriter writer)
 		{
@@ -596,14 +596,14 @@ namespace DataDynamics.Shared
 					sb.Append(' ');
 					sb.Append("Name");
 					sb.Append("='");
-					sb.Append(si.Name);
+					sb.Append(System.Security.SecurityElement.Escape(si.Name));
 					sb.Append('\'');
 
 					sb.Append(' ');
 
 					sb.Append("Base");
 					sb.Append("='");
-					sb.Append(si.BaseStyle.Name);
+					sb.Append(System.Security.SecurityElement.Escape(si.BaseStyle.Name));
 					sb.Append('\'');
 					sb.Append("/>\n");
 

@@ -15,7 +15,7 @@ namespace DataDynamics.Shared.Design
 	{
 		public UiEditCtrl()
 		{
-			base.ButtonStyle = UiButtonCtrl.ButtonMode.Edit;
+			base.ButtonStyle = UiButtonCtrl.ButtonMode.Flat;
 			m_bTextLock = false;
 			m_strText = null;
 		}
@@ -91,7 +91,7 @@ namespace DataDynamics.Shared.Design
 			{
 				m_editCtrl.Text = m_strText;
 			}
-			m_editCtrl.BorderStyle = BorderStyle.None;
+			m_editCtrl.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			m_editCtrl.TextChanged += new EventHandler(edit_TextChanged);
 			return m_editCtrl;
 		

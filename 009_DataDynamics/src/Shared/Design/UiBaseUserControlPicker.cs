@@ -6,7 +6,7 @@ namespace DataDynamics.Shared.Design
 {
 	//Hide this class
 	[ToolboxItem(false)]
-	public class UiBaseUserControlPicker : UserControl, IStyleEditor
+	public class UiBaseUserControlPicker : UserControl, IStyleEditor, IValuePicker
 	{
 		private UiStyleChangedEventHandler StylePropertyChangedEvent;
 		private System.ComponentModel.Container components = null;

@@ -231,7 +231,7 @@ namespace DataDynamics.Shared.Design
         public void CmdResetProperty()
         {
             if (EditedStyle != null) {
-                EditedStyle.Attributes.ResetPropVal(EditedProperty);
+                EditedStyle.Attributes.ClearProperty(EditedProperty);
                 ResetValue();
             }
         }
@@ -245,7 +245,7 @@ namespace DataDynamics.Shared.Design
             bool res = false;
 
             if (EditedStyle != null) {
-                res = EditedStyle.Attributes.IsPropVal(EditedProperty);
+                res = EditedStyle.Attributes.IsAssigned(EditedProperty);
             }
 
             return res;
@@ -505,7 +505,7 @@ namespace DataDynamics.Shared.Design
                 // A highlighted border marks a property that is set explicitly; a white border
                 // marks one left at its default.
                 if (EditedStyle != null)
-                    if (EditedStyle.Attributes.IsPropVal(EditedProperty))
+                    if (EditedStyle.Attributes.IsAssigned(EditedProperty))
                         styleBackground.Border.Color = SystemColors.Highlight;
                     else
                         styleBackground.Border.Color = Color.White;
@@ -570,7 +570,7 @@ namespace DataDynamics.Shared.Design
             if (labelText != null && labelText.Length > 0 && labelWidth > 0) {
                 FontStyle fStyle = FontStyle.Regular;
                 if (EditedStyle != null)
-                    if (EditedStyle.Attributes.IsPropVal(EditedProperty))
+                    if (EditedStyle.Attributes.IsAssigned(EditedProperty))
                         fStyle = FontStyle.Bold;
 
                 using (Font f = new Font(Font, fStyle)) {
@@ -786,7 +786,7 @@ namespace DataDynamics.Shared.Design
         {
             UiListBoxCtrl list = HostedControl as UiListBoxCtrl;
             if (list != null) {
-                list.m_painter = painterFunc;
+                list.samplePainter = painterFunc;
             }
         }
 

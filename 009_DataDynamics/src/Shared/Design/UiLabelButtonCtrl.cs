@@ -106,7 +106,7 @@ namespace DataDynamics.Shared.Design
         {
             // Assumes the drop-down is still open when this runs, because HostedControl is cleared
             // once it closes.
-            EnumValue = (HostedControl as IValuePicker).m_picked;
+            EnumValue = (HostedControl as IValuePicker).EnumValue;
             NotifyStyleChanged();
             Invalidate();
         }

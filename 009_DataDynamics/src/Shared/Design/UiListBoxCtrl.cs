@@ -8,7 +8,7 @@ namespace DataDynamics.Shared.Design
 	/// IDropDownNotify parent to close.
 	/// </summary>
 	[ToolboxItem(false)]
-	public class UiListBoxCtrl : System.Windows.Forms.ListBox, IStyleEditor
+	public class UiListBoxCtrl : System.Windows.Forms.ListBox, IStyleEditor, IValuePicker
 	{
 		public UiListBoxCtrl()
 		{

@@ -91,7 +91,7 @@ namespace DataDynamics.Shared.Design
 		private UiGroupLabel uiGroupLabel7;
 		private UiGroupLabel uiGroupLabel8;
 		private TabControl uiTab;
-		private az m_pgSub;
+		private ResettablePropertyGrid m_pgSub;
 		private UiStyle m_style;
 		private UiGroupLabel uiGroupLabel9;
 		private Panel panelCorners;
@@ -1390,7 +1390,7 @@ namespace DataDynamics.Shared.Design
 			uiBaseStyle.BaseStyleChanged += new EventHandler(OnStyleBaseChanged);
 
 			// The grid is created here instead of in the designer code and fills the All tab.
-			m_pgSub = new az(null);
+			m_pgSub = new ResettablePropertyGrid(null);
 			m_pgSub.CommandsVisibleIfAvailable = true;
 			m_pgSub.TabIndex = 0;
 			m_pgSub.PropertyValueChanged += new PropertyValueChangedEventHandler(OnPropertyValueChanged);

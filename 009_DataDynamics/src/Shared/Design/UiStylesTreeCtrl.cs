@@ -1213,18 +1213,19 @@ namespace DataDynamics.Shared.Design
 						TreeCtrl.Styles.Add(this.OldStyle);
 						this.OldStyle = null;
 					}
-					// Children are moved back under the restored node only when it had a parent
-					// node. Their base style is pointed back at the restored style, since the
-					// deleted style object is not the one re-added.
-					if (CurrentChildren != null && CurrentParentNode != null)
+					// Children are moved back under the restored node from where Execute put them,
+					// the parent node's list or the root list. Their base style is pointed back at
+					// the restored style, since the deleted style object is not the one re-added.
+					if (CurrentChildren != null)
 					{
+						TreeNodeCollection siblings = (CurrentParentNode != null) ? CurrentParentNode.Nodes : TreeCtrl.Nodes;
 						int childCount = CurrentChildren.Count;
 						for (int idx=0; idx<childCount; idx++)
 						{
 							HierarchyTreeNode childNode = CurrentChildren[idx] as HierarchyTreeNode;
-							if (CurrentParentNode.Nodes.Contains(childNode))
+							if (siblings.Contains(childNode))
 							{
-								CurrentParentNode.Nodes.Remove(childNode);
+								siblings.Remove(childNode);
 								CurrentNode.Nodes.Add(childNode);
 								if (childNode.HierNode != null && childNode.HierNode.Style != null && hierNode.Style != null)
 									childNode.HierNode.Style.BaseStyle = hierNode.Style;

@@ -25,7 +25,7 @@ namespace DataDynamics.Shared.Design
 		public UiToggleButtonCtrl()
 		{
 			// A toggle button keeps its pushed state between clicks instead of springing back.
-			ButtonStyle = ButtonMode.EnabledToggle;
+			ButtonStyle = ButtonMode.Toggle;
 			// Pure green pixels in the image are drawn transparent through the color key.
 			_transparentColor = Color.FromArgb(0,255,0);
 		}
@@ -47,9 +47,9 @@ namespace DataDynamics.Shared.Design
 				_pushed = value;
 
 				if( _pushed )
-					SetState(ButtonState2.Pushed);
+					SetState(ButtonState2.Toggled);
 				else
-					SetState(ButtonState2.Normal);
+					SetState(ButtonState2.Idle);
 
 				Invalidate();
 			}
@@ -89,7 +89,7 @@ namespace DataDynamics.Shared.Design
 
 				// Hot state draws a faint shadow first, then the image one pixel up-left over it,
 				// giving a raised look.
-				if( State == ButtonState2.Hot )
+				if( State == ButtonState2.Hover )
 				{
 
 					ColorMatrix cm = new ColorMatrix();
@@ -114,7 +114,7 @@ namespace DataDynamics.Shared.Design
 					m_RectImage.Offset(1,1);
 				}
 				else
-					if( State == ButtonState2.Pushed )
+					if( State == ButtonState2.Toggled )
 				{
 					// Pushed state shifts the image one pixel down-right for a pressed look, then
 					// puts it back.
@@ -123,7 +123,7 @@ namespace DataDynamics.Shared.Design
 						Image.Height,GraphicsUnit.Pixel,attr);
 					m_RectImage.Offset(-1,-1);
 				}
-					else if( State == ButtonState2.Normal )
+					else if( State == ButtonState2.Idle )
 					{
 						gr.DrawImage(Image,m_RectImage, 0, 0,Image.Width,
 							Image.Height,GraphicsUnit.Pixel,attr);
@@ -141,7 +141,7 @@ namespace DataDynamics.Shared.Design
 				format.Alignment=StringAlignment.Center;
 				format.LineAlignment=StringAlignment.Center;
 
-				if( State == ButtonState2.Hot )
+				if( State == ButtonState2.Hover )
 				{
 					// Hot text uses the same shadow-then-offset trick as the image, with a dark
 					// copy behind.
@@ -156,11 +156,11 @@ namespace DataDynamics.Shared.Design
 					contextRect.Offset(1,1);
 				}
 				else
-					if( State == ButtonState2.Pushed )
+					if( State == ButtonState2.Toggled )
 				{
 					gr.DrawString(Text,Font,SystemBrushes.ControlText,contextRect,format);
 				}
-					else if( State == ButtonState2.Normal )
+					else if( State == ButtonState2.Idle )
 					{
 						gr.DrawString(Text,Font,SystemBrushes.ControlText,contextRect,format);
 					}
@@ -192,7 +192,7 @@ namespace DataDynamics.Shared.Design
 		/// </summary>
 		protected override void OnToggleButton()
 		{
-			if( State == ButtonState2.Pushed )
+			if( State == ButtonState2.Toggled )
 				_pushed = true;
 			else
 				_pushed = false;

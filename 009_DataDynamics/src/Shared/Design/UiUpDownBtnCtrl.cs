@@ -25,7 +25,7 @@ namespace DataDynamics.Shared.Design
 
 		public UiUpDownBtnCtrl()
 		{
-			ButtonStyle = ButtonMode.PopupButton;
+			ButtonStyle = ButtonMode.Spin;
 
 			_DefaultValue = 0;
 			// ResetValue runs before the limits are set, so it relies only on _DefaultValue.

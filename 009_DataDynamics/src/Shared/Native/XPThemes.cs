@@ -835,7 +835,8 @@ namespace DataDynamics.Shared.Native
 		public static bool IsXPThemesSupported()
 		{
 			// Themes count as supported only if the OS has the feature and the application is
-			// themed. A SecurityException from the unmanaged code demand reports false.
+			// themed. A SecurityException from the unmanaged code demand, or a system without the
+			// theme library, reports false.
 			bool result = OSFeature.Feature.IsPresent(OSFeature.Themes);
 			if (result)
 			{
@@ -849,6 +850,10 @@ namespace DataDynamics.Shared.Native
 					result = NativeMethods.IsAppThemed();
 				}
 				catch(SecurityException)
+				{
+					result = false;
+				}
+				catch(DllNotFoundException)
 				{
 					result = false;
 				}
