@@ -3,6 +3,37 @@ namespace AxTIFFVIEWERLib
 	#region ActiveX Event Delegate & Event Argument Class
 
 	/// <summary>
+	/// The _DTiffViewerEvents_MouseDownEvent class provides the event information.
+	/// </summary>
+	public class _DTiffViewerEvents_MouseDownEvent
+	{
+		
+		/// <summary>
+		/// The arguments of the control's MouseDown, unchanged: the button and shift masks, and
+		/// x, y in pixels relative to the control.
+		/// </summary>
+		public short button;
+		public short shift;
+		public int x;
+		public int y;
+		/// <summary>
+		/// The constructor. Initializes all the instance variables.
+		/// </summary>
+		public _DTiffViewerEvents_MouseDownEvent(
+			short button,
+			short shift,
+			int x,
+			int y)
+		{
+			this.button = button;
+			this.shift = shift;
+			this.x = x;
+			this.y = y;
+		}
+
+	}
+
+	/// <summary>
 	/// The _DTiffViewerEvents_MouseDownEventHandler delegate handles the MouseDown event of the AxTiffViewer control.
 	/// </summary>
 	public delegate void _DTiffViewerEvents_MouseDownEventHandler(
@@ -10,11 +41,73 @@ namespace AxTIFFVIEWERLib
 		AxTIFFVIEWERLib._DTiffViewerEvents_MouseDownEvent e);
 
 	/// <summary>
+	/// The _DTiffViewerEvents_MouseMoveEvent class provides the event information.
+	/// </summary>
+	public class _DTiffViewerEvents_MouseMoveEvent
+	{
+		
+		/// <summary>
+		/// The arguments of the control's MouseMove, unchanged: the button and shift masks, and
+		/// x, y in pixels relative to the control.
+		/// </summary>
+		public short button;
+		public short shift;
+		public int x;
+		public int y;
+		/// <summary>
+		/// The constructor. Initializes all the instance variables.
+		/// </summary>
+		public _DTiffViewerEvents_MouseMoveEvent(
+			short button,
+			short shift,
+			int x,
+			int y)
+		{
+			this.button = button;
+			this.shift = shift;
+			this.x = x;
+			this.y = y;
+		}
+
+	}
+
+	/// <summary>
 	/// The _DTiffViewerEvents_MouseMoveEventHandler delegate handles the MouseMove event of the AxTiffViewer control.
 	/// </summary>
 	public delegate void _DTiffViewerEvents_MouseMoveEventHandler(
 		object sender, 
 		AxTIFFVIEWERLib._DTiffViewerEvents_MouseMoveEvent e);
+
+	/// <summary>
+	/// The _DTiffViewerEvents_MouseUpEvent class provides the event information.
+	/// </summary>
+	public class _DTiffViewerEvents_MouseUpEvent
+	{
+		
+		/// <summary>
+		/// The arguments of the control's MouseUp, unchanged: the button and shift masks, and
+		/// x, y in pixels relative to the control.
+		/// </summary>
+		public short button;
+		public short shift;
+		public int x;
+		public int y;
+		/// <summary>
+		/// The constructor. Initializes all the instance variables.
+		/// </summary>
+		public _DTiffViewerEvents_MouseUpEvent(
+			short button,
+			short shift,
+			int x,
+			int y)
+		{
+			this.button = button;
+			this.shift = shift;
+			this.x = x;
+			this.y = y;
+		}
+
+	}
 
 	/// <summary>
 	/// The _DTiffViewerEvents_MouseUpEventHandler delegate handles the MouseUp event of the AxTiffViewer control.

@@ -1071,5 +1071,14 @@ namespace TIFFVIEWERLib {
         [MethodImplAttribute(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         [DispId(-552)]
         public virtual extern void AboutBox();
+
+        // The events of _DTiffViewerEvents_Event, served by _DTiffViewerEvents_EventProvider.
+        public virtual extern event _DTiffViewerEvents_ClickEventHandler Click;
+        public virtual extern event _DTiffViewerEvents_DblClickEventHandler DblClick;
+        public virtual extern event _DTiffViewerEvents_MouseDownEventHandler MouseDown;
+        public virtual extern event _DTiffViewerEvents_MouseMoveEventHandler MouseMove;
+        public virtual extern event _DTiffViewerEvents_MouseUpEventHandler MouseUp;
+        public virtual extern event _DTiffViewerEvents_ThumbnailProcessingEventHandler ThumbnailProcessing;
+        public virtual extern event _DTiffViewerEvents_ThumbnailCompleteEventHandler ThumbnailComplete;
     }
 }
