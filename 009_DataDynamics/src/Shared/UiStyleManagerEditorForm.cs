@@ -530,8 +530,9 @@ namespace DataDynamics.Shared
 		/// <param name="margin"></param>
 		private void SizeStylePropCtrl( int margin )
 		{
-			//Adjust style properties Left and sizes.
-			if (this.StylesInitialized == false) 
+			//Adjust style properties Left and sizes. A resize can come before Load has made the
+			// edit control, as it does under Mono when the window is created.
+			if (this.StylesInitialized == false || this.m_styleEdtCtrl == null) 
                 return;
 
             this.mLblStyleName.Top = margin;
