@@ -81,6 +81,25 @@ Public Class ReportWithoutImages
     ''' </remarks>
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.ReportHeader = New DataDynamics.ActiveReports.ReportHeader
+        Me.PageHeader = New DataDynamics.ActiveReports.PageHeader
+        Me.Detail = New DataDynamics.ActiveReports.Detail
+        Me.PageFooter = New DataDynamics.ActiveReports.PageFooter
+        Me.ReportFooter = New DataDynamics.ActiveReports.ReportFooter
+        Me.TitleLabel = New DataDynamics.ActiveReports.Label
+        Me.DateNowLabel = New DataDynamics.ActiveReports.Label
+        Me.TextBox4 = New DataDynamics.ActiveReports.TextBox
+        Me.PageHeaderText = New DataDynamics.ActiveReports.TextBox
+        Me.Filename = New DataDynamics.ActiveReports.TextBox
+        Me.UserFieldA = New DataDynamics.ActiveReports.TextBox
+        Me.UserFieldB = New DataDynamics.ActiveReports.TextBox
+        Me.UserFieldC = New DataDynamics.ActiveReports.TextBox
+        Me.Year = New DataDynamics.ActiveReports.TextBox
+        Me.Sections.Add(Me.ReportHeader)
+        Me.Sections.Add(Me.PageHeader)
+        Me.Sections.Add(Me.Detail)
+        Me.Sections.Add(Me.PageFooter)
+        Me.Sections.Add(Me.ReportFooter)
     End Sub
 
 #End Region
@@ -109,6 +128,9 @@ Public Class ReportWithoutImages
     ''' Printer and margins are set before any section is formatted.
     ''' </summary>
     Private Sub ReportWithoutImages_ReportStart(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ReportStart
+
+        ' The file whose details the report prints: the current record's.
+        mstrFilename = CurrentRecord.Filename
 
         Try
             ' Only InvalidPrinterException is caught. After the warning, the report still runs and

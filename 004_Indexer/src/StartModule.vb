@@ -10,13 +10,18 @@ Option Strict On
 #End Region
 
 ''' <summary>
-''' The program's start: the splash screen, then the main window.
+''' The program's start: the splash screen while the main window is made, then the main window.
 ''' </summary>
 Public Module StartModule
 
     Public Sub Main()
         Application.EnableVisualStyles()
-        Application.Run(New Splash())
+        Dim splashScreen As New Splash()
+        splashScreen.Show()
+        Application.DoEvents()
+        Dim mainWindow As New MainMDI()
+        splashScreen.Close()
+        Application.Run(mainWindow)
     End Sub
 
 End Module

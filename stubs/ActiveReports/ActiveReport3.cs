@@ -44,11 +44,6 @@ namespace DataDynamics.ActiveReports
 			get { return m_document; }
 		}
 
-		public static float CentimetersToPoints(float centimeters)
-		{
-			return centimeters / 2.54f * 72f;
-		}
-
 		/// <summary>
 		/// Runs the report on one page: ReportStart, the report header's and page header's Format,
 		/// then FetchData and the detail's Format for each record, then the page footer's and report
