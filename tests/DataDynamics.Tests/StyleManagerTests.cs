@@ -113,14 +113,20 @@ namespace DataDynamics.Tests
 			// A later change of the base shows in the next resolution.
 			parent.BackColor = Color.Yellow;
 			Assert.Equal(Color.Yellow, child.ResolvedStyle.BackColor);
+
+			// A child that blends its back color mixes it with the one it is applied over.
+			child.BackColor = Color.FromArgb(0, 0, 100);
+			child.BackOptions.ColorBlending = ColorBlending.Blend;
+			Assert.Equal(Color.FromArgb(127, 127, 50).ToArgb(), child.ResolvedStyle.BackColor.ToArgb());
 		}
 
 		[Fact]
-		public void InheritanceSpansSeveralLevelsForHighHalfProperties()
+		public void ResolvedStyleCarriesValuesFromEveryLevel()
 		{
 			UiStyle root = new UiStyle();
 			root.Corners.RadiusX = 4;
 			root.Border.Style = BorderStyle.Dashed;
+			root.FontData.GdiCharSet = 204;
 			UiStyle middle = new UiStyle();
 			middle.BaseStyle = root;
 			middle.TextFormat.WordWrap = WordWrapping.Enabled;
@@ -133,6 +139,7 @@ namespace DataDynamics.Tests
 			Assert.Equal(BorderStyle.Dashed, resolved.BorderLeft.Style);
 			Assert.Equal(BorderStyle.Double, resolved.BorderTop.Style);
 			Assert.Equal(WordWrapping.Enabled, resolved.TextFormat.WordWrap);
+			Assert.Equal(204, resolved.FontData.GdiCharSet);
 		}
 
 		[Fact]
@@ -183,6 +190,26 @@ namespace DataDynamics.Tests
 					StyleProperties.BackColor, StyleProperties.FontBold,
 					StyleProperties.BorderLeftStyle, StyleProperties.BorderTopStyle,
 					StyleProperties.BorderRightStyle, StyleProperties.BorderBottomStyle }, changes.ToArray());
+			}
+		}
+
+		[Fact]
+		public void ManagerReportsRemovedClearedAndLoadedStyles()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			{
+				ArrayList events = new ArrayList();
+				manager.StyleDisposing += delegate(object s, UiStyleEventArgs e) { events.Add("disposing " + e.Style.Name); };
+				manager.StylesCleared += delegate(object s, EventArgs e) { events.Add("cleared"); };
+				manager.StylesLoaded += delegate(object s, EventArgs e) { events.Add("loaded"); };
+				manager.Add(new UiStyle(), "Mine");
+				string xml = manager.ToXml();
+
+				manager.Remove("Mine");
+				manager.FromXml(xml);
+
+				Assert.Equal(new object[] { "disposing Mine", "cleared", "loaded" }, events.ToArray());
+				Assert.True(manager.Contains("Mine"));
 			}
 		}
 

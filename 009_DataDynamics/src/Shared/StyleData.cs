@@ -1234,6 +1234,7 @@ namespace DataDynamics.Shared
 			c.ForeImageAlignment = ForeImageAlignment;
 			c.FontName = FontName;
 			c.FontBold = FontBold;
+			c.FontGdiCharSet = FontGdiCharSet;
 			c.FontItalic = FontItalic;
 			c.FontStrikeout = FontStrikeout;
 			c.FontUnderline = FontUnderline;

@@ -487,7 +487,7 @@ namespace DataDynamics.Shared
 					Attributes.SetForeColor(rhsData.ForeColor);
 				if (rhsData.IsAssignedLow(StyleProperties.BackColor))
 				{
-					ColorBlending cb = (ColorBlending)Attributes.FormatFlags[StyleData.ColorBlendingSection];
+					ColorBlending cb = (ColorBlending)rhsData.FormatFlags[StyleData.ColorBlendingSection];
 					Attributes.SetBackColor(BlendColor(cb, Attributes.BackColor, rhsData.BackColor));
 				}
 
