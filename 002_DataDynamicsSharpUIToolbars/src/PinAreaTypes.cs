@@ -1,0 +1,15 @@
+namespace DataDynamics.SharpUI.Toolbars
+{
+	/// <summary>
+	/// The side of the host a pane is docked and pinned to. Top, Bottom, Left and Right have the
+	/// values of the same members of DockDirections (ToolWindow.PinArea casts one to the other).
+	/// </summary>
+	public enum PinAreaTypes
+	{
+		None = 0,
+		Top = 1,
+		Bottom = 2,
+		Left = 3,
+		Right = 4
+	}
+}
