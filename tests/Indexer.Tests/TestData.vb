@@ -87,6 +87,20 @@ Public Class TestData
         timer.Start()
     End Sub
 
+    ''' <summary>
+    ''' Calls the control's protected On<name> with the event's arguments, as the user's click, key or
+    ''' mouse does.
+    ''' </summary>
+    Public Shared Sub Raise(ByVal control As Control, ByVal name As String, ByVal e As EventArgs)
+        control.GetType().GetMethod("On" & name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public, Nothing, New Type() {e.GetType()}, Nothing) _
+            .Invoke(control, New Object() {e})
+        Application.DoEvents()
+    End Sub
+
+    Public Shared Sub Click(ByVal control As Control)
+        Raise(control, "Click", EventArgs.Empty)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Window IsNot Nothing Then
             Window.Close()
