@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
-using DataDynamics.SharpUI.Shared;
+using DataDynamics.Shared;
 
 namespace DataDynamics.SharpUI.Toolbars
 {

@@ -3,7 +3,7 @@ using System.Windows.Forms;
 namespace DataDynamics.SharpUI.Toolbars
 {
 	// Drawing methods
-	internal class ToolbarPainting
+	internal partial class ToolbarPainting
 	{
 		/// <summary>
 		/// Static painters for resize grips, toolbar grab handles and static tool borders. Each
@@ -675,7 +675,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// Paints the parts of a button by state. Callers paint the frame, background, image and
 		/// text as separate passes.
 		/// </summary>
-		internal class BandPainter
+		internal partial class BandPainter
 		{
 			internal static void DrawButtonFrame(Graphics theGraphics, Rectangle rectangle, ButtonTool button, UiToolbarManager manager)
 			{

@@ -2,7 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Reflection;
-using DataDynamics.SharpUI.Toolbars.Docking;
+
 using System.Xml;
 using System.IO;
 using System.Windows.Forms;
