@@ -6,10 +6,10 @@ namespace DataDynamics.SharpUI.Toolbars
 	/// </summary>
 	public enum PinAreaTypes
 	{
-		None = 0,
-		Top = 1,
-		Bottom = 2,
-		Left = 3,
-		Right = 4
+		Left = DockDirections.Left,
+		Right = DockDirections.Right,
+		Top = DockDirections.Top,
+		Bottom = DockDirections.Bottom,
+		None
 	}
 }
