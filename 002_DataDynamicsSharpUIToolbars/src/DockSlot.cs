@@ -1,8 +1,9 @@
 namespace DataDynamics.SharpUI.Toolbars
 {
 	/// <summary>
-	/// Where a pane goes beside another: on its side (Top ... Right), or into a new split of the
-	/// other pane's area (TopSplit ... RightSplit).
+	/// The side of a pane where another pane goes, splitting its area. ClientPaneLayout names the
+	/// sides TopSplit ... RightSplit, SplitLayout and the dock manager Top ... Right: the same
+	/// values.
 	/// </summary>
 	internal enum DockSlot
 	{
@@ -10,9 +11,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		Bottom,
 		Left,
 		Right,
-		TopSplit,
-		BottomSplit,
-		LeftSplit,
-		RightSplit
+		TopSplit = Top,
+		BottomSplit = Bottom,
+		LeftSplit = Left,
+		RightSplit = Right
 	}
 }
