@@ -3740,6 +3740,48 @@ namespace DataDynamics.SharpUI.Toolbars
 			return null;
 		}
 
+		/// <summary>
+		/// The auto-hidden pane that is slid out, the one ToolWindow.Slide slides in before it
+		/// slides another out.
+		/// </summary>
+		internal Pane GetPaneInEffect()
+		{
+			return GetAutoVisiblePane();
+		}
+
+		/// <summary>
+		/// Adds a floating pane to the list. It takes no place in the split tree.
+		/// </summary>
+		internal void AddFloatingPane(Pane pPane)
+		{
+			if (!owner.ToolbarManager.Panes.ContainsPane(pPane))
+				owner.ToolbarManager.Panes.AddPaneInternal(pPane);
+		}
+
+		/// <summary>
+		/// Takes a pane that lost its last tool window out of the layout wherever it was (the split
+		/// tree, its channel or its floating window) and hands it back to the manager's pane pool.
+		/// </summary>
+		internal void RemovePaneAndToolWindows(Pane pPane)
+		{
+			if (pPane == null || pPane.IdentityId == 0 || !owner.ToolbarManager.Panes.ContainsPane(pPane))
+				return;
+			if (pPane.Channel != null && pPane.Channel.PinnedPanes.ContainsPane(pPane))
+				pPane.Channel.RemovePane(pPane);
+			ClosePane(pPane);
+			if (owner.ActivePane == pPane)
+				owner.ActivePane = null;
+			FloatingPaneForm floatForm = pPane.FloatToolWindow;
+			pPane.FloatToolWindow = null;
+			pPane.PaneState = PaneStates.Hidden;
+			pPane.Channel = null;
+			pPane.LeftSplitId = pPane.TopSplitId = pPane.RightSplitId = pPane.BottomSplitId = -1;
+			owner.ToolbarManager.ReturnPaneToPool(pPane);
+			if (floatForm != null && !floatForm.IsDisposed)
+				floatForm.Dispose();
+			owner.RefreshDockLayout();
+		}
+
 		#endregion Misc Getters
 
 		#region Component Designer generated code

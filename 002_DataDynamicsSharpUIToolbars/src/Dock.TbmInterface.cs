@@ -41,7 +41,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		System.Windows.Forms.Cursor GetDragCursor(System.Windows.Forms.DragDropEffects dde);
 	}
 
-	internal enum DockAreaTypes
+	public enum DockAreaTypes
 	{
 		Floating,
 		Top,

@@ -82,19 +82,19 @@ namespace DataDynamics.SharpUI.Toolbars
 					switch(hotSide)
 					{
 						case ToolItemKind.ClientCompassTop:
-							g.DrawImageUnscaled(Pane.eao, area);
+							g.DrawImageUnscaled(Pane.CompassTopHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassBottom:
-							g.DrawImageUnscaled(Pane.eap, area);
+							g.DrawImageUnscaled(Pane.CompassBottomHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassLeft:
-							g.DrawImageUnscaled(Pane.eam, area);
+							g.DrawImageUnscaled(Pane.CompassLeftHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassRight:
-							g.DrawImageUnscaled(Pane.ean, area);
+							g.DrawImageUnscaled(Pane.CompassRightHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassCenter:
-							g.DrawImageUnscaled(Pane.eaq, area);
+							g.DrawImageUnscaled(Pane.CompassCenterHotImage, area);
 							break;
 					}
 				}
@@ -105,16 +105,16 @@ namespace DataDynamics.SharpUI.Toolbars
 					switch(hotSide)
 					{
 						case ToolItemKind.ClientCompassTop:
-							g.DrawImageUnscaled(Pane.eat, area);
+							g.DrawImageUnscaled(Pane.CompassMiniTopHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassBottom:
-							g.DrawImageUnscaled(Pane.eau, area);
+							g.DrawImageUnscaled(Pane.CompassMiniBottomHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassLeft:
-							g.DrawImageUnscaled(Pane.ear, area);
+							g.DrawImageUnscaled(Pane.CompassMiniLeftHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassRight:
-							g.DrawImageUnscaled(Pane.eas, area);
+							g.DrawImageUnscaled(Pane.CompassMiniRightHotImage, area);
 							break;
 					}
 				}
@@ -123,16 +123,16 @@ namespace DataDynamics.SharpUI.Toolbars
 					switch(side)
 					{
 						case ToolItemKind.ClientCompassTop:
-							g.DrawImageUnscaled(Pane.eak, area);
+							g.DrawImageUnscaled(Pane.StickerTopHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassBottom:
-							g.DrawImageUnscaled(Pane.eal, area);
+							g.DrawImageUnscaled(Pane.StickerBottomHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassLeft:
-							g.DrawImageUnscaled(Pane.eai, area);
+							g.DrawImageUnscaled(Pane.StickerLeftHotImage, area);
 							break;
 						case ToolItemKind.ClientCompassRight:
-							g.DrawImageUnscaled(Pane.eaj, area);
+							g.DrawImageUnscaled(Pane.StickerRightHotImage, area);
 							break;
 						// Any other kind has no image and is filled with a solid colour.
 						default:
@@ -146,22 +146,22 @@ namespace DataDynamics.SharpUI.Toolbars
 				switch(side)
 				{
 					case ToolItemKind.ClientCompass:
-						g.DrawImageUnscaled(Pane.eac, area);
+						g.DrawImageUnscaled(Pane.CompassImage, area);
 						break;
 					case ToolItemKind.ClientCompassMini:
-						g.DrawImageUnscaled(Pane.ead, area);
+						g.DrawImageUnscaled(Pane.CompassMiniImage, area);
 						break;
 					case ToolItemKind.ClientCompassTop:
-						g.DrawImageUnscaled(Pane.eag, area);
+						g.DrawImageUnscaled(Pane.StickerTopImage, area);
 						break;
 					case ToolItemKind.ClientCompassBottom:
-						g.DrawImageUnscaled(Pane.eah, area);
+						g.DrawImageUnscaled(Pane.StickerBottomImage, area);
 						break;
 					case ToolItemKind.ClientCompassLeft:
-						g.DrawImageUnscaled(Pane.eae, area);
+						g.DrawImageUnscaled(Pane.StickerLeftImage, area);
 						break;
 					case ToolItemKind.ClientCompassRight:
-						g.DrawImageUnscaled(Pane.eaf, area);
+						g.DrawImageUnscaled(Pane.StickerRightImage, area);
 						break;
 					default:
 						g.FillRectangle(Brushes.Pink, area);

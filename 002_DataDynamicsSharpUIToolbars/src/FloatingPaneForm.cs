@@ -90,7 +90,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		#region Dock Activate
 		private void HideWindow()
 		{
-			floatingPane.PaneManager.enq(floatingPane);
+			floatingPane.PaneManager.DockPane(floatingPane);
 			// Closing the form after this flag is set neither disposes the pane nor docks it.
 			dockOnActivate = true;		
 			Visible = false;
@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 
 		private void ShowWindow()
 		{
-			floatingPane.PaneManager.epg(floatingPane, Point.Empty);
+			floatingPane.PaneManager.ShowPaneMenu(floatingPane, Point.Empty);
 
 		}
 		#endregion
@@ -120,7 +120,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			}
 			else if (isDragging == true)
 			{
-				floatingPane.PaneManager.eqd(true, floatingPane);
+				floatingPane.PaneManager.SetDragCapture(true, floatingPane);
 			}
 			base.OnClosed(e);
 		}
@@ -181,7 +181,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// DoEvents lets pending messages finish before the manager takes over the drag.
 			Application.DoEvents();
 
-			floatingPane.PaneManager.enp(floatingPane);
+			floatingPane.PaneManager.BeginPaneDrag(floatingPane);
 			isDragging = false;
 		}
 
@@ -194,8 +194,8 @@ namespace DataDynamics.SharpUI.Toolbars {
 				isDragging = false;
 				Point ptMouse = Control.MousePosition;
 				Point ptClient = PointToClient(ptMouse);
-				floatingPane.PaneManager.enp(floatingPane);
-				floatingPane.PaneManager.epb(ptClient, floatingPane);
+				floatingPane.PaneManager.BeginPaneDrag(floatingPane);
+				floatingPane.PaneManager.HandlePaneMouseMove(ptClient, floatingPane);
 				return;
 			}
 

@@ -88,7 +88,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		private ClientPaneLayout panes;
 		private ToolWindowCollection toolWindows;
 		private int identity;
-		private int selectedIndex = -1;
+		protected int selectedIndex = -1;
 		private PinAreaTypes pinArea = PinAreaTypes.Left;
 		private bool pinned = true;
 		private PaneStates paneState = PaneStates.Normal;
@@ -342,7 +342,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (tw.Pane == this)
 				tw.PaneInternal = null;
 			if (toolWindows.Count == 0)
+			{
 				selectedIndex = -1;
+				// An emptied pane leaves the layout, unless it is the client pane or the EzMdi tabs.
+				if (paneManager != null && paneManager.Layout != null && !(this is TabbedPane))
+					paneManager.Layout.RemovePaneAndToolWindows(this);
+			}
 			else if (wasSelected)
 				SelectedToolWindow = toolWindows[Math.Min(index, toolWindows.Count - 1)];
 			else if (index < selectedIndex)
@@ -387,6 +392,18 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (toolWindows.Count == 0)
 				return null;
 			return toolWindows[(SelectedIndex + toolWindows.Count - 1) % toolWindows.Count];
+		}
+
+		/// <summary>The tool window Ctrl+Tab goes to: the next one.</summary>
+		internal ToolWindow GetFirstDisplayableToolWindow()
+		{
+			return GetNextToolWindow();
+		}
+
+		/// <summary>The tool window Ctrl+Shift+Tab goes to: the previous one.</summary>
+		internal ToolWindow GetLastDisplayableToolWindow()
+		{
+			return GetPreviousToolWindow();
 		}
 
 		/// <summary>The tab under a screen point, or null.</summary>

@@ -84,6 +84,10 @@ namespace DataDynamics.SharpUI.Toolbars
 		private bool syncingMdi = false;
 
 		internal bool hostNotWired = true;    
+		// Ctrl+Tab through the EzMdi documents: the selection moves without reordering the
+		// documents' most-recently-used list until Ctrl is released.
+		internal bool pendingFlushSelectedToolWindow = false;
+		internal bool resetCtrlTab = false;
 		internal IPaneRenderer tabPainter = null;
 		private System.ComponentModel.Container components = null;
 
@@ -209,8 +213,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					TabbedPane dockpane = (p.Controls[i] as TabbedPane);
 					dockpane.CreateTabPainter();
-					dockpane.eem();
-					dockpane.eem();
+					dockpane.RecalcLayout();
+					dockpane.RecalcLayout();
 					dockpane.Invalidate();
 				}
 			}
@@ -227,7 +231,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					TabbedPane dockpane = (p.Controls[i] as TabbedPane);
 					dockpane.EnsureSelectedTabVisible();
-					dockpane.eem();
+					dockpane.RecalcLayout();
 					dockpane.Invalidate();
 				}
 			}
@@ -293,7 +297,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if(dockpane.ToolWindows[i].HostedControl == sender)
 					{
 						dockpane.ToolWindows[i].Text = (sender as Control).Text;
-						dockpane.eem();
+						dockpane.RecalcLayout();
 						return;
 					}
 				}
@@ -345,7 +349,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ToolWindow tw = dockpane.ToolWindows[i];
 						if(tw.HostedControl == sender)
 						{
-							dockpane.eet(tw);
+							dockpane.RemoveToolWindow(tw);
 							return;
 						}
 					}
@@ -471,10 +475,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				toolwindow.Selected = false;
 				toolwindow.HostedControl = childForm;
 
-				if(toolbarManager.EzMdiOptions.OverflowStyle == MdiOverflowStyle.Popup)
-					dockpane.eer(toolwindow, -1, true);
+				if(toolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Menu)
+					dockpane.AddToolWindowInternal(toolwindow, -1, true);
 				else
-					dockpane.eer(toolwindow, 0, true);
+					dockpane.AddToolWindowInternal(toolwindow, 0, true);
 
 				toolwindow.Pane = dockpane;
 				if(childForm.Icon != null)
@@ -501,7 +505,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Callers pass EventArgs.Empty to skip the activation notice during setup.
 			if(e != EventArgs.Empty)
 				OnMdiSelectionChanged(dockpane,null);
-			dockpane.eem();
+			dockpane.RecalcLayout();
 			dockpane.Invalidate();
 			settingUpMdi = false;
 		}
@@ -840,6 +844,29 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal Size ClientOffset{get{Size sz = Size.Empty;sz.Width = DockOrigin.Width + clientAreaBounds.Left;
 		sz.Height = DockOrigin.Height + clientAreaBounds.Top;return sz;}}
 
+		/// <summary>
+		/// True once, for the selection change a Ctrl+Tab made: the tabbed pane then leaves its
+		/// most-recently-used order as it is, and Ctrl's release (resetCtrlTab) reorders it.
+		/// </summary>
+		internal bool CtrlTabPending
+		{
+			get
+			{
+				if(!pendingFlushSelectedToolWindow)
+					return false;
+				pendingFlushSelectedToolWindow = false;
+				resetCtrlTab = true;
+				return true;
+			}
+		}
+
+		/// <summary>The pane whose tool windows Ctrl+Tab, PageUp and PageDown go through.</summary>
+		internal Pane activeTabbedPane
+		{
+			get { return ActivePane; }
+			set { ActivePane = value; }
+		}
+
 		//
 		//	property: Active pane
 		//
@@ -899,7 +926,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			ptDrawingRelative.Y = pt.Y - ClientOffset.Height;
 
 			// Points are turned into dock coordinates by removing the band and channel offsets.
-			SplitData smSide = Layout.splitLayout.exa(ptDrawingRelative);
+			SplitData smSide = Layout.splitLayout.SplitAt(ptDrawingRelative);
 			if(!smSide.IsEmpty())
 			{
 				return;
@@ -928,7 +955,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if(dckpane != null)
 			{
-				if(dckpane.efe(point) != Pane.HitTestValues.None)
+				if(dckpane.GetToolWindowHitTest(point) != Pane.HitTestValues.None)
 				{
 					return;
 				}
@@ -966,7 +993,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal void DockPane(Pane pane)
 		{
 			DockDirections objDD = DockDirections.Top;
-			switch(pane.dzm)
+			switch(pane.SavedDirection)
 			{
 				case PinAreaTypes.Top:
 				{
@@ -990,7 +1017,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 			}
 
-			if(pane.eaw == null)
+			if(pane.SavedToolWindows == null)
 			{
 				RestorePaneToDock(pane);
 				return;
@@ -1000,20 +1027,20 @@ namespace DataDynamics.SharpUI.Toolbars
 			ArrayList alTW = new ArrayList();
 			// Only entries on the same edge as the first kept entry are collected. Null entries
 			// stand for the main area. Tool windows that are hidden or not docked are dropped.
-			for(int i = pane.eaw.Length,j = 0;j < i;j++)
+			for(int i = pane.SavedToolWindows.Length,j = 0;j < i;j++)
 			{
-				if(alEdges.Count > 0 && pane.eav[j] != (Edges)alEdges[0])
+				if(alEdges.Count > 0 && pane.SavedEdges[j] != (Edges)alEdges[0])
 					continue;
-				if(pane.eaw[j] == null)
+				if(pane.SavedToolWindows[j] == null)
 				{
 					alTW.Add(null);
-					alEdges.Add(pane.eav[j]);
+					alEdges.Add(pane.SavedEdges[j]);
 					continue;
 				}
-				ToolWindow tw = pane.eaw[j];
+				ToolWindow tw = pane.SavedToolWindows[j];
 				if(!tw.Visible || tw.Pane == null || tw.Pane.PaneState != PaneStates.Docked) continue;
 				alTW.Add(tw);
-				alEdges.Add(pane.eav[j]);
+				alEdges.Add(pane.SavedEdges[j]);
 			}
 			
 			ToolWindow[] objTWs = new ToolWindow[alTW.Count];
@@ -1039,16 +1066,16 @@ namespace DataDynamics.SharpUI.Toolbars
 			
 			Size sz = paneNew.SelectedToolWindow.DockedSize;
 
-			if(paneNew.dzp != -1)
+			if(paneNew.SavedHeight != -1)
 			{
-				sz.Height = paneNew.dzp;
-				splitdata.Height        = paneNew.dzp;
+				sz.Height = paneNew.SavedHeight;
+				splitdata.Height        = paneNew.SavedHeight;
 			}
 			
-			if(paneNew.dzq != -1)
+			if(paneNew.SavedWidth != -1)
 			{
-				sz.Width = paneNew.dzq;
-				splitdata.Width       = paneNew.dzq;
+				sz.Width = paneNew.SavedWidth;
+				splitdata.Width       = paneNew.SavedWidth;
 			}
 				
 			paneNew.SelectedToolWindow.DockedSize = sz;
@@ -1068,20 +1095,20 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Windows from the selected index onward are appended with -1, and earlier
 					// ones go back to their old index, which keeps the tab order.
 					if(m >= cnt)
-						selectedtw.Pane.eer(paneNew.ToolWindows[m],-1,false);
+						selectedtw.Pane.AddToolWindowInternal(paneNew.ToolWindows[m],-1,false);
 					else
-						selectedtw.Pane.eer(paneNew.ToolWindows[m],m,false);
+						selectedtw.Pane.AddToolWindowInternal(paneNew.ToolWindows[m],m,false);
 				}
 
 				Layout.ClosePane(paneNew);
 				paneNew.Visible = false;
 				if(toolbarManager.DesignTimeMode)
 					toolbarManager.DestroyDesignComponent(paneNew);
-				selectedtw.Pane.dzm = paneNew.dzm;
-				selectedtw.Pane.eav = paneNew.eav;
-				selectedtw.Pane.eaw = paneNew.eaw;
-				selectedtw.Pane.dzp = paneNew.dzp;
-				selectedtw.Pane.dzq = paneNew.dzq;
+				selectedtw.Pane.SavedDirection = paneNew.SavedDirection;
+				selectedtw.Pane.SavedEdges = paneNew.SavedEdges;
+				selectedtw.Pane.SavedToolWindows = paneNew.SavedToolWindows;
+				selectedtw.Pane.SavedHeight = paneNew.SavedHeight;
+				selectedtw.Pane.SavedWidth = paneNew.SavedWidth;
 				paneNew = selectedtw.Pane;
 			}
 			else
@@ -1096,7 +1123,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			paneNew.PinAreaInternal = paneNew.PinArea;
 			paneNew.Show();
 			paneNew.Parent = HostControl;
-			paneNew.edv();
+			paneNew.RefreshDockedState();
 
 			//	destroy floating window if it is visible.		
 			if(paneNew.FloatToolWindow != null)
@@ -1113,7 +1140,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					tw.HideContent();
 				}
 			}
-			paneNew.eem();
+			paneNew.RecalcLayout();
 
 			RefreshDockLayout();
 			
@@ -1148,7 +1175,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if(pane.PaneState == PaneStates.Docked)
 			{
-				pane.eeh();
+				pane.SaveDockPosition();
 				Layout.RemovePaneFromSplits(pane);
 				
 				Channel ch = this.leftChannel;
@@ -1183,7 +1210,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ActivePane = null;
 				if(pane.PaneState == PaneStates.AutoHidden)
 				{
-					pane.eeb();
+					pane.RemovePaneAndSplitter();
 					return;
 				}
 				pane.BringToFront();
@@ -1208,7 +1235,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int nWidth;
 			int nHeight;
 			
-			pane.eej(out paneLocations, out ddLocations, out eDockTo, out nWidth, out nHeight, out paneSplit);
+			pane.GetRestoreInfo(out paneLocations, out ddLocations, out eDockTo, out nWidth, out nHeight, out paneSplit);
 			NotifyPanesChanging();
 			// Merging into the partner pane means the original pane is removed from whichever
 			// collection owns it. Floating panes are owned by the toolbar manager, and docked ones
@@ -1216,9 +1243,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(paneSplit != null && (paneSplit.Pinned || paneSplit.Floating))
 			{
 				if (pane.ToolWindows.Count > 1)
-					paneSplit.eep(pane.ToolWindows);
+					paneSplit.AddToolWindows(pane.ToolWindows);
 				else
-					paneSplit.eer(pane.ToolWindows[0], 0, true);
+					paneSplit.AddToolWindowInternal(pane.ToolWindows[0], 0, true);
 
 				//	close the floating window of the restored pane.
 				if (pane.FloatToolWindow != null)
@@ -1254,7 +1281,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			Rectangle rcNoCommit;
 			DockPaneWithEdges(pane,paneLocations,ddLocations,true,out rcNoCommit);
 			pane.Parent = HostControl;
-			pane.edv();
+			pane.RefreshDockedState();
 
 			//	destroy floating window if it is visible.		
 			if(pane.FloatToolWindow != null)
@@ -1264,7 +1291,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			pane.Visible = true;
 
-			pane.eem();
+			pane.RecalcLayout();
 			pane.BringToFront();
 
 			//	Paint UI objects.		
@@ -1455,7 +1482,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				if(objTWs[j].Pane != null)
 				{
-					objTWs[j].Pane.eeh();
+					objTWs[j].Pane.SaveDockPosition();
 				}
 			}
 			if(this.HostControl!=null && this.HostControl is Form)
@@ -1469,7 +1496,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			toolbarManager.RefreshDockLayout();
-			Layout.splitLayout.exc();
+			Layout.splitLayout.RecalculateBounds();
 			RebuildSplitEdges();
 		}
 
@@ -1521,7 +1548,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for(int j = 0;j < l;j++)
 			{
 				Pane prt = this.toolbarManager.Panes[j];
-				prt.eek(dockBounds.Height, dockBounds.Width);
+				prt.SetPaneRect(dockBounds.Height, dockBounds.Width);
 			}
 		}
 
@@ -1542,7 +1569,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for(;j < nCount;j++)
 			{
 				Pane objPane = paneLayout.Panes[j];
-				objPane.eem();
+				objPane.RecalcLayout();
 				objPane.Invalidate(true);
 				objPane.Update();
 			}
@@ -1777,7 +1804,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						else if(splitdata1.SplitPaneID == paneNew.IdentityId)
 						{
-							pane.ebc();
+							pane.ResetSplitData();
 						}
 					}
 				}
@@ -1933,7 +1960,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int savedsng = 0;
 					int savedsngDock = 0;
 					PinAreaTypes savedpa = PinAreaTypes.None;
-					paneNew.eei(out savedsng, out savedsngDock, out savedpa);
+					paneNew.GetSavedDockSize(out savedsng, out savedsngDock, out savedpa);
 					// The remembered size depends on the axis the pane was last docked on. A pane
 					// moving from a side to top or bottom takes the other saved value.
 					if(savedpa == PinAreaTypes.Bottom || savedpa == PinAreaTypes.Top)
@@ -1957,7 +1984,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int savedsng = 0;
 					int savedsngDock = 0;
 					PinAreaTypes savedpa = PinAreaTypes.None;
-					paneNew.eei(out savedsng, out savedsngDock, out savedpa);
+					paneNew.GetSavedDockSize(out savedsng, out savedsngDock, out savedpa);
 					if(savedpa == PinAreaTypes.Bottom || savedpa == PinAreaTypes.Top)
 						sgn = savedsng;
 					else if(savedpa == PinAreaTypes.Right ||
@@ -1993,7 +2020,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int d,c;
 			for(d = objTable.Count,c = 0;c < d;c++)
 			{
-				switch(objTable[c].egh)
+				switch(objTable[c].Kind)
 				{
 					case Pane.EdgeKind.Top:
 						tdalready = true;
@@ -2012,14 +2039,14 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			for(int i = 0;i < objTable.Count;)
 			{
-				SplitData rlItemEx = this.Layout.splitLayout.ewy(objTable[i].egi);
+				SplitData rlItemEx = this.Layout.splitLayout.FindById(objTable[i].SplitId);
 				if(rlItemEx.IsEmpty())
 				{
 					i++;
 					continue;
 				}
 				
-				switch(objTable[i].egh)
+				switch(objTable[i].Kind)
 				{
 					case Pane.EdgeKind.Top:
 						// Edge-table rows narrow the new pane's rectangle. For Top rows, the top
@@ -2036,18 +2063,18 @@ namespace DataDynamics.SharpUI.Toolbars
 							// Split ids 0 to 3 are the four outer dock edges. Panes with identity
 							// 0 and these outer splits count for horizontal extent only when the
 							// new pane is pinned top or bottom.
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = objTable[i].egj.Left;
+								int sng = objTable[i].Pane.Left;
 								if(sngLeft < 0 || sng < sngLeft)
 									sngLeft = sng;
 							}
 						}
 						if(!tdalready)
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = ((Control)objTable[i].egj).Right;
+								int sng = ((Control)objTable[i].Pane).Right;
 								if(sngRight < 0 || sng > sngRight)
 									sngRight = sng;
 							}
@@ -2061,18 +2088,18 @@ namespace DataDynamics.SharpUI.Toolbars
 						
 						if(!ralready)
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
 							{
-								int sng = objTable[i].egj.Top;
+								int sng = objTable[i].Pane.Top;
 								if(sngTop < 0 || sng < sngTop)
 									sngTop = sng;
 							}
 						}
 						if(!lalready)
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
 							{
-								int sng = objTable[i].egj.BottomBoundary;
+								int sng = objTable[i].Pane.BottomBoundary;
 								if(sngBottom < 0 || sng > sngBottom)
 									sngBottom = sng;
 							}
@@ -2086,18 +2113,18 @@ namespace DataDynamics.SharpUI.Toolbars
 						//	align the left and right edges for the top/bottom case.
 						if(!(lalready))
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = objTable[i].egj.Left;
+								int sng = objTable[i].Pane.Left;
 								if(sngLeft < 0 || sng < sngLeft)
 									sngLeft = sng;
 							}
 						}
 						if(!ralready)
 						{				
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = ((Control)objTable[i].egj).Right;
+								int sng = ((Control)objTable[i].Pane).Right;
 								if(sngRight < 0 || sng > sngRight)
 									sngRight = sng;
 							}
@@ -2111,18 +2138,18 @@ namespace DataDynamics.SharpUI.Toolbars
 
 						if(!tdalready)
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
 							{
-								int sng = objTable[i].egj.Top;
+								int sng = objTable[i].Pane.Top;
 								if(sngTop < 0 || sng < sngTop)
 									sngTop = sng;
 							}
 						}
 						if(!balready)
 						{
-							if(objTable[i].egj.IdentityId > 0 || objTable[i].egi > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
+							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Left || paneNew.PinArea == PinAreaTypes.Right)
 							{
-								int sng = objTable[i].egj.BottomBoundary;
+								int sng = objTable[i].Pane.BottomBoundary;
 								if(sngBottom < 0 || sng > sngBottom)
 									sngBottom = sng;
 							}
@@ -2200,7 +2227,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int count = alSplit.Count;
 						for(int k = 0; k < count; k++)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy((int)alSplit[k]);
+							SplitData split = this.paneLayout.splitLayout.FindById((int)alSplit[k]);
 							if(split.IsEmpty())
 								continue;
 							// Split bounds sit 2 pixels before the pane edge they serve, so a
@@ -2289,7 +2316,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								alTops.Add(paneId);
 								fpRigntLeft.SecondPanes.Add(p.IdentityId);
 								p.TopSplitId = fpRigntLeft.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 							else
@@ -2312,7 +2339,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										bool vis = p.Visible;
 										if(vis)
 											p.Visible = false;
-										p.eek(DockBounds.Height, DockBounds.Width);
+										p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 										if(vis)
 											p.Visible = true;
 										paneLayout.ReplacePane(p);
@@ -2351,14 +2378,14 @@ namespace DataDynamics.SharpUI.Toolbars
 										sng1 *= -1;
 								}
 								alTops.Add(paneId);
-								SplitData rlItem = this.paneLayout.splitLayout.ewy(p.BottomSplitId);
+								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.BottomSplitId);
 								if(!rlItem.IsEmpty() && rlItem.SecondPanes.Count > 0)
 								{
 									paneLayout.AdjustTopPinnedPanes(rlItem.SecondPanes, ref alTops, sng1);
 								}
 								fpRigntLeft.SecondPanes.Add(p.IdentityId);
 								p.TopSplitId = fpRigntLeft.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 						}
@@ -2366,8 +2393,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						// registered, and the split layout is recomputed last, once every pane id
 						// it names exists.
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.exh(fpRigntLeft);
-						paneLayout.splitLayout.exc();
+						paneLayout.splitLayout.AddSplit(fpRigntLeft);
+						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
 						
@@ -2376,7 +2403,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int count = alSplit.Count;
 						for(int k = 0; k < count; k++)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy((int)alSplit[k]);
+							SplitData split = this.paneLayout.splitLayout.FindById((int)alSplit[k]);
 							if(split.IsEmpty())
 								continue;
 							if(split.Bounds.Top + 2 == paneNew.Rect.Top)
@@ -2448,7 +2475,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								alTops.Add(paneId);
 								fpRigntLeft.FirstPanes.Add(p.IdentityId);
 								p.RightSplitId = fpRigntLeft.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 							else
@@ -2464,7 +2491,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									if(vis)
 										p.Visible = false;
 									fpRigntLeft.FirstPanes.Add(p.IdentityId);
-									p.eek(DockBounds.Height, DockBounds.Width);
+									p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 									if(vis)
 										p.Visible = true;
 									paneLayout.ReplacePane(p);
@@ -2501,7 +2528,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										sng1 *= -1;
 								}
 								alTops.Add(paneId);
-								SplitData rlItem = this.paneLayout.splitLayout.ewy(p.LeftSplitId);
+								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.LeftSplitId);
 								if(!rlItem.IsEmpty() && rlItem.FirstPanes.Count > 0)
 								{
 									paneLayout.AdjustRightPinnedPanes(rlItem.FirstPanes, ref alTops, sng1);
@@ -2509,13 +2536,13 @@ namespace DataDynamics.SharpUI.Toolbars
 								
 								fpRigntLeft.FirstPanes.Add(p.IdentityId);
 								p.RightSplitId = fpRigntLeft.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 						}
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.exh(fpRigntLeft);
-						paneLayout.splitLayout.exc();
+						paneLayout.splitLayout.AddSplit(fpRigntLeft);
+						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
 	
@@ -2524,7 +2551,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int count = alSplit.Count;
 						for(int k = 0; k < count; k++)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy((int)alSplit[k]);
+							SplitData split = this.paneLayout.splitLayout.FindById((int)alSplit[k]);
 							if(split.IsEmpty())
 								continue;
 
@@ -2597,7 +2624,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								alTops.Add(paneId);
 								fpTopBottom.FirstPanes.Add(p.IdentityId);
 								p.BottomSplitId = fpTopBottom.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 							else
@@ -2612,7 +2639,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									bool vis = p.Visible;
 									if(vis)
 										p.Visible = false;
-									p.eek(DockBounds.Height, DockBounds.Width);
+									p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 									if(vis)
 										p.Visible = true;
 									paneLayout.ReplacePane(p);
@@ -2646,21 +2673,21 @@ namespace DataDynamics.SharpUI.Toolbars
 										sng1 *= -1;
 								}
 								alTops.Add(paneId);
-								SplitData rlItem = this.paneLayout.splitLayout.ewy(p.TopSplitId);
+								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.TopSplitId);
 								if(!rlItem.IsEmpty() && rlItem.FirstPanes.Count > 0)
 								{
 									paneLayout.AdjustBottomPinnedPanes(rlItem.FirstPanes, ref alTops, sng1);
 								}
 								fpTopBottom.FirstPanes.Add(p.IdentityId);
 								p.BottomSplitId = fpTopBottom.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 						}
 						
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.exh(fpTopBottom);
-						paneLayout.splitLayout.exc();
+						paneLayout.splitLayout.AddSplit(fpTopBottom);
+						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
 
@@ -2669,7 +2696,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int count = alSplit.Count;
 						for(int k = 0; k < count; k++)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy((int)alSplit[k]);
+							SplitData split = this.paneLayout.splitLayout.FindById((int)alSplit[k]);
 							if(split.IsEmpty())
 								continue;
 							if(split.Bounds.Top + 2 == paneNew.Rect.Top)
@@ -2740,7 +2767,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								alTops.Add(paneId);
 								fpTopBottom.SecondPanes.Add(p.IdentityId);
 								p.LeftSplitId = fpTopBottom.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 							else
@@ -2756,7 +2783,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									if(vis)
 										p.Visible = false;
 									fpTopBottom.SecondPanes.Add(p.IdentityId);
-									p.eek(DockBounds.Height, DockBounds.Width);
+									p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 									if(vis)
 										p.Visible = true;
 									paneLayout.ReplacePane(p);
@@ -2790,12 +2817,12 @@ namespace DataDynamics.SharpUI.Toolbars
 								
 								fpTopBottom.SecondPanes.Add(p.IdentityId);
 								p.LeftSplitId = fpTopBottom.Id;
-								p.eek(DockBounds.Height, DockBounds.Width);
+								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 								// This is read after ReplacePane, unlike the other three edge
 								// cases. The right split found belongs to the pane as just
 								// repositioned.
-								SplitData rlItem = this.paneLayout.splitLayout.ewy(p.RightSplitId);
+								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.RightSplitId);
 								if(!rlItem.IsEmpty() && rlItem.SecondPanes.Count > 0)
 								{
 									paneLayout.AdjustLeftPinnedPanes(rlItem.SecondPanes, ref alTops, sng1);
@@ -2804,8 +2831,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 						}
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.exh(fpTopBottom);
-						paneLayout.splitLayout.exc();
+						paneLayout.splitLayout.AddSplit(fpTopBottom);
+						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
 				}
@@ -2859,7 +2886,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if(splitdata1.SplitPaneID == paneNew.IdentityId)
 							{
-								pane.ebc();
+								pane.ResetSplitData();
 							}
 						}
 					}
@@ -3449,7 +3476,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				for(int i = 0;    i < j;     i++)
 				{
-					if(pEdgeTable[i].egh > pEdgeTable[i + 1].egh)
+					if(pEdgeTable[i].Kind > pEdgeTable[i + 1].Kind)
 					{
 						Pane.EdgeEntry Swap = pEdgeTable[i];
 						pEdgeTable[i]	 = pEdgeTable[i + 1];
@@ -3472,8 +3499,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				// Rows are appended one at a time and addressed by nAppended, which is not the
 				// same as i. Each rejected row is removed at once so later indices stay aligned.
-				aEdgeTable.egm(new Pane.EdgeEntry());
-				aEdgeTable[nAppended].egj = panes[i];
+				aEdgeTable.Add(new Pane.EdgeEntry());
+				aEdgeTable[nAppended].Pane = panes[i];
 				switch(rlLocations[i])
 				{
 					case ToolbarGripStyle.Top:
@@ -3482,11 +3509,11 @@ namespace DataDynamics.SharpUI.Toolbars
 							aEdgeTable.RemoveAt(nAppended);
 							continue;
 						}
-						aEdgeTable[nAppended].egh = Pane.EdgeKind.Top;
+						aEdgeTable[nAppended].Kind = Pane.EdgeKind.Top;
 						// The outer split ids are fixed by position: 0 is top, 1 is left, 2 is
 						// bottom and 3 is right. A grip on a pane's top side gives a Top edge
 						// against split 0.
-						aEdgeTable[nAppended].egi = 0;
+						aEdgeTable[nAppended].SplitId = 0;
 						break;
 					case ToolbarGripStyle.Bottom:
 						if(paneNew.PinArea == PinAreaTypes.Top)
@@ -3494,8 +3521,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							aEdgeTable.RemoveAt(nAppended);
 							continue;
 						}
-						aEdgeTable[nAppended].egh = Pane.EdgeKind.Bottom;
-						aEdgeTable[nAppended].egi = 2;
+						aEdgeTable[nAppended].Kind = Pane.EdgeKind.Bottom;
+						aEdgeTable[nAppended].SplitId = 2;
 						break;
 					case ToolbarGripStyle.Right:
 						if(paneNew.PinArea == PinAreaTypes.Left)
@@ -3503,8 +3530,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							aEdgeTable.RemoveAt(nAppended);
 							continue;
 						}
-						aEdgeTable[nAppended].egh = Pane.EdgeKind.Left;
-						aEdgeTable[nAppended].egi = 1;
+						aEdgeTable[nAppended].Kind = Pane.EdgeKind.Left;
+						aEdgeTable[nAppended].SplitId = 1;
 						break;
 					case ToolbarGripStyle.Left:
 						if(paneNew.PinArea == PinAreaTypes.Right)
@@ -3512,11 +3539,11 @@ namespace DataDynamics.SharpUI.Toolbars
 							aEdgeTable.RemoveAt(nAppended);
 							continue;
 						}
-						aEdgeTable[nAppended].egh = Pane.EdgeKind.Right;
-						aEdgeTable[nAppended].egi = 3;
+						aEdgeTable[nAppended].Kind = Pane.EdgeKind.Right;
+						aEdgeTable[nAppended].SplitId = 3;
 						break;
 					case ToolbarGripStyle.AddBottom:
-						if(aEdgeTable[nAppended].egj.PinArea == paneNew.PinArea || aEdgeTable[nAppended].egj.IdentityId == 0)
+						if(aEdgeTable[nAppended].Pane.PinArea == paneNew.PinArea || aEdgeTable[nAppended].Pane.IdentityId == 0)
 						{
 							bool b = true;
 							for(int j = 0;j < panes.Length;j++)
@@ -3534,15 +3561,15 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								if(bCommit)
 								{
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Bottom, true, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Bottom, true, out rcNoCommit);
 									PaneSplits splitdata = paneNew.SavedSplitData;
 									splitdata.RelativeAdd = false;
-									splitdata.SplitPaneID = aEdgeTable[nAppended].egj.IdentityId;
+									splitdata.SplitPaneID = aEdgeTable[nAppended].Pane.IdentityId;
 									splitdata.SplitMethod = ToolDragState.Bottom;
 									paneNew.SavedSplitData = splitdata;
 								}
 								else
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Bottom, false, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Bottom, false, out rcNoCommit);
 
 								bDone = true;
 								return;
@@ -3560,13 +3587,13 @@ namespace DataDynamics.SharpUI.Toolbars
 						// The edge kind depends on whether the reference pane's own bottom split
 						// is the outer bottom edge, id 2.
 						if(panes[i].BottomSplitId == 2)
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Bottom;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Bottom;
 						else
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Top;
-						aEdgeTable[nAppended].egi   = panes[i].BottomSplitId;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Top;
+						aEdgeTable[nAppended].SplitId   = panes[i].BottomSplitId;
 						break;
 					case ToolbarGripStyle.AddTop:
-						if(aEdgeTable[nAppended].egj.PinArea == paneNew.PinArea || aEdgeTable[nAppended].egj.IdentityId == 0)
+						if(aEdgeTable[nAppended].Pane.PinArea == paneNew.PinArea || aEdgeTable[nAppended].Pane.IdentityId == 0)
 						{
 							bool b = true;
 							for(int j = 0;j < panes.Length;j++)
@@ -3581,15 +3608,15 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								if(bCommit)
 								{
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Top, true, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Top, true, out rcNoCommit);
 									PaneSplits splitdata = paneNew.SavedSplitData;
 									splitdata.RelativeAdd = false;
-									splitdata.SplitPaneID = aEdgeTable[nAppended].egj.IdentityId;
+									splitdata.SplitPaneID = aEdgeTable[nAppended].Pane.IdentityId;
 									splitdata.SplitMethod = ToolDragState.Top;
 									paneNew.SavedSplitData = splitdata;
 								}
 								else
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Top, false, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Top, false, out rcNoCommit);
 
 								bDone = true;
 								return;
@@ -3605,13 +3632,13 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 						}
 						if(panes[i].TopSplitId == 0)
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Top;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Top;
 						else
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Bottom;
-						aEdgeTable[nAppended].egi   = panes[i].TopSplitId;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Bottom;
+						aEdgeTable[nAppended].SplitId   = panes[i].TopSplitId;
 						break;
 					case ToolbarGripStyle.AddLeft:
-						if(aEdgeTable[nAppended].egj.PinArea == paneNew.PinArea || aEdgeTable[nAppended].egj.IdentityId == 0)
+						if(aEdgeTable[nAppended].Pane.PinArea == paneNew.PinArea || aEdgeTable[nAppended].Pane.IdentityId == 0)
 						{
 							bool b = true;
 							for(int j = 0;j < panes.Length;j++)
@@ -3626,15 +3653,15 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								if(bCommit)
 								{
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Left, true, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Left, true, out rcNoCommit);
 									PaneSplits splitdata = paneNew.SavedSplitData;
 									splitdata.RelativeAdd = false;
-									splitdata.SplitPaneID = aEdgeTable[nAppended].egj.IdentityId;
+									splitdata.SplitPaneID = aEdgeTable[nAppended].Pane.IdentityId;
 									splitdata.SplitMethod = ToolDragState.Left;
 									paneNew.SavedSplitData = splitdata;
 								}
 								else
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Left, false, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Left, false, out rcNoCommit);
 
 								bDone = true;
 								return;
@@ -3659,13 +3686,13 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 						}
 						if(panes[i].LeftSplitId == 3)
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Right;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Right;
 						else
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Left;
-						aEdgeTable[nAppended].egi   = panes[i].LeftSplitId;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Left;
+						aEdgeTable[nAppended].SplitId   = panes[i].LeftSplitId;
 						break;
 					case ToolbarGripStyle.AddRight:
-						if(aEdgeTable[nAppended].egj.PinArea == paneNew.PinArea || aEdgeTable[nAppended].egj.IdentityId == 0)
+						if(aEdgeTable[nAppended].Pane.PinArea == paneNew.PinArea || aEdgeTable[nAppended].Pane.IdentityId == 0)
 						{
 							bool b = true;
 							for(int j = 0;j < panes.Length;j++)
@@ -3680,15 +3707,15 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								if(bCommit)
 								{
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Right, true, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Right, true, out rcNoCommit);
 									PaneSplits splitdata = paneNew.SavedSplitData;
 									splitdata.RelativeAdd = false;
-									splitdata.SplitPaneID = aEdgeTable[nAppended].egj.IdentityId;
+									splitdata.SplitPaneID = aEdgeTable[nAppended].Pane.IdentityId;
 									splitdata.SplitMethod = ToolDragState.Right;
 									paneNew.SavedSplitData = splitdata;
 								}
 								else
-									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].egj, ToolDragState.Right, false, out rcNoCommit);
+									DockPaneToSide(ref paneNew, aEdgeTable[nAppended].Pane, ToolDragState.Right, false, out rcNoCommit);
 
 								bDone = true;
 								return;
@@ -3713,19 +3740,19 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 						}
 						if(panes[i].RightSplitId == 1)
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Left;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Left;
 						else
-							aEdgeTable[nAppended].egh = Pane.EdgeKind.Right;
-						aEdgeTable[nAppended].egi   = panes[i].RightSplitId;
+							aEdgeTable[nAppended].Kind = Pane.EdgeKind.Right;
+						aEdgeTable[nAppended].SplitId   = panes[i].RightSplitId;
 						break;
 				}
 				// Any row whose split crosses in orientation but does not intersect an earlier
 				// row's split is dropped. Only mutually intersecting constraints bound the new
 				// rectangle.
-				SplitData rlRef = this.paneLayout.splitLayout.ewy(aEdgeTable[nAppended].egi);
+				SplitData rlRef = this.paneLayout.splitLayout.FindById(aEdgeTable[nAppended].SplitId);
 				for(int j = 0;j < nAppended;j++)
 				{
-					SplitData rlItem = this.paneLayout.splitLayout.ewy(aEdgeTable[j].egi);
+					SplitData rlItem = this.paneLayout.splitLayout.FindById(aEdgeTable[j].SplitId);
 
 					if(rlItem.Orientation == rlRef.Orientation)
 						continue;
@@ -3758,9 +3785,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				p = this.Layout.Panes[j];
 				if(p == null) continue;
 				if(p.PaneState != PaneStates.Docked) continue;
-				p.eeh();
-				p.dzp = p.DockedSize.Height;
-				p.dzq = p.DockedSize.Width;
+				p.SaveDockPosition();
+				p.SavedHeight = p.DockedSize.Height;
+				p.SavedWidth = p.DockedSize.Width;
 				bool isHorizontal = true;
 				bool eOver = false;
 				// There are two passes: first splits whose extent matches the pane along its axis,
@@ -3772,7 +3799,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// panes.
 					if(p.TopSplitId > 3)
 					{
-						rlRef = this.Layout.splitLayout.ewy(p.TopSplitId);
+						rlRef = this.Layout.splitLayout.FindById(p.TopSplitId);
 						if((isHorizontal && rlRef.Width == p.Width) ||
 							(!isHorizontal && rlRef.Width != p.Width))
 						{
@@ -3797,7 +3824,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					if(p.BottomSplitId > 3)
 					{	
-						rlRef = this.paneLayout.splitLayout.ewy(p.BottomSplitId);
+						rlRef = this.paneLayout.splitLayout.FindById(p.BottomSplitId);
 						if((isHorizontal && rlRef.Width == p.Width) ||
 							(!isHorizontal && rlRef.Width != p.Width))
 						{
@@ -3822,7 +3849,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					if(p.RightSplitId > 3)
 					{
-						rlRef = this.paneLayout.splitLayout.ewy(p.RightSplitId);
+						rlRef = this.paneLayout.splitLayout.FindById(p.RightSplitId);
 						if((!isHorizontal && rlRef.Height == p.Height) ||
 							(isHorizontal && rlRef.Height != p.Height))
 						{
@@ -3846,7 +3873,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					if(p.LeftSplitId > 3)
 					{
-						rlRef = this.paneLayout.splitLayout.ewy(p.LeftSplitId);
+						rlRef = this.paneLayout.splitLayout.FindById(p.LeftSplitId);
 						if((!isHorizontal && rlRef.Height == p.Height) ||
 							(isHorizontal && rlRef.Height != p.Height))
 						{
@@ -3874,25 +3901,25 @@ namespace DataDynamics.SharpUI.Toolbars
 						eOver = true;
 				}
 				
-				p.eav = new Edges[alDir.Count];
+				p.SavedEdges = new Edges[alDir.Count];
 				{
 					int i = 0;
 					foreach(Edges w in alDir)
-						p.eav[i++] = w;
+						p.SavedEdges[i++] = w;
 				}
-				p.eaw = new ToolWindow[alTW.Count];
+				p.SavedToolWindows = new ToolWindow[alTW.Count];
 				{
 					int i = 0;
 					for(;i < alTW.Count;i++)
 					{
 						if(alTW[i] == null)
-							p.eaw[i] = null;
+							p.SavedToolWindows[i] = null;
 						else 
-							p.eaw[i] = alTW[i] as ToolWindow;
+							p.SavedToolWindows[i] = alTW[i] as ToolWindow;
 					}
 					alDir.Clear();
 					alTW.Clear();
-					p.eem();
+					p.RecalcLayout();
 				}
 			}
 		}
@@ -3905,7 +3932,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// The splits crossing the rectangle are fetched again after every change.
 				// Shrinking the pane can uncover a different blocking split, so the loop runs
 				// until a pass finds none to correct.
-				alSplit = paneLayout.splitLayout.exj(paneNew.Rect);
+				alSplit = paneLayout.splitLayout.FindIntersecting(paneNew.Rect);
 				alSplit.Sort();
 				fixed_ = false;
 			
@@ -3916,7 +3943,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Horizontal) continue;
 							// A split that only touches the pane's own edges, or lies on the near
 							// side of it, does not block it and is skipped.
@@ -3955,7 +3982,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Horizontal) continue;
 							if(split.Bounds.Top + 2 == paneNew.Rect.Top ||
 								split.Bounds.Top + 2 == paneNew.Rect.Bottom ||
@@ -3986,7 +4013,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Vertical) continue;
 							if(split.Bounds.Top + 2 == paneNew.Rect.Top ||
 								split.Bounds.Left + 2 == paneNew.Rect.Right ||
@@ -4017,7 +4044,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Vertical) continue;
 							if(split.Bounds.Top + 2 == paneNew.Rect.Bottom ||
 								split.Bounds.Left + 2 == paneNew.Rect.Right ||
@@ -4057,7 +4084,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			bool fixed_ = true;
 			while(fixed_)
 			{
-				alSplit = paneLayout.splitLayout.exj(rcNoCommit);
+				alSplit = paneLayout.splitLayout.FindIntersecting(rcNoCommit);
 				alSplit.Sort();
 				fixed_ = false;
 			
@@ -4068,7 +4095,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Horizontal) continue;
 							if(split.Bounds.Top + 2 == rcNoCommit.Top ||
 								split.Bounds.Top + 2 == rcNoCommit.Bottom ||
@@ -4099,7 +4126,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Horizontal) continue;
 							if(split.Bounds.Top + 2 == rcNoCommit.Top ||
 								split.Bounds.Top + 2 == rcNoCommit.Bottom ||
@@ -4130,7 +4157,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Vertical) continue;
 							if(split.Bounds.Top + 2 == rcNoCommit.Top ||
 								split.Bounds.Left + 2 == rcNoCommit.Right ||
@@ -4161,7 +4188,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						foreach(int index in alSplit)
 						{
-							SplitData split = this.paneLayout.splitLayout.ewy(index);
+							SplitData split = this.paneLayout.splitLayout.FindById(index);
 							if(split.IsEmpty() || split.Orientation == ToolRowMode.Vertical) continue;
 							if(split.Bounds.Top + 2 == rcNoCommit.Bottom ||
 								split.Bounds.Left + 2 == rcNoCommit.Right ||
@@ -4634,14 +4661,14 @@ namespace DataDynamics.SharpUI.Toolbars
 				Pane showingPane = this.Layout.GetAutoVisiblePane();
 				if(showingPane == null)
 				{
-					pane.eec();
+					pane.InsertIntoSplitter();
 					pane.PaneState = PaneStates.AutoVisible;
 				}
 				else if(showingPane.IdentityId != pane.IdentityId)
 				{
-					showingPane.eeb();
+					showingPane.RemovePaneAndSplitter();
 					showingPane.PaneState = PaneStates.AutoHidden;
-					pane.eec();
+					pane.InsertIntoSplitter();
 					pane.PaneState = PaneStates.AutoVisible;
 				}
 				ch.RecalculateLayout();
@@ -4673,26 +4700,26 @@ namespace DataDynamics.SharpUI.Toolbars
 					if(showingPane == null)
 					{
 						pane.SelectedToolWindow = tw;
-						pane.eec();
+						pane.InsertIntoSplitter();
 						pane.PaneState = PaneStates.AutoVisible;
 					}
 					else if(showingPane.IdentityId == pane.IdentityId)
 					{
 						if(pane.SelectedToolWindow.IdentityId != tw.IdentityId)
 						{
-						showingPane.eeb();
+						showingPane.RemovePaneAndSplitter();
 						showingPane.PaneState = PaneStates.AutoHidden;
 						pane.SelectedToolWindow = tw;
-						pane.eec();
+						pane.InsertIntoSplitter();
 						pane.PaneState = PaneStates.AutoVisible;
 						}
 					}
 					else
 					{
-						showingPane.eeb();
+						showingPane.RemovePaneAndSplitter();
 						showingPane.PaneState = PaneStates.AutoHidden;
 						pane.SelectedToolWindow = tw;
-						pane.eec();
+						pane.InsertIntoSplitter();
 						pane.PaneState = PaneStates.AutoVisible;
 					}
 					
@@ -4744,6 +4771,222 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		internal void OnChannelEnter(EventArgs e, Channel ch)
 		{
+		}
+
+		/// <summary>
+		/// Mouse moves over a pane, and over a pane being dragged through the drag capture. A
+		/// tracked splitter follows the pointer: its tracking bar with the tracker on, the split
+		/// itself without it. A title bar or tab pressed and moved past the drag size starts a pane
+		/// drag: the pane leaves the client area (or its tab leaves the pane) and is dragged. During
+		/// a drag the dock stickers are laid out and hit, and the frame shows where the pane would
+		/// go. Otherwise the caption button under the pointer turns hot, and a split under it sets
+		/// the sizing cursor.
+		/// </summary>
+		internal void HandlePaneMouseMove(Point ptMouse, Pane pane)
+		{
+			if(pane == null || pane.IsDisposed)
+				return;
+			Point ptScreen = pane.PointToScreen(ptMouse);
+			if(pane.FloatToolWindow != null && !pane.FloatToolWindow.IsDisposed && pane.Parent == pane.FloatToolWindow && pane.FloatToolWindow.Bounds.Contains(ptScreen) == false)
+				ptScreen = pane.FloatToolWindow.PointToScreen(ptMouse);
+			Point pnt = ptMouse;
+			if(pane is TabbedPane && pane.Parent is Pane)
+				pnt.Offset(((Pane)pane.Parent).Rect.Location);
+			else
+				pnt.Offset(pane.Rect.Location);
+
+			if(splitterTracking)
+			{
+				bool vertical = trackedSplit.Orientation == ToolRowMode.Vertical;
+				int position = Math.Max(trackedSplit.Start, Math.Min(trackedSplit.End, vertical ? pnt.Y : pnt.X));
+				if(toolbarManager.ToolWindowOptions.EnableSplitterTracker)
+				{
+					ClearDragPreview(false);
+					Point objPoint = vertical ? new Point(trackedSplit.Bounds.Left, position) : new Point(position, trackedSplit.Bounds.Top);
+					objPoint.Offset(ClientOffset.Width, ClientOffset.Height);
+					dragFrame.Location = hostControl.PointToScreen(objPoint);
+					clearFrame = dragFrame;
+					ShowDragFrame();
+				}
+				else
+				{
+					hostControl.SuspendLayout();
+					trackedSplit.Resize(paneLayout, position, vertical ? dockBounds.Height : dockBounds.Width);
+					paneLayout.splitLayout.Replace(trackedSplit);
+					if(vertical)
+						paneLayout.splitLayout.UpdateHeights();
+					else
+						paneLayout.splitLayout.UpdateWidths();
+					hostControl.ResumeLayout(true);
+				}
+				return;
+			}
+
+			if(paneDragging)
+			{
+				if(draggedPane == null)
+					return;
+				PaneCollection pcPane = new PaneCollection(this);
+				pcPane.Container = Layout;
+				if(toolbarManager.ToolWindowOptions.EnableDockStickers && !toolbarManager.DesignTimeMode)
+					UpdateDockStickers(ptScreen);
+				PinAreaTypes dropArea;
+				Pane.HitTestValues[] htvReturn = paneLayout.HitTestPaneStickers(ptScreen, ref pcPane, out dropArea);
+				Rectangle frame = Rectangle.Empty;
+				if(htvReturn != null && htvReturn.Length > 0 && htvReturn[0] != Pane.HitTestValues.None && pcPane.PaneCount > 0 && (Control.ModifierKeys & Keys.Control) != Keys.Control)
+				{
+					if(htvReturn[0] == Pane.HitTestValues.TitleBar || htvReturn[0] == Pane.HitTestValues.TabArea)
+					{
+						Pane target = pcPane[0];
+						frame = target.Floating && target.FloatToolWindow != null ? target.FloatToolWindow.Bounds : target.RectangleToScreen(target.ClientRectangle);
+					}
+					else
+					{
+						PinAreaTypes oldArea = draggedPane.PinAreaInternal;
+						draggedPane.PinAreaInternal = dropArea;
+						Rectangle rc;
+						DockPaneFromHitTest(false, htvReturn, ref draggedPane, pcPane, out rc);
+						draggedPane.PinAreaInternal = oldArea;
+						if(!rc.IsEmpty)
+						{
+							rc.Offset(ClientOffset.Width, ClientOffset.Height);
+							frame = hostControl.RectangleToScreen(rc);
+						}
+					}
+				}
+				if(frame.IsEmpty && draggedPane.AllowFloat)
+					frame = new Rectangle(draggedPane.GetFloatLocation(ptScreen), draggedPane.FloatingSize);
+				if(frame != clearFrame)
+				{
+					ClearDragPreview(false);
+					dragFrame = frame;
+					DrawDragPreview();
+					clearFrame = dragFrame;
+				}
+				if(toolbarManager.ToolWindowOptions.EnableAlphaDocking && toolbarManager.ToolWindowOptions.EnableDockStickers && !toolbarManager.DesignTimeMode)
+					ShowDockStickers();
+				return;
+			}
+
+			if(buttonPressed && (Control.MouseButtons & MouseButtons.Left) == MouseButtons.Left)
+			{
+				Size drag = SystemInformation.DragSize;
+				Pane.HitTestValues htvDown = pane.GetToolWindowHitTest(pane.PointToScreen(dragStartPoint));
+				if(tabClickPending)
+					htvDown = Pane.HitTestValues.TabArea;
+				if((htvDown == Pane.HitTestValues.TitleBar || htvDown == Pane.HitTestValues.TabArea) &&
+					(Math.Abs(ptMouse.X - dragStartPoint.X) > drag.Width || Math.Abs(ptMouse.Y - dragStartPoint.Y) > drag.Height) &&
+					pane.IdentityId != 0 && !(pane is TabbedPane) && pane.Pinned && pane.PaneState == PaneStates.Docked)
+				{
+					buttonPressed = false;
+					tabClickPending = false;
+					SetDragCapture(false, null);
+					Pane dragged = pane;
+					if(htvDown == Pane.HitTestValues.TabArea && pane.ToolWindowCount > 1)
+					{
+						// A tab dragged out of a pane takes its tool window out into a pane of its
+						// own, which is dragged from where its tab was.
+						ToolWindow tw = pane.SelectedToolWindow;
+						tw.Floating = true;
+						dragged = tw.Pane;
+						dragged.FloatToolWindow.Location = dragged.GetFloatLocation(ptScreen);
+					}
+					else
+					{
+						NotifyPanesChanging();
+						pane.SaveDockPosition();
+						paneLayout.RemovePaneFromSplits(pane);
+						pane.Visible = false;
+						if(pane == ActivePane)
+							ActivePane = null;
+						RefreshDockLayout();
+						RefreshPaneLayout();
+					}
+					dragged.GrabOffset = new SizeF((float)dragStartPoint.X / Math.Max(1, pane.Width), (float)dragStartPoint.Y / Math.Max(1, pane.Height));
+					BeginPaneDrag(dragged);
+					HandlePaneMouseMove(dragged.PointToClient(ptScreen), dragged);
+				}
+				return;
+			}
+
+			// Hover: the caption button under the pointer turns hot until the pointer leaves it.
+			Pane.HitTestValues htv = pane.GetToolWindowHitTest(ptScreen);
+			ToolbarMessageKind hot = ToolbarMessageKind.Visible;
+			switch(htv)
+			{
+				case Pane.HitTestValues.Delete: hot = ToolbarMessageKind.CloseHot; break;
+				case Pane.HitTestValues.PushPin: hot = ToolbarMessageKind.PinHot; break;
+				case Pane.HitTestValues.Collapse: hot = ToolbarMessageKind.CollapseHot; break;
+				case Pane.HitTestValues.Expand: hot = ToolbarMessageKind.ExpandHot; break;
+			}
+			if(pane.ToolState != hot && !buttonPressed)
+			{
+				pane.ToolState = hot;
+				if(hot != ToolbarMessageKind.Visible && toolStateTimer != null)
+					StartToolStateTimer(hot, pane, pane.RectangleToScreen(pane.ClientRectangle));
+			}
+			SplitData split = paneLayout == null ? SplitData.Empty : paneLayout.splitLayout.SplitAt(pnt);
+			if(!split.IsEmpty() && split.Id > 3)
+				pane.Cursor = split.Orientation == ToolRowMode.Vertical ? Cursors.HSplit : Cursors.VSplit;
+			else
+				pane.Cursor = Cursors.Default;
+		}
+
+		/// <summary>
+		/// Lays out the dock stickers for a drag at ptScreen: an arrow at the middle of each edge
+		/// of the dock area, and a compass over the docked pane under the pointer (the smaller one,
+		/// without a centre, over the client pane). Each sticker under the pointer becomes active.
+		/// </summary>
+		internal void UpdateDockStickers(Point ptScreen)
+		{
+			int third = Pane.StickerSize / 3;
+			Rectangle dock = dockBounds;
+			dock.Location = Point.Empty;
+			dock.Offset(ClientOffset.Width, ClientOffset.Height);
+			dock = hostControl.RectangleToScreen(dock);
+			Pane target = null;
+			for(int i = toolbarManager.Panes.PaneCount - 1; i >= 0; i--)
+			{
+				Pane p = toolbarManager.Panes[i];
+				if(p == draggedPane || p.Floating || (p.IdentityId != 0 && (!p.Visible || p.PaneState != PaneStates.Docked)))
+					continue;
+				Rectangle r = p.IdentityId == 0 ? p.Rect : p.RectangleToScreen(p.ClientRectangle);
+				if(p.IdentityId == 0)
+				{
+					r.Offset(ClientOffset.Width, ClientOffset.Height);
+					r = hostControl.RectangleToScreen(r);
+				}
+				if(r.Contains(ptScreen))
+				{
+					target = p;
+					break;
+				}
+			}
+			ArrayList stickers = new ArrayList();
+			stickers.Add(new DockArrow(ToolItemKind.TopSticker, null, new Rectangle(dock.Left + (dock.Width - third) / 2, dock.Top + 8, third, third)));
+			stickers.Add(new DockArrow(ToolItemKind.BottomSticker, null, new Rectangle(dock.Left + (dock.Width - third) / 2, dock.Bottom - third - 8, third, third)));
+			stickers.Add(new DockArrow(ToolItemKind.LeftSticker, null, new Rectangle(dock.Left + 8, dock.Top + (dock.Height - third) / 2, third, third)));
+			stickers.Add(new DockArrow(ToolItemKind.RightSticker, null, new Rectangle(dock.Right - third - 8, dock.Top + (dock.Height - third) / 2, third, third)));
+			if(target != null)
+			{
+				Rectangle r = target.IdentityId == 0 ? hostControl.RectangleToScreen(new Rectangle(target.Rect.Location + ClientOffset, target.Rect.Size)) : target.RectangleToScreen(target.ClientRectangle);
+				Rectangle area = new Rectangle(r.Left + (r.Width - Pane.StickerSize) / 2, r.Top + (r.Height - Pane.StickerSize) / 2, Pane.StickerSize, Pane.StickerSize);
+				bool mini = target.IdentityId == 0 && !toolbarManager.EzMdiContainer;
+				stickers.Add(new DockArrow(mini ? ToolItemKind.ClientCompassMini : ToolItemKind.ClientCompass, target, area));
+			}
+			// Stickers that stay where they were keep their state, so only changes are redrawn.
+			foreach(DockArrow arrow in stickers)
+			{
+				arrow.Active = arrow.Area.Contains(ptScreen);
+				if(arrow.Active)
+					arrow.HitTest(ptScreen);
+				foreach(DockArrow old in dockStickers)
+				{
+					if(old.Area == arrow.Area && old.Side == arrow.Side && old.Pane == arrow.Pane && old.Active == arrow.Active && !arrow.Active)
+						arrow.Dirty = old.Dirty;
+				}
+			}
+			dockStickers = stickers;
 		}
 
 		/// <summary>
@@ -4851,11 +5094,11 @@ namespace DataDynamics.SharpUI.Toolbars
 							this.toolbarManager.OwnedPopupForms.Add(draggedPane.FloatToolWindow);
 						}
 						draggedPane.FloatToolWindow.ClientSize          = draggedPane.FloatingSize;
-						draggedPane.FloatToolWindow.Location            = draggedPane.efc(System.Windows.Forms.Control.MousePosition);
+						draggedPane.FloatToolWindow.Location            = draggedPane.GetFloatLocation(System.Windows.Forms.Control.MousePosition);
 						draggedPane.Visible                             = true;
 						draggedPane.Size                                = draggedPane.FloatToolWindow.ClientSize;
 						draggedPane.Location                            = draggedPane.FloatToolWindow.ClientRectangle.Location;
-						draggedPane.eem();
+						draggedPane.RecalcLayout();
 						draggedPane.FloatToolWindow.Show();
 						draggedPane.Focus();
 						draggedPane.SelectedToolWindow.NotifyLocationChanged();
@@ -4954,7 +5197,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					DockPaneFromHitTest(true, htvReturn, ref draggedPane, pcPane,out var xx);
 					draggedPane.Visible = true;
 					this.RefreshPaneLayout();
-					draggedPane.edv();
+					draggedPane.RefreshDockedState();
 					if(draggedPane.FloatToolWindow != null)
 					{
 						draggedPane.FloatToolWindow.Dispose();
@@ -4993,8 +5236,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						else if(objPoint.Y > trackedSplit.End)
 							objPoint.Y = trackedSplit.End;
 						trackedSplit.Resize(paneLayout, objPoint.Y, dockBounds.Height);
-						this.paneLayout.splitLayout.exb(trackedSplit);
-						this.paneLayout.splitLayout.exd();
+						this.paneLayout.splitLayout.Replace(trackedSplit);
+						this.paneLayout.splitLayout.UpdateHeights();
 					}
 					else
 					{
@@ -5003,8 +5246,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						else if(objPoint.X > trackedSplit.End)
 							objPoint.X = trackedSplit.End;
 						trackedSplit.Resize(paneLayout, objPoint.X, dockBounds.Width);
-						this.paneLayout.splitLayout.exb(trackedSplit);
-						this.paneLayout.splitLayout.exe();
+						this.paneLayout.splitLayout.Replace(trackedSplit);
+						this.paneLayout.splitLayout.UpdateWidths();
 					}
 					HostControl.ResumeLayout(true);
 					NotifyPanesChanged();
@@ -5025,7 +5268,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// state was set on mouse-down.
 				if(htvDown == Pane.HitTestValues.Delete && pane.ToolState == ToolbarMessageKind.Down)
 				{
-					pane.efd();
+					pane.CloseSelected();
 					RefreshPaneLayout();
 				}
 				else if(htvDown == Pane.HitTestValues.PushPin && pane.ToolState == ToolbarMessageKind.Select)
@@ -5055,7 +5298,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				else if(htvDown == Pane.HitTestValues.Expand && pane.ToolState == ToolbarMessageKind.UpInDown)
 				{
-					pane.eci();
+					pane.Expand();
 					pane.ToolState = ToolbarMessageKind.Visible;
 				}
 				else if(htvDown == Pane.HitTestValues.Collapse && pane.ToolState == ToolbarMessageKind.UpInSelect)
@@ -5131,7 +5374,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				pnt.Y += pane.Rect.Top;
 			}
 			
-			trackedSplit = paneLayout.splitLayout.exa(pnt);
+			trackedSplit = paneLayout.splitLayout.SplitAt(pnt);
 
 			// Only inner splits, with ids above 3, can be dragged. A split whose computed range is
 			// inverted has no room to move.
@@ -5199,10 +5442,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			ActivePane = pane;
 
 			// Get the area of the pane that was hit.
-			Pane.HitTestValues htvDown = pane.efe(ptMouseInScreenCoords);
+			Pane.HitTestValues htvDown = pane.GetToolWindowHitTest(ptMouseInScreenCoords);
 			if(htvDown == Pane.HitTestValues.TabArea)
 			{
-				ToolWindow tw = pane.efg(ptMouseInScreenCoords);
+				ToolWindow tw = pane.GetToolWindowAt(ptMouseInScreenCoords);
 				if(tw != null)
 				{
 					if(tw != pane.SelectedToolWindow)
@@ -5220,7 +5463,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// A tab drag is armed only if the same tab is still under the pointer
 						// after the selection change.
-						if(pane.efg(ptMouseInScreenCoords) == tw)
+						if(pane.GetToolWindowAt(ptMouseInScreenCoords) == tw)
 						{
 							tabClickPending = true;
 							SetDragCapture(true, pane);
@@ -5230,7 +5473,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							buttonPressed = false;
 					}
 				}
-				pane.efh();
+				pane.Invalidate();
 			}
 			else if(htvDown == Pane.HitTestValues.TitleBar)
 			{
@@ -5343,7 +5586,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if(pane.AllowFloat)
 				{
-					pane.eeh();
+					pane.SaveDockPosition();
 					paneLayout.RemovePaneFromSplits(pane);
 					pane.PaneState = PaneStates.Floating;
 					if(pane.FloatToolWindow == null ||
@@ -5359,7 +5602,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// An empty FloatLocation means the pane has never floated, so the window opens
 					// at the click point.
 					if(pane.FloatLocation.IsEmpty)
-						pane.FloatToolWindow.Location = pane.PointToScreen(pane.efc(ptDClick));
+						pane.FloatToolWindow.Location = pane.PointToScreen(pane.GetFloatLocation(ptDClick));
 					else
 						pane.FloatToolWindow.Location = pane.FloatLocation;
 					
@@ -5375,7 +5618,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			else if(htvDown == Pane.HitTestValues.TabArea && pane.AllowFloat)
 			{
 				ToolWindow tw = pane.SelectedToolWindow;
-				pane.eet(tw);
+				pane.RemoveToolWindow(tw);
 				pane.Refresh();
 				Pane paneDocking = toolbarManager.GetPooledPane();
 				Control hostedcontrol = tw.HostedControl;
@@ -5386,7 +5629,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				tw.UiToolbarManager = toolbarManager;
 				if(hostedcontrol != null)
 					tw.HostedControl = hostedcontrol;
-				paneDocking.eeg(pane);
+				paneDocking.AddPaneExitModeInfo(pane);
 				paneDocking.Width = pane.Width;
 				paneDocking.Height = pane.Height;
 				paneDocking.BackColor = toolbarManager.BackColor;
@@ -5412,7 +5655,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				Rectangle rc = Rectangle.Empty;
 				rc.Size = paneDocking.FloatingSize;
 				paneDocking.Rect						= rc;
-				paneDocking.eem();
+				paneDocking.RecalcLayout();
 				dp.Show();
 				// The floating form is nudged one pixel and back to force a relayout after Show.
 				dp.Height += 1;
@@ -5693,7 +5936,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							pane.SelectedToolWindow.Visible = false;
 						break;
 					case "DD_Close":
-						pane.efd();
+						pane.CloseSelected();
 						RefreshPaneLayout();
 						break;
 					case "DD_Floating":
@@ -5706,7 +5949,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						pane.Refresh();
 						break;
 					case "DD_Expand":
-						pane.eci();
+						pane.Expand();
 						break;
 					case "DD_Collapse":
 						pane.SelectedToolWindow.Collapse();
@@ -5745,7 +5988,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if(autoHideTicks < 10)
 					return;
 				autoHideTimer.Stop();
-				autoHidePane.eeb();
+				autoHidePane.RemovePaneAndSplitter();
 				StopSlideTimer();
 			}
 		}
@@ -5842,7 +6085,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			
 			if(slideHide)
 			{
-				slidePane.eeb();
+				slidePane.RemovePaneAndSplitter();
 				slidePane.PaneState = PaneStates.AutoHidden;
 			}
 			else
@@ -5863,7 +6106,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					slidePane.Channel.RecalculateLayout();
 				}
-				slidePane.eec();
+				slidePane.InsertIntoSplitter();
 
 				slidePane.PaneState = PaneStates.AutoVisible;
 				Rectangle rc = slidePane.Channel.GetPaneBounds(slidePane);
@@ -6004,7 +6247,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				Layout.ClearPanes();
 				if(Layout.splitLayout != null)
 				{
-					Layout.splitLayout.exm();
+					Layout.splitLayout.Clear();
 					Layout.splitLayout = null;
 				}
 			}

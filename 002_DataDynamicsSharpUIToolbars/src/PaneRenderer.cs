@@ -34,13 +34,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (((Control)pane).ClientSize.IsEmpty)
 				return;
 
-			if (pane.PaneManager._uiToolbarManager.ClientSize.IsEmpty)
+			if (pane.PaneManager.HostControl.ClientSize.IsEmpty)
 			{
 				return;
 			}
 			// The gradient spans the whole manager client rectangle rather than the pane, so panes
 			// side by side show one continuous gradient instead of each restarting it.
-			LinearGradientBrush backBrush = new LinearGradientBrush(pane.PaneManager._uiToolbarManager.ClientRectangle, m_colors.TitleEdgeColor, m_colors.HoverBackColor, LinearGradientMode.Horizontal);
+			LinearGradientBrush backBrush = new LinearGradientBrush(pane.PaneManager.HostControl.ClientRectangle, m_colors.TitleEdgeColor, m_colors.HoverBackColor, LinearGradientMode.Horizontal);
 			// For panes pinned on the right, the blend starts at factor 0.95, so the left end is
 			// already 95% of the way to HoverBackColor and the pane looks almost flat.
 			if (pane.PinArea == PinAreaTypes.Right)
@@ -90,25 +90,25 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		public void DrawTitlebarText(Graphics g, Pane pane, Rectangle area, bool focused)
 		{
-			Color m_clrHotTab = pane.PaneManager.m_TabOptions.TextColor;
+			Color m_clrHotTab = pane.PaneManager.ToolbarManager.TextColor;
 			string text = "";
 			StringFormat stringF = new StringFormat();
 			if (pane.SelectedToolWindow != null)
 			{
 				// Right-to-left text is cut from the end and drawn far-aligned. Left-to-right text
 				// goes through ShortenPath, which fits it to the bar width.
-				if (pane.PaneManager.m_TabOptions.RightToLeftInternal)
+				if (pane.PaneManager.ToolbarManager.RightToLeftInternal)
 				{
 					stringF.Alignment = StringAlignment.Far;
-					text = Pane.TrimTextToWidth(pane.SelectedToolWindow.Text, pane.PaneManager.m_TabOptions.Font, area.Width, g);
+					text = Pane.TrimTextToWidth(pane.SelectedToolWindow.Text, pane.PaneManager.ToolbarManager.Font, area.Width, g);
 				}
 				else
 				{
-					text = Pane.ShortenPath(pane.SelectedToolWindow.Text, pane.PaneManager.m_TabOptions.Font, area.Width, g);
+					text = Pane.ShortenPath(pane.SelectedToolWindow.Text, pane.PaneManager.ToolbarManager.Font, area.Width, g);
 				}
 			}
 
-			g.DrawString(text, pane.PaneManager.m_TabOptions.Font, new SolidBrush(m_clrHotTab), area, stringF);
+			g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(m_clrHotTab), area, stringF);
 		}
 
 		/// <summary>
@@ -167,7 +167,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			imgArea.X += 5;
 			imgArea.Y += 3;
 			// An auto-hide pane shows a different glyph, one pixel lower than the docked glyph.
-			if (pane.PaneState == DockPaneState.DockAutoHide)
+			if (pane.PaneState == PaneStates.AutoVisible)
 			{
 				imgArea.Y += 1;
 				g.DrawImageUnscaled(Pane.img_NormalButton, imgArea);
@@ -475,7 +475,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			// Right-to-left horizontal tabs put the icon at the far right and the text to its
 			// left.
-			if (!vert && pane.PaneManager.m_TabOptions.RightToLeftInternal)
+			if (!vert && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				// Seventeen pixels are skipped to clear the slanted edge.
 				if (angled)
@@ -559,7 +559,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			// "Iy" is measured so the height covers both ascenders and descenders. The text box is
 			// then centred across the tab: a 20-pixel tab with 14-pixel text starts 3 pixels in.
-			int textHeight = (int)g.MeasureString("Iy", pane.PaneManager.m_TabOptions.Font).Height;
+			int textHeight = (int)g.MeasureString("Iy", pane.PaneManager.ToolbarManager.Font).Height;
 			if (vert)
 			{
 				imageArea.Width = textHeight;
@@ -574,22 +574,22 @@ namespace DataDynamics.SharpUI.Toolbars
 			StringFormat stringF = new StringFormat();
 			string text;
 			// Vertical tabs fit the text to the box height, because the text is drawn rotated.
-			if (!vert && pane.PaneManager.m_TabOptions.RightToLeftInternal)
+			if (!vert && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				stringF.Alignment = StringAlignment.Far;
-				text = Pane.TrimTextToWidth(toolWindow.Text, pane.PaneManager.m_TabOptions.Font, imageArea.Width, g);
+				text = Pane.TrimTextToWidth(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, imageArea.Width, g);
 			}
 			else if (vert)
-				text = Pane.ShortenPath(toolWindow.Text, pane.PaneManager.m_TabOptions.Font, imageArea.Height, g);
+				text = Pane.ShortenPath(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, imageArea.Height, g);
 			else
-				text = Pane.ShortenPath(toolWindow.Text, pane.PaneManager.m_TabOptions.Font, imageArea.Width, g);
+				text = Pane.ShortenPath(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, imageArea.Width, g);
 
 
 			switch (direction)
 			{
 				case TabPositions.Top:
 				case TabPositions.Bottom:
-					g.DrawString(text, pane.PaneManager.m_TabOptions.Font, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), imageArea, stringF);
+					g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), imageArea, stringF);
 					break;
 				case TabPositions.Left:
 					// Left tabs are rotated 270 degrees so the text reads bottom to top.
@@ -600,7 +600,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// With a slant and icons on, the 17-pixel slant allowance is added back
 						// and the text is pulled up another ten pixels.
 						g.TranslateTransform(-(imageArea.Height - 17), 0);
-						g.DrawString(text, pane.PaneManager.m_TabOptions.Font, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), -(imageArea.Top + 10), imageArea.Left, stringF);
+						g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -(imageArea.Top + 10), imageArea.Left, stringF);
 						// ResetTransform clears every transform on g, including any the caller set
 						// before this call.
 						g.ResetTransform();
@@ -609,7 +609,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						g.RotateTransform(270.0F);
 						g.TranslateTransform(-imageArea.Height, 0);
-						g.DrawString(text, pane.PaneManager.m_TabOptions.Font, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), -imageArea.Top, imageArea.Left, stringF);
+						g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -imageArea.Top, imageArea.Left, stringF);
 						g.ResetTransform();
 					}
 					break;
@@ -617,7 +617,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Right tabs are rotated 90 degrees so the text reads top to bottom.
 					g.RotateTransform(90.0F);
 					g.TranslateTransform(0, -imageArea.Width);
-					g.DrawString(text, pane.PaneManager.m_TabOptions.Font, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), imageArea.Top, -imageArea.Left, stringF);
+					g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), imageArea.Top, -imageArea.Left, stringF);
 					g.ResetTransform();
 					break;
 			}
@@ -820,7 +820,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			bool bShowIcons = options.ShowIcons;
 			Image image = null;
-			if (!vert && pane.PaneManager.m_TabOptions.RightToLeftInternal)
+			if (!vert && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				if (angled)
 				{
@@ -896,7 +896,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 			}
 
-			int textHeight = (int)g.MeasureString("Iy", pane.PaneManager.m_TabOptions.Font).Height;
+			int textHeight = (int)g.MeasureString("Iy", pane.PaneManager.ToolbarManager.Font).Height;
 			if (vert)
 			{
 				imageArea.Width = textHeight;
@@ -914,11 +914,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Only a TabbedPane shows its selected tab in bold. The text is fitted with the same
 			// font it is drawn in, so the bold width is allowed for.
 			if (pane is TabbedPane)
-				tabFont = new Font(pane.PaneManager.m_TabOptions.Font, FontStyle.Bold);
+				tabFont = new Font(pane.PaneManager.ToolbarManager.Font, FontStyle.Bold);
 			else
-				tabFont = pane.PaneManager.m_TabOptions.Font;
+				tabFont = pane.PaneManager.ToolbarManager.Font;
 			string text;
-			if (!vert && pane.PaneManager.m_TabOptions.RightToLeftInternal)
+			if (!vert && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				stringF.Alignment = StringAlignment.Far;
 				text = Pane.TrimTextToWidth(toolWindow.Text, tabFont, imageArea.Width, g);
@@ -932,28 +932,28 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				case TabPositions.Top:
 				case TabPositions.Bottom:
-					g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), imageArea, stringF);
+					g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), imageArea, stringF);
 					break;
 				case TabPositions.Left:
 					if (angled && bShowIcons)
 					{
 						g.RotateTransform(270.0F);
 						g.TranslateTransform(-(imageArea.Height - 17), 0);
-						g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), -(imageArea.Top + 10), imageArea.Left, stringF);
+						g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -(imageArea.Top + 10), imageArea.Left, stringF);
 						g.ResetTransform();
 					}
 					else
 					{
 						g.RotateTransform(270.0F);
 						g.TranslateTransform(-imageArea.Height, 0); 
-						g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), -imageArea.Top, imageArea.Left, stringF);
+						g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -imageArea.Top, imageArea.Left, stringF);
 						g.ResetTransform();
 					}
 					break;
 				case TabPositions.Right:
 					g.RotateTransform(90.0F);
 					g.TranslateTransform(0, -imageArea.Width);
-					g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.m_TabOptions.TextColor), imageArea.Top, -imageArea.Left, stringF);
+					g.DrawString(text, tabFont, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), imageArea.Top, -imageArea.Left, stringF);
 					g.ResetTransform();
 					break;
 			}
@@ -965,9 +965,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		public void DrawEzMdiButtonArea(Graphics g, Pane pane, Rectangle area)
 		{
-			LinearGradientBrush outerBrush = new LinearGradientBrush(pane.PaneManager._uiToolbarManager.ClientRectangle, m_colors.TitleEdgeColor, m_colors.HoverBackColor, LinearGradientMode.Horizontal);
+			LinearGradientBrush outerBrush = new LinearGradientBrush(pane.PaneManager.HostControl.ClientRectangle, m_colors.TitleEdgeColor, m_colors.HoverBackColor, LinearGradientMode.Horizontal);
 			// When document tabs are on the right, the first two pixels are left unpainted.
-			if (pane.PaneManager.m_TabOptions.EzMdiOptions.Tabs.Position == TabPositions.Right)
+			if (pane.PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position == TabPositions.Right)
 			{
 				area.X += 2;
 				area.Width -= 2;

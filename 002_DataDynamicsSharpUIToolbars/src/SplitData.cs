@@ -266,9 +266,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(end == -1)
 			{
 				if(splitOrientation == ToolRowMode.SplitHorizontal)
-					end = pPanes.Owner.foj.Width;
+					end = pPanes.Owner.DockBounds.Width;
 				else
-					end = pPanes.Owner.foj.Height;
+					end = pPanes.Owner.DockBounds.Height;
 
 				end -= iExtra;
 			}

@@ -78,7 +78,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		{
 		    // Left and right tab positions scroll along Y; top and bottom scroll along X. bLeft
 		    // moves the strip toward its start by adding the amount to the offset.
-		    var position = this.PaneManager.fog.EzMdiOptions.Tabs.Position;
+		    var position = this.PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position;
             if (position == TabPositions.Left || position == TabPositions.Right)
 			{
 				if(!bLeft)
@@ -120,7 +120,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		{
 		    // In menu overflow mode the strip never scrolls. Overflowing tabs are moved to the
 		    // front instead, so the offset is pinned at 0.
-		    if (this.PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Menu)
+		    if (this.PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Menu)
 			{
 				TabStripBounds.Y = 0;
 				return;
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		private void ValidateWidth()
 		{
 		    // Same rule as ValidateHeight, applied along X for top and bottom tabs.
-		    if (this.PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Menu)
+		    if (this.PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Menu)
 			{
 				TabStripBounds.X = 0;
 				return;
@@ -177,11 +177,11 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// follows on from the one before it.
 			int start = TabStripBounds.Left + 4;
 			int i = 0, totalWidth = 0;
-			int count = base.dyf.Count;
+			int count = base.ToolWindows.Count;
 			ToolWindow window;
 			Rectangle rect = Rectangle.Empty;
 			Rectangle tabArea =	Rectangle.Empty;
-		    var ezMdiOptions = this.PaneManager.fog.EzMdiOptions;
+		    var ezMdiOptions = this.PaneManager.ToolbarManager.EzMdiOptions;
 		    // The WindowsXP style never draws angled tabs, whatever IsTabAngled says.
 		    bool angled = ezMdiOptions.Tabs.IsTabAngled && ezMdiOptions.Tabs.Style != TabStyles.WindowsXP;
 		    bool tabsOnBottom = ezMdiOptions.Tabs.Position == TabPositions.Bottom;
@@ -189,18 +189,18 @@ namespace DataDynamics.SharpUI.Toolbars {
 
 			for(; i < count; i++)
 			{
-				window = base.dyf[i];
+				window = base.ToolWindows[i];
 				rect = Rectangle.Empty;
 				rect.X = start;
 
 				// For OfficeXP, the selected tab is nudged one pixel toward the start so its
 				// border overlaps its neighbour's.
-				if(codeJockStyle && i == dyd)
+				if(codeJockStyle && i == selectedIndex)
 				{
 					rect.X -= 1;
 				}
 
-				tabArea = dyv;
+				tabArea = tabAreaBounds;
 				rect.Y = tabsOnBottom ? tabArea.Top : tabArea.Top + 2;
 				rect.Height = tabArea.Height - 2;
 
@@ -215,7 +215,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					rect.Width = 19;
 				}
 
-				if (this.PaneManager.fog.EzMdiIcons)
+				if (this.PaneManager.ToolbarManager.EzMdiIcons)
 				{
 					Image image = window.Image;
 					if (image != null)
@@ -234,15 +234,15 @@ namespace DataDynamics.SharpUI.Toolbars {
 				
 				// The selected tab is measured in bold, which matches how it is drawn. If it were
 				// measured in the regular font, its text would be clipped.
-				if(i == base.dyd)
+				if(i == base.selectedIndex)
 				{
 					// A new Font is created on every layout pass and is never disposed here.
-					Font font = new Font(this.PaneManager.fog.Font, PaneManager.fog.Font.Style | FontStyle.Bold);
+					Font font = new Font(this.PaneManager.ToolbarManager.Font, PaneManager.ToolbarManager.Font.Style | FontStyle.Bold);
 					rect.Width += Convert.ToInt32(g.MeasureString(window.Text, font).Width);
 				}
 				else
 				{
-					rect.Width += Convert.ToInt32(g.MeasureString(window.Text, PaneManager.fog.Font).Width);
+					rect.Width += Convert.ToInt32(g.MeasureString(window.Text, PaneManager.ToolbarManager.Font).Width);
 				}
 
 				if (!angled)
@@ -255,7 +255,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					// 10 pixels less than the tab width, but totalWidth still adds the full width.
 					start += rect.Width - 10;
 				}
-				base.dyf[i].TabArea = rect;
+				base.ToolWindows[i].TabArea = rect;
 
 				totalWidth += rect.Width;
 			}
@@ -275,28 +275,28 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// the measured text width, because the text runs along the side.
 			int start = TabStripBounds.Top + 4;
 			int i = 0, totalHeight = 0;
-			int count = base.dyf.Count;
+			int count = base.ToolWindows.Count;
 			ToolWindow window;
 			Rectangle rect = Rectangle.Empty;
 			Rectangle tabArea =	Rectangle.Empty;
 
-            var ezMdiOptions = this.PaneManager.fog.EzMdiOptions;
+            var ezMdiOptions = this.PaneManager.ToolbarManager.EzMdiOptions;
             bool angled = ezMdiOptions.Tabs.IsTabAngled && ezMdiOptions.Tabs.Style != TabStyles.WindowsXP;
             bool tabsOnRight = ezMdiOptions.Tabs.Position == TabPositions.Right;
 		    bool codeJockStyle = ezMdiOptions.Tabs.Style == TabStyles.OfficeXP; 
 
 			for(; i < count; i++)
 			{
-				window = base.dyf[i];
+				window = base.ToolWindows[i];
 				rect = Rectangle.Empty;
 				rect.Y = start;
 
-				if(codeJockStyle && i == dyd)
+				if(codeJockStyle && i == selectedIndex)
 				{
 					rect.Y -= 1;
 				}
 
-				tabArea = dyv;
+				tabArea = tabAreaBounds;
 				rect.X = tabsOnRight ? tabArea.Left : tabArea.Left + 2;
 				rect.Width = tabArea.Width - 2;
 
@@ -309,7 +309,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					rect.Height = 19;
 				}
 
-				if (this.PaneManager.fog.EzMdiIcons)
+				if (this.PaneManager.ToolbarManager.EzMdiIcons)
 				{
 					Image image = window.Image;
 					if (image != null)
@@ -325,16 +325,16 @@ namespace DataDynamics.SharpUI.Toolbars {
 					}
 				}
 				
-				if(i == base.dyd)
+				if(i == base.selectedIndex)
 				{
-					Font font = new Font(this.PaneManager.fog.Font, PaneManager.fog.Font.Style | FontStyle.Bold);
+					Font font = new Font(this.PaneManager.ToolbarManager.Font, PaneManager.ToolbarManager.Font.Style | FontStyle.Bold);
 					// Text width, not height, is added here: the text is laid out along the tab's
 					// long axis.
 					rect.Height += Convert.ToInt32(g.MeasureString(window.Text, font).Width);
 				}
 				else
 				{
-					rect.Height += Convert.ToInt32(g.MeasureString(window.Text, PaneManager.fog.Font).Width);
+					rect.Height += Convert.ToInt32(g.MeasureString(window.Text, PaneManager.ToolbarManager.Font).Width);
 				}
 
 				if (!angled)
@@ -347,7 +347,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					start += rect.Height - 10;
 				}
 
-				base.dyf[i].TabArea = rect;
+				base.ToolWindows[i].TabArea = rect;
 				totalHeight += rect.Height;
 			}
 
@@ -360,11 +360,11 @@ namespace DataDynamics.SharpUI.Toolbars {
 		/// </summary>
 		private void CalcPaneHeight()
 		{
-			bool tabsOnRight = PaneManager.fog.EzMdiOptions.Tabs.Position == TabPositions.Right;
+			bool tabsOnRight = PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position == TabPositions.Right;
 			Rectangle rect = Rectangle.Empty;
 			// Count is never negative, so this branch always runs, including when the pane is
 			// empty.
-			if (this.dyf.Count >= 0)
+			if (this.ToolWindows.Count >= 0)
 			{
 				// A scratch bitmap gives a Graphics object for measuring text outside a paint
 				// call.
@@ -372,18 +372,18 @@ namespace DataDynamics.SharpUI.Toolbars {
 				Graphics g = Graphics.FromImage(bitmap);
 
 				// Get the max height for the font.
-				int maxHeight = (int)g.MeasureString("Iy", PaneManager.fog.Font).Height;
+				int maxHeight = (int)g.MeasureString("Iy", PaneManager.ToolbarManager.Font).Height;
 
-			    var options = PaneManager.fog.EzMdiOptions;
+			    var options = PaneManager.ToolbarManager.EzMdiOptions;
 				bool overflowArrows = options.OverflowStyle == OverflowStyles.Arrows;
 
-			    if (PaneManager.fog.EzMdiIcons)
+			    if (PaneManager.ToolbarManager.EzMdiIcons)
 				{
-					int count = this.dyf.Count, i;
+					int count = this.ToolWindows.Count, i;
 					ToolWindow window;
 					for(i = 0; i < count; i++)
 					{
-						window = this.dyf[i];
+						window = this.ToolWindows[i];
 						if (window.Image != null && window.Image.Height > maxHeight)
 						{
 							maxHeight = window.Image.Height;
@@ -416,7 +416,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					TabStripBounds.X = rect.Left;
 				}
 
-				dyv = rect;
+				tabAreaBounds = rect;
 
 				// Get the pane tab locations.
 				CalcToolWindowHeights(g);
@@ -437,13 +437,13 @@ namespace DataDynamics.SharpUI.Toolbars {
 					pinListRect.X = left;
 					pinListRect.Width = 17;
 					pinListRect.Height = 15;
-					this.dyr = pinListRect;		
+					this.hideButtonBounds = pinListRect;		
 
 					bottom = bottom - 21;
 				}
 				else
 				{
-					this.dyr = Rectangle.Empty;
+					this.hideButtonBounds = Rectangle.Empty;
 				}
 
 				// Scroll left and right buttons
@@ -497,14 +497,14 @@ namespace DataDynamics.SharpUI.Toolbars {
 				// The arrows are enabled only when the first or last tab lies outside the space
 				// left above the buttons. AdjustTitlebar resets both flags to false before this
 				// runs.
-				if (this.dyf.Count > 0)
+				if (this.ToolWindows.Count > 0)
 				{
-					if (this.dyf[0].TabArea.Top < rectTabsArea.Top)
+					if (this.ToolWindows[0].TabArea.Top < rectTabsArea.Top)
 					{
 						this.scrollLeftEnabled = true;
 					}
 
-					if (this.dyf[this.dyf.Count - 1].TabArea.Bottom > rectTabsArea.Bottom)
+					if (this.ToolWindows[this.ToolWindows.Count - 1].TabArea.Bottom > rectTabsArea.Bottom)
 					{
 						this.scrollRightEnabled = true;
 					}
@@ -513,10 +513,10 @@ namespace DataDynamics.SharpUI.Toolbars {
 			}
 			else
 			{
-				this.dyr = Rectangle.Empty;
+				this.hideButtonBounds = Rectangle.Empty;
 			}				
 			// Stores the laid-out strip rectangle. Draw and HitTest read it.
-			this.dyv = rect;
+			this.tabAreaBounds = rect;
 		}
 
 		/// <summary>
@@ -526,9 +526,9 @@ namespace DataDynamics.SharpUI.Toolbars {
 		{
 			// The pane may not have a parent yet. It is then attached to whatever control the
 			// manager returns, before sizing runs against that parent.
-			if (this.Parent == null && PaneManager != null && PaneManager.fof != null && PaneManager.fof.foz != null)
+			if (this.Parent == null && PaneManager != null && PaneManager.Layout != null && PaneManager.Layout.Panes != null)
 			{
-				this.Parent = (Control)PaneManager.fof.foz.ern(0);
+				this.Parent = (Control)PaneManager.Layout.Panes.FindPaneByIdentity(0);
 			}
 
 			// Cleared on every layout. Only tabs that are cut off at this layout turn the arrows
@@ -536,32 +536,32 @@ namespace DataDynamics.SharpUI.Toolbars {
 			this.scrollLeftEnabled = false;
 			this.scrollRightEnabled = false;
 
-			var position = PaneManager.fog.EzMdiOptions.Tabs.Position;
+			var position = PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position;
 			if (position == TabPositions.Left || position == TabPositions.Right)
 			{
 				CalcPaneHeight();
 			}
 			else
 			{
-				bool tabsOnBottom = PaneManager.fog.EzMdiOptions.Tabs.Position == TabPositions.Bottom;
+				bool tabsOnBottom = PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position == TabPositions.Bottom;
 				Rectangle rect = Rectangle.Empty;
-				if (this.dyf.Count >= 0)
+				if (this.ToolWindows.Count >= 0)
 				{
 					Bitmap bitmap = new Bitmap(6, 6);
 					Graphics g = Graphics.FromImage(bitmap);
 
 					// Get the max height for the font.
-					int maxHeight = (int)g.MeasureString("Iy", PaneManager.fog.Font).Height;
+					int maxHeight = (int)g.MeasureString("Iy", PaneManager.ToolbarManager.Font).Height;
 
-					bool overflowArrows = PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows;
+					bool overflowArrows = PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows;
 
-					if (PaneManager.fog.EzMdiIcons)
+					if (PaneManager.ToolbarManager.EzMdiIcons)
 					{
-						int count = this.dyf.Count, i;
+						int count = this.ToolWindows.Count, i;
 						ToolWindow window;
 						for(i = 0; i < count; i++)
 						{
-							window = this.dyf[i];
+							window = this.ToolWindows[i];
 							if (window.Image != null && window.Image.Height > maxHeight)
 							{
 								maxHeight = window.Image.Height;
@@ -591,7 +591,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 						TabStripBounds.Y = rect.Top;
 					}
 
-					dyv = rect;
+					tabAreaBounds = rect;
 
 					// Get the pane tab locations.
 					CalcToolWindowWidths(g);
@@ -610,13 +610,13 @@ namespace DataDynamics.SharpUI.Toolbars {
 						pinListRect.Y = top;
 						pinListRect.Width = 17;
 						pinListRect.Height = 15;
-						this.dyr = pinListRect;
+						this.hideButtonBounds = pinListRect;
 
 						right = right - 21;
 					}
 					else
 					{
-						this.dyr = Rectangle.Empty;
+						this.hideButtonBounds = Rectangle.Empty;
 					}
 
 					// Scroll left and right buttons
@@ -662,14 +662,14 @@ namespace DataDynamics.SharpUI.Toolbars {
 
 					// Calc the scroll status
 					Rectangle rectTabsArea = Rectangle.FromLTRB(rect.Left, rect.Top, overflowArrows ? this.ScrollLeftBounds.Left - 2 : this.OpenMenuBounds.Left - 2, rect.Bottom);
-					if (this.dyf.Count > 0)
+					if (this.ToolWindows.Count > 0)
 					{
-						if (this.dyf[0].TabArea.Left < rectTabsArea.Left)
+						if (this.ToolWindows[0].TabArea.Left < rectTabsArea.Left)
 						{
 							this.scrollLeftEnabled = true;
 						}
 
-						if (this.dyf[this.dyf.Count - 1].TabArea.Right > rectTabsArea.Right)
+						if (this.ToolWindows[this.ToolWindows.Count - 1].TabArea.Right > rectTabsArea.Right)
 						{
 							this.scrollRightEnabled = true;
 						}
@@ -677,18 +677,18 @@ namespace DataDynamics.SharpUI.Toolbars {
 				}
 				else
 				{
-					this.dyr = Rectangle.Empty;
+					this.hideButtonBounds = Rectangle.Empty;
 				}
-				this.dyv = rect;
+				this.tabAreaBounds = rect;
 			}
 
 			// These areas are cleared on every layout, so a tabbed pane never reports them.
-			this.dys = Rectangle.Empty;
-			this.dyq = Rectangle.Empty;
+			this.pinButtonBounds = Rectangle.Empty;
+			this.titleBarBounds = Rectangle.Empty;
 
 			// Docking padding keeps hosted controls clear of the tab strip on its side, with a
 			// 2-pixel margin on the other sides.
-			switch (PaneManager.fog.EzMdiOptions.Tabs.Position)
+			switch (PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position)
 			{
 				case TabPositions.Top:
 					base.DockPadding.Left = 2;
@@ -723,7 +723,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		/// </summary>
 		internal void CreateTabPainter()
 		{
-			var manager = PaneManager.fog;
+			var manager = PaneManager.ToolbarManager;
 			// Any other style leaves the previous painter in place. If none was ever created, Draw
 			// fails on a null painter.
 			switch (manager.EzMdiOptions.Tabs.Style)
@@ -757,18 +757,18 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// filled.
 			this.tabPainter.DrawBackground(g, this);
          
-			Rectangle rect = this.dyv;
-			int toolWindowCount = this.dyf.Count;
+			Rectangle rect = this.tabAreaBounds;
+			int toolWindowCount = this.ToolWindows.Count;
 
 			if (toolWindowCount < 1)
 			{
 				return;
 			}
 
-            var tabOptions = this.PaneManager.fog.EzMdiOptions.Tabs;
+            var tabOptions = this.PaneManager.ToolbarManager.EzMdiOptions.Tabs;
 		    bool isVertical = tabOptions.Position != TabPositions.Bottom && tabOptions.Position != TabPositions.Top;
 			this.tabPainter.DrawTabBackground(g, this, rect, tabOptions);
-			bool overflowArrows = this.PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows;
+			bool overflowArrows = this.PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows;
 
 			Rectangle tabsArea = Rectangle.Empty;
 			if (!isVertical)
@@ -791,7 +791,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			for (i = toolWindowCount - 1; i >= 0; i--)
 			{
 				// Draw Tab
-				window = this.dyf[i];
+				window = this.ToolWindows[i];
 				tabArea = window.TabArea;
 
 				// In arrow mode every style except VisualStudio2005 draws all tabs and relies on
@@ -799,7 +799,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				// span are drawn.
 				if ((overflowArrows && tabOptions.Style != TabStyles.VisualStudio2005) || tabsArea.Contains(tabArea))
 				{
-					if (i != dyd)
+					if (i != selectedIndex)
 					{
 						this.tabPainter.DrawTab(g, this, window, tabArea, tabOptions);
 					}
@@ -834,7 +834,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// Draw close button
 			if (SelectedToolWindow == null || SelectedToolWindow.AllowHide)
 			{
-				Rectangle closeRect = dyr;
+				Rectangle closeRect = hideButtonBounds;
 				if (!closeRect.IsEmpty)
 				{
 					this.tabPainter.DrawClose(g, this, closeRect, false);
@@ -877,9 +877,9 @@ namespace DataDynamics.SharpUI.Toolbars {
 		protected override void Close()
 		{
 			// Retrieve the close window.
-			if (this.dyd >= 0 && this.dyd < this.dyf.Count)
+			if (this.selectedIndex >= 0 && this.selectedIndex < this.ToolWindows.Count)
 			{
-				Control control = this.dyf[this.dyd].HostedControl;
+				Control control = this.ToolWindows[this.selectedIndex].HostedControl;
 				// A hosted Form is closed so its own closing logic runs. Any other control only
 				// has its tool window hidden.
 				if (control is Form)
@@ -888,7 +888,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				}
 				else
 				{
-					this.dyf[this.dyd].Visible = false;
+					this.ToolWindows[this.selectedIndex].Visible = false;
 				}
 			}
 		}
@@ -902,7 +902,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		protected override HitTestValues HitTest(Point ptScreen)
 		{
 			Point pos = PointToClient(ptScreen);
-			Rectangle tabArea = this.dyv;
+			Rectangle tabArea = this.tabAreaBounds;
 			// Buttons are tested only inside the strip. The hide button is checked first, so it
 			// wins wherever it overlaps another button.
 			if (tabArea.Contains(pos))
@@ -944,7 +944,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 		    // A scroll step of 10 pixels, or 20 when icons are shown, so tabs with images scroll
 		    // at a similar pace.
 		    int amount = 10;
-			if (PaneManager.fog.EzMdiIcons)
+			if (PaneManager.ToolbarManager.EzMdiIcons)
 			{
 				amount = 20;
 			}
@@ -1161,12 +1161,12 @@ namespace DataDynamics.SharpUI.Toolbars {
 		{
 		    // Skipped while this manager flag is set, so the order is not changed during that
 		    // state.
-		    if (this.PaneManager.ekz)
+		    if (this.PaneManager.CtrlTabPending)
                 return;
 
 			if (this.SelectedToolWindow != null)
 			{
-				this.PaneManager.fog.SuspendLayout();
+				this.PaneManager.ToolbarManager.SuspendLayout();
 				int index = m_chronoToolWindows.IndexOf(this.SelectedToolWindow);
 				if (index != -1)
 				{
@@ -1176,7 +1176,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				// Moves the selection to the front, giving most-recently-used order. It is removed
 				// first so the list never holds duplicates.
 				this.m_chronoToolWindows.Insert(0, this.SelectedToolWindow);
-				this.PaneManager.fog.ResumeLayout(false);
+				this.PaneManager.ToolbarManager.ResumeLayout(false);
 			}
 		}
 		#endregion
@@ -1190,11 +1190,11 @@ namespace DataDynamics.SharpUI.Toolbars {
 			set
 			{
 				// The valid range is 0 to Count - 1; with no tool windows every value throws.
-				if (value >= this.dyf.Count || value < 0)
+				if (value >= this.ToolWindows.Count || value < 0)
 				{
 					throw new ArgumentOutOfRangeException("value must be in the range 0 - ToolWindows.Count - 1");
 				}
-				SelectedToolWindow = this.dyf[value];
+				SelectedToolWindow = this.ToolWindows[value];
 			}
 		}
 
@@ -1222,7 +1222,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 
 		internal void EnsureSelectedTabVisible()
 		{
-            var position = this.PaneManager.fog.EzMdiOptions.Tabs.Position;
+            var position = this.PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position;
             if (position == TabPositions.Left || position == TabPositions.Right)
 			{
 				EnsureSelectedTabVisibleVertical();
@@ -1234,7 +1234,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				if (tab == null)
 					return;
 
-			    if (this.PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows)
+			    if (this.PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows)
 				{
 					Rectangle arrowLeftRect = this.ScrollLeftBounds;
 					int rightLimit = arrowLeftRect.Left;
@@ -1255,7 +1255,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				{
 					// In menu mode a tab that is cut off is moved to index 0 rather than scrolled.
 					// The first tab never needs this.
-					if (dyd > 0)
+					if (selectedIndex > 0)
 					{
 						int menuLeft = OpenMenuBounds.Left;
 						int selectedTabRight = tab.TabArea.Right;
@@ -1265,7 +1265,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 						    this.ToolWindows.MoveToIndex(0, tab);
 						    // The index is reset by hand after the move, so it keeps pointing at
 						    // the moved tab.
-						    dyd = 0;
+						    selectedIndex = 0;
 						}
 					}
 				}
@@ -1280,7 +1280,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			if (tab == null)
 				return;
 
-            if (this.PaneManager.fog.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows)
+            if (this.PaneManager.ToolbarManager.EzMdiOptions.OverflowStyle == OverflowStyles.Arrows)
 			{
 				Rectangle arrowLeftRect = this.ScrollLeftBounds;
 				int scrollPosition = arrowLeftRect.Top;
@@ -1300,7 +1300,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			}
 			else
 			{
-				if (dyd > 0)
+				if (selectedIndex > 0)
 				{
 				    int menuPosition = OpenMenuBounds.Top;
 					int selectedTabRight = tab.TabArea.Bottom;
@@ -1308,7 +1308,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 					{
 						// Move to first tab
                         ToolWindows.MoveToIndex(0, tab);
-                        dyd = 0;
+                        selectedIndex = 0;
 					}
 				}
 			}

@@ -1787,6 +1787,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 
+		/// <summary>Lays the hosted control out again after the pane changed size.</summary>
+		internal void UpdateWindow()
+		{
+			Refresh();
+		}
+
 		internal void ShowContent()
 		{
 			if (m_hostedControl != null)

@@ -180,7 +180,7 @@ namespace DataDynamics.SharpUI.Toolbars {
                 if (owningPane.ToolWindows.Contains(value))
                     owningPane.RemoveToolWindow(value);
             } else
-                if (value.Pane != null && value.Pane.PaneManager.uiToolbarManager.AutoRedraw)
+                if (value.Pane != null && value.Pane.PaneManager.ToolbarManager.AutoRedraw)
                     value.Pane.RemoveToolWindow(value);
 
             OnContainerChanged();

@@ -134,7 +134,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			if (focused)
 			{
-				if (pane.PaneState == DockState.DockAutoHide)
+				if (pane.PaneState == PaneStates.AutoVisible)
 				{
 					rectIcon.Y += 1;
 					g.DrawImageUnscaled(Pane.UnpinActiveIcon, rectIcon);
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else
 			{
-				if (pane.PaneState == DockState.DockAutoHide)
+				if (pane.PaneState == PaneStates.AutoVisible)
 				{
 					rectIcon.Y += 1;
 					g.DrawImageUnscaled(Pane.UnpinIcon, rectIcon);

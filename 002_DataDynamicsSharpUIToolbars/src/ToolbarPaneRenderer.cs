@@ -26,7 +26,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// Clears the whole client area with the manager's back colour before any other part is
 			// painted on top.
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), pane.ClientRectangle);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), pane.ClientRectangle);
 		}
 
 		public void DrawTitlebar(Graphics g, Pane pane, Rectangle area, bool focused)
@@ -44,7 +44,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		public void DrawTitlebarText(Graphics g, Pane pane, Rectangle area,
 			bool focused)
 		{
-			Color textColor = pane.PaneManager.fog.TextColor;
+			Color textColor = pane.PaneManager.ToolbarManager.TextColor;
 			// A focused title bar switches the caption from the manager's text colour to the
 			// system inactive caption text colour.
 			if (focused)
@@ -56,19 +56,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// In right-to-left layout the caption is right-aligned and trimmed by the
 				// right-to-left variant so the kept part matches the reading direction.
-				if (pane.PaneManager.fog.RightToLeftInternal)
+				if (pane.PaneManager.ToolbarManager.RightToLeftInternal)
 				{
 					stringFormat.Alignment = StringAlignment.Far;
 					text = Pane.TrimStringToWidthRtl(pane.SelectedToolWindow.Text,
-						pane.PaneManager.fog.Font, area.Width, g);
+						pane.PaneManager.ToolbarManager.Font, area.Width, g);
 				}
 				else
 				{
 						text = Pane.TrimStringToWidth(pane.SelectedToolWindow.Text,
-						  pane.PaneManager.fog.Font, area.Width, g);
+						  pane.PaneManager.ToolbarManager.Font, area.Width, g);
 				}
 			}
-			g.DrawString(text, pane.PaneManager.fog.Font, new SolidBrush(textColor), area, stringFormat);
+			g.DrawString(text, pane.PaneManager.ToolbarManager.Font, new SolidBrush(textColor), area, stringFormat);
 		}
 
 		public void DrawClose(Graphics g, Pane pane, Rectangle area, bool focused)
@@ -82,7 +82,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			// The background is filled before the glyph and the bevel last, so the border is never
 			// covered by the image.
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), area);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), area);
 			g.DrawImageUnscaled(Pane.bmpClose, rectangle);
 
 			//Draw sunken border when hovered, raised border otherwise
@@ -107,11 +107,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			rectangle.X += 5;
 			rectangle.Y += 3;
 
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), area);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), area);
 
 			// The docked pin glyph sits one pixel lower than the floating one, so both glyphs line
 			// up in the button.
-			if (pane.PaneState == PaneState.Docked)
+			if (pane.PaneState == PaneStates.Docked)
 			{
 				rectangle.Y += 1;
 				g.DrawImageUnscaled(Pane.bmpPinDown, rectangle);
@@ -137,7 +137,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		public void DrawCollapse(Graphics g, Pane pane, Rectangle area, bool focused)
 		{
 			area.Y -= 1;
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), area);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), area);
 			Rectangle rectangle = area;
 			// The glyph's Y is set to an absolute 2, not offset from the button, so it assumes the
 			// button lies near the top of the drawing surface.
@@ -162,7 +162,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		public void DrawExpand(Graphics g, Pane pane, Rectangle area, bool focused)
 		{
 			area.Y -= 1;
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), area);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), area);
 			Rectangle rectangle = area;
 			g.DrawImageUnscaled(Dock.MaxRestoreImage, rectangle);
 
@@ -360,7 +360,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			Image image = null;
 			// Right-to-left applies only to horizontal tabs; vertical tabs keep the left-to-right
 			// layout because their text is rotated.
-			if (!vertical && pane.PaneManager.fog.RightToLeftInternal)
+			if (!vertical && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				if (angled)
 				{
@@ -450,7 +450,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			// Draw tab text
-			int fontHeight = (int)g.MeasureString("Iy", pane.PaneManager.fog.Font).Height;
+			int fontHeight = (int)g.MeasureString("Iy", pane.PaneManager.ToolbarManager.Font).Height;
 			// The text box is sized to one line of the font, measured with "Iy" to include
 			// ascender and descender, and centred across the tab.
 			if (vertical)
@@ -467,28 +467,28 @@ namespace DataDynamics.SharpUI.Toolbars
 			StringFormat stringFormat = new StringFormat();
 
 			string text;
-			if (!vertical && pane.PaneManager.fog.RightToLeftInternal)
+			if (!vertical && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				stringFormat.Alignment = StringAlignment.Far;
-				text = Pane.TrimStringToWidthRtl(toolWindow.Text, pane.PaneManager.fog.Font, rectText.Width, g);
+				text = Pane.TrimStringToWidthRtl(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, rectText.Width, g);
 			}
 			else if (vertical)
 			{
 				// Vertical text runs along the tab's height, so it is trimmed to that height and
 				// not the width.
-				text = Pane.TrimStringToWidth(toolWindow.Text, pane.PaneManager.fog.Font, rectText.Height, g);
+				text = Pane.TrimStringToWidth(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, rectText.Height, g);
 			}
 			else
 			{
-				text = Pane.TrimStringToWidth(toolWindow.Text, pane.PaneManager.fog.Font, rectText.Width, g);
+				text = Pane.TrimStringToWidth(toolWindow.Text, pane.PaneManager.ToolbarManager.Font, rectText.Width, g);
 			}
 
 			switch (tabPosition)
 			{
 				case TabPositions.Top:
 				case TabPositions.Bottom:
-					g.DrawString(text, pane.PaneManager.fog.Font,
-						  new SolidBrush(pane.PaneManager.fog.TextColor), rectText, stringFormat);
+					g.DrawString(text, pane.PaneManager.ToolbarManager.Font,
+						  new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), rectText, stringFormat);
 					break;
 
 				case TabPositions.Left:
@@ -502,8 +502,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							// 17 and 10 pixels shift the text past the slant and the icon.
 							g.RotateTransform(270);
 							g.TranslateTransform(-(rectText.Height - 17), 0);
-							g.DrawString(text, pane.PaneManager.fog.Font,
-								new SolidBrush(pane.PaneManager.fog.TextColor),
+							g.DrawString(text, pane.PaneManager.ToolbarManager.Font,
+								new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 								-(rectText.Top + 10), rectText.Left, stringFormat);
 							g.ResetTransform();
 						}
@@ -511,8 +511,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							g.RotateTransform(270);
 							g.TranslateTransform(-(rectText.Height), 0);
-							g.DrawString(text, pane.PaneManager.fog.Font,
-								new SolidBrush(pane.PaneManager.fog.TextColor),
+							g.DrawString(text, pane.PaneManager.ToolbarManager.Font,
+								new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 								-(rectText.Top), rectText.Left, stringFormat);
 							g.ResetTransform();
 						}
@@ -521,8 +521,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						g.RotateTransform(270);
 						g.TranslateTransform(-(rectText.Height), 0);
-						g.DrawString(text, pane.PaneManager.fog.Font,
-							new SolidBrush(pane.PaneManager.fog.TextColor),
+						g.DrawString(text, pane.PaneManager.ToolbarManager.Font,
+							new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 							-(rectText.Top), rectText.Left, stringFormat);
 						g.ResetTransform();
 					}
@@ -534,8 +534,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					// afterwards keeps later drawing on the same Graphics unrotated.
 					g.RotateTransform(90);
 					g.TranslateTransform(0, -(rectText.Width));
-					g.DrawString(text, pane.PaneManager.fog.Font,
-						new SolidBrush(pane.PaneManager.fog.TextColor),
+					g.DrawString(text, pane.PaneManager.ToolbarManager.Font,
+						new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 						rectText.Top, -(rectText.Left), stringFormat);
 					g.ResetTransform();
 					break;
@@ -714,7 +714,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Draw tab icon
 			bool showIcon = options.ShowIcons;
 			Image image = null;
-			if (!vertical && pane.PaneManager.fog.RightToLeftInternal)
+			if (!vertical && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				if (angled)
 				{
@@ -795,7 +795,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			// Draw tab text
-			int fontHeight = (int)g.MeasureString("Iy", pane.PaneManager.fog.Font).Height;
+			int fontHeight = (int)g.MeasureString("Iy", pane.PaneManager.ToolbarManager.Font).Height;
 			if (vertical)
 			{
 				rectText.Width = fontHeight;
@@ -812,12 +812,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Tabs on a TabbedPane show the selected caption in bold; other panes keep the
 			// manager's font.
 			if (pane is TabbedPane)
-				renderFont = new Font(pane.PaneManager.fog.Font, FontStyle.Bold);
+				renderFont = new Font(pane.PaneManager.ToolbarManager.Font, FontStyle.Bold);
 			else
-				renderFont = pane.PaneManager.fog.Font;
+				renderFont = pane.PaneManager.ToolbarManager.Font;
 
 			string text;
-			if (!vertical && pane.PaneManager.fog.RightToLeftInternal)
+			if (!vertical && pane.PaneManager.ToolbarManager.RightToLeftInternal)
 			{
 				stringFormat.Alignment = StringAlignment.Far;
 				text = Pane.TrimStringToWidthRtl(toolWindow.Text, renderFont, rectText.Width, g);
@@ -836,7 +836,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case TabPositions.Top:
 				case TabPositions.Bottom:
 					g.DrawString(text, renderFont,
-						  new SolidBrush(pane.PaneManager.fog.TextColor), rectText, stringFormat);
+						  new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), rectText, stringFormat);
 					break;
 
 				case TabPositions.Left:
@@ -847,7 +847,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							g.RotateTransform(270);
 							g.TranslateTransform(-(rectText.Height - 17), 0);
 							g.DrawString(text, renderFont,
-								new SolidBrush(pane.PaneManager.fog.TextColor),
+								new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 								-(rectText.Top + 10), rectText.Left, stringFormat);
 							g.ResetTransform();
 						}
@@ -856,7 +856,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							g.RotateTransform(270);
 							g.TranslateTransform(-(rectText.Height), 0);
 							g.DrawString(text, renderFont,
-								new SolidBrush(pane.PaneManager.fog.TextColor),
+								new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 								-(rectText.Top), rectText.Left, stringFormat);
 							g.ResetTransform();
 						}
@@ -866,7 +866,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						g.RotateTransform(270);
 						g.TranslateTransform(-(rectText.Height), 0);
 						g.DrawString(text, renderFont,
-							new SolidBrush(pane.PaneManager.fog.TextColor),
+							new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 							-(rectText.Top), rectText.Left, stringFormat);
 						g.ResetTransform();
 					}
@@ -876,7 +876,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					g.RotateTransform(90);
 					g.TranslateTransform(0, -(rectText.Width));
 					g.DrawString(text, renderFont,
-						new SolidBrush(pane.PaneManager.fog.TextColor),
+						new SolidBrush(pane.PaneManager.ToolbarManager.TextColor),
 						rectText.Top, -(rectText.Left), stringFormat);
 					g.ResetTransform();
 					break;
@@ -887,13 +887,13 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// With tabs on the right, two pixels on the left are left unpainted, so the tab
 			// strip's separator line is kept.
-			if (pane.PaneManager.fog.EzMdiOptions.Tabs.Position == TabPositions.Right)
+			if (pane.PaneManager.ToolbarManager.EzMdiOptions.Tabs.Position == TabPositions.Right)
 			{
 				area.X += 2;
 				area.Width -= 2;
 			}
 
-			g.FillRectangle(new SolidBrush(pane.PaneManager.fog.BackColor), area);
+			g.FillRectangle(new SolidBrush(pane.PaneManager.ToolbarManager.BackColor), area);
 		}
 
 		public void DrawChannelBack(Graphics g, Channel channel, Rectangle area, UiToolbarManager toolbarManager)
