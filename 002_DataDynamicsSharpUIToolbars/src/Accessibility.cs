@@ -73,7 +73,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             // HitTest receives screen coordinates; they are converted into the band's own
             // coordinates here before the band is asked which tool lies under the point.
-            g = band.UiToolbarManager.BandDockManager.tj(g, band);
+            g = band.UiToolbarManager.BandDockManager.GetPopupPoint(g, band);
 
             Tool t = null;
             band.HitTestInternal(g, ref t);
@@ -165,7 +165,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             // Same conversion as for popup bands but through a different manager method, since a
             // docked band sits in a different host than a popup form.
-            g = band.UiToolbarManager.BandDockManager.ti(g, band);
+            g = band.UiToolbarManager.BandDockManager.GetDockableBandPoint(g, band);
 
             Tool t = null;
             band.HitTestInternal(g, ref t);

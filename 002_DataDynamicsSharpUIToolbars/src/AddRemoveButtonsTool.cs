@@ -304,7 +304,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 }
                 UiToolbarManager uiToolbarManager = this.ownerBand.UiToolbarManager;
                 Point empty = Point.Empty;
-                PopupForm form = uiToolbarManager.BandDockManager.tm(this.ownerBand);
+                PopupForm form = uiToolbarManager.BandDockManager.FindPopupForm(this.ownerBand);
                 // When no popup form is found, the location stays at Point.Empty.
                 if (form != null)
                 {

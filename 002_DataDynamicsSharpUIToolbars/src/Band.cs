@@ -764,7 +764,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 // The tool goes to the band named by BandHost, which need not be
                                 // this band. If no band matches, the tool is not inserted anywhere
                                 // but is still loaded from the element.
-                                Band band = this.toolbarManager.Bands.FindBand(strBandKey);
+                                Band band = this.toolbarManager.Bands.FindBandByName(strBandKey);
                                 if (band != null)
                                 {
                                     if (nLocationIndex < 0 || nLocationIndex >= band.Tools.Count)
@@ -794,7 +794,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         ImageSerializer.XmlAttributeHelper.TryGetInt(toolNode, "LocationIndex", ref nLocationIndex);
                         string strBandKey = String.Empty;
                         ImageSerializer.XmlAttributeHelper.TryGetString(toolNode, "BandHost", ref strBandKey);
-                        Band band = this.toolbarManager.Bands.FindBand(strBandKey);
+                        Band band = this.toolbarManager.Bands.FindBandByName(strBandKey);
                         if (band != null)
                         {
                             if (nLocationIndex < 0 || nLocationIndex >= band.Tools.Count)
@@ -1426,7 +1426,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
                     if (this.toolbarManager != null && this.toolbarManager.AutoRedraw == true)
                     {
-                        this.toolbarManager.Bands.Invalidate();
+                        this.toolbarManager.Bands.NotifyChanged();
                     }
                 }
             }
@@ -1449,7 +1449,7 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 strKeyDefault = strBase;
                 int ntempcount = 1;
-                for (BandCollection bands = this.toolbarManager.Bands; bands.FindBand(strKeyDefault + ntempcount.ToString()) != null; ntempcount++) ;
+                for (BandCollection bands = this.toolbarManager.Bands; bands.FindBandByName(strKeyDefault + ntempcount.ToString()) != null; ntempcount++) ;
                 strKeyDefault += ntempcount.ToString();
             }
 
@@ -1495,7 +1495,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							strSuffix = strSuffix.Substring(strSuffix.LastIndexOf(".") + 1);
 						}
 						strSuffix = strSuffix.Substring(0, 1).ToLower() + strSuffix.Substring(1);
-						this.toolbarManager.Bands.FormUniqueName(ref strUniqueName, strSuffix);
+						this.toolbarManager.Bands.EnsureUniqueName(ref strUniqueName, strSuffix);
 						m_strKey = strUniqueName;
 
 						// keep the designer's site name in sync with the band name
@@ -1743,7 +1743,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 if (t is StaticTool)
                 {
                     StaticTool tool = t as StaticTool;
-                    if (tool.Type != ToolType.Separator)
+                    if (tool.Type != StaticToolTypes.Label)
                     {
                         tool.RefreshLockIndicator();
                     }
@@ -1998,7 +1998,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 // Only tools that have a command are released.
                 if (tool.Command != null)
                 {
-                    tool.Command.Release();
+                    tool.Command.RaiseQueryState();
                 }
             }
 
@@ -2074,11 +2074,11 @@ namespace DataDynamics.SharpUI.Toolbars
                 }
                 else if (value == true)
                 {
-                    this.UiToolbarManager.BandDockManager.SetFocusedBand(this);
+                    this.UiToolbarManager.BandDockManager.EnterNavigation(this);
                 }
                 else
                 {
-                    this.UiToolbarManager.BandDockManager.ClearFocusedBand();
+                    this.UiToolbarManager.BandDockManager.LeaveNavigation();
                 }
             }
         }
@@ -2507,7 +2507,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (this.UiToolbarManager != null && this.UiToolbarManager.BandDockManager != null)
 				{
-                    FloatingWindow dockableWindow = this.UiToolbarManager.BandDockManager.GetDockableWindow(this);
+                    FloatingWindow dockableWindow = this.UiToolbarManager.BandDockManager.FindFloatingForm(this);
 					if (dockableWindow != null)
 					{
 						dockableWindow.m_ptGrabBandOffset = value;
@@ -2807,7 +2807,7 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 if (this.UiToolbarManager.BandDockManager != null)
                 {
-                    FloatingWindow dockableWindow = this.UiToolbarManager.BandDockManager.GetDockableWindow(this);
+                    FloatingWindow dockableWindow = this.UiToolbarManager.BandDockManager.FindFloatingForm(this);
                     if (dockableWindow != null)
                     {
                         dockableWindow.Close();

@@ -361,6 +361,30 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 
+		/// <summary>
+		/// Returns the position of the band, or -1.
+		/// </summary>
+		public int IndexOf(Band band)
+		{
+			return IndexOfBand(band);
+		}
+
+		/// <summary>
+		/// Inserts the band at the given position.
+		/// </summary>
+		public void Insert(int index, Band band)
+		{
+			InsertBand(index, band);
+		}
+
+		/// <summary>
+		/// Puts the bands back in their docking order after their rows changed.
+		/// </summary>
+		internal void Reindex()
+		{
+			SortBands();
+		}
+
 		internal void SortBands()
 		{
 			Sort();
@@ -474,7 +498,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				Band currentBand = this[i];
 				// Bands are searched in list order, and the first band holding the tool wins.
-				Tool tool = currentBand.Tools.InternalItem(toolName);
+				Tool tool = currentBand.Tools.FindByName(toolName);
 				if(tool != null)
 					return tool;
 			}

@@ -243,7 +243,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         // the direct children of pane 0 is cycled.
                                         if (this.toolbarManager.EzMdiContainer)
                                         { // nav the Ez MDI content
-                                            Pane paneToScanForDocuments = this.toolbarManager.Panes.ItemByIndex(0);
+                                            Pane paneToScanForDocuments = this.toolbarManager.Panes[0];
                                             TabbedPane ezContainer = null;
                                             if (paneToScanForDocuments != null)
                                                 for (int countChildControls = paneToScanForDocuments.Controls.Count, childControlIndex = 0; childControlIndex < countChildControls; ++childControlIndex)

@@ -579,7 +579,7 @@ namespace DataDynamics.SharpUI.Toolbars
 	                        DockableBand dockableBand = t.ParentBand as DockableBand;
 	                        // Only docked bands are repainted through their dock's host control.
 	                        if (null != dockableBand && dockableBand.RowLocation != null && dockableBand.DockingArea != DockAreaTypes.Floating)
-	                            dockableBand.RowLocation.Owner.HostControl.Invalidate(dockableBand.BandArea);
+	                            dockableBand.RowLocation.Owner.DockHost.Invalidate(dockableBand.BandArea);
 	                    }
                     }
                 }
@@ -624,7 +624,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					DockableBand bandDock = (DockableBand)band;
 					if( bandDock.DockingArea != DockAreaTypes.Floating )
-						bandDock.RowLocation.Owner.HostControl.Invalidate( bandDock.BandArea );
+						bandDock.RowLocation.Owner.DockHost.Invalidate( bandDock.BandArea );
                 }
 
                 activeBand2 = null;

@@ -953,7 +953,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							&& curModBand is Toolbar)
 						{
 							Toolbar curModToolbar = curModBand as Toolbar;
-							Band foundBandInBase = toolbarManager.Bands.FindBand(curModToolbar.Name);
+							Band foundBandInBase = toolbarManager.Bands.FindBandByName(curModToolbar.Name);
 							if (foundBandInBase == null)
 							{
 								// A band copied from the child is marked isPinned so that
@@ -1142,7 +1142,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							&& curModBand is Toolbar)
 						{
 							Toolbar curModToolbar = curModBand as Toolbar;
-							Band foundBandInBase = toolbarManager.Bands.FindBand(curModToolbar.Name);
+							Band foundBandInBase = toolbarManager.Bands.FindBandByName(curModToolbar.Name);
 							if (foundBandInBase == null)
 							{
 								Toolbar newToolBand = new Toolbar(curModToolbar);
@@ -1269,7 +1269,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (dock != null)
 						{
 							dock.DockedBands.Remove(curDb);
-							dock.Rows.RemoveRowFromBands(curDb);
+							dock.Rows.DetachBand(curDb);
 							toolbarManager.Bands.RemoveAt(refLoopInd);
 							dock.UpdateDockSize(false);
 							dock.Invalidate();
@@ -1332,7 +1332,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				Tool curTool = checkBand.Tools[refLoopInd];
 				if (curTool != null && curTool.SubBand != null)
 				{
-					Band forChildBand = toolbarManager.Bands.FindBand(curTool.SubBand.Name);
+					Band forChildBand = toolbarManager.Bands.FindBandByName(curTool.SubBand.Name);
 					if (forChildBand != null && forChildBand is PopupBand)
 					{
 						curTool.SubBand = forChildBand as PopupBand;

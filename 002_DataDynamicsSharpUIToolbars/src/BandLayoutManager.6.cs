@@ -407,7 +407,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if (ctrl is PopupForm)
 							{
-								dragDropEffects1 = ((PopupForm)ctrl).cqg(activeTool);
+								dragDropEffects1 = ((PopupForm)ctrl).DoDragTool(activeTool);
 							}
 							else if (ctrl is FloatingWindow)
 							{

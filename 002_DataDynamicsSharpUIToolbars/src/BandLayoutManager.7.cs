@@ -661,7 +661,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						
 						// The generated name is recorded before the instance exists, so the
 						// recorded add and the inserted tool share the same name and index.
-						string strName = baTarget.Tools.GenerateChildName("tool");
+						string strName = baTarget.Tools.GenerateUniqueName("tool");
 						toolbarManager.RecordToolAdded(strName, baTarget.Name, iIndex, tlD.GetType().ToString());
 						System.ComponentModel.Design.DesignerTransaction dt = BeginDesignerTransaction();
 						NotifyBandCollectionChanging();
@@ -730,7 +730,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							iIt = baTarget.Tools.Count;
 						}
 
-						string strName = baTarget.Tools.GenerateChildName("tool");
+						string strName = baTarget.Tools.GenerateUniqueName("tool");
 						toolbarManager.RecordToolAdded(strName, baTarget.Name, iIt, tlD.GetType().ToString());
 						if ( bInfo )
 							ctNew = CreateToolInstance(tlD, baTarget, tlD.GetType().ToString(), strName);
@@ -809,7 +809,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 
 						NotifyBandChanging(baTarget);
-						string strName = baTarget.Tools.GenerateChildName("tool");
+						string strName = baTarget.Tools.GenerateUniqueName("tool");
 						toolbarManager.RecordToolAdded(strName, baTarget.Name, iIt, tlD.GetType().ToString());
 						if ( bInfo )
 							ctNew = CreateToolInstance(tlD, baTarget, tlD.GetType().ToString(), strName);
@@ -1082,7 +1082,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			lastClickPoint = Point.Empty;
 		}
 
-		internal void OnFormMouseDown(Form fwForm, MouseEventArgs e)
+		internal void OnFormMouseUp(Form fwForm, MouseEventArgs e)
 		{
 			// Right-button presses are ignored during a drag.
 			if ( IsDragging && ( ( e.Button & MouseButtons.Right ) != 0 ) )
@@ -1116,7 +1116,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		}
 		
-		internal void OnFormMouseMove(Form fwForm, MouseEventArgs e)
+		internal void OnFormMouseDown(Form fwForm, MouseEventArgs e)
 		{
 			if ( IsDragging )
 				return;
@@ -1147,7 +1147,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				InvalidateDocks();
 		}
 
-		internal void OnFormMouseUp(Form fwForm, MouseEventArgs e)
+		internal void OnFormMouseMove(Form fwForm, MouseEventArgs e)
 		{
 			
 			if ( isDraggingBand )

@@ -435,7 +435,7 @@ namespace DataDynamics.SharpUI.Toolbars
                   // treat row 1 as the innermost row, while the status bar itself still uses row
                   // 0.
                   int bottomRow = 0;
-                  if (dock.Rows.HasStatus && !(dock.DraggingBand is Statusbar))
+                  if (dock.Rows.FirstRowIsStatusbar && !(dock.DraggingBand is Statusbar))
                     bottomRow = 1;
 
                   if (dock.DraggingBand.RowsIndex == bottomRow)
@@ -610,7 +610,7 @@ namespace DataDynamics.SharpUI.Toolbars
       System.Windows.Forms.MouseEventArgs e)
     {
       // In this mode the cursor changed during the gesture is put back to the saved one.
-      if (toolbarManager.CurrentMode == UiToolbarManager.DockMode.Wasd &&
+      if (toolbarManager.CurrentMode == CurrentModeTypes.WhatsThisHelp &&
         Cursor.Current != Cursors.Default)
       {
         Cursor.Current = savedCursor;
@@ -847,7 +847,7 @@ namespace DataDynamics.SharpUI.Toolbars
       else
       {
         // Update the cursor if necessary.
-        if (toolbarManager.CurrentMode == UiToolbarManager.DockMode.Wasd &&
+        if (toolbarManager.CurrentMode == CurrentModeTypes.WhatsThisHelp &&
           Cursor.Current != Cursors.Default)
         {
           Cursor.Current = savedCursor;

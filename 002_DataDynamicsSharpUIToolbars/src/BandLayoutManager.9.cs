@@ -78,7 +78,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     // refreshes the tab.
                     toolbarManager.PaneManager.resetCtrlTab = false;
 
-                    Pane docPane = toolbarManager.Panes.GetPane(0);
+                    Pane docPane = toolbarManager.Panes[0];
 
                     TabbedPane tabCtrl = null;
 

@@ -290,7 +290,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.activeBand = value;
 				if (this.activeBand != null && this.activeBand is DockableBand && ((DockableBand)this.activeBand).RowLocation != null)
 				{
-					((DockableBand)this.activeBand).RowLocation.ahg((DockableBand)this.activeBand);
+					((DockableBand)this.activeBand).RowLocation.MoveToFront((DockableBand)this.activeBand);
 				}
 			}
 		}
@@ -334,7 +334,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			this.CloseOrphanForms();
 			BandCollection bands = this.toolbarManager.Bands;
-			bands.wz();
+			bands.SortBands();
 			this.RenumberRows();
 			int count = bands.Count;
 			for (int i = 0; i < count; i++)
@@ -555,7 +555,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// A window whose band is no longer in Bands (index -1) is closed, detached
 						// from the host form and dropped from the list. Windows with no band are
 						// kept.
-						if (floatingForm.flj != null && this.toolbarManager.Bands.xa(floatingForm.flj) == -1)
+						if (floatingForm.flj != null && this.toolbarManager.Bands.IndexOfBand(floatingForm.flj) == -1)
 						{
 							floatingForm.Close();
 							if (this.hostControl != null && this.hostControl.FindForm() != null)
@@ -570,7 +570,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (form is PopupForm)
 						{
 							PopupForm popupForm = form as PopupForm;
-							if (popupForm.fmb != null && this.toolbarManager.Bands.xa(popupForm.fmb) == -1)
+							if (popupForm.OwnerBand != null && this.toolbarManager.Bands.IndexOfBand(popupForm.OwnerBand) == -1)
 							{
 								popupForm.Close();
 								if (this.hostControl != null && this.hostControl.FindForm() != null)
@@ -683,7 +683,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				this[(int)dlLocation].UiToolbarManager = this.toolbarManager;
 			}
-			this[(int)dlLocation].Rows.fkk = this[(int)dlLocation];
+			this[(int)dlLocation].Rows.DockHost = this[(int)dlLocation];
 			this[(int)dlLocation].AllowDrop = true;
 		}
 
@@ -981,9 +981,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (iMouseY > clientRectangle3.Height)
 						{
 							// Below the client area the band is inserted at row 1 when
-							// dock.Rows.fki is set, otherwise at row 0.
+							// dock.Rows.FirstRowIsStatusbar is set, otherwise at row 0.
 							int bIncreaseRow = 0;
-							if (dock.Rows.fki)
+							if (dock.Rows.FirstRowIsStatusbar)
 							{
 								bIncreaseRow = 1;
 							}
@@ -1155,7 +1155,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if (form is PopupForm)
 					{
 						PopupForm popupForm = (PopupForm)form;
-						PopupBand popupBand = popupForm.fmb;
+						PopupBand popupBand = popupForm.OwnerBand;
 						Point pt2 = this.GetPopupBandPoint(pt, popupBand);
 						pt2 = this.GetPopupBandLocation(pt2, popupBand);
 						if (popupForm.Bounds.Contains(pt2))

@@ -208,6 +208,17 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// Puts the band first in placement order so it wins over other bands during the next
 		/// layout.
 		/// </summary>
+		/// <summary>
+		/// Repaints the dock that shows this row.
+		/// </summary>
+		internal void Invalidate()
+		{
+			if (Owner != null && Owner.DockHost != null)
+			{
+				Owner.DockHost.Invalidate();
+			}
+		}
+
 		internal void MoveToFront(DockableBand bndFocus)
 		{
 			if (bndFocus != null)
@@ -761,7 +772,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// the front.
 				DockableBand lastOriginalBand = (DockableBand)this[0];
 
-				DockableBand lastFloatingBand = Owner.DockHost.BandDockManager.DockingBand as DockableBand;
+				DockableBand lastFloatingBand = Owner.DockHost.BandDockManager.GrabbedBand as DockableBand;
 				
 				if (lastFloatingBand != null)
 				{
@@ -1242,6 +1253,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				dckOwner = value;
 			}
+		}
+
+		/// <summary>
+		/// The dock these rows belong to, under the name the dockable bands use.
+		/// </summary>
+		internal Dock DesignatedTargetDock
+		{
+			get { return dckOwner; }
+		}
+
+		internal int IndexOf(BandRow row)
+		{
+			return IndexOfRow(row);
 		}
 
 		internal void PaintBands(Graphics graphics)

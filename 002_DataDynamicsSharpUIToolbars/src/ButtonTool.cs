@@ -1979,7 +1979,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PopupEdgeMargin;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.PopupBorderMargin;
+                    return ToolbarPainting.BandPainter3.PopupOffset;
 
                 case ToolbarStyles.IE:
                     return ToolbarPainting.BandPainter2.LayoutMetric55;

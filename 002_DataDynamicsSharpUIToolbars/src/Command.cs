@@ -384,7 +384,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         if (_imageIndex != -1)
                         {
-                            toolbarManager.ImageManager.FreeImage(_imageIndex);
+                            toolbarManager.ImageManager.ReleaseImage(_imageIndex);
                             _imageIndex = -1;
                         }
                         RefreshBands(false);
@@ -685,7 +685,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         // generated names, for example Command becomes command.
                         shortName = shortName.Substring(0, 1).ToLower() + shortName.Substring(1);
 
-                        toolbarManager.Commands.GetUnusedCommandName(ref uniqueName, shortName);
+                        toolbarManager.Commands.EnsureUniqueName(ref uniqueName, shortName);
                         _toolName = uniqueName;
 
                         if (toolbarManager.DesignTimeMode && Site != null)
@@ -763,7 +763,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         }
                         if (toolbarManager != null)
                         {
-                            toolbarManager.Commands.UpdateTools();
+                            toolbarManager.Commands.NotifyChanged();
                         }
                     }
                 }
@@ -837,7 +837,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             if (toolbarManager != null &&
                                 toolbarManager.Commands != null)
                             {
-                                _toolName = toolbarManager.Commands.GetUnusedCommandName(string.Empty);
+                                _toolName = toolbarManager.Commands.GenerateUniqueName(string.Empty);
                             }
 
                             if (e.InnerException != null)
@@ -1159,7 +1159,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 image.Save(memStr, System.Drawing.Imaging.ImageFormat.Bmp);
 
                 memStr.Seek(0, SeekOrigin.Begin);
-                char[] data = ImageSerializer.HexImageDecoder.StreamToHex(memStr, -1);
+                char[] data = ImageSerializer.HexImageDecoder.StreamToHexChars(memStr, -1);
                 // A fixed prefix goes before the hex image data, and HexImageDecoder.StringToImage
                 // in LoadXml reads it back; both sides have to agree on it.
                 string imgID = "03000000";
@@ -1401,7 +1401,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 if (toolbarManager != null &&
                     toolbarManager.ImageManager != null )
                 {
-                    toolbarManager.ImageManager.FreeImage(_imageIndex );
+                    toolbarManager.ImageManager.ReleaseImage(_imageIndex );
                 }
                 _imageIndex = -1;
             }

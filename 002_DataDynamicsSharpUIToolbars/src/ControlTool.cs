@@ -285,7 +285,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// manager.
 			pt1 = HostedControl.PointToScreen(pt);
 			pt  = ParentBand.UiToolbarManager.Parent.PointToClient(pt);
-			ParentBand.UiToolbarManager.BandDockManager.tq(ParentBand, pt, HostedControl.Parent, HostedControl.Parent.PointToClient(pt1));
+			ParentBand.UiToolbarManager.BandDockManager.ProcessHitTest(ParentBand, pt, HostedControl.Parent, HostedControl.Parent.PointToClient(pt1));
 		}
 
 		/// <summary>
@@ -321,7 +321,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (HostedControl != null)
 			{
-				ParentBand.UiToolbarManager.BandDockManager.sy();
+				ParentBand.UiToolbarManager.BandDockManager.SaveFocus();
 				if (HostedControl.CanFocus)
 					HostedControl.Focus();
 				else if (HostedControl.CanSelect)
@@ -336,7 +336,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			bool cancel = false;
 			if (ParentBand != null && ParentBand.UiToolbarManager != null)
-				cancel = ParentBand.UiToolbarManager.fbh(this, GeneratedByTypes.ToolPress);
+				cancel = ParentBand.UiToolbarManager.RaiseToolClickForTool(this, GeneratedByTypes.ToolPress);
 
 			if (!cancel)
 				OnClick();
@@ -471,7 +471,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					ControlBounds.Y = pt.Y + (Size.Height - ControlSize.Height) / 2;
 					
-					if ((Text != null) && (CaptionStyle != TextDrawStyle.Omit))
+					if ((Text != null) && (CaptionStyle != ToolCaptionStyles.IconOnly))
 					{
 						rect = textAreaRect;
 						if (!textLeft)
@@ -705,7 +705,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// form, or the dock panel for its docking area.
 			if(ParentBand is DockableBand && (ParentBand as DockableBand).DockingArea == DockAreaTypes.Floating)
 			{
-				FloatingWindow parent = bm.tn(ParentBand);
+				FloatingWindow parent = bm.FindFloatingForm(ParentBand);
 				if (parent != null)
 				{
 					HostedControl.Parent = parent;
@@ -721,7 +721,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else if(ParentBand is PopupBand)
 			{
-				PopupForm parent = bm.tm(ParentBand);
+				PopupForm parent = bm.FindPopupForm(ParentBand);
 				if(parent !=null)
 				{
 					HostedControl.Parent = parent;
@@ -735,7 +735,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else
 			{
-				Dock parent = bm.pw(((DockableBand)ParentBand).DockingArea);
+				Dock parent = bm.GetDock(((DockableBand)ParentBand).DockingArea);
 				if(parent != null)
 				{
 					HostedControl.Parent = parent;
@@ -823,7 +823,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					case 1282: //PID_CONTROL
 						string name = brIn.ReadString();
 						if (name != null && name.Length > 0)
-							HostedControl = ParentBand.UiToolbarManager.feo(name);
+							HostedControl = ParentBand.UiToolbarManager.FindControlByName(name);
 						break;
 					case 1549: //PID_AUTOSIZE
 						AutoSizeValue = (AutoSizeTypes)brIn.ReadInt32();
@@ -865,7 +865,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// The field is set directly, which skips the Control setter: no events are
 					// hooked and no refresh is made.
-					this.HostedControl = ParentBand.UiToolbarManager.feo(control);
+					this.HostedControl = ParentBand.UiToolbarManager.FindControlByName(control);
 					int val = 0;
 
 					if (ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "X", ref val))
@@ -1001,7 +1001,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				else
 				{
-					if (captionStyleValue != TextDrawStyle.Omit)
+					if (captionStyleValue != ToolCaptionStyles.IconOnly)
 						DrawGrip(theGraphics, textAreaRect, style, true);
 					
 					HostedControl.BringToFront();
@@ -1196,7 +1196,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					dirtyFlag = true;
 					Refresh();
 					if (this.Tools != null && this.Tools.UiToolbarManager != null)
-						this.Tools.UiToolbarManager.fhl(this, "Image", value, ToolbarFeature.ae | ToolbarFeature.ag);
+						this.Tools.UiToolbarManager.RecordToolPropertyChange(this, "Image", value, ToolbarFeature.Image);
 				}
 			}
 		}
@@ -1385,7 +1385,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// A caption widens a control-sized tool by the text width plus a 4px gap. In Content
 			// mode the dock width is fixed, so the caption takes that space from the control
 			// instead.
-			if (Text != null && CaptionStyle != TextDrawStyle.Omit)
+			if (Text != null && CaptionStyle != ToolCaptionStyles.IconOnly)
 			{
 				if (springControl)
 					DockSize.Width += rectText.Width + 4;
@@ -1439,7 +1439,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					int nSpringWidth = szSpring.Width;
 					nSpringWidth -= 2;
-					if ((Text != null) && (CaptionStyle != TextDrawStyle.Omit))
+					if ((Text != null) && (CaptionStyle != ToolCaptionStyles.IconOnly))
 					{
 						System.Drawing.Size size = TextArea.Size;
 						nSpringWidth -= (size.Width + ParentBand.ToolsVPadding*2);
@@ -1676,10 +1676,10 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// The md flag is set only around the Focus call, so the dock manager can tell focus
 			// that this tool moved itself.
-			ParentBand.UiToolbarManager.BandDockManager.md = true;
+			ParentBand.UiToolbarManager.BandDockManager.IsFocusingHostedControl = true;
 			if (HostedControl != null && !HostedControl.Focused)
 				HostedControl.Focus();
-			ParentBand.UiToolbarManager.BandDockManager.md = false;
+			ParentBand.UiToolbarManager.BandDockManager.IsFocusingHostedControl = false;
 			base.OnGotFocus();
 		}
 

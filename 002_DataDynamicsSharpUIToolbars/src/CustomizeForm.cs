@@ -1071,12 +1071,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			NewToolbar f = new NewToolbar();
 			f.RightToLeft = toolbarManager.RightToLeft;
 			f.Text = Localization.ResourceStrings.GetStringOrDefault("NewToolbarTitle", "New Toolbar");
-            // The new band's Name is left empty and handed to the dialog through fma. A cancelled
+            // The new band's Name is left empty and handed to the dialog through ToolbarName. A cancelled
             // dialog disposes the band, so nothing is added.
             Toolbar tb = new Toolbar();
             tb.UiToolbarManager = ToolbarManager;
 			tb.Name = "";
-			f.fma = tb.Name;
+			f.ToolbarName = tb.Name;
             UiToolbarManager.reservedFlagTwo = true;
 			if (f.ShowDialog() == DialogResult.OK)
 			{
@@ -1084,7 +1084,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// point.
 				toolbarManager.RecordBandAdded(tb.Name, typeof(Toolbar).ToString(),string.Empty);
 				tb.DockingAreaInternal = DockAreaTypes.Floating;
-				tb.Text = f.fma;
+				tb.Text = f.ToolbarName;
 				tb.BuiltIn = false;
 
 				toolbarManager.SuspendLayout();
@@ -1106,11 +1106,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			NewToolbar c = new NewToolbar();
 			c.RightToLeft = toolbarManager.RightToLeft;
 			c.Text = Localization.ResourceStrings.GetStringOrDefault("RenameToolbarTitle", "Rename Toolbar");
-			c.fma = toolbarManager.Bands[(string)bandNames[lbToolbars.SelectedIndex]].Text;
+			c.ToolbarName = toolbarManager.Bands[(string)bandNames[lbToolbars.SelectedIndex]].Text;
 		    UiToolbarManager.reservedFlagTwo = true;
             if (c.ShowDialog() == DialogResult.OK)
             {
-                toolbarManager.Bands[(string)bandNames[lbToolbars.SelectedIndex]].Text = c.fma;
+                toolbarManager.Bands[(string)bandNames[lbToolbars.SelectedIndex]].Text = c.ToolbarName;
                 RefreshToolbarList();
             }
             UiToolbarManager.reservedFlagTwo = false;
@@ -1394,7 +1394,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			// Releasing capture here lets the popup menu take the mouse.
 			btnModifySelection.Capture = false;
-			PopupMenu menu = (PopupMenu)toolbarManager.BandDockManager.rb();
+			PopupMenu menu = (PopupMenu)toolbarManager.BandDockManager.BuildToolMenu();
 			if (toolbarManager.RaiseCustomizeMenuShow((Band)menu))
 			{
 				System.Drawing.Point pt = btnModifySelection.Location;
@@ -1411,13 +1411,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				menu.Show(p);
 			}
 			else
-				toolbarManager.BandDockManager.rs(toolbarManager,new ToolbarManagerEventArgs());
+				toolbarManager.BandDockManager.OnRenameToolClosed(toolbarManager,new ToolbarManagerEventArgs());
 		}
 
 		private void CustomizeForm_Activated(object sender, EventArgs e)
 		{
 			if (toolbarManager != null && toolbarManager.BandDockManager != null)
-				toolbarManager.BandDockManager.og = true;
+				toolbarManager.BandDockManager.IsTrackingEnabled = true;
 		}
 
 		private void btnKeyboard_Click(object sender, EventArgs e)
@@ -1437,9 +1437,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			if ((e.Button & MouseButtons.Left) != 0)
 			{
-				if (toolbarManager.BandDockManager.fjp)
+				if (toolbarManager.BandDockManager.IsCommandActive)
 				{
-					toolbarManager.BandDockManager.ux(Control.MousePosition);
+					toolbarManager.BandDockManager.OnScreenMouseMove(Control.MousePosition);
 					return;
 				}
 				// A drag of the selected command starts only after the pointer has moved away from
@@ -1447,7 +1447,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (dragStart.X != e.X || dragStart.Y != e.Y)
 				{
 					Tool tool = commandsMenu.Tools[lbCommands.SelectedIndex];
-					toolbarManager.BandDockManager.qv(tool.Command);
+					toolbarManager.BandDockManager.BeginCommandDrag(tool.Command);
 				}
 			}
 		}

@@ -125,7 +125,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			r.X += 5;
 			r.Y += 3;
 			// The auto-hide pin sits one pixel lower than the docked pin.
-			if((int)pane.PaneState == (int) PaneState.DockAutoHide)
+			if((int)pane.PaneState == (int) PaneStates.AutoHidden)
 			{
 				r.Y += 1;
 				g.DrawImageUnscaled(Pane.AutoHidePinImage, r);

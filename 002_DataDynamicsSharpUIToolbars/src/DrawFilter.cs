@@ -85,7 +85,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     // While bands are expanding during docking, disabled tools still paint their
                     // frame, which avoids flicker gaps.
                     if (button.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.ExpandingOnDocking)
+                        !baseManager.BandDockManager.IsDockingEnabled)
                     {
                         return;
                     }
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     button.ParentBand.suppressLayout)
                 {
                     if (button.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.ExpandingOnDocking)
+                        !baseManager.BandDockManager.IsDockingEnabled)
                     {
                         return;
                     }
@@ -315,7 +315,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 if ((!baseManager.CustomizeMode && !baseManager.DesignTimeMode) ||
                     menuItem.ParentBand.suppressLayout) {
                     if (menuItem.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.ExpandingOnDocking) {
+                        !baseManager.BandDockManager.IsDockingEnabled) {
                         return;
                     }
                 }
@@ -402,7 +402,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         // While expanding on docking, a disabled tool that is not Normal is
                         // cleared with the popup background so that a stale hover fill is removed.
-                        if (baseManager.BandDockManager.ExpandingOnDocking
+                        if (baseManager.BandDockManager.IsDockingEnabled
                             && menuItem.State != ToolState.Normal)
                         {
                             theGraphics.FillRectangle(
@@ -960,7 +960,7 @@ namespace DataDynamics.SharpUI.Toolbars
             // form bounds.
             if (band.OwnerTool != null) {
                 if (band.OwnerTool is AddRemoveButtonsTool) {
-                    Point TopLeft = baseManager.BandDockManager.GetFormLocation(
+                    Point TopLeft = baseManager.BandDockManager.GetPopupBandLocation(
                                             band.OwnerTool.BorderArea.Location,
                                             (PopupBand)band.OwnerTool.ParentBand);
                     renderingRect.Location = TopLeft;
@@ -969,12 +969,12 @@ namespace DataDynamics.SharpUI.Toolbars
                 else {
                     Point TopLeft = Point.Empty;
                     if (band.OwnerTool.ParentBand is DockableBand) {
-                        TopLeft = baseManager.BandDockManager.GetFormLocation(
+                        TopLeft = baseManager.BandDockManager.GetDockedBandLocation(
                                             band.OwnerTool.Location,
                                             (DockableBand)band.OwnerTool.ParentBand);
                     }
                     else {
-                        TopLeft = baseManager.BandDockManager.GetFormLocation(
+                        TopLeft = baseManager.BandDockManager.GetPopupBandLocation(
                                             band.OwnerTool.Location,
                                             (PopupBand)band.OwnerTool.ParentBand);
                     }
@@ -987,7 +987,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 renderingRect = baseManager.ToolForm.Bounds;
             }
 
-            PopupForm popupForm = baseManager.BandDockManager.GetPopupForm(band);
+            PopupForm popupForm = baseManager.BandDockManager.FindPopupForm(band);
 
             // The unclipped owner rectangle is kept, because after Intersect only the original
             // edges can tell whether the tool extends past the form on each side.

@@ -260,7 +260,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				TriggerClick();
 				e.Handled = true;
                 // Return raises the tool click, which goes through GenerateClick.
-                ParentBand.UiToolbarManager.BandDockManager.sr();
+                ParentBand.UiToolbarManager.BandDockManager.RestoreFocus();
 				return;
 			}
 			else if (e.KeyCode == Keys.Down)
@@ -353,7 +353,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				pt.X = m_textboxControl.Left + e.X;
 				pt.Y = m_textboxControl.Top + e.Y;
 				Point p = ownerBand.UiToolbarManager.Parent.PointToClient(m_textboxControl.Parent.PointToScreen(pt));
-				ownerBand.UiToolbarManager.BandDockManager.tq(ownerBand, p, m_textboxControl.Parent, pt);
+				ownerBand.UiToolbarManager.BandDockManager.ProcessHitTest(ownerBand, p, m_textboxControl.Parent, pt);
 			}
 		}
 		#endregion Events
@@ -431,7 +431,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				else
 				{
-					if (AutoSize == ToolAutoSizes.None)
+					if (AutoSize == AutoSizeTypes.None)
 					{
 						if (ownerBand is PopupMenu)
 						{
@@ -489,7 +489,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			Rectangle rcTextbox = ControlBounds;
 			if (ownerBand is PopupMenu)
 			{
-				if (AutoSize != ToolAutoSizes.None)
+				if (AutoSize != AutoSizeTypes.None)
 				{
 					rcTextbox.X -= 2;
 					rcTextbox.Y += 2;
@@ -522,7 +522,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				else
 				{
-					if (AutoSize != ToolAutoSizes.None)
+					if (AutoSize != AutoSizeTypes.None)
 					{
 						ToolbarStyles style = ownerBand.UiToolbarManager.ToolbarStyle ;
 						rcTextbox.X -= m_rcArrow.Width;
@@ -594,7 +594,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					DockAreaTypes areaType = ((DockableBand)ownerBand).DockingArea;
 					if (areaType == DockAreaTypes.Left || areaType == DockAreaTypes.Right)
 					{
-						if (VerticalDisplayMode != ToolAutoSizes.None)
+						if (VerticalDisplayMode != VerticalDisplayTypes.Hide)
 						{
 							return base.Size;
 						}
@@ -859,7 +859,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				DockAreaTypes areaType = ((DockableBand)ownerBand).DockingArea;
 				if (areaType == DockAreaTypes.Left || areaType == DockAreaTypes.Right)
 				{
-					if (VerticalDisplayMode != ToolAutoSizes.None)
+					if (VerticalDisplayMode != VerticalDisplayTypes.Hide)
 					{
 						// When docked vertically in a non-None display mode, the text box is
 						// hidden and the tool draws like a plain button.
@@ -927,11 +927,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			Dock pDockingPanel = null;
 			if (ownerBand is DockableBand)
 			{
-				pDockingPanel = oManager.BandDockManager.pw(((DockableBand)ownerBand).DockingArea);
+				pDockingPanel = oManager.BandDockManager.GetDock(((DockableBand)ownerBand).DockingArea);
 			}
 			if (pDockingPanel != null)
 			{
-				ptDropLocation = oManager.BandDockManager.tb(this.Control.Location, ownerBand as DockableBand);
+				ptDropLocation = oManager.BandDockManager.GetDockedBandLocation(this.Control.Location, ownerBand as DockableBand);
 				ptDropLocation.Y += this.Control.Size.Height;
 				ptDropLocation.X -= 1;
 
@@ -980,11 +980,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				ContainerControl cc = null;
 				if (ownerBand is DockableBand)
 				{
-					cc = (ContainerControl)oManager.BandDockManager.tn(ownerBand);
+					cc = (ContainerControl)oManager.BandDockManager.FindFloatingForm(ownerBand);
 				}
 				else
 				{
-					cc = oManager.BandDockManager.tm(ownerBand);
+					cc = oManager.BandDockManager.FindPopupForm(ownerBand);
 				}
 				if (cc != null)
 				{
@@ -1041,21 +1041,21 @@ namespace DataDynamics.SharpUI.Toolbars
 			// The keyboard mode, the key-eating flag and the receiver tool are saved before they
 			// are redirected to this tool. All three are restored once FilterWindowMessage
 			// returns, which happens only after the list has closed.
-			ToolbarDisplayMode oKeyboardMode = oManager.BandDockManager.fjn;
-			bool oOldParentFormEatKeys = oManager.BandDockManager.nh;
-			Tool oOldReceiver = oManager.BandDockManager.mw;
+			ToolbarDisplayMode oKeyboardMode = oManager.BandDockManager.DragMode;
+			bool oOldParentFormEatKeys = oManager.BandDockManager.EatParentFormKeys;
+			Tool oOldReceiver = oManager.BandDockManager.KeyReceiverTool;
 
-			oManager.BandDockManager.fjn = ToolbarDisplayMode.ForToolbar;
-			oManager.BandDockManager.nh = true;
-			oManager.BandDockManager.mw = this;
+			oManager.BandDockManager.DragMode = ToolbarDisplayMode.ForToolbar;
+			oManager.BandDockManager.EatParentFormKeys = true;
+			oManager.BandDockManager.KeyReceiverTool = this;
 			((System.Windows.Forms.Control.ControlAccessibleObject)m_ComboDropDown.AccessibilityObject).NotifyClients(AccessibleEvents.Selection);
 			// Blocks here until the drop-down is dismissed.
 			FilterWindowMessage();
 
 			subBandShown = false;
-			oManager.BandDockManager.fjn = oKeyboardMode;
-			oManager.BandDockManager.nh = oOldParentFormEatKeys;
-			oManager.BandDockManager.mw = oOldReceiver;
+			oManager.BandDockManager.DragMode = oKeyboardMode;
+			oManager.BandDockManager.EatParentFormKeys = oOldParentFormEatKeys;
+			oManager.BandDockManager.KeyReceiverTool = oOldReceiver;
 		}
 		#endregion Overrides
 
@@ -1082,7 +1082,7 @@ namespace DataDynamics.SharpUI.Toolbars
             else
                 rcTextbox.X -= this.m_rcArrow.Width;
 
-            if (AutoSize == ToolAutoSizes.None)
+            if (AutoSize == AutoSizeTypes.None)
 			{
                 if (ownerBand.UiToolbarManager.RightToLeftInternal)
 					rcTextbox.X -= 1;
@@ -1147,7 +1147,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 DockAreaTypes areaType = ((DockableBand)ownerBand).DockingArea;
                 if (areaType == DockAreaTypes.Left || areaType == DockAreaTypes.Right)
                 {
-                    if (VerticalDisplayMode != ToolAutoSizes.None)
+                    if (VerticalDisplayMode != VerticalDisplayTypes.Hide)
                     {
                         base.Draw(theGraphics, point);
                         return;
@@ -1183,7 +1183,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 DockAreaTypes areaType = ((DockableBand)ownerBand).DockingArea;
                 if (areaType == DockAreaTypes.Left || areaType == DockAreaTypes.Right)
                 {
-                    if (VerticalDisplayMode != ToolAutoSizes.None)
+                    if (VerticalDisplayMode != VerticalDisplayTypes.Hide)
                     {
                         base.Draw(theGraphics, point);
                         return;
@@ -1224,7 +1224,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				DrawFrame(theGraphics, rcTextbox, style);
 				return;
 			}
-			if (captionStyleValue != CaptionStyles.Default)
+			if (captionStyleValue != ToolCaptionStyles.Default)
 			{
 				DrawGrip(theGraphics, this.textAreaRect, style, true);
 			}
@@ -1317,7 +1317,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.BandPainter3.ChevronAreaWidth;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.buy;
+                    return ToolbarPainting.BandPainter2.BandOffset;
 				default:
 					return 0;
 			}
@@ -1389,7 +1389,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		protected void ReleaseDockCapture()
 		{
-            ParentBand.UiToolbarManager.BandDockManager.ta();
+            ParentBand.UiToolbarManager.BandDockManager.SetCapture(false);
 		}
 
 		protected override void CleanUp()
@@ -1501,12 +1501,12 @@ namespace DataDynamics.SharpUI.Toolbars
 								// the cursor. A popup band or a floating form uses its own client
 								// origin, and a docked band is offset by its dock panel location.
 								Point pt = manager.Parent.PointToClient(ptEditMouse);
-								Band band = manager.BandDockManager.qt(pt);
+								Band band = manager.BandDockManager.FindBandAt(pt);
 								if (band != null)
 								{
 									if (band is PopupBand)
 									{
-										ContainerControl cc = manager.BandDockManager.tm(band);
+										ContainerControl cc = manager.BandDockManager.FindPopupForm(band);
 										if (cc != null)
 										{
 											pt = cc.PointToClient(ptEditMouse);
@@ -1514,14 +1514,14 @@ namespace DataDynamics.SharpUI.Toolbars
 									}
 									else if (((DockableBand)band).DockingArea == DockAreaTypes.Floating)
 									{
-										if ((Form)manager.BandDockManager.tn(band) != null)
+										if ((Form)manager.BandDockManager.FindFloatingForm(band) != null)
 										{
-											pt = ((Form)manager.BandDockManager.tn(band)).PointToClient(ptEditMouse);
+											pt = ((Form)manager.BandDockManager.FindFloatingForm(band)).PointToClient(ptEditMouse);
 										}
 									}
 									else
 									{
-										Dock dp = manager.BandDockManager.pw(((DockableBand)band).DockingArea);
+										Dock dp = manager.BandDockManager.GetDock(((DockableBand)band).DockingArea);
 										if (dp != null)
 										{
 											pt.X -= dp.Location.X;

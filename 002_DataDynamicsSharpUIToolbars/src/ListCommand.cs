@@ -240,7 +240,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if ( node1 == null || node1.NodeType != XmlNodeType.Element )
 							continue;
 						li = new ListItem();
-						li.com ( (XmlElement) node1 );
+						li.LoadXml ( (XmlElement) node1 );
 						items.Add ( li );
 					}
 				}
@@ -349,7 +349,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				for( int i=0;i<n;i++ )
 				{
 					itemElm = layoutDoc.CreateElement ( "ListItem" );
-					items[i].cok ( itemElm, layoutDoc );
+					items[i].SaveXml ( itemElm, layoutDoc );
 					lviElm.AppendChild ( itemElm );
 				}
 			}

@@ -175,7 +175,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (utm.EzMdiContainer)
 			{
 				// Ez MDI
-				Pane mdiPane= utm.Panes.GetInternalPaneByIndex(0);
+				Pane mdiPane= utm.Panes[0];
 				TabbedPane mdiTabControl = null;
 
 				if (mdiPane != null)
@@ -433,12 +433,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (sender is Tool)
 			{
-				ownerBand.UiToolbarManager.BandDockManager.HideAutoHideBandsOnDeactivate();
+				ownerBand.UiToolbarManager.BandDockManager.HideFloatingBands();
 				// Place the child window associated with sender at the top.
 				if (ownerBand.UiToolbarManager.EzMdiContainer)
 				{
 					/* Ez Mdi */
-					Pane mdiPane= ownerBand.UiToolbarManager.Panes.GetInternalPaneByIndex(0);
+					Pane mdiPane= ownerBand.UiToolbarManager.Panes[0];
 					TabbedPane mdiTabControl = null;
 
 					if (mdiPane != null)
@@ -520,7 +520,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (ownerBand.UiToolbarManager.EzMdiContainer)
 			{
-				Pane mdiPane= ownerBand.UiToolbarManager.Panes.GetInternalPaneByIndex(0);
+				Pane mdiPane= ownerBand.UiToolbarManager.Panes[0];
 				TabbedPane mdiTabControl = null;
 				if (mdiPane != null)
 				{
@@ -617,7 +617,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (ownerBand.UiToolbarManager.EzMdiContainer)
 			{
-				Pane mdiPane= ownerBand.UiToolbarManager.Panes.GetInternalPaneByIndex(0);
+				Pane mdiPane= ownerBand.UiToolbarManager.Panes[0];
 				TabbedPane mdiTabControl = null;
 				if (mdiPane != null)
 				{

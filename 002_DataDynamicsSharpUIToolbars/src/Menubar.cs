@@ -359,7 +359,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						rect = Rectangle.Empty;
 
-						int intDockStyles = this.UiToolbarManager.BandDockManager.MdiButtons;
+						int intDockStyles = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 						if ( (intDockStyles & MdiIconButton) != 0)
 						{
@@ -511,7 +511,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						rectButton = Rectangle.Empty;
 
-						int intDockStyles = this.UiToolbarManager.BandDockManager.MdiButtons;
+						int intDockStyles = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 						if ( (intDockStyles & MdiIconButton) != 0)
 						{
@@ -666,7 +666,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						rectButton = Rectangle.Empty;
 
-						int intDockStyles = this.UiToolbarManager.BandDockManager.MdiButtons;
+						int intDockStyles = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 						if ( (intDockStyles & MdiIconButton) != 0)
 						{
@@ -789,7 +789,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					int intRightEdge = this.MoreToolsArea.Width + 2;
 
-					int intDockStyle = this.UiToolbarManager.BandDockManager.MdiButtons;
+					int intDockStyle = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 					if ( (intDockStyle & MdiIconButton) != 0 )
 					{
@@ -1000,7 +1000,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// their order on screen.
 						int intRightEdge = this.MoreToolsArea.Width + 2;
 
-						int intDockStyle = this.UiToolbarManager.BandDockManager.MdiButtons;
+						int intDockStyle = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 						if ( (intDockStyle & MdiIconButton) != 0 )
 						{
@@ -1331,7 +1331,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						int intRightEdge = this.MoreToolsArea.Height + 2;
 
-						int intDockStyle = this.UiToolbarManager.BandDockManager.MdiButtons;
+						int intDockStyle = this.UiToolbarManager.BandDockManager.MenuVisibility;
 
 						if ( (intDockStyle & MdiIconButton) != 0 )
 						{

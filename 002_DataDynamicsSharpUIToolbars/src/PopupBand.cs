@@ -94,7 +94,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				detachable=value;
 				if(UiToolbarManager!=null)
-					UiToolbarManager.DoRecordUndoAction(this, "Detachable", value, ToolbarFeature.SkipUndo);
+					UiToolbarManager.RecordBandPropertyChange(this, "Detachable", value, ToolbarFeature.SkipUndo);
 			}
 		}
 		#endregion
@@ -199,7 +199,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				tool = Tools[i];
 
 				index = toolbarBand.Tools.Add(tool.Clone());
-				toolbarBand.Tools[index].Name = Tools.GetNondefaultResolvedKey(tool.Name);
+				toolbarBand.Tools[index].Name = Tools.GenerateUniqueName(tool.Name);
 			}
 
 			// give it a generic name
@@ -207,12 +207,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// An empty name, or one equal to the popup's own name, is replaced by a generated
 				// key. The key is written back to the settings so the next detach reuses it.
-				toolbarBand.Name = toolbarManager.Bands.GenerateNextDefaultKey(Name);
+				toolbarBand.Name = toolbarManager.Bands.GenerateUniqueName(Name);
 				detachableSettings.Name = toolbarBand.Name;
 
 				if (OwnerTool != null)
 				{
-					toolbarManager.EnsureUniqueKey(toolbarBand.Name, typeof(Toolbar).ToString(), OwnerTool.Name);
+					toolbarManager.RecordBandAdded(toolbarBand.Name, typeof(Toolbar).ToString(), OwnerTool.Name);
 				}
 			}
 
@@ -244,7 +244,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		private void ToolbarBand_Closed(object sender, ToolbarManagerEventArgs e)
 		{
-			if (toolbarManager.BandDockManager.ClosedBandNames.Contains(toolbarBand.Name))
+			if (toolbarManager.BandDockManager.hiddenBandNames.Contains(toolbarBand.Name))
 				return;
 
 			toolbarBand.Tools.Clear();
@@ -275,7 +275,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if ((toolbarBandName.Length > 0))
 				{
-					Band b = UiToolbarManager.Bands.GetBand(toolbarBandName);
+					Band b = UiToolbarManager.Bands.FindBandByName(toolbarBandName);
 					// The non-short-circuit & still calls "is"; "is" is false for null, so the
 					// result is the same as with &&.
 					if (b!=null & b is DockableBand)
@@ -315,7 +315,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// and no form is touched.
 				if (toolbarManager !=null && toolbarManager.Parent!=null && toolbarManager.BandDockManager!=null)
 				{
-					PopupForm populeForm=toolbarManager.BandDockManager.GetFormForBand(this);
+					PopupForm populeForm=toolbarManager.BandDockManager.FindPopupForm(this);
 					if (value == true) 
 					{
 						// Set new visible part
@@ -375,7 +375,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// Unhooking the window comes before invalidating, which forces a repaint of the form
 			// bound to this band.
-			PopupForm populeForm=this.UiToolbarManager.BandDockManager.GetFormForBand(this);
+			PopupForm populeForm=this.UiToolbarManager.BandDockManager.FindPopupForm(this);
 			if (populeForm!=null)
 			{
 				populeForm.UnhookWindow();
@@ -393,7 +393,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			foreach (Tool tool in Tools)
 			{
-				if (tool.Visible && tool.InternalVisibleTool && tool.InvokeHitTest(pt) != ToolItemHitTestValues.NotOnTool)
+				if (tool.Visible && tool.InternalVisibleTool && tool.InvokeHitTest(pt) != ToolHitTestValues.None)
 				{					
 					toolReturn = tool;
 					return BandHitTestValues.Tool;
@@ -700,7 +700,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						floatingPosition=value;
 						if(UiToolbarManager!=null && UiToolbarManager.BandDockManager!=null)
 						{
-							PopupForm populeForm=UiToolbarManager.BandDockManager.GetFormForBand(this);
+							PopupForm populeForm=UiToolbarManager.BandDockManager.FindPopupForm(this);
 							if (populeForm!=null)
 							{
 								populeForm.Location = value;
@@ -780,7 +780,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (name != null && name.Length > 0 && UiToolbarManager != null && UiToolbarManager.Bands!=null)
 						{
 							// check to see if the band is already in the Bands collection (could be...)
-							Band bandReal = UiToolbarManager.Bands.GetBand(name);
+							Band bandReal = UiToolbarManager.Bands.FindBandByName(name);
 							// If the named band is not loaded yet, only its name is kept;
 							// ClonedBand resolves it later.
 							if (bandReal !=null & bandReal is DockableBand)
@@ -818,7 +818,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (name != null && name.Length > 0)
 			{
 				// Unlike LoadInternal, this uses UiToolbarManager and Bands without a null check.
-				Band tempBand=UiToolbarManager.Bands.GetBand(name);
+				Band tempBand=UiToolbarManager.Bands.FindBandByName(name);
 				if (tempBand !=null & tempBand is DockableBand)
 				{
 					toolbarBand=tempBand as DockableBand;
@@ -908,8 +908,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			FloatLocation = point;
 			ShowWithAnimation(true);
-			UiToolbarManager.BandDockManager.CurrentHighlightedBand=this;
-			UiToolbarManager.BandDockManager.CheckDockRules(null, null, !UiToolbarManager.BandDockManager.m_inHighlightMode);
+			UiToolbarManager.BandDockManager.CurrentBand=this;
+			UiToolbarManager.BandDockManager.BeginToolDragCore(null, null, !UiToolbarManager.BandDockManager.IsCustomizing2);
 		}
 		#region AutoRedraw
 		

@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Only a menu currently shown in a popup form has its form resized; otherwise
 					// the new size is picked up on the next layout.
-					PopupForm popupForm = this.UiToolbarManager.BandDockManager.GetPopupForm( this );
+					PopupForm popupForm = this.UiToolbarManager.BandDockManager.FindPopupForm( this );
 					if( popupForm != null )
 						popupForm.SetFormSize();
 				}

@@ -130,7 +130,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             // The unpinned glyph is shifted 3 pixels further left, ending 1 pixel right of the
             // button edge, so it sits in the same place as the docked glyph.
-            if (pane.PaneState == PaneState.Docked)
+            if (pane.PaneState == PaneStates.Docked)
                 g.DrawImageUnscaled(Pane.PinImage, pinRect);
             else
             {

@@ -271,7 +271,7 @@ namespace DataDynamics.SharpUI.Toolbars
 											// SubBand, so the popup's RefCount is not incremented
 											// here, unlike in LoadXml. A name that is unknown or
 											// resolves to a non-PopupBand leaves no sub band.
-											Band bnd = ParentBand.UiToolbarManager.Bands.xb(name);
+											Band bnd = ParentBand.UiToolbarManager.Bands.FindBandByName(name);
 											if (bnd != null)
 											{
 												if (bnd is PopupBand)
@@ -362,7 +362,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			ImageSerializer.XmlAttributeHelper.TryGetString(elm, "SubBandName", ref strTextValue);
 			if (strTextValue != null && strTextValue.Length > 0)
 			{
-				Band bnd = ownerBand.UiToolbarManager.Bands.xb(strTextValue);
+				Band bnd = ownerBand.UiToolbarManager.Bands.FindBandByName(strTextValue);
 				if (bnd != null)
 				{
 					if (bnd is PopupBand)
@@ -547,7 +547,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				// The encoded characters are stored after a fixed header string, and LoadXml's
 				// decoder reads that format back.
-				char []		charValues		= ImageSerializer.HexImageDecoder.akg(ms, -1L);
+				char []		charValues		= ImageSerializer.HexImageDecoder.StreamToHexChars(ms, -1L);
 				string		strHead			= "03000000";
 				string		strFull			= strHead + new string(charValues);
 
@@ -1573,7 +1573,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (ownerBand is PopupBand)
 				{
 					// Popup Bands
-					PopupForm				form				= ownerBand.UiToolbarManager.BandDockManager.tm(ownerBand);
+					PopupForm				form				= ownerBand.UiToolbarManager.BandDockManager.FindPopupForm(ownerBand);
 					if (form != null)
 					{
 						(form.AccessibilityObject as System.Windows.Forms.Control.ControlAccessibleObject).NotifyClients(events,
@@ -1586,7 +1586,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					DockableBand	band			= ownerBand as DockableBand;
 					if (band.DockingArea == DockAreaTypes.Floating)
 					{
-						FloatingWindow	form				= band.UiToolbarManager.BandDockManager.tn(band);
+						FloatingWindow	form				= band.UiToolbarManager.BandDockManager.FindFloatingForm(band);
 						if (form != null)
 						{
 							(form.AccessibilityObject as System.Windows.Forms.Control.ControlAccessibleObject).NotifyClients(events,
@@ -1599,9 +1599,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						int			indexOfTool				= 0;
 						if (band.RowLocation != null)
 						{
-							if (band.RowLocation.fkg != null)
+							if (band.RowLocation.Owner != null)
 							{
-								Dock			dock				= band.RowLocation.fkg.fkk;
+								Dock			dock				= band.RowLocation.Owner.DockHost;
 								if (dock != null)
 								{
 									for (int j=0; j<dock.DockedBands.Count; j++)
@@ -1644,7 +1644,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// fully and at once through Update, and a dock repaints the band's area.
 					if (ownerBand is PopupBand)
 					{
-						PopupForm		popupForm		= ownerBand.UiToolbarManager.BandDockManager.tm(ownerBand);
+						PopupForm		popupForm		= ownerBand.UiToolbarManager.BandDockManager.FindPopupForm(ownerBand);
 						if (popupForm != null)
 						{
 							popupForm.Invalidate(rec);
@@ -1656,7 +1656,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						DockableBand		band				= ownerBand as DockableBand;
 						if (band.DockingArea == DockAreaTypes.Floating)
 						{
-							FloatingWindow	dockForm			= band.UiToolbarManager.BandDockManager.tn(band);
+							FloatingWindow	dockForm			= band.UiToolbarManager.BandDockManager.FindFloatingForm(band);
 							if (dockForm != null)
 							{
 								dockForm.Invalidate();
@@ -1667,9 +1667,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							if (band.RowLocation != null)
 							{
-								if (band.RowLocation.fkg != null)
+								if (band.RowLocation.Owner != null)
 								{
-									Dock		dckArea			= band.RowLocation.fkg.fkk;
+									Dock		dckArea			= band.RowLocation.Owner.DockHost;
 									if (dckArea != null)
 									{
 										dckArea.Invalidate((ParentBand as DockableBand).BandArea );
@@ -1748,7 +1748,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// The dropdown is always animated when opened through the public method, and the dock
 			// manager is called afterwards.
 			ShowDropdownInternal(true);
-			ownerBand.UiToolbarManager.BandDockManager.qw(this, null);
+			ownerBand.UiToolbarManager.BandDockManager.BeginToolDrag(this, null);
 		}
 		/// <summary>
 		/// Entrypoint for sub classes to display the dropdown.
@@ -1780,7 +1780,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				bool					bPopSplitToolState				= (((uiToolbarMgr.ToolbarStyle == ToolbarStyles.OfficeXP)
 					|| (uiToolbarMgr.ToolbarStyle == ToolbarStyles.Default))
 					&& (State != ToolState.Customize)
-					&& (uiToolbarMgr.BandDockManager.fjn != ToolbarDisplayMode.Undocking));
+					&& (uiToolbarMgr.BandDockManager.DragMode != ToolbarDisplayMode.Undocking));
 				// The offset between the tool and the dropdown depends on the toolbar style
 				int						nLocationAdjustment				= 0;
 				// OfficeXP and Default share the tool's edge with the popup; the other styles push
@@ -1806,7 +1806,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Determine where the floating screen rect is
 					DockableBand		dckBandHost					= ownerBand as DockableBand;
-					Dock				dckArea						= uiToolbarMgr.BandDockManager.pw(dckBandHost.DockingArea);
+					Dock				dckArea						= uiToolbarMgr.BandDockManager.GetDock(dckBandHost.DockingArea);
 					if (dckArea != null)
 					{
 						switch (dckBandHost.DockingArea)
@@ -1818,7 +1818,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									// Position the dropdown
 									sharedSidePlacement				= ToolbarLayoutMode.Bottom;
-									ptToolCorner					= uiToolbarMgr.BandDockManager.tb(Location, dckBandHost);
+									ptToolCorner					= uiToolbarMgr.BandDockManager.GetDockedBandLocation(Location, dckBandHost);
 									ptToolCornerUnAdj				= ptToolCorner;
 									// Height-1 overlaps the popup with the tool's bottom border by
 									// one pixel; nLocationAdjustment adds one more pixel for
@@ -1881,7 +1881,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 									// Position the dropdown
 									sharedSidePlacement				= ToolbarLayoutMode.Bottom;
-									ptToolCorner					= uiToolbarMgr.BandDockManager.tb(Location, dckBandHost);
+									ptToolCorner					= uiToolbarMgr.BandDockManager.GetDockedBandLocation(Location, dckBandHost);
 									ptToolCornerUnAdj				= ptToolCorner;
 									ptToolCorner.Y					+= (Size.Height - 1) + nLocationAdjustment;
 									// Determine the current screen that the tool is closed at
@@ -1930,7 +1930,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								// Position the dropdown
 								sharedSidePlacement				= ToolbarLayoutMode.Left;
-								ptToolCorner					= uiToolbarMgr.BandDockManager.tb(Location, dckBandHost);
+								ptToolCorner					= uiToolbarMgr.BandDockManager.GetDockedBandLocation(Location, dckBandHost);
 								Screen				scrRight		= Screen.FromPoint(ptToolCorner);
 								// On vertical dock areas the popup opens to the left of the tool.
 								// If that leaves the screen, it flips to the right side,
@@ -1979,7 +1979,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					else if (dckBandHost.DockingArea == DockAreaTypes.Floating)
 					{
-						FloatingWindow	floatForm				= uiToolbarMgr.BandDockManager.tn(dckBandHost);
+						FloatingWindow	floatForm				= uiToolbarMgr.BandDockManager.FindFloatingForm(dckBandHost);
 						if (floatForm != null)
 						{
 							// Position the dropdown
@@ -2088,7 +2088,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				else
 				{
 					// Determine where the popup form is
-					PopupForm				popupForm				= uiToolbarMgr.BandDockManager.tm(ownerBand);
+					PopupForm				popupForm				= uiToolbarMgr.BandDockManager.FindPopupForm(ownerBand);
 					if (popupForm != null)
 					{
 						// Get the parent location on screen
@@ -2212,7 +2212,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// The tool form is drawn over the tool so the open dropdown looks attached
 						// to it on the side given by SharedSide.
-						Point		ptFormPos		= uiToolbarMgr.BandDockManager.tb(Location, ownerBand as DockableBand);
+						Point		ptFormPos		= uiToolbarMgr.BandDockManager.GetDockedBandLocation(Location, ownerBand as DockableBand);
 						ToolPopupForm		frmTool			= uiToolbarMgr.ToolForm;
 						frmTool.DisplayTool					= this;
 						frmTool.ClientSize					= Size;
@@ -2398,7 +2398,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (ownerBand is DockableBand && (ownerBand as DockableBand).RowLocation != null)
 				{
-					(ownerBand as DockableBand).RowLocation.wz();
+					(ownerBand as DockableBand).RowLocation.SortBands();
 					return;
 				}
 				ownerBand.Refresh();
@@ -3049,7 +3049,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					recFloating.Size							= tool.Size;
 					// Bounds are in screen coordinates: the tool offset plus the band's location
 					// plus the popup form's location.
-					PopupForm				form				= tool.ParentBand.UiToolbarManager.BandDockManager.tm(tool.ParentBand);
+					PopupForm				form				= tool.ParentBand.UiToolbarManager.BandDockManager.FindPopupForm(tool.ParentBand);
 					recFloating.Offset(tool.ParentBand.Location.X + form.Location.X,
 							tool.ParentBand.Location.Y + form.Location.Y);
 					return recFloating;
@@ -3116,13 +3116,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					// by the band and window location.
 					if ((tool.ParentBand as DockableBand).DockingArea != DockAreaTypes.Floating)
 					{
-						Dock			dckArea					= tool.ParentBand.UiToolbarManager.BandDockManager.pw((tool.ParentBand as DockableBand).DockingArea);
-						recFloating.Location					= tool.ParentBand.UiToolbarManager.BandDockManager.tb(
+						Dock			dckArea					= tool.ParentBand.UiToolbarManager.BandDockManager.GetDock((tool.ParentBand as DockableBand).DockingArea);
+						recFloating.Location					= tool.ParentBand.UiToolbarManager.BandDockManager.GetDockedBandLocation(
 							recFloating.Location, tool.ParentBand as DockableBand);
 					}
 					else
 					{
-						FloatingWindow	form				= tool.ParentBand.UiToolbarManager.BandDockManager.tn(tool.ParentBand);
+						FloatingWindow	form				= tool.ParentBand.UiToolbarManager.BandDockManager.FindFloatingForm(tool.ParentBand);
 						recFloating.Offset(tool.ParentBand.Location.X + form.Location.X,
 							tool.ParentBand.Location.Y + form.Location.Y);
 					}

@@ -37,7 +37,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// the window normally.
 				if (process && this.owner.ParentBand != null && this.owner.ParentBand.UiToolbarManager != null)
 				{
-					if (this.owner.ParentBand.UiToolbarManager.BandDockManager.ProcessCommandKey(key, false))
+					if (this.owner.ParentBand.UiToolbarManager.BandDockManager.ProcessToolKey(key, false))
 						return;
 				}
 			}			
@@ -45,7 +45,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// Focus entering the tool is reported so the container can track the active band.
 				if (this.owner.ParentBand != null && this.owner.ParentBand.UiToolbarManager != null)
-					this.owner.ParentBand.UiToolbarManager.BandDockManager.SwitchFocusToContainer(owner.ParentBand);
+					this.owner.ParentBand.UiToolbarManager.BandDockManager.CurrentBand = owner.ParentBand;
 			}
 
 			base.WndProc(ref msg);

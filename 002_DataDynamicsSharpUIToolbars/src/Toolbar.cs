@@ -274,7 +274,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// make room for the handle if necessary
 				Rectangle grabHandleRect = this.grabHandleArea;
 				grabHandleRect.Size = Size.Empty;
-				if  ( GrabHandle.None != GrabHandle )
+				if  ( GrabHandleTypes.None != GrabHandle )
 				{
 					grabHandleRect.Height = this.GetGrabHandleWidth();
 					// Handle and button span the bar's cross-axis width, taken from
@@ -422,7 +422,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// make room for the handle if necessary
 				Rectangle grabHandleRect = this.grabHandleArea;
 				grabHandleRect.Size = Size.Empty;
-				if  ( GrabHandle.None != GrabHandle )
+				if  ( GrabHandleTypes.None != GrabHandle )
 				{
 					grabHandleRect.Width = this.GetGrabHandleWidth();
 					grabHandleRect.Height = this.HeightHorizDisplay - 2 * shadowWidth - 2 * this.ToolsVSpacing;
@@ -571,7 +571,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				// position the grab handle
 				Rectangle grabHandleRect = this.grabHandleArea;
-				if  ( GrabHandle.None == GrabHandle )
+				if  ( GrabHandleTypes.None == GrabHandle )
 					grabHandleRect.Location = Point.Empty;
 				else
 				{
@@ -826,7 +826,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				// position the grab handle
 				Rectangle grabHandleRect = this.grabHandleArea;
-				if  ( GrabHandle.None == GrabHandle )
+				if  ( GrabHandleTypes.None == GrabHandle )
 				{
 					grabHandleRect.Location = Point.Empty;
 				}

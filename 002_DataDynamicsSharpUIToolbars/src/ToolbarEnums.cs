@@ -472,11 +472,47 @@ namespace DataDynamics.SharpUI.Toolbars
 	}
 
 	/// <summary>
-	/// The slack of a band in its row: Row to the left, Column to the right.
+	/// The slack of a band in its row: Row to the left, Column to the right; Index is the band's row index.
 	/// </summary>
 	internal struct ToolbarPosition
 	{
 		internal int Row;
 		internal int Column;
+		internal int Index;
+	}
+
+	/// <summary>
+	/// The state of a floating window's caption buttons.
+	/// </summary>
+	internal enum ToolWindowState
+	{
+		Normal,
+		CloseHover,
+		ClosePressed,
+		OptionsHover,
+		OptionsPressed,
+		Pressed = ClosePressed,
+		Away = ClosePressed
+	}
+
+	/// <summary>
+	/// Whether a floating window is where its band put it, or is being dragged.
+	/// </summary>
+	internal enum ToolbarAlignMode
+	{
+		Normal,
+		Dragged
+	}
+
+	/// <summary>
+	/// The edge of a floating window that is being dragged to resize it.
+	/// </summary>
+	internal enum ChannelSide
+	{
+		None,
+		Top,
+		Bottom,
+		Left,
+		Right
 	}
 }

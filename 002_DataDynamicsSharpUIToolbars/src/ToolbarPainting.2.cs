@@ -11,7 +11,7 @@ internal partial class BandPainter
 /// </summary>
 internal static void DrawSplitPopupBackground(System.Drawing.Graphics theGraphics, System.Drawing.Rectangle rectangle, SplitPopupTool button, UiToolbarManager manager)
 {
-if ((!button.Enabled || !button.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout) && button.State != ToolState.Customize && !manager.BandDockManager.fjm) return;
+if ((!button.Enabled || !button.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout) && button.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled) return;
 System.Drawing.Rectangle region = System.Drawing.Rectangle.Empty;
 // The filled region spans from the button edge to the far side of the drop-down area. That area
 // lies on the left in right-to-left layout and on the right otherwise.
@@ -238,7 +238,7 @@ internal static void DrawMenuItemBorder(System.Drawing.Graphics theGraphics, Sys
 {
 rectangle.Width = rectangle.Width - 1;
 rectangle.Height = rectangle.Height - 1;
-if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || menuItem.ParentBand.suppressLayout) && menuItem.State != ToolState.Customize && !manager.BandDockManager.fjm) return;
+if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || menuItem.ParentBand.suppressLayout) && menuItem.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled) return;
 switch (menuItem.State)
 {
 case ToolState.Customize:
@@ -305,7 +305,7 @@ if (menuItem.State != ToolState.Customize)
 {
 // A disabled item is normally left unpainted. With the dock manager flag set and a state other
 // than Normal, it is filled with the popup color instead of the hover color.
-if (manager.BandDockManager.fjm && menuItem.State != ToolState.Normal)
+if (manager.BandDockManager.IsDockingEnabled && menuItem.State != ToolState.Normal)
 {
 theGraphics.FillRectangle(new System.Drawing.SolidBrush(manager.PopupBackColor), rectangle);
 }
@@ -793,7 +793,7 @@ if (band.OwnerTool != null)
 // be in the same coordinates as the popup form bounds for the intersection below to mean anything.
 if (band.OwnerTool is AddRemoveButtonsTool)
 {
-_loc = manager.BandDockManager.tc(band.OwnerTool.BorderArea.Location, (PopupBand)band.OwnerTool.ParentBand);
+_loc = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.BorderArea.Location, (PopupBand)band.OwnerTool.ParentBand);
 _rcPopup.Location = _loc;
 _rcPopup.Size = band.OwnerTool.BorderArea.Size;
 }
@@ -802,11 +802,11 @@ else
 _loc2 = System.Drawing.Point.Empty;
 if (band.OwnerTool.ParentBand is DockableBand)
 {
-_loc2 = manager.BandDockManager.tb(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
+_loc2 = manager.BandDockManager.GetDockedBandLocation(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
 }
 else
 {
-_loc2 = manager.BandDockManager.tc(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
+_loc2 = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
 }
 _rcPopup.Location = _loc2;
 _rcPopup.Size = band.OwnerTool.Size;
@@ -818,7 +818,7 @@ _rcPopup = manager.ToolForm.Bounds;
 }
 
 
-PopupForm _pForm = manager.BandDockManager.tm(band);
+PopupForm _pForm = manager.BandDockManager.FindPopupForm(band);
 
 System.Drawing.Rectangle _rcForm;
 System.Drawing.Point _loc3;

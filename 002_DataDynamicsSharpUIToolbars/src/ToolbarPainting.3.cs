@@ -109,7 +109,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					else if (toolbarManager.ToolForm != null && toolbarManager.ToolForm.Visible)
 						controlRect = toolbarManager.ToolForm.Bounds;
 
-					PopupForm popupWindow = toolbarManager.BandDockManager.GetPopupForm(band);
+					PopupForm popupWindow = toolbarManager.BandDockManager.FindPopupForm(band);
 
 					screenRect = controlRect;
 					// With no owner tool and no visible tool form the owner rectangle stays empty
@@ -525,7 +525,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// Each bit of this mask selects one MDI window element: 0x8 the child
 						// icon, 0x4 minimize, 0x2 restore, 0x1 close.
-						Int64 MdiButtons = toolbarManager.BandDockManager.mdiButtons;
+						Int64 MdiButtons = toolbarManager.BandDockManager.MenuVisibility;
 
 						if ((MdiButtons & 0x8) > 0)
 						{

@@ -293,7 +293,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			internal static void DrawToolFrame(Graphics theGraphics, Rectangle rectangle, ButtonTool tool, UiToolbarManager toolbarsManager)
 			{
 
-				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.isMouseDownProcessing) && (tool.State != ToolState.Customize))
+				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsDockingEnabled) && (tool.State != ToolState.Customize))
 				{
 					return;
 				}
@@ -342,7 +342,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			/// </summary>
 			internal static void DrawCheckedHatchOverlay(Graphics theGraphics, Rectangle rectangle, ButtonTool tool, UiToolbarManager toolbarsManager)
 			{
-				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.isMouseDownProcessing) && (tool.State != ToolState.Customize))
+				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsDockingEnabled) && (tool.State != ToolState.Customize))
 				{
 					return;
 				}
@@ -567,7 +567,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if (mb.ShowWindowButtons)
 					{
 						//Draw Mdi Buttons
-						int elements = toolbarsManager.BandDockManager.MdiButtonsMask;
+						int elements = toolbarsManager.BandDockManager.MenuVisibility;
 
 						// Add Child icon
 						if ((elements & 8) != 0)

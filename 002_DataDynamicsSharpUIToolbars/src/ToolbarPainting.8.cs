@@ -139,7 +139,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     if (mb.ShowWindowButtons)
                     {
                         int mdiButtonsFlag = 0x0;
-                        mdiButtonsFlag = ab.BandDockManager.MdiButtonFlags;
+                        mdiButtonsFlag = ab.BandDockManager.MenuVisibility;
                         
                         // Bit 0x8 draws the child window icon, 0x4 the minimize button, 0x2
                         // restore and 0x1 close.
@@ -615,7 +615,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         // With CustomizeShowAll set, disabled buttons still get their state border
                         // and background.
-                        if(button.State != ToolState.Customize && !ab.BandDockManager.CustomizeShowAll)
+                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsDockingEnabled)
                             return;
                     }
                 }
@@ -675,7 +675,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 {
                     if((!ab.CustomizeMode && !ab.DesignTimeMode) || button.ParentBand.suppressLayout)
                     {
-                        if(button.State != ToolState.Customize && !ab.BandDockManager.CustomizeShowAll) 
+                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsDockingEnabled) 
                             return;
                     }
                 }

@@ -653,7 +653,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         // mdiButtonDisplayed is a bit set: 8 is the child icon, 4 minimize, 2
                         // restore, 1 close. Each button is drawn only when its bit is set.
-                        int buttonDisplayed = ab.BandDockManager.mdiButtonDisplayed;
+                        int buttonDisplayed = ab.BandDockManager.MenuVisibility;
                         if ((buttonDisplayed & 8) != 0)
                         {
                             // The parent is cast to Form without a null check, so setting bit 8
@@ -858,7 +858,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             ownerRect = ab.ToolForm.Bounds;
                         }
                     }
-                    PopupForm tformOwner = ab.BandDockManager.GetToolspaceFormOwner(band);
+                    PopupForm tformOwner = ab.BandDockManager.FindPopupForm(band);
                     rect = ownerRect;
                     if (tformOwner != null && !rect.IsEmpty)
                     {

@@ -314,11 +314,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			VisualTheme.Initialize();
 			colorManager.ApplyToolbarStyle(this);
-			BandDockManager.Refresh();
+			BandDockManager.RefreshBands();
 			// Dereferences dockManager directly. The line above has already forced BandDockManager
 			// to build it, so this needs Parent to be set.
-			dockManager.LayoutEverything();
-			dockManager.SnapDock();
+			dockManager.RefreshLayout();
+			dockManager.ArrangeDocks();
 			PaneManager.RefreshEzMdiPaneState();
 			paneManager.InvalidateChannels();
 			paneManager.RefreshPaneLayout();
@@ -557,7 +557,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if(this.bands == null)
 				{
 					bands = new BandCollection(this);
-					bands.AlwaysSetOwnerOnAdd = true;
+					bands.isLoaded = true;
 					this.bands.CollectionChanged += new EventHandler(UiToolbarManager_CollectionChanged);
 				}
 				return bands;
@@ -606,8 +606,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if(this.BandDockManager != null)
 			{
-				this.dockManager.ResizeIcons();
-				this.dockManager.LayoutEverything();
+				this.dockManager.ResetBands();
+				this.dockManager.RefreshLayout();
 				this.paneManager.RefreshDockLayout();
 			}
 		}
@@ -866,7 +866,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.smoothIconColors = value;
 				if (this.toolbarStyle == ToolbarStyles.OfficeXP && BandDockManager != null)
 				{
-					this.dockManager.ResizeIcons();
+					this.dockManager.ResetBands();
 					this.ApplyLayoutChanges();
 				}
 				RecordPropertyChange("SmoothIconColors", value, ToolbarFeature.Boolean);
@@ -894,7 +894,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					this.largeIcons = value;
 					if (BandDockManager != null)
 					{
-						this.dockManager.ResizeIcons();
+						this.dockManager.ResetBands();
 						this.ApplyLayoutChanges();
 					}
 					RecordPropertyChange("LargeIcons", value, ToolbarFeature.Boolean);
@@ -1157,7 +1157,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if(autoRedraw && BandDockManager != null)
 			{
-				BandDockManager.Refresh();
+				BandDockManager.RefreshBands();
 			}
 		}
 
@@ -2399,7 +2399,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			i = 0;
 			while(i < elementCount)
 			{			
-				b = Bands.FindBand(nameList[i].ToString());
+				b = Bands.FindBandByName(nameList[i].ToString());
 				string bType = binReader.ReadString();
 
 				if(b == null)
@@ -2565,7 +2565,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						int deleteIndex = binReader.ReadInt32();
 						s = binReader.ReadString();
-						Band b = Bands.FindBand(s);
+						Band b = Bands.FindBandByName(s);
 						if(b != null)
 						{
 							if (deleteIndex < 0 || deleteIndex >= b.Tools.Count)
@@ -2595,7 +2595,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									if (b.Tools != null)
 									{
-										t.Name = b.Tools.GenerateUniqueToolName(t.Name);
+										t.Name = b.Tools.GenerateUniqueName(t.Name);
 										AddDesignComponent(t, t.Name);
 									}
 								}
@@ -2617,7 +2617,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					int deleteIndex = binReader.ReadInt32();
 					s = binReader.ReadString();
-					Band b = Bands.FindBand(s);
+					Band b = Bands.FindBandByName(s);
 
 					if(b != null)
 					{
@@ -3205,7 +3205,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ImageSerializer.XmlAttributeHelper.TryGetInt(node, "LocationIndex", ref ind);
 						string strTempName = string.Empty;
 						ImageSerializer.XmlAttributeHelper.TryGetString(node, "BandHost", ref strTempName);
-						Band tempBand = Bands.FindBand(strTempName);
+						Band tempBand = Bands.FindBandByName(strTempName);
 						if(tempBand != null)
 						{
 							if (ind < 0 || ind >= tempBand.Tools.Count)
@@ -3238,7 +3238,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ImageSerializer.XmlAttributeHelper.TryGetInt(node, "LocationIndex", ref ind);
 					string strTempName = string.Empty;
 					ImageSerializer.XmlAttributeHelper.TryGetString(node, "BandHost", ref strTempName);
-					Band tempBand = Bands.FindBand(strTempName);
+					Band tempBand = Bands.FindBandByName(strTempName);
 					if(tempBand != null)
 					{
 						if (ind < 0 || ind >= tempBand.Tools.Count)
@@ -3302,7 +3302,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				string strName = string.Empty;
 				ImageSerializer.XmlAttributeHelper.TryGetString(node as XmlElement, "Name", ref strName);
-				b = Bands.FindBand(strName);
+				b = Bands.FindBandByName(strName);
 
 				// add the item
 				if(b == null)
@@ -3714,7 +3714,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				Image ilImages = ImageSerializer.HexImageDecoder.ImageListToImage(customizeImages);
 				MemoryStream stream = ImageSerializer.ImageToMetafileStream(ilImages);
 				stream.Seek(0,SeekOrigin.Begin);
-				char[] hex = ImageSerializer.HexImageDecoder.GetCharArray(stream,-1);
+				char[] hex = ImageSerializer.HexImageDecoder.StreamToHexChars(stream,-1);
 				// The reader's hex image decoder expects this prefix in front of the hex data.
 				string header = "03000000";
 				child.InnerText = header + new string(hex);
@@ -4329,11 +4329,11 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				if(BandDockManager != null)
 				{
-					this.dockManager.ResizeIcons();
+					this.dockManager.ResetBands();
 					if(autoRedraw)
 					{
-						this.dockManager.LayoutEverything();
-						this.dockManager.SnapDock();
+						this.dockManager.RefreshLayout();
+						this.dockManager.ArrangeDocks();
 						this.PaneManager.RefreshEzMdiPaneState();
 						this.paneManager.InvalidateChannels();
 						this.paneManager.RefreshPaneLayout();
@@ -4519,7 +4519,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				
 				theContainer.PerformLayout();
 				this.parent = theContainer;
-				this.BandDockManager.ParentForm = theContainer;
+				this.BandDockManager.Host = theContainer;
 				this.PaneManager.HostControl = theContainer;
 				if (Bands!=null)
 				{
@@ -4700,7 +4700,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					
 					parent.SuspendLayout();
 					dockManager = new BandLayoutManager(this);
-					dockManager.ParentForm = parent;
+					dockManager.Host = parent;
 					parent.ResumeLayout(true);
 				}
 				return dockManager;
@@ -4708,10 +4708,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			set
 			{
 				dockManager = value;
-				foreach (BandLayoutManager dck in dockManager)
+				foreach (Dock dck in dockManager)
 				{
-					dck.ParentForm = parent;
-					dck.DockingManager = this;
+					dck.Parent = parent;
+					dck.UiToolbarManager = this;
 				}
 			}
 		}
@@ -4779,7 +4779,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// quickly.
 			if(BandDockManager != null && autoRedraw)
 			{
-				BandDockManager.ResetModes();
+				BandDockManager.ResetNavigation();
 				this.RefreshDockLayout();
 
 				// rebuild popup forms
@@ -5224,7 +5224,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 					if(customizeForm == null || !customizeForm.Visible)
 					{
-						BandDockManager.RegenerateMoreToolsBand();
+						BandDockManager.RefreshBandLayouts();
 					}
 				}
 				this.Refresh();
@@ -5309,8 +5309,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		private void OnCustomizeFormClose(object sender, EventArgs e)
 		{
-			BandDockManager.RegenerateMoreToolsBand();
-			BandDockManager.RemoveEmptyDockers();
+			BandDockManager.RefreshBandLayouts();
+			BandDockManager.CloseOrphanForms();
 			Refresh();
 			this.RaiseCustomizeFormHide();
 
@@ -5591,12 +5591,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 				}
 
-				dockManager.AddDock(DockAreaTypes.Top, topstr);
-				dockManager.AddDock(DockAreaTypes.Right, rightstr);
-				dockManager.AddDock(DockAreaTypes.Bottom, bottomstr);
-				dockManager.AddDock(DockAreaTypes.Left, leftstr);
+				dockManager.CreateDock(DockAreaTypes.Top, topstr);
+				dockManager.CreateDock(DockAreaTypes.Right, rightstr);
+				dockManager.CreateDock(DockAreaTypes.Bottom, bottomstr);
+				dockManager.CreateDock(DockAreaTypes.Left, leftstr);
 			}
-			dockManager.RefreshDocks();
+			dockManager.ArrangeDocks();
 		}
 		#endregion
 
@@ -5630,22 +5630,22 @@ namespace DataDynamics.SharpUI.Toolbars
 			
 			if(o == null)
 			{
-				this.dockManager.ClearSelection();
+				this.dockManager.ResetSelection();
 				this.paneManager.ClearActivePane();
 			}
 			else if(o is Band)
 			{
 				this.paneManager.ClearActivePane();
-				this.dockManager.ManageSelectedBand(o as Band);
+				this.dockManager.SelectBand(o as Band);
 			}
 			else if(o is Tool)
 			{
 				this.paneManager.ClearActivePane();
-				this.dockManager.ManageSelectedTool(o as Tool);
+				this.dockManager.SetActiveTool(o as Tool);
 			}
 			else if(o is Pane)
 			{
-				this.dockManager.ClearSelection();
+				this.dockManager.ResetSelection();
 				
 				if(((Pane)o).SelectedToolWindow != null)
 				{
@@ -5659,13 +5659,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else if(o is ToolWindow)
 			{
-				this.dockManager.ClearSelection();
+				this.dockManager.ResetSelection();
 				this.paneManager.SetActiveToolWindow(o as ToolWindow);
 			}
 			else
 			{
 				this.paneManager.ClearActivePane();
-				this.dockManager.ClearSelection();
+				this.dockManager.ResetSelection();
 			}
 
 			if (o == null)
@@ -5715,16 +5715,35 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (this.dockManager != null)
 			{
-				this.dockManager.DoLayout();
+				this.dockManager.ReorderDocks();
 			}
 			parent.ResumeLayout(true);
 		}// RefreshDockLayout
+
+		/// <summary>
+		/// The names the docks and dockable bands use for RefreshDockLayout, ApplyLayoutChanges
+		/// and RecordBandPropertyChange.
+		/// </summary>
+		internal void UpdateParentLayout()
+		{
+			RefreshDockLayout();
+		}
+
+		internal void RedockBands()
+		{
+			ApplyLayoutChanges();
+		}
+
+		internal void PropertyChangedHandler(Band band, string property, object value, ToolbarFeature pt)
+		{
+			RecordBandPropertyChange(band, property, value, pt);
+		}
 
 		internal void OnComponentAdded(object sender, ComponentEventArgs e)
 		{
 			if(dockManager != null && autoRedraw)
 			{
-				this.BandDockManager.LayoutEverything();
+				this.BandDockManager.RefreshLayout();
 				this.Refresh();
 			}
 		}
@@ -5867,7 +5886,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// exist.
 			if (disposing && dockManager != null)
 			{
-				dockManager.DisposeChildren();
+				dockManager.ReleaseResources();
 			}
 			this.UnWireContainer(Parent);
 

@@ -728,7 +728,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					Band band = activeBar.Bands.xb(this.objectName);
+					Band band = activeBar.Bands.FindBandByName(this.objectName);
 					if (band == null)
 					{
 						return;
@@ -746,7 +746,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					ToolWindow toolWindow = activeBar.ToolWindows.exu(this.objectName);
+					ToolWindow toolWindow = activeBar.ToolWindows[this.objectName];
 					if (toolWindow == null)
 					{
 						return;
@@ -764,7 +764,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					ToolWindow collectionWindow = activeBar.ToolWindows.exu(this.objectName);
+					ToolWindow collectionWindow = activeBar.ToolWindows[this.objectName];
 					if (collectionWindow == null)
 					{
 						return;
@@ -791,7 +791,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						tool2.ParentBand.Tools.Remove(tool2);
 					}
-					Band band2 = activeBar.Bands.xb(this.propertyName);
+					Band band2 = activeBar.Bands.FindBandByName(this.propertyName);
 					if (band2 == null)
 					{
 						return;
@@ -806,7 +806,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					Band band3 = activeBar.Bands.xb(this.objectName);
+					Band band3 = activeBar.Bands.FindBandByName(this.objectName);
 					if (band3 == null)
 					{
 						// When the band does not exist, propertyValue holds a type name. A
@@ -839,7 +839,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (((tool3 != null) && (tool3.SubBand != null)))
 						{
 							tool3.SubBand.ClonedBand = band3 as DockableBand;
-							tool3.SubBand.aeq();
+							tool3.SubBand.Detach();
 						}
 					}
 					return;
@@ -872,7 +872,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							return;
 						}
 						tool4 = toolInstance as Tool;
-						Band band4 = activeBar.Bands.xb(this.propertyName);
+						Band band4 = activeBar.Bands.FindBandByName(this.propertyName);
 						if (band4 != null)
 						{
 							band4.Tools.Add(tool4);

@@ -29,6 +29,14 @@ namespace DataDynamics.InternalClasses
 			InitializeComponent();
 		}
 
+		/// <summary>
+		/// The about box of the product the owner belongs to, with its assembly's version.
+		/// </summary>
+		public AboutBoxForm(object owner) : this()
+		{
+			lblProductName.Text = string.Format(lblProductName.Text, owner.GetType().Assembly.GetName().Version);
+		}
+
 		protected override void Dispose( bool disposing )
 		{
 			if( disposing )

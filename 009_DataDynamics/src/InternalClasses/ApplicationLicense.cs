@@ -18,6 +18,15 @@ namespace DataDynamics.InternalClasses
 				/// Only ProductType.SharpUI shows anything. While the static field is set, later
 				/// calls return without creating another banner.
 				/// </summary>
+				/// <summary>
+				/// The banner for a product whose caller has no form at hand: it goes with the
+				/// active form, if any.
+				/// </summary>
+				public static void ShowEvaluationForm( ProductType prodType)
+				{
+						ShowEvaluationForm(prodType, Form.ActiveForm);
+				}
+
 				public static void ShowEvaluationForm( ProductType prodType, Form form)
 				{
 						switch(prodType)
@@ -53,7 +62,8 @@ namespace DataDynamics.InternalClasses
 				public SharpUIEvalForm(Form form)
 				{
 						InitializeComponent();
-						form.Closed += new EventHandler(OnOwnerFormClosed);
+						if (form != null)
+								form.Closed += new EventHandler(OnOwnerFormClosed);
 				}
 
 				//=====================================================================

@@ -279,6 +279,9 @@ namespace DataDynamics.InternalClasses
 	/// </summary>
 	public enum ProductType
 	{
-		SharpUI	= 0
+		SharpUI	= 0,
+
+		// The name the toolbars use.
+		SharpUIToolbars = SharpUI
 	}
 }

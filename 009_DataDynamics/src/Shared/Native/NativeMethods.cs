@@ -203,11 +203,17 @@ namespace DataDynamics.Shared.Native
 		/// <summary>Parts of the WINDOW class; callers cast them from ints.</summary>
 		public enum ThemeParts
 		{
+			FP_SMALLCAPTION		= 2,
+			FP_MINCLOSEBUTTON	= 15,
+			FP_CLOSEBUTTON		= 19,
+			FP_DONTCAREBUTTON	= 23
 		}
 
 		/// <summary>States of the WINDOW class parts; callers cast them from ints.</summary>
 		public enum ThemeStates
 		{
+			FST_ACTIVE		= 1,
+			FST_INACTIVE	= 2
 		}
 
 		/// <summary>Text drawing flags (DT_...) for DrawThemeText.</summary>
