@@ -258,7 +258,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					m_icon = Image;
 					if (m_uiToolbarManager != null)
-						m_uiToolbarManager.ImageManager.RemoveImageAt(m_iconImageIndex);
+						m_uiToolbarManager.ImageManager.ReleaseImage(m_iconImageIndex);
 					m_iconImageIndex = -1;
 				}
 				m_uiToolbarManager = value;
@@ -1203,7 +1203,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						if (m_iconImageIndex >= 0)
 						{
-							mgr.ImageManager.RemoveImageAt(m_iconImageIndex);
+							mgr.ImageManager.ReleaseImage(m_iconImageIndex);
 							m_iconImageIndex = -1;
 							m_iconImageSize = Size.Empty;
 						}
@@ -1241,20 +1241,20 @@ namespace DataDynamics.SharpUI.Toolbars
 			dlg.RightToLeft = this.UiToolbarManager.RightToLeft;
 			Image img = this.Image;
 			if (img != null)
-				dlg.m_editorBitmap = img as Bitmap;
+				dlg.Image = img as Bitmap;
 			else
-				dlg.m_editorBitmap = new Bitmap(16, 16);
+				dlg.Image = new Bitmap(16, 16);
 			UiToolbarManager maybeTheOwner = m_uiToolbarManager;
 			if (maybeTheOwner.LastImagePath != null && maybeTheOwner.LastImagePath.Length > 0)
-				dlg.m_fileName = maybeTheOwner.LastImagePath;
+				dlg.LastImagePath = maybeTheOwner.LastImagePath;
 			if (!maybeTheOwner.LastImageEditorBounds.IsEmpty)
-				dlg.m_dialogBounds = maybeTheOwner.LastImageEditorBounds;
+				dlg.LastImageEditorBounds = maybeTheOwner.LastImageEditorBounds;
 			if (dlg.ShowDialog() == DialogResult.OK)
 			{
-				Bitmap newBitmap = new Bitmap(dlg.m_editorBitmap);
+				Bitmap newBitmap = new Bitmap(dlg.Image);
 				this.Image = newBitmap;
-				if (dlg.m_fileName != null && dlg.m_fileName.Length > 0)
-					maybeTheOwner.LastImagePath = dlg.m_fileName;
+				if (dlg.LastImagePath != null && dlg.LastImagePath.Length > 0)
+					maybeTheOwner.LastImagePath = dlg.LastImagePath;
 				Rectangle editedsize = Rectangle.Empty;
 				editedsize.Location = dlg.Location;
 				editedsize.Size = dlg.Bounds.Size;
