@@ -482,7 +482,7 @@ namespace DataDynamics.SharpUI.Toolbars
 	}
 
 	/// <summary>
-	/// The state of a floating window's caption buttons.
+	/// The state of a floating window's caption buttons, and of the window (Normal, Active).
 	/// </summary>
 	internal enum ToolWindowState
 	{
@@ -491,6 +491,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		ClosePressed,
 		OptionsHover,
 		OptionsPressed,
+		Active,
 		Pressed = ClosePressed,
 		Away = ClosePressed
 	}
