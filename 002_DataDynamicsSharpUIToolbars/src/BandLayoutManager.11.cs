@@ -482,7 +482,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					Application.AddMessageFilter( dragMode );
 				}
                 if (toolbarManager.PaneManager != null && toolbarManager.AutoRedraw == true)
-                    toolbarManager.PaneManager.RefreshLayout();
+                    toolbarManager.PaneManager.RefreshPaneLayout();
 			}
 
             if (Host != null)

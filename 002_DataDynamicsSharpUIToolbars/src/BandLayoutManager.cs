@@ -755,7 +755,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (this.ToolbarManager != null && this.ToolbarManager.PaneManager != null)
 			{
-				this.ToolbarManager.PaneManager.enu();
+				this.ToolbarManager.PaneManager.ResizePanes();
 			}
 		}
 

@@ -458,7 +458,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if (mdiTabControl != null)
 					{
 						// Suspend Layouts.
-						mdiTabControl.PaneManager.EzMdiContainer.SuspendLayout();
+						mdiTabControl.PaneManager.HostControl.SuspendLayout();
 						mdiTabControl.SuspendLayout();
 
 						// Activate child
@@ -485,7 +485,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						// Resume layouts.
 						mdiTabControl.ResumeLayout(true);
-						mdiTabControl.PaneManager.EzMdiContainer.ResumeLayout(false);
+						mdiTabControl.PaneManager.HostControl.ResumeLayout(false);
 						// Done.
 					}
 				}

@@ -3882,7 +3882,7 @@ namespace DataDynamics.SharpUI.Toolbars
      }
      this.toolbarManager.DestroyDesignComponent(tool);
      // Dock control images are regenerated after a tool window is removed.
-     this.toolbarManager.PaneManager.GenerateDockControlImages();
+     this.toolbarManager.PaneManager.RefreshToolWindows();
     }
     else if (e.Tool.Tag is Pane)
     {

@@ -78,7 +78,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			// The docking logic assumes the host control is a Pane; a host of any other type
 			// leaves p null and the state checks above throw.
-			_pmgrDesktop.epb(pos, p);
+			_pmgrDesktop.HandlePaneMouseMove(pos, p);
 		}
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
@@ -596,7 +596,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// repositioned after the reorder.
 				int	count = pane.ToolWindowCount;
 				for(int i=0; i < count; i++)
-					pane.UiToolbarManager.ToolWindows.exz(pane.ToolWindows[i]);
+					pane.UiToolbarManager.ToolWindows.MoveToEnd(pane.ToolWindows[i]);
 			}
 		}
 	}
