@@ -27,6 +27,19 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// selected
 		/// </summary>
-		Selected = 3
+		Selected = 3,
+
+		/// <summary>
+		/// disabled
+		/// </summary>
+		Disabled = 4,
+
+		// The same states under the names the painters and controls use for them.
+		Focused = Pressed,
+		NORMAL = Normal, Default = Normal, StateNone = Normal,
+		HOT = Hot, Hover = Hot, Hovered = Hot, HotTrack = Hot, Highlight = Hot, Popup = Hot, StateNormal = Hot,
+		PRESSED = Pressed, Pushed = Pressed, Down = Pressed, StateSelected = Pressed,
+		Active = Selected,
+		DISABLED = Disabled, Disable = Disabled, StateDisabled = Disabled
 	}
 }

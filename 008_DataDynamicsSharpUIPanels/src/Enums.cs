@@ -12,21 +12,34 @@ namespace DataDynamics.SharpUI.Panels
 		Text = 1,
 		Image = 2,
 		Frame = 4,
-		All = 15
+		All = 15,
+		Normal = None,
+		Hot = 1,
+		Disabled = 2,
+		Focused = 4,
+		NormalOrHot = Normal | Hot
 	}
 
 	internal enum ScrollDirection
 	{
 		Forward = 0,
 		Backward = 1,
-		Both = 2
+		Both = 2,
+		None = 3,
+		Empty = 4,
+		GroupHeader = 5,
+		Group = GroupHeader
 	}
 
 	internal enum SizeMode
 	{
 		Auto = 0,
 		Fixed = 1,
-		Stretch = 2
+		Stretch = 2,
+		OutsideClient = 3,
+		Client = 4,
+		InsideClient = 5,
+		ClientArea = Client
 	}
 
 	internal enum ItemState
@@ -35,7 +48,12 @@ namespace DataDynamics.SharpUI.Panels
 		Hot = 1,
 		Pressed = 2,
 		Disabled = 3,
-		Selected = 4
+		Selected = 4,
+		NoWhere = 5,
+		ItemSpace = 6,
+		ButtonSpace = 7,
+		UpButtonSpace = 8,
+		DownButtonSpace = 9
 	}
 
 	internal enum SeparatorStyle
@@ -47,7 +65,15 @@ namespace DataDynamics.SharpUI.Panels
 		Dashed = 4,
 		Gradient = 5,
 		Raised = 6,
-		Sunken = 7
+		Sunken = 7,
+		NoWhere = None,
+		TabPage = 8,
+		Border = 9,
+		CloseButton = 10,
+		FirstButton = 11,
+		PreviousButton = 12,
+		NextButton = 13,
+		LastButton = 14
 	}
 
 	internal enum GroupKind
@@ -56,7 +82,13 @@ namespace DataDynamics.SharpUI.Panels
 		Content = 1,
 		Footer = 2,
 		Separator = 3,
-		Trailer = 4
+		Trailer = 4,
+		None = 5,
+		ClientArea = Content,
+		ClientRect = Content,
+		CloseButton = 6,
+		ExpandCollapseButton = 7,
+		GroupImage = ExpandCollapseButton
 	}
 
 	/// <summary>
@@ -87,7 +119,7 @@ namespace DataDynamics.SharpUI.Panels
 		Fade = 3
 	}
 
-	public enum BorderStyle
+	public enum PanelBorderStyle
 	{
 		Custom = -1,
 		None = 0,
@@ -136,7 +168,8 @@ namespace DataDynamics.SharpUI.Panels
 		None = 0,
 		GroupDragging = 1,
 		ContainerDragging = 2,
-		ApplicationDragging = 3
+		ApplicationDragging = 3,
+		SameGroupDragging = GroupDragging
 	}
 
 	public enum GroupLayoutType
@@ -218,7 +251,13 @@ namespace DataDynamics.SharpUI.Panels
 	public enum TabStyle
 	{
 		Tab = 0,
-		Button = 1
+		Button = 1,
+		Default = Tab,
+		Standard = Tab,
+		None = Tab,
+		Ribbon = Tab,
+		VsNetTabStyle = Tab,
+		Office2003 = Tab
 	}
 
 	public enum TabsAlignment
@@ -232,7 +271,8 @@ namespace DataDynamics.SharpUI.Panels
 	public enum TextAlignType
 	{
 		Near = 0,
-		Far = 1
+		Far = 1,
+		Center = 2
 	}
 
 	public enum VisualDragOption

@@ -9,9 +9,10 @@ namespace DataDynamics.SharpUI.Panels
 	using DataDynamics.InternalClasses;
 
 	using ControlPaint		 = System.Windows.Forms.ControlPaint;
-	using SystemColors		 = System.Windows.Forms.SystemColors;
+	using SystemColors		 = System.Drawing.SystemColors;
 	using ButtonBorderStyle	 = System.Windows.Forms.ButtonBorderStyle;
 	using BorderStyle		 = DataDynamics.Shared.BorderStyle;
+	using UiRoundedCorners	 = DataDynamics.Shared.RoundedCornerFlags;
 		
 	/// <summary>
 	/// Paints the tab strip, each tab, the scroll and close buttons and the page client area for

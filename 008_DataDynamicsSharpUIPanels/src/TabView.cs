@@ -487,6 +487,15 @@ namespace DataDynamics.SharpUI.Panels
 			}
 		}
 
+		/// <summary>
+		/// Sets the tab's outline from its four corners, clockwise from the top left. The painters
+		/// round the corners themselves, as the tab view's RoundedCorners say.
+		/// </summary>
+		internal void SetPoints(Point[] points, DataDynamics.Shared.RoundedCornerFlags roundedCorners)
+		{
+			m_quadrilateral = new TabOutline(points[0], points[1], points[2], points[3], m_tabView.TabPosition, m_tabView);
+		}
+
 		internal DrawState2 DrawState 
 		{
 			get 
@@ -557,7 +566,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		int m_row;
 
-		TabOutline	m_quadrilateral = null;
+		TabOutline	m_quadrilateral;
 
 		#endregion Private Fields
 

@@ -2,6 +2,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
 using DataDynamics.Shared;
+using RoundedCorners = DataDynamics.Shared.RoundedCornerFlags;
 
 namespace DataDynamics.SharpUI.Panels
 {

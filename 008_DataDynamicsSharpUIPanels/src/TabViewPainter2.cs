@@ -7,6 +7,8 @@ using System.Windows.Forms;
 
 using DataDynamics.Shared;
 using DataDynamics.InternalClasses;
+using UiRound = DataDynamics.Shared.RoundedCornerFlags;
+using UiTabStyle = DataDynamics.SharpUI.Panels.TabStyle;
 #endregion
 
 namespace DataDynamics.SharpUI.Panels

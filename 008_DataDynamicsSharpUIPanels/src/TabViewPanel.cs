@@ -177,7 +177,7 @@ namespace DataDynamics.SharpUI.Panels
 			//Draw corners using corresponding bmpBack
 			//Top Left
 
-			if ((_tabView.RoundedCorners & CornerStyle.Left1) >0)
+			if ((_tabView.RoundedCorners & RoundedCornerFlags.TopLeft) >0)
 			{
 				bool  draw1stLeft = true;
 
@@ -214,7 +214,7 @@ namespace DataDynamics.SharpUI.Panels
 				}
 			}
 			//Top Right
-			if ((_tabView.RoundedCorners & CornerStyle.Right1) >0)
+			if ((_tabView.RoundedCorners & RoundedCornerFlags.TopRight) >0)
 			{
 			
 				// Whether a corner is rounded depends on TabPosition, because the tab's outline
@@ -266,7 +266,7 @@ namespace DataDynamics.SharpUI.Panels
 				}
 			}
 			//Bottom Left
-			if ((_tabView.RoundedCorners & CornerStyle.Right2) >0)
+			if ((_tabView.RoundedCorners & RoundedCornerFlags.BottomLeft) >0)
 			{
 
 				bool  draw3Right = true;
@@ -313,7 +313,7 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			
 			//Bottom Right
-			if ((_tabView.RoundedCorners & CornerStyle.Left2) >0)
+			if ((_tabView.RoundedCorners & RoundedCornerFlags.BottomRight) >0)
 			{
 
 				bool  draw4Left = true;

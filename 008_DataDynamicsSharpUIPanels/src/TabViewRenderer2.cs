@@ -26,19 +26,20 @@ namespace DataDynamics.SharpUI.Panels
 			// The theme state always stays Normal here. The resolved style chosen below is kept
 			// only in the local parameter and does not affect the output.
 			NativeMethods.TabState state = NativeMethods.TabState.Normal;
+			UiStyle resolved = null;
 			switch( drawState ) 
 			{
 				case DrawState2.Hot:
-					styleSheet = styleSheet.ResolvedHot;
+					resolved = styleSheet.ResolvedHot;
 					break;
 				case DrawState2.Disabled:
-					styleSheet = styleSheet.ResolvedDisabled;
+					resolved = styleSheet.ResolvedDisabled;
 					break;
 				case DrawState2.Focused:
-					styleSheet = styleSheet.ResolvedFocused;
+					resolved = styleSheet.ResolvedFocused;
 					break;
 				default:
-					styleSheet = styleSheet.ResolvedNormal;
+					resolved = styleSheet.ResolvedNormal;
 					break;
 			}
 			// The whole rectangle is cleared to the tab view's back color first, so the themed
@@ -62,6 +63,7 @@ namespace DataDynamics.SharpUI.Panels
 			if ( m_tabView.TabStyle == TabStyle.VsNetTabStyle ) 
 			{
 				NativeMethods.TabState state = NativeMethods.TabState.Normal;
+				UiStyle resolved = null;
 
 				switch( drawState ) 
 				{
@@ -69,19 +71,19 @@ namespace DataDynamics.SharpUI.Panels
 						// A selected tab keeps the Selected theme state even while hovered or
 						// focused, so it never drops back to the plain hot or focused look.
 						state = selected ? NativeMethods.TabState.Selected : NativeMethods.TabState.Hot;
-						styleSheet = styleSheet.ResolvedHot;
+						resolved = styleSheet.ResolvedHot;
 						break;
 					case DrawState2.Disabled:
 						state = NativeMethods.TabState.Disabled;
-						styleSheet = styleSheet.ResolvedDisabled;
+						resolved = styleSheet.ResolvedDisabled;
 						break;
 					case DrawState2.Focused:
 						state = selected ? NativeMethods.TabState.Selected : NativeMethods.TabState.Focused;
-						styleSheet = styleSheet.ResolvedFocused;
+						resolved = styleSheet.ResolvedFocused;
 						break;
 					default:
 						if (selected) state = NativeMethods.TabState.Selected;
-						styleSheet = styleSheet.ResolvedNormal;
+						resolved = styleSheet.ResolvedNormal;
 						break;
 				}
 

@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using DataDynamics.Shared;
-using DataDynamics.SharpUI.Shared;
 
 namespace DataDynamics.SharpUI.Panels
 {

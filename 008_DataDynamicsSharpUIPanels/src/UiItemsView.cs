@@ -3297,7 +3297,7 @@ namespace DataDynamics.SharpUI.Panels
 
 			fEditTextBox = new TextBox();
 
-			fEditTextBox.BorderStyle = BorderStyle.None;
+			fEditTextBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 
 			fEditTextBox.KeyDown +=new KeyEventHandler(OnEditKeyDown);
 			fEditTextBox.Leave +=new EventHandler(OnEditLeave);

@@ -36,7 +36,7 @@ namespace DataDynamics.SharpUI.Panels
                 UiItemsView view = Owner as UiItemsView;
                 // A single-selection view reports itself as a plain client area; any other
                 // selection type reports a list.
-                if (view.SelectionType == ItemSelectionType.Single)
+                if (view.SelectionType == SelectionType.Single)
                     return AccessibleRole.Client;
                 return AccessibleRole.List;
             }

@@ -8,7 +8,6 @@ using System.ComponentModel;
 using System.ComponentModel.Design;
 
 using DataDynamics.Shared;
-using DataDynamics.SharpUI.Utils;
 
 namespace DataDynamics.SharpUI.Panels
 {

@@ -1892,7 +1892,7 @@ namespace DataDynamics.SharpUI.Panels
 				return;
 			}
 			m_textBox = new TextBox();
-			m_textBox.BorderStyle = BorderStyle.None;
+			m_textBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			m_textBox.KeyDown += new KeyEventHandler(EndGroupLabelEdit);
 			m_textBox.Leave += new EventHandler(EndGroupLabelEdit);
 			m_textBox.LostFocus += new EventHandler(EndGroupLabelEdit);

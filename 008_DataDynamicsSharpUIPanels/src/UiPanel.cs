@@ -21,7 +21,7 @@ namespace DataDynamics.SharpUI.Panels
 	[ToolboxBitmap(typeof(UiPanel), "Res.UiPanel.ico")]
 	internal class UiPanel : Control
 	{
-		private BorderStyle borderStyle;
+		private PanelBorderStyle borderStyle;
 		PanelRenderer	border;		// border used by this panel
 
 		// tooltip of the caption, created on first use
@@ -84,9 +84,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Border look & style
 		/// </summary>
-		[DefaultValue(BorderStyle.Shadow)]
+		[DefaultValue(PanelBorderStyle.Shadow)]
 		[Category("Appearance")]
-		internal BorderStyle FrameStyle
+		internal PanelBorderStyle FrameStyle
 		{
 			// return border style
 			get
@@ -100,31 +100,31 @@ namespace DataDynamics.SharpUI.Panels
 				// so FrameRenderer falls back to the shared blank renderer.
 				switch(borderStyle)
 				{
-					case BorderStyle.Flat:
+					case PanelBorderStyle.Flat:
 						FrameRenderer = new ClassicPanelRenderer(0, 2);
 						break;
-					case BorderStyle.Bevel:
+					case PanelBorderStyle.Bevel:
 						FrameRenderer = new ShadowPanelRenderer(75, 25);
 						break;
-					case BorderStyle.Embos:
+					case PanelBorderStyle.Embos:
 						FrameRenderer = new ShadowPanelRenderer(25, 75);
 						break;
-					case BorderStyle.Shadow:
+					case PanelBorderStyle.Shadow:
 						FrameRenderer = new ShadowPanelRenderer(-100, 100);
 						break;
-					case BorderStyle.SolidFrame:
+					case PanelBorderStyle.SolidFrame:
 						FrameRenderer = new SkinPanelRenderer(4, "SolidFrame.png", 18, 18, 26, 26, 2, 2, 6, 6, false);
 						break;
-					case BorderStyle.BrushedMetal:
+					case PanelBorderStyle.BrushedMetal:
 						FrameRenderer = new SkinPanelRenderer(2, "BrushedMetal.png", 18, 18, 22, 22, 2, 2, 6, 6, false);
 						break;
-					case BorderStyle.Bubble:
+					case PanelBorderStyle.Bubble:
 						FrameRenderer = new SkinPanelRenderer(2, "Bubble.png", 26, 26, 30, 30, 2, 12, 8, 20, false);
 						break;
-					case BorderStyle.Film:
+					case PanelBorderStyle.Film:
 						FrameRenderer = new SkinPanelRenderer(2, "FilmStrip.png", 14, 20, 10, 17, 2, 10, 2, 12, false);
 						break;
-					case BorderStyle.Liquid:
+					case PanelBorderStyle.Liquid:
 						FrameRenderer = new SkinPanelRenderer(0, "Liquid.png", 13, 44, 20, 40, 2, 8, 6, 11, true);
 						((SkinPanelRenderer)FrameRenderer).SetCaptionLayout(3, 30, 6, 30);
 						break;
@@ -272,7 +272,7 @@ namespace DataDynamics.SharpUI.Panels
 			TabStop = false;
 			// Setting the style here creates the initial renderer. It must come after SetStyle
 			// because the setter invalidates and lays out the control.
-			FrameStyle = BorderStyle.Shadow;
+			FrameStyle = PanelBorderStyle.Shadow;
 		}
 
 		#endregion

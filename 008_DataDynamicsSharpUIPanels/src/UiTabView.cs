@@ -1472,14 +1472,15 @@ namespace DataDynamics.SharpUI.Panels
 				UiTabPage selectedTab = this.SelectedTab;
 				UiTabPage tabPage;
 
-				// Borrows the device context only long enough to read the bitmap currently
-				// selected into it. That bitmap is copied into a Bitmap and passed to every
-				// DrawTabPage call. The handle has to be released before the Graphics object draws
-				// again, because GDI+ calls on a Graphics fail while its HDC is held.
-				IntPtr graphicsHandle = e.Graphics.GetHdc();
-				IntPtr objectHandle = NativeMethods2.GetCurrentObject(graphicsHandle,OBJ_BITMAP);
-				Bitmap tabPageRegion = Image.FromHbitmap(objectHandle);
-				e.Graphics.ReleaseHdc(graphicsHandle);
+				// A copy of the background painted so far, passed to every DrawTabPage call, which
+				// restores the square corners of rounded tabs from it. It is painted into a bitmap
+				// of its own, since the paint's Graphics need not draw on a device context (with
+				// double buffering under Mono it draws on a bitmap that GDI cannot hand out).
+				Bitmap tabPageRegion = new Bitmap(Math.Max(this.Width, 1), Math.Max(this.Height, 1));
+				using (Graphics backGraphics = Graphics.FromImage(tabPageRegion))
+				{
+					_renderer.DrawBackground(backGraphics, this.ClientRectangle, "TaskBar",this.Styles.BackgroundStyle,m_BarDrawState);
+				}
 
 				// ClipBounds is a float rectangle. Casting truncates it, so a clip of 10.7 wide
 				// becomes 10 and a fractional origin is rounded toward zero.

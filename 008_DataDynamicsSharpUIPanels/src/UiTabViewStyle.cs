@@ -6,7 +6,6 @@ using System.Drawing;
 using System.Runtime.Serialization;
 
 using DataDynamics.Shared;
-using DataDynamics.SharpUI.Shared;
 
 namespace DataDynamics.SharpUI.Panels
 {
@@ -49,7 +48,7 @@ namespace DataDynamics.SharpUI.Panels
 			try
 			{
 				string xml = (string)info.GetValue("UiTabViewStyle", typeof(string));
-				_className = UiStylesTypeConverter.ConvertClassName (xml);
+				_className = UiStylesTypeConverter.GetClassNameFromXml (xml);
 				InitializeStyleSheets();
 				FromXml (xml);
 			}
@@ -66,10 +65,10 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void InitializeStyleSheets()
 		{
 			#region TabView Background
-			BackgroundStyle = new UiPanelStyle("TabView.Background", ButtonPart.Normal);
+			BackgroundStyle = new UiPanelStyle("TabView.Background", ButtonPart.Disabled);
 			BackgroundStyle.Normal.Border.Style = BorderStyle.ThreeDSimple;
 			BackgroundStyle.Normal.BackOptions.Style = FillStyle.Image;
-			BackgroundStyle.Normal.BackOptions.ImageAlignment = (ImageAlignment.Right | ImageAlignment.Bottom);
+			BackgroundStyle.Normal.BackOptions.ImageAlignment = ImageAlignment.FarBottom;
 			BackgroundStyle.Normal.ForeColor = SystemColors.ControlText;
 			TabPainter.ResetFont (BackgroundStyle.Normal.FontData);
 			
@@ -118,7 +117,7 @@ namespace DataDynamics.SharpUI.Panels
 		void CreateSheet(UiStyle backStyle)
 		{
 			backStyle.BackOptions.Style = FillStyle.Image;
-			backStyle.BackOptions.ImageAlignment = (ImageAlignment.Right | ImageAlignment.Bottom);
+			backStyle.BackOptions.ImageAlignment = ImageAlignment.FarBottom;
 			backStyle.Border.Style = BorderStyle.ThreeDSimple;
 			backStyle.Border.Width = 1;
 			backStyle.Border.Color = SystemColors.ControlDark;

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using System.Threading;
 using Dt=DataDynamics;
 using DataDynamics.Shared;
-using DataDynamics.Shared.ImageUtil;
 using DataDynamics.Shared.Native;
 
 namespace DataDynamics.SharpUI.Panels
@@ -1953,7 +1952,7 @@ namespace DataDynamics.SharpUI.Panels
 			// CommitLabelEdit returns early when the group is null, and it unhooks these handlers
 			// before disposing the text box.
 			this.m_txtbox = new TextBox();
-			m_txtbox.BorderStyle = BorderStyle.None;
+			m_txtbox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			m_txtbox.KeyDown +=new KeyEventHandler(OnTextBoxKeyDown);
 			m_txtbox.Leave +=new EventHandler(OnTextBoxLeave);
 			m_txtbox.LostFocus +=new EventHandler(OnTextBoxLeave);

@@ -1001,7 +1001,7 @@ namespace DataDynamics.SharpUI.Panels
         #region public static extern int OpenThemeData(IntPtr handle, [MarshalAs(UnmanagedType.LPTStr)] string classList)
 
         [DllImport("uxtheme.dll")]
-        public static extern int OpenThemeData(IntPtr handle, [MarshalAs(UnmanagedType.LPTStr)] string classList);
+        public static extern IntPtr OpenThemeData(IntPtr handle, [MarshalAs(UnmanagedType.LPTStr)] string classList);
 
         #endregion
         #region public static extern int GetCurrentThemeName(StringBuilder themeFileName, int charactersAlowed, StringBuilder colorThemeName, int colorCharactersAllowed, StringBuilder sizeName, int sizeAllowed)

@@ -77,7 +77,10 @@ namespace DataDynamics.Shared
 						}
 						break;
 					case FillStyle.Gradient:
-						FillGradient(g, options.GradientOptions, style.BackColor, alpha, rc);
+						FillGradient(g, options.GradientOptions, style.BackColor, alpha, rc, LinearGradientMode.Horizontal);
+						break;
+					case FillStyle.GradientVertical:
+						FillGradient(g, options.GradientOptions, style.BackColor, alpha, rc, LinearGradientMode.Vertical);
 						break;
 					case FillStyle.Custom:
 						if (options.Brush != null)
@@ -96,11 +99,40 @@ namespace DataDynamics.Shared
 		}
 
 		/// <summary>
-		/// None draws a left-to-right gradient; the other gradient styles spread from the center
-		/// outwards. Empty start or end colors take the back color; a middle color, if set, lies
-		/// half way.
+		/// Fills the polygon's area as the style's BackOptions say: the background of rc, clipped
+		/// to the polygon. Fewer than three points fill rc itself.
 		/// </summary>
-		private void FillGradient(Graphics g, GradientOptions gradient, Color backColor, int alpha, Rectangle rc)
+		public void DrawBackground(Graphics g, UiStyle style, Rectangle rc, Point[] points)
+		{
+			if (g == null || points == null || points.Length < 3)
+			{
+				DrawBackground(g, style, rc);
+				return;
+			}
+			GraphicsState state = g.Save();
+			try
+			{
+				using (GraphicsPath path = new GraphicsPath())
+				{
+					path.AddPolygon(points);
+					g.SetClip(path, CombineMode.Intersect);
+					Rectangle bounds = Rectangle.Round(path.GetBounds());
+					bounds.Inflate(1, 1);
+					DrawBackground(g, style, Rectangle.Union(rc, bounds));
+				}
+			}
+			finally
+			{
+				g.Restore(state);
+			}
+		}
+
+		/// <summary>
+		/// None draws a gradient along mode (left to right, or top to bottom); the other gradient
+		/// styles spread from the center outwards. Empty start or end colors take the back color; a
+		/// middle color, if set, lies half way.
+		/// </summary>
+		private void FillGradient(Graphics g, GradientOptions gradient, Color backColor, int alpha, Rectangle rc, LinearGradientMode mode)
 		{
 			Color start = WithAlpha(gradient.StartColor.IsEmpty ? backColor : gradient.StartColor, alpha);
 			Color end = WithAlpha(gradient.EndColor.IsEmpty ? backColor : gradient.EndColor, alpha);
@@ -108,7 +140,7 @@ namespace DataDynamics.Shared
 
 			if (gradient.Style == GradientStyle.None)
 			{
-				LinearGradientBrush brush = m_cache.GetLinearGradientBrush(start, end, rc, LinearGradientMode.Horizontal);
+				LinearGradientBrush brush = m_cache.GetLinearGradientBrush(start, end, rc, mode);
 				if (!middle.IsEmpty)
 					brush.InterpolationColors = CreateBlend(start, WithAlpha(middle, alpha), end);
 				g.FillRectangle(brush, rc);
@@ -174,6 +206,46 @@ namespace DataDynamics.Shared
 			DrawSide(g, rc, Borders.Bottom, style.BorderBottom);
 		}
 
+		/// <summary>
+		/// Draws the open outline through the points (no closing edge), each edge in the settings
+		/// of the side it lies on. An empty borders mask draws every edge; otherwise only the edges
+		/// on the named sides.
+		/// </summary>
+		public void DrawBorders(Graphics g, UiStyle style, Point[] points, Borders borders)
+		{
+			if (g == null || style == null || points == null || points.Length < 2)
+				return;
+
+			int left = int.MaxValue, top = int.MaxValue, right = int.MinValue, bottom = int.MinValue;
+			foreach (Point p in points)
+			{
+				left = Math.Min(left, p.X);
+				top = Math.Min(top, p.Y);
+				right = Math.Max(right, p.X);
+				bottom = Math.Max(bottom, p.Y);
+			}
+			for (int i = 0; i + 1 < points.Length; i++)
+			{
+				Point a = points[i];
+				Point b = points[i + 1];
+				Borders side;
+				if (Math.Abs(b.X - a.X) < Math.Abs(b.Y - a.Y))
+					side = (a.X + b.X <= left + right) ? Borders.Left : Borders.Right;
+				else
+					side = (a.Y + b.Y <= top + bottom) ? Borders.Top : Borders.Bottom;
+				if (borders != 0 && (borders & side) == 0)
+					continue;
+
+				BorderInfo border = side == Borders.Left ? style.BorderLeft : side == Borders.Top ? style.BorderTop :
+					side == Borders.Right ? style.BorderRight : style.BorderBottom;
+				if (border.Style == BorderStyle.None || border.Width <= 0)
+					continue;
+				Pen pen = m_cache.GetPen(BorderColor(border.Color), border.Width, DashOf(border.Style));
+				g.DrawLine(pen, a, b);
+				m_cache.ReleasePen(pen);
+			}
+		}
+
 		private void DrawSide(Graphics g, Rectangle rc, Borders side, BorderInfo border)
 		{
 			int width = border.Width;
@@ -221,12 +293,24 @@ namespace DataDynamics.Shared
 						FillBand(g, rc, side, width - line, line, color);
 					}
 					break;
+				case BorderStyle.Separator:
+					if (side == Borders.Bottom)
+						FillBand(g, rc, side, 0, width, color);
+					break;
+				case BorderStyle.Etched:
+					// A groove: the shaded line outside, the lit one inside.
+					FillBand(g, rc, side, 0, Math.Max(width / 2, 1), ControlPaint.Dark(color));
+					if (width > 1)
+						FillBand(g, rc, side, width / 2, width - width / 2, ControlPaint.LightLight(color));
+					break;
+				case BorderStyle.Inset:
 				case BorderStyle.ThreeDOutset:
 				case BorderStyle.ThreeDLightOutset:
 					// Raised: the left and top sides lit, the right and bottom sides shaded. The
-					// full outset has a brighter and a darker outer line.
-					bool lit = (side == Borders.Left || side == Borders.Top);
-					if (border.Style == BorderStyle.ThreeDOutset && width > 1)
+					// full outset has a brighter and a darker outer line. Inset is the full outset
+					// the other way round.
+					bool lit = (side == Borders.Left || side == Borders.Top) != (border.Style == BorderStyle.Inset);
+					if (border.Style != BorderStyle.ThreeDLightOutset && width > 1)
 					{
 						FillBand(g, rc, side, 0, 1, lit ? ControlPaint.LightLight(color) : ControlPaint.DarkDark(color));
 						FillBand(g, rc, side, 1, width - 1, lit ? ControlPaint.Light(color) : ControlPaint.Dark(color));
@@ -307,7 +391,43 @@ namespace DataDynamics.Shared
 			if (style.Image != null)
 				DrawImage(g, style.Image, content, style.ImageAlignment, ImageAlignment.CenterCenter);
 
-			if (text == null || text.Length == 0)
+			DrawText(g, style, content, text, false);
+		}
+
+		/// <summary>
+		/// Draws the style's foreground image inside the margins and borders of rc.
+		/// </summary>
+		public void DrawForeground(Graphics g, UiStyle style, Rectangle rc)
+		{
+			if (g == null || style == null || style.Image == null)
+				return;
+
+			Rectangle content = style.Info.GetContentRectangle(rc);
+			if (content.Width > 0 && content.Height > 0)
+				DrawImage(g, style.Image, content, style.ImageAlignment, ImageAlignment.CenterCenter);
+		}
+
+		/// <summary>
+		/// Draws the text alone, as DrawText does.
+		/// </summary>
+		public void DrawForeground(Graphics g, UiStyle style, Rectangle rc, string text, bool vertical)
+		{
+			DrawText(g, style, rc, text, vertical);
+		}
+
+		public void DrawText(Graphics g, UiStyle style, Rectangle rc, string text)
+		{
+			DrawText(g, style, rc, text, false);
+		}
+
+		/// <summary>
+		/// Draws the text in rc in the style's font, color and format, with no background;
+		/// vertical text runs top to bottom. Text needs a font: a style whose font data give none
+		/// raises DDException.
+		/// </summary>
+		public void DrawText(Graphics g, UiStyle style, Rectangle rc, string text, bool vertical)
+		{
+			if (g == null || style == null || text == null || text.Length == 0 || rc.Width <= 0 || rc.Height <= 0)
 				return;
 
 			FontRef fontRef = m_cache.GetFont(style.FontData);
@@ -329,9 +449,11 @@ namespace DataDynamics.Shared
 					sf.Trimming = format.TextTrimming;
 					if (format.WordWrap != WordWrapping.Enabled)
 						sf.FormatFlags |= StringFormatFlags.NoWrap;
+					if (vertical)
+						sf.FormatFlags |= StringFormatFlags.DirectionVertical;
 
 					SolidBrush brush = m_cache.GetSolidBrush(style.ForeColor.IsEmpty ? SystemColors.ControlText : style.ForeColor);
-					g.DrawString(text, fontRef.Font, brush, content, sf);
+					g.DrawString(text, fontRef.Font, brush, rc, sf);
 					m_cache.ReleaseSolidBrush(brush);
 				}
 			}

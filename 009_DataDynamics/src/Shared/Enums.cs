@@ -89,7 +89,13 @@ namespace DataDynamics.Shared
 		Dotted				= 3,
 		Double				= 4,
 		ThreeDOutset		= 5,
-		ThreeDLightOutset	= 6
+		ThreeDLightOutset	= 6,
+		Inset				= 7,	// sunken: the left and top sides shaded, the right and bottom lit
+		Etched				= 8,	// a groove: a shaded line, then a lit one
+		Separator			= 9,	// a line on the bottom side only
+		// The same styles under the names the control libraries use.
+		Single = Solid, Custom = Solid, HasinBorders = Solid,
+		Outset = ThreeDOutset, Raised = ThreeDOutset, ThreeDSimple = ThreeDLightOutset, InsetDouble = Inset
 	}
 
 	/// <summary>
@@ -127,7 +133,10 @@ namespace DataDynamics.Shared
 		Solid		= 1,
 		Hatched		= 2,
 		Gradient	= 3,
-		Custom		= 4
+		Custom		= 4,
+		GradientVertical	= 5,	// a top-to-bottom gradient
+		// The same fills under the names the control libraries use.
+		Default = Solid, False = Solid, HorizontalGradient = Gradient, Image = None
 	}
 
 	/// <summary>
@@ -203,7 +212,10 @@ namespace DataDynamics.Shared
 	public enum WordWrapping
 	{
 		Disabled	= 0,
-		Enabled		= 1
+		Enabled		= 1,
+		// The same settings under the names the control libraries use.
+		None = Disabled, Default = Disabled, False = Disabled, NoWrap = Disabled, Truncate = Disabled, Clip = Disabled,
+		True = Enabled, Wrap = Enabled, WordBreak = Enabled, EmergencyBreak = Enabled
 	}
 
 	/// <summary>
@@ -219,7 +231,21 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public enum UiFlatStyle
 	{
-		System	= 0
+		System	= 0,	// the look of the style manager, else the themed look where themes are supported
+		Flat		= 1,
+		Popup		= 2,
+		Standard	= 3,
+		Office2003	= 4,
+		Themer		= 5,	// the system's visual styles (XP themes)
+		VisualStudio	= 6,
+		Office2007	= 7,
+		Outlook		= 8,
+		Flat2000	= 9,
+		Stanza		= 10,
+		Custom		= 11,
+		// The same looks under the names the control libraries use.
+		FromManager = System, Default = System, Disable = System, Table = System,
+		WindowsXP = Themer, XP = Themer
 	}
 
 	/// <summary>
@@ -279,6 +305,7 @@ namespace DataDynamics.InternalClasses
 	/// </summary>
 	public enum ProductType
 	{
-		SharpUI	= 0
+		SharpUI	= 0,
+		DataDynamics_ActiveReports	= 1
 	}
 }

@@ -891,6 +891,23 @@ namespace DataDynamics.Shared
 	#endregion
 	public sealed class UiStylesTypeConverter : ExpandableObjectConverter
 	{
+		/// <summary>
+		/// The ClassName attribute of the XML's root element (as a style collection writes it), or
+		/// null when there is none.
+		/// </summary>
+		public static string GetClassNameFromXml(string xml)
+		{
+			if (xml == null || xml.Length == 0)
+				return null;
+			using (System.Xml.XmlTextReader reader = new System.Xml.XmlTextReader(new System.IO.StringReader(xml)))
+			{
+				reader.DtdProcessing = System.Xml.DtdProcessing.Prohibit;
+				reader.XmlResolver = null;
+				reader.MoveToContent();
+				return reader.GetAttribute("ClassName");
+			}
+		}
+
 		#region UiStylesTypeConverter Overrides
 
 		#region Conversion from a specified type
