@@ -6180,41 +6180,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 		
-		#region the names the band layout manager, the drag capture and the designer use
-		internal void RefreshLayout()
-		{
-			RefreshDockLayout();
-		}
-
-		internal void enu()
-		{
-			RefreshDockLayout();
-		}
-
-		internal void epb(Point ptMouse, Pane pane)
-		{
-			HandlePaneMouseMove(ptMouse, pane);
-		}
-
-		/// <summary>
-		/// The control the EzMdi documents are laid out in: the client pane.
-		/// </summary>
-		internal Control EzMdiContainer
-		{
-			get { return paneLayout == null ? null : paneLayout.Panes.FindPaneByIdentity(0); }
-		}
-
-		/// <summary>
-		/// Lays the panes and channels out and repaints them, after the designer removed a tool
-		/// window.
-		/// </summary>
-		internal void GenerateDockControlImages()
-		{
-			RefreshPaneLayout();
-			InvalidateChannels();
-		}
-		#endregion
-
 		private class WindowTitleComparer : IComparer
 		{
 			int IComparer.Compare(Object x, Object y)

@@ -251,13 +251,6 @@ namespace DataDynamics.SharpUI.Toolbars {
             InnerList.Remove(value);
             InnerList.Add(value);
         }
-
-        /// <summary>
-        /// The name PaneCollection.MovePaneToFront calls MoveToEnd by.
-        /// </summary>
-        internal void exz(ToolWindow value) {
-            MoveToEnd(value);
-        }
         #endregion
     }
     #endregion
