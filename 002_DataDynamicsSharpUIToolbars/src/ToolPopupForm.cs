@@ -78,7 +78,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
             // The shadow windows belong to the manager and are shared by popups, so only their
             // entries in the list are removed, never the windows themselves.
-            if (this.m_uiToolbarManager != null)
+            if (disposing && this.m_uiToolbarManager != null)
             {
 				if (this.m_uiToolbarManager.OwnedPopupForms.Contains(this.m_uiToolbarManager.ToolShadowRight))
 					this.m_uiToolbarManager.OwnedPopupForms.Remove(this.m_uiToolbarManager.ToolShadowRight);

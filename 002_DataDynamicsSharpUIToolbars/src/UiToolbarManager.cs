@@ -4779,7 +4779,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// quickly.
 			if(BandDockManager != null && autoRedraw)
 			{
-				BandDockManager.ResetNavigation();
+				BandDockManager.RefreshLayout();
 				this.RefreshDockLayout();
 
 				// rebuild popup forms
@@ -5878,7 +5878,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		protected override void Dispose( bool disposing )
 		{
 			// In the designer, disposal is left to the design host, and a second call is a no-op.
-			if(disposed || DesignTimeMode)
+			// The finalizer (disposing false) leaves the bands and forms, which it may not touch.
+			if(disposed || DesignTimeMode || !disposing)
 				return;
 
 			disposed = true;

@@ -55,6 +55,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					returnValue = false;
 				}
+				catch (DllNotFoundException)
+				{
+					// No theme library (uxtheme) on this system: the bars draw unthemed.
+					returnValue = false;
+				}
 			}
 			if (returnValue)
 			{
