@@ -1301,7 +1301,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			while (!slVictim.IsEmpty())
 			{
 				int iCount, i, s;
-				if (slVictim.Orientation == ToolRowMode.Vertical)
+				if (slVictim.Orientation == ToolRowMode.SplitHorizontal)
 				{
 					// The pane is on the first (left) side of a vertical split, so the panes on
 					// the second side grow left to take over its X, width and percent, and inherit
@@ -1534,7 +1534,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (int iSplit = 0; iSplit < iSplitCount; iSplit++)
 			{
 				slTemp = splitLayout.GetAt(iSplit);
-				if (slTemp.IsEmpty() || (slTemp.Orientation == ToolRowMode.Vertical) ||
+				if (slTemp.IsEmpty() || (slTemp.Orientation == ToolRowMode.SplitHorizontal) ||
 					(0 == slTemp.SecondPanes.Count))
 				{
 					continue;
@@ -1891,7 +1891,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (int iSplit = 0; iSplit < iSplitCount; iSplit++)
 			{
 				slTemp = splitLayout.GetAt(iSplit);
-				if (slTemp.IsEmpty() || (slTemp.Orientation == ToolRowMode.Vertical) ||
+				if (slTemp.IsEmpty() || (slTemp.Orientation == ToolRowMode.SplitHorizontal) ||
 					(0 == slTemp.FirstPanes.Count))
 				{
 					continue;
@@ -2160,7 +2160,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (int iSplit = 0; iSplit < iSplitCount; iSplit++)
 			{
 				slTemp = splitLayout.GetAt(iSplit);
-				if (slTemp.IsEmpty() || (ToolRowMode.Horizontal == slTemp.Orientation) ||
+				if (slTemp.IsEmpty() || (ToolRowMode.SplitVertical == slTemp.Orientation) ||
 					(0 == slTemp.FirstPanes.Count))
 				{
 					continue;
@@ -2427,7 +2427,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (int iSplit = 0; iSplit < iSplitCount; iSplit++)
 			{
 				slTemp = splitLayout.GetAt(iSplit);
-				if (slTemp.IsEmpty() || ToolRowMode.Horizontal == slTemp.Orientation ||
+				if (slTemp.IsEmpty() || ToolRowMode.SplitVertical == slTemp.Orientation ||
 					0 == slTemp.SecondPanes.Count)
 				{
 					continue;

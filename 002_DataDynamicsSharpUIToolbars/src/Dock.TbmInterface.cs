@@ -41,12 +41,16 @@ namespace DataDynamics.SharpUI.Toolbars
 		System.Windows.Forms.Cursor GetDragCursor(System.Windows.Forms.DragDropEffects dde);
 	}
 
+	/// <summary>
+	/// Where a band sits. Top, Right, Bottom and Left are also the indices of their docks in the
+	/// band layout manager, which creates them in that order.
+	/// </summary>
 	public enum DockAreaTypes
 	{
-		Floating,
 		Top,
+		Right,
 		Bottom,
 		Left,
-		Right
+		Floating
 	}
 }

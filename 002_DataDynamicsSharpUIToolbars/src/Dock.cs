@@ -1202,6 +1202,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				// repaint.
 				if (toolbarManager != null && toolbarManager.ToolbarStyle==ToolbarStyles.Office2003)
 					this.Invalidate();
+				// The thickness follows the rows. A size the window system sets (Mono gives a dock
+				// the size its window was made with when it is shown) is put right at once.
+				if (bandDockManager != null && Visible)
+					UpdateDockSize(false);
 			}
 		}
 

@@ -361,14 +361,14 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// A control added to the pane by hand (in the designer) gets a tool window of its own. The
-		/// hosted controls of the tool windows are added while this handler is detached.
+		/// A control dropped on the pane in the designer gets a tool window of its own; the hosted
+		/// controls of tool windows are not.
 		/// </summary>
 		internal void OnControlAdded(object sender, ControlEventArgs e)
 		{
-			if (e.Control is Pane || UiToolbarManager == null)
+			if (e.Control is Pane || UiToolbarManager == null || !UiToolbarManager.DesignTimeMode)
 				return;
-			foreach (ToolWindow tw in toolWindows)
+			foreach (ToolWindow tw in UiToolbarManager.ToolWindows)
 			{
 				if (tw.HostedControl == e.Control)
 					return;
@@ -457,7 +457,6 @@ namespace DataDynamics.SharpUI.Toolbars
 				Parent = paneManager.HostControl;
 				Visible = true;
 				RefreshDockedState();
-				paneManager.RefreshDockLayout();
 			}
 		}
 
@@ -556,7 +555,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			Visible = true;
 			RecalcLayout();
 			floatToolWindow.Show();
-			paneManager.RefreshDockLayout();
+			paneManager.RefreshPaneLayout();
 		}
 
 		public Point FloatLocation
@@ -839,14 +838,32 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			get
 			{
-				if (paneManager == null || paneManager.HostControl == null)
-					return Size.Empty;
-				if (Parent != null && Parent != paneManager.HostControl)
-					return Size.Empty;
-				if (paneState == PaneStates.Floating || paneState == PaneStates.AutoHidden || paneState == PaneStates.AutoVisible)
-					return Size.Empty;
-				return paneManager.ClientOffset;
+				return OnHost ? paneManager.ClientOffset : Size.Empty;
 			}
+		}
+
+		/// <summary>
+		/// Whether the pane is laid out in the dock area of the host: the client pane, and the
+		/// panes that are (or are being) docked. A pane docked from its floating window is placed
+		/// before it moves to the host.
+		/// </summary>
+		private bool OnHost
+		{
+			get
+			{
+				if (paneManager == null || paneManager.HostControl == null)
+					return false;
+				if (this is TabbedPane && Parent is Pane)
+					return false;
+				return identity == 0 || paneState == PaneStates.Docked || paneState == PaneStates.Normal || paneState == PaneStates.Dragging || paneState == PaneStates.VisibleDragging;
+			}
+		}
+
+		protected override void OnParentChanged(EventArgs e)
+		{
+			base.OnParentChanged(e);
+			if (OnHost && Parent == paneManager.HostControl)
+				Rect = rect;
 		}
 
 		protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
@@ -856,12 +873,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			rect = new Rectangle(Left - offset.Width, Top - offset.Height, Width, Height);
 		}
 
-		/// <summary>Puts the control where its dock rectangle says, after the dock offset moved.</summary>
-		internal void ApplyRect()
+		/// <summary>
+		/// Puts the control where its dock rectangle says, for the dock area's new offset in the
+		/// host; panes off the host keep their place.
+		/// </summary>
+		internal void ApplyRect(Size newOffset)
 		{
-			Size offset = DockOffset;
+			if (!OnHost)
+				return;
 			Rectangle r = rect;
-			Bounds = new Rectangle(r.Left + offset.Width, r.Top + offset.Height, r.Width, r.Height);
+			Bounds = new Rectangle(r.Left + newOffset.Width, r.Top + newOffset.Height, r.Width, r.Height);
+			rect = r;
 		}
 
 		/// <summary>The pane's rectangle in dock coordinates (the split layout's).</summary>

@@ -679,6 +679,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			leftDockingPanel.AccessibleRole = AccessibleRole.Default;
 			leftDockingPanel.AccessibleName = "";
 
+			// The panes are laid out inside the band docks and draw with their images, so the
+			// docks exist before the first pane does.
+			toolbarManager.EnsureDockAreas();
 			toolbarManager.RefreshDockLayout();
 
 			activePane = null;
@@ -1318,6 +1321,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			
 			dockStickers.Clear();
+			Size oldOffset = ClientOffset;
 			Size objOldSz,objNewSz;
 			Point pOldLoc;
 			if(dockBounds.IsEmpty)
@@ -1405,6 +1409,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			Size OldPanelSize = channelOffset;
 			channelOffset.Width              = left;
 			channelOffset.Height             = top;
+
+			// The panes keep their place in dock coordinates: when the band docks or the channels
+			// moved the dock area, the panes move with it.
+			if(oldOffset != new Size(left + clientAreaBounds.Left, top + clientAreaBounds.Top) && toolbarManager.Panes != null)
+			{
+				foreach(Pane pane in toolbarManager.Panes)
+					pane.ApplyRect(new Size(left + clientAreaBounds.Left, top + clientAreaBounds.Top));
+			}
 
 			if(liveLayout)
 			{
@@ -6238,6 +6250,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			if(Layout != null)
 			{
+				// The layout is torn down, not laid out again, while the panes go.
+				toolbarManager.SuspendLayout();
 				// Panes are disposed from last to first because disposal may remove them from the
 				// layout.
 				for(int i = Layout.PaneCount - 1; i >= 0; i--)
