@@ -329,8 +329,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Takes a tool window out of the pane; the next one is selected when it was the selected
-		/// one. The pane itself stays where it is, even when empty.
+		/// Takes a tool window out of the pane's list (the tool window still names the pane until
+		/// it is given another); the next one is selected when it was the selected one. A pane
+		/// left empty leaves the layout.
 		/// </summary>
 		internal void RemoveToolWindow(ToolWindow tw)
 		{
@@ -339,8 +340,6 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			bool wasSelected = index == SelectedIndex;
 			toolWindows.Remove(tw);
-			if (tw.Pane == this)
-				tw.PaneInternal = null;
 			if (toolWindows.Count == 0)
 			{
 				selectedIndex = -1;
@@ -1082,6 +1081,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		internal Rectangle TabArea { get { return tabAreaBounds; } }
 		internal Rectangle HideButtonBounds { get { return hideButtonBounds; } }
+		internal Rectangle PinButtonBounds { get { return pinButtonBounds; } }
 		internal Rectangle MenuButtonBounds { get { return menuButtonBounds; } }
 		internal Rectangle ExpandButtonBounds { get { return expandButtonBounds; } }
 		internal Rectangle CollapseButtonBounds { get { return collapseButtonBounds; } }

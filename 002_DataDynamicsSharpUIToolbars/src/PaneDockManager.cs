@@ -4880,7 +4880,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			}
 
-			if(buttonPressed && (Control.MouseButtons & MouseButtons.Left) == MouseButtons.Left)
+			if(buttonPressed)
 			{
 				Size drag = SystemInformation.DragSize;
 				Pane.HitTestValues htvDown = pane.GetToolWindowHitTest(pane.PointToScreen(dragStartPoint));
@@ -4908,6 +4908,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						NotifyPanesChanging();
 						pane.SaveDockPosition();
 						paneLayout.RemovePaneFromSplits(pane);
+						pane.PaneState = PaneStates.Dragging;
 						pane.Visible = false;
 						if(pane == ActivePane)
 							ActivePane = null;

@@ -1,0 +1,307 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Windows.Forms;
+using DataDynamics.SharpUI.Toolbars;
+using Xunit;
+
+namespace DataDynamics.SharpUI.Toolbars.Tests
+{
+	/// <summary>
+	/// Tool windows on a form: docked to its edges, tabbed, floated and docked back, auto-hidden
+	/// and slid out, resized by their splitters, closed and shown again, dragged over the dock
+	/// arrows, and their layout saved and loaded. The mouse goes to the pane dock manager as the
+	/// panes hand it on.
+	/// </summary>
+	public class DockingTests : IDisposable
+	{
+		private readonly Form form = new Form();
+		private readonly UiToolbarManager manager = new UiToolbarManager();
+
+		public DockingTests()
+		{
+			form.FormBorderStyle = FormBorderStyle.None;
+			form.ClientSize = new Size(600, 400);
+			manager.SuspendLayout();
+			manager.Parent = form;
+		}
+
+		public void Dispose()
+		{
+			form.Dispose();
+		}
+
+		private ToolWindow Window(string name)
+		{
+			ToolWindow window = new ToolWindow();
+			window.Name = name;
+			window.Text = name;
+			manager.ToolWindows.Add(window);
+			window.HostedControl = new TextBox();
+			return window;
+		}
+
+		private PaneDockManager Docking
+		{
+			get { return manager.PaneManager; }
+		}
+
+		/// <summary>Shows the form and lays the panes out as the form's layout does.</summary>
+		private void Show()
+		{
+			manager.ResumeLayout(true);
+			form.Show();
+			LayOut();
+		}
+
+		private void LayOut()
+		{
+			Docking.RefreshDockLayout();
+			Application.DoEvents();
+		}
+
+		/// <summary>The area the panes dock in, in the form's client coordinates.</summary>
+		private Rectangle DockArea
+		{
+			get { return new Rectangle(new Point(Docking.ClientOffset), Docking.DockBounds.Size); }
+		}
+
+		private Pane ClientPane
+		{
+			get { return manager.Panes.FindPaneByIdentity(0); }
+		}
+
+		private static Point Center(Rectangle area)
+		{
+			return new Point(area.Left + area.Width / 2, area.Top + area.Height / 2);
+		}
+
+		private void Click(Pane pane, Point point)
+		{
+			Docking.HandlePaneMouseDown(point, pane, true);
+			Docking.HandlePaneMouseUp(point, pane, true);
+			Application.DoEvents();
+		}
+
+		[Fact]
+		public void DockedWindowsSitOnTheirEdges()
+		{
+			ToolWindow left = Window("left"), right = Window("right"), top = Window("top"), bottom = Window("bottom");
+			left.Dock(DockDirections.Left, Edges.Left);
+			right.Dock(DockDirections.Right, Edges.Right);
+			top.Dock(DockDirections.Top, Edges.Top);
+			bottom.Dock(DockDirections.Bottom, Edges.Bottom);
+			Show();
+
+			Rectangle area = DockArea;
+			Rectangle l = left.ToolWindowContainer.Bounds, r = right.ToolWindowContainer.Bounds;
+			Rectangle t = top.ToolWindowContainer.Bounds, b = bottom.ToolWindowContainer.Bounds;
+			Assert.Equal(new Rectangle(area.Left, area.Top, left.DockedSize.Width, area.Height), l);
+			Assert.Equal(new Rectangle(area.Right - right.DockedSize.Width, area.Top, right.DockedSize.Width, area.Height), r);
+			Assert.Equal(new Rectangle(l.Right, area.Top, r.Left - l.Right, top.DockedSize.Height), t);
+			Assert.Equal(new Rectangle(l.Right, area.Bottom - bottom.DockedSize.Height, r.Left - l.Right, bottom.DockedSize.Height), b);
+			Assert.Equal(Rectangle.FromLTRB(l.Right, t.Bottom, r.Left, b.Top), ClientPane.Bounds);
+			Assert.Same(form, left.ToolWindowContainer.Parent);
+			Assert.Equal(PinAreaTypes.Left, left.PinArea);
+		}
+
+		[Fact]
+		public void WindowsDockedAsTabsShareOnePaneAndTheClickedTabShows()
+		{
+			ToolWindow first = Window("first"), second = Window("second");
+			first.Dock(DockDirections.Left, Edges.Left);
+			second.Dock(DockDirections.Left, first, Edges.Right, true);
+			Show();
+
+			Pane pane = first.ToolWindowContainer;
+			Assert.Same(pane, second.ToolWindowContainer);
+			Assert.Equal(new ToolWindow[] { first, second }, new ToolWindow[] { pane.ToolWindows[0], pane.ToolWindows[1] });
+			Assert.Same(second, pane.SelectedToolWindow);
+
+			Click(pane, Center(first.TabArea));
+			Assert.Same(first, pane.SelectedToolWindow);
+			Assert.True(first.HostedControl.Visible);
+			Assert.False(second.HostedControl.Visible);
+		}
+
+		[Fact]
+		public void FloatedWindowDocksBackOnItsEdge()
+		{
+			ToolWindow left = Window("left"), right = Window("right");
+			left.Dock(DockDirections.Left, Edges.Left);
+			right.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Pane pane = right.ToolWindowContainer;
+			Point title = new Point(pane.Width / 2, 8);
+
+			// A double click on the title floats the pane; the client pane takes its place.
+			Click(pane, title);
+			Click(pane, title);
+			Assert.True(right.Floating);
+			Assert.IsType<FloatingPaneForm>(pane.Parent);
+			Assert.True(pane.Parent.Visible);
+			Assert.Equal(DockArea.Right, ClientPane.Bounds.Right);
+
+			right.Floating = false;
+			LayOut();
+			Pane docked = right.ToolWindowContainer;
+			Assert.False(right.Floating);
+			Assert.Same(form, docked.Parent);
+			Assert.Equal(DockArea.Right, docked.Bounds.Right);
+			Assert.Equal(docked.Bounds.Left, ClientPane.Bounds.Right);
+		}
+
+		[Fact]
+		public void AutoHiddenWindowSlidesOutAndIsPinnedBack()
+		{
+			ToolWindow right = Window("right");
+			right.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Pane pane = right.ToolWindowContainer;
+
+			// The pin button moves the pane into the right channel, which takes a strip of the
+			// form; the client pane takes the pane's place. The pane stays slid out while active.
+			Click(pane, Center(pane.PinButtonBounds));
+			Assert.False(pane.Pinned);
+			Assert.True(pane.Channel.PinnedPanes.ContainsPane(pane));
+			Assert.Equal(PaneStates.AutoVisible, pane.PaneState);
+			Assert.Equal(DockArea.Right, ClientPane.Bounds.Right);
+			Assert.Equal(pane.Channel.Left, DockArea.Right);
+			Assert.True(pane.Channel.Width > 0);
+
+			right.Slide(SlideDirections.In, false);
+			Assert.Equal(PaneStates.AutoHidden, pane.PaneState);
+			Assert.False(pane.Visible);
+
+			right.Slide(SlideDirections.Out, true);
+			Assert.Equal(PaneStates.AutoVisible, pane.PaneState);
+			Assert.True(pane.Visible);
+			Assert.Equal(pane.Channel.Left, pane.Bounds.Right);
+
+			pane.Pinned = true;
+			LayOut();
+			Assert.Equal(PaneStates.Docked, pane.PaneState);
+			Assert.True(pane.Visible);
+			Assert.Equal(DockArea.Right, pane.Bounds.Right);
+		}
+
+		[Fact]
+		public void DraggedSplitterResizesThePanesOnBothSides()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			Pane pane = left.ToolWindowContainer;
+
+			// The splitter lies across the border of the two panes; its new place is where it is let go.
+			Point grip = new Point(pane.Width - 1, pane.Height / 2);
+			Docking.HandlePaneMouseDown(grip, pane, true);
+			Docking.HandlePaneMouseMove(new Point(grip.X + 60, grip.Y), pane);
+			Docking.HandlePaneMouseUp(new Point(grip.X + 60, grip.Y), pane, true);
+
+			Assert.Equal(grip.X + 60, pane.Width);
+			Assert.Equal(pane.Right, ClientPane.Left);
+			Assert.Equal(DockArea.Right, ClientPane.Right);
+		}
+
+		[Fact]
+		public void ClosedWindowIsShownAgainWhereItWas()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			Pane pane = left.ToolWindowContainer;
+
+			Click(pane, Center(pane.HideButtonBounds));
+			Assert.False(left.Visible);
+			Assert.Null(left.ToolWindowContainer);
+			Assert.Equal(DockArea.Left, ClientPane.Left);
+
+			left.Visible = true;
+			LayOut();
+			Assert.NotNull(left.ToolWindowContainer);
+			Assert.Equal(new Rectangle(DockArea.Left, DockArea.Top, left.DockedSize.Width, DockArea.Height), left.ToolWindowContainer.Bounds);
+		}
+
+		/// <summary>
+		/// Dragging a pane by its title shows an arrow at each edge of the dock area and a compass
+		/// over the pane under the pointer; dropping it on an arrow docks it to that edge, unless
+		/// the pane may not dock there: then it floats.
+		/// </summary>
+		[Fact]
+		public void DraggedPaneShowsTheDockArrowsAndDocksToTheOneDroppedOn()
+		{
+			ToolWindow left = Window("left"), right = Window("right"), bottom = Window("bottom");
+			left.Dock(DockDirections.Left, Edges.Left);
+			right.Dock(DockDirections.Right, Edges.Right);
+			bottom.Dock(DockDirections.Bottom, Edges.Bottom);
+			bottom.AllowDockLeft = false;
+			Show();
+
+			Pane pane = right.ToolWindowContainer;
+			Point title = new Point(pane.Width / 2, 8);
+			Docking.HandlePaneMouseDown(title, pane, true);
+			Docking.HandlePaneMouseMove(pane.PointToClient(form.PointToScreen(Center(ClientPane.Bounds))), pane);
+			Assert.Equal(PaneStates.Dragging, pane.PaneState);
+			Assert.Equal(5, Docking.dockStickers.Count);
+			Assert.Same(ClientPane, ((DockArrow)Docking.dockStickers[4]).Pane);
+			DropOn(ToolItemKind.LeftSticker, pane);
+			Assert.Equal(DockArea.Left, right.ToolWindowContainer.Left);
+			Assert.Equal(PinAreaTypes.Left, right.PinArea);
+			Assert.Equal(DockArea.Right, ClientPane.Right);
+
+			pane = bottom.ToolWindowContainer;
+			Docking.HandlePaneMouseDown(title, pane, true);
+			Docking.HandlePaneMouseMove(new Point(title.X - 40, title.Y - 40), pane);
+			DropOn(ToolItemKind.LeftSticker, pane);
+			Assert.True(bottom.Floating);
+		}
+
+		/// <summary>Moves the dragged pane onto the arrow at one edge and lets it go there.</summary>
+		private void DropOn(ToolItemKind side, Pane pane)
+		{
+			Point point = pane.PointToClient(Center(EdgeArrow(side).Area));
+			Docking.HandlePaneMouseMove(point, pane);
+			Assert.True(EdgeArrow(side).Active);
+			Docking.HandlePaneMouseUp(point, pane, true);
+			Application.DoEvents();
+		}
+
+		private DockArrow EdgeArrow(ToolItemKind side)
+		{
+			foreach (DockArrow sticker in Docking.dockStickers)
+			{
+				if (sticker.Pane == null && sticker.Side == side)
+					return sticker;
+			}
+			return null;
+		}
+
+		[Theory]
+		[InlineData(FileFormat.Xml)]
+		[InlineData(FileFormat.Binary)]
+		public void SavedLayoutLoadsBackTheSame(FileFormat format)
+		{
+			ToolWindow left = Window("left"), tab = Window("tab"), right = Window("right");
+			left.Dock(DockDirections.Left, Edges.Left);
+			tab.Dock(DockDirections.Left, left, Edges.Right, true);
+			right.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			int leftWidth = left.ToolWindowContainer.Width, rightWidth = right.ToolWindowContainer.Width;
+			MemoryStream saved = new MemoryStream();
+			manager.SaveLayout(saved, format);
+
+			right.Floating = true;
+			left.Visible = false;
+			saved.Position = 0;
+			manager.LoadLayout(saved, format);
+			LayOut();
+
+			Assert.Same(left.ToolWindowContainer, tab.ToolWindowContainer);
+			Assert.Same(tab, left.ToolWindowContainer.SelectedToolWindow);
+			Assert.Equal(new Rectangle(DockArea.Left, DockArea.Top, leftWidth, DockArea.Height), left.ToolWindowContainer.Bounds);
+			Assert.False(right.Floating);
+			Assert.Equal(new Rectangle(DockArea.Right - rightWidth, DockArea.Top, rightWidth, DockArea.Height), right.ToolWindowContainer.Bounds);
+		}
+	}
+}
