@@ -379,7 +379,7 @@ namespace DataDynamics.SharpUI.Panels
             {
                 if (null != sm && sm.FlatStyle != UiFlatStyle.System)
                 {
-                    if (supportsThemes || sm.FlatStyle != UiFlatStyle.Themer)
+                    if (supportsThemes || sm.FlatStyle != UiFlatStyle.WindowsXP)
                         return sm.FlatStyle;
                     else
                     {
@@ -389,14 +389,14 @@ namespace DataDynamics.SharpUI.Panels
                 else
                 {
                     if (supportsThemes)
-                        return UiFlatStyle.Themer;
+                        return UiFlatStyle.WindowsXP;
                     else
                     {
                         return UiFlatStyle.Flat;
                     }
                 }
             }
-            else if (fs == UiFlatStyle.Themer)
+            else if (fs == UiFlatStyle.WindowsXP)
             {
                 if (!supportsThemes)
                 {

@@ -129,7 +129,7 @@ namespace DataDynamics.SharpUI.Panels
 			set { flatStyle = value; }
 		}
 
-		UiFlatStyle flatStyle = UiFlatStyle.Table;
+		UiFlatStyle flatStyle = UiFlatStyle.System;
 		bool expandHovers = true;
 		bool labelEdits = false;
 		AnimationType animation;

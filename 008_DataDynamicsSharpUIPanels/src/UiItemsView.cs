@@ -77,7 +77,7 @@ namespace DataDynamics.SharpUI.Panels
 
 		ImagePosition		fImagePosition		= ImagePosition.Near;
 		
-		UiFlatStyle			fFlatStyle			= UiFlatStyle.Disable;
+		UiFlatStyle			fFlatStyle			= UiFlatStyle.System;
 
 		#region Draggin/Dropping Variables
 
@@ -252,12 +252,12 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			get
 			{
-				// System and Standard flat styles always report Control.DefaultFont, whatever font
+				// WindowsXP and Standard flat styles always report Control.DefaultFont, whatever font
 				// was set.
 				UiFlatStyle style = LicenseChecker.ResolveFlatStyle(fStyleManager,fFlatStyle,bXPThemeSupported);
-				if ( (UiFlatStyle.System == style) || (UiFlatStyle.Standard == style) )
+				if ( (UiFlatStyle.WindowsXP == style) || (UiFlatStyle.Standard == style) )
 				{
-					// When the FlatStyle is System or Standard, the
+					// When the FlatStyle is WindowsXP or Standard, the
 					// Control.DefaultFont is used.
 					if(!base.Font.Equals(Control.DefaultFont))
 						return Control.DefaultFont;
@@ -581,7 +581,7 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			// A control with an explicit FlatStyle ignores the manager's flat style; only Disable
 			// follows it.
-			if(fFlatStyle==UiFlatStyle.Disable)
+			if(fFlatStyle==UiFlatStyle.System)
 			{
 				CreateStyleControls();
 				RefreshLayout(true);
@@ -639,7 +639,7 @@ namespace DataDynamics.SharpUI.Panels
 
 			UiFlatStyle style = fFlatStyle;
 
-			if(style==UiFlatStyle.Disable)
+			if(style==UiFlatStyle.System)
 				style = LicenseChecker.ResolveFlatStyle(fStyleManager,fFlatStyle,bXPThemeSupported);
 
 			switch(style)
@@ -648,9 +648,9 @@ namespace DataDynamics.SharpUI.Panels
 				fStyleControl = new PlainItemsPanel( this );
 				break;
 
-			// Without XP themes, System falls back to the Modern painter, which, like Standard,
+			// Without XP themes, WindowsXP falls back to the Modern painter, which, like Standard,
 			// forces ItemHighlight to None.
-			case UiFlatStyle.System:
+			case UiFlatStyle.WindowsXP:
 				if(bXPThemeSupported)
 					fStyleControl = new ExplorerBarItemsPanel(this);
 				else
@@ -706,7 +706,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected bool IsFlatStyleOverridden()
 		{
-			return !(fFlatStyle==UiFlatStyle.Disable);
+			return !(fFlatStyle==UiFlatStyle.System);
 		}
 
 		/// <summary>
@@ -714,7 +714,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected void ResetFlatStyle()
 		{
-			fFlatStyle=UiFlatStyle.Disable;
+			fFlatStyle=UiFlatStyle.System;
 			CreateStyleControls();
 			RefreshLayout(true);
 		}
@@ -1749,9 +1749,9 @@ namespace DataDynamics.SharpUI.Panels
 
 				UiFlatStyle style=LicenseChecker.ResolveFlatStyle(fStyleManager,fFlatStyle,bXPThemeSupported);
 
-				// System flat style uses a plain rectangular region. Other styles clip the control
+				// WindowsXP flat style uses a plain rectangular region. Other styles clip the control
 				// to a rounded region built from the background style.
-				if(UiFlatStyle.System==style)
+				if(UiFlatStyle.WindowsXP==style)
 				{
 					Region = new Region (ClientRectangle);
 				}

@@ -181,7 +181,7 @@ namespace DataDynamics.SharpUI.Panels
 
         private void OnFlatStyleChanged(object sender, EventArgs e)
         {
-            if (FlatStyle == UiFlatStyle.Default)
+            if (FlatStyle == UiFlatStyle.System)
             {
                 CreateFlatStyle();
                 Relayout(true);
@@ -551,7 +551,7 @@ namespace DataDynamics.SharpUI.Panels
                 case UiFlatStyle.Office2003: 
                     m_flatStyle = new ListBarBasicRenderer(this); 
                     break;
-                case UiFlatStyle.XP: 
+                case UiFlatStyle.WindowsXP: 
                     m_flatStyle = new ThemedListBarRenderer(this); 
                     break;
                 case UiFlatStyle.Standard: 
@@ -769,12 +769,12 @@ namespace DataDynamics.SharpUI.Panels
 
 		protected bool IsStandardFlatStyle()
 		{
-			return (FlatStyle != UiFlatStyle.Default);
+			return (FlatStyle != UiFlatStyle.System);
 		}
 
 		protected void ApplyOwnerDrawnStyle()
 		{
-            base.FlatStyle = UiFlatStyle.Default;
+            base.FlatStyle = UiFlatStyle.System;
 			CreateFlatStyle();
 			Relayout(true);
 		}
@@ -1758,7 +1758,7 @@ namespace DataDynamics.SharpUI.Panels
 				// for the XP renderer and rounded from the background style otherwise. The
 				// selected style object is disposed once the region exists.
 				UiStyle backStyle = TabPainter.SelectStyle(m_styles.BackgroundStyle, DrawState2.Normal);
-				if (LicenseChecker.ResolveFlatStyle(StyleManager, FlatStyle, m_xp) == UiFlatStyle.XP)
+				if (LicenseChecker.ResolveFlatStyle(StyleManager, FlatStyle, m_xp) == UiFlatStyle.WindowsXP)
 				{
 					Region = new Region(ClientRectangle);
 				}

@@ -15,7 +15,7 @@ namespace DataDynamics.SharpUI.Panels
 	/// </summary>
 	[Serializable]
 	[ToolboxItem(false)]
-	[Designer("DataDynamics.SharpUI.Panels.Design.UiPanelDesigner")]
+	[Designer(typeof(UiPanelDesigner))]
 	[DefaultProperty("Caption")]
 	[DefaultEvent("ButtonClicked")]
 	[ToolboxBitmap(typeof(UiPanel), "Res.UiPanel.ico")]

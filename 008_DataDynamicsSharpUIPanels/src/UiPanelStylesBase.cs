@@ -98,7 +98,6 @@ namespace DataDynamics.SharpUI.Panels
 					style.NameChanged += new UiStyleNameChangeEventHandler(OnStyleNameChanged);
 				}
 			}
-			ConnectToStyleManager(styleManager);
 			if (StylesCreated != null)
 			{
 				StylesCreated(this, e);
@@ -106,7 +105,8 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 		/// <summary>
-		/// Builds the style sheets again with their defaults.
+		/// Returns to the state just after construction: the style sheets are built again with
+		/// their defaults, linked to no style manager.
 		/// </summary>
 		public virtual void Reset()
 		{
@@ -117,6 +117,7 @@ namespace DataDynamics.SharpUI.Panels
 					panelStyle.Dispose();
 				}
 			}
+			styleManager = null;
 			InitializeStyleSheets();
 		}
 

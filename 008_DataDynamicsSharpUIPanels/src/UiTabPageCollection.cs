@@ -89,6 +89,17 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		/// <param name="index">The position to insert the tabpage.</param>
 		/// <param name="value">The UiTabPage to insert.</param>
+		/// <summary>
+		/// Adds the pages in their order, as Add does with each.
+		/// </summary>
+		public void AddRange(UiTabPage[] values)
+		{
+			foreach (UiTabPage value in values)
+			{
+				Add(value);
+			}
+		}
+
 		public void Insert(int index, UiTabPage value)
 		{
             base.List.Insert(index, value);

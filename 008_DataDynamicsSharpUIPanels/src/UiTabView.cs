@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Panels
 		private TabPosition _tabPosition = TabPosition.Top;
 		private bool m_bLargeIcons = false;
 		private int m_iTabSpacing = 0;
-		private UiFlatStyle m_FlatStyle = UiFlatStyle.FromManager;
+		private UiFlatStyle m_FlatStyle = UiFlatStyle.System;
 		private int m_iSelectedIndex = 0;
 		private bool m_bShowToolTips = true;
 		private bool _bLayoutEnabled = true;
@@ -566,7 +566,7 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			// A manager's flat style only matters when this control takes its look from the
 			// manager.
-			if (m_FlatStyle == UiFlatStyle.FromManager)
+			if (m_FlatStyle == UiFlatStyle.System)
 			{
 				CreateStyle();
 				this.UpdateLayout(true);
@@ -1134,7 +1134,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected bool IsFlatStyleApplied()
 		{
-			return m_FlatStyle!=UiFlatStyle.FromManager;
+			return m_FlatStyle!=UiFlatStyle.System;
 		}
 
 		/// <summary>
@@ -1142,7 +1142,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected void ResetFlatStyle()
 		{
-			m_FlatStyle = UiFlatStyle.FromManager;
+			m_FlatStyle = UiFlatStyle.System;
 			CreateStyle();
 			this.UpdateLayout(true);
 		}

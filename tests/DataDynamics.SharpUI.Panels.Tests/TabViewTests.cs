@@ -1,5 +1,3 @@
-using System;
-using System.Drawing;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Panels;
 using Xunit;
@@ -8,24 +6,11 @@ namespace DataDynamics.SharpUI.Panels.Tests
 {
 	/// <summary>
 	/// The tab view on a form: pages are added, one is selected by code or by a click on its tab,
-	/// the selected page alone shows its controls, and the events fire.
+	/// the selected page alone shows its controls, the events fire, and the close button closes
+	/// the selected page unless TabPageClosing cancels.
 	/// </summary>
 	public class TabViewTests
 	{
-		/// <summary>
-		/// Hands the mouse handlers a click as the window would.
-		/// </summary>
-		private class ClickableTabView : UiTabView
-		{
-			public void Click(Point point)
-			{
-				MouseEventArgs e = new MouseEventArgs(MouseButtons.Left, 1, point.X, point.Y, 0);
-				OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, point.X, point.Y, 0));
-				OnMouseDown(e);
-				OnMouseUp(e);
-			}
-		}
-
 		private static UiTabPage AddPage(UiTabView tabView, string text)
 		{
 			UiTabPage page = new UiTabPage();
@@ -37,9 +22,13 @@ namespace DataDynamics.SharpUI.Panels.Tests
 			return page;
 		}
 
-		private static Point Center(Rectangle rc)
+		private static UiTabView ShowTabView(Form form)
 		{
-			return new Point(rc.Left + rc.Width / 2, rc.Top + rc.Height / 2);
+			UiTabView tabView = new UiTabView();
+			tabView.Dock = DockStyle.Fill;
+			form.Controls.Add(tabView);
+			form.Show();
+			return tabView;
 		}
 
 		[Fact]
@@ -47,15 +36,12 @@ namespace DataDynamics.SharpUI.Panels.Tests
 		{
 			using (Form form = new Form())
 			{
-				ClickableTabView tabView = new ClickableTabView();
-				tabView.Dock = DockStyle.Fill;
-				form.Controls.Add(tabView);
+				UiTabView tabView = ShowTabView(form);
 				UiTabPage general = AddPage(tabView, "General");
 				UiTabPage files = AddPage(tabView, "Files");
 				UiTabPage options = AddPage(tabView, "Options");
 				int changes = 0;
 				tabView.SelectedIndexChanged += delegate { changes++; };
-				form.Show();
 				Application.DoEvents();
 
 				Assert.Same(general, tabView.SelectedTab);
@@ -70,13 +56,47 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				Assert.False(general.Visible);
 				Assert.Equal(1, changes);
 
-				tabView.Click(Center(options.TabArea));
-				Application.DoEvents();
-				Assert.Equal("Options", tabView.TabAtPoint(Center(options.TabArea)).Text);
-				Assert.Equal(2, tabView.SelectedIndex);
+				Mouse.Click(tabView, options.TabArea);
+				Assert.Same(options, tabView.SelectedTab);
 				Assert.True(options.Visible);
 				Assert.False(files.Visible);
 				Assert.Equal(2, changes);
+
+				// A disabled page's tab takes no click.
+				files.Enabled = false;
+				Mouse.Click(tabView, files.TabArea);
+				Assert.Same(options, tabView.SelectedTab);
+				Assert.Equal(2, changes);
+			}
+		}
+
+		[Fact]
+		public void TheCloseButtonClosesTheSelectedPageUnlessClosingIsCancelled()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				tabView.TabButtons = TabButtons.CloseTab;
+				AddPage(tabView, "General");
+				UiTabPage files = AddPage(tabView, "Files");
+				tabView.SelectedTab = files;
+				Application.DoEvents();
+				bool cancel = true;
+				UiTabPage closing = null, closed = null;
+				tabView.TabPageClosing += delegate(object sender, UiTabViewCancelEventArgs e) { closing = e.TabPage; e.Cancel = cancel; };
+				tabView.TabPageClosed += delegate(object sender, UiTabViewEventArgs e) { closed = e.TabPage; };
+
+				Mouse.Click(tabView, tabView.CloseButtonBounds);
+				Assert.Same(files, closing);
+				Assert.Null(closed);
+				Assert.Equal(2, tabView.TabPages.Count);
+
+				cancel = false;
+				Mouse.Click(tabView, tabView.CloseButtonBounds);
+				Assert.Same(files, closed);
+				Assert.Equal(1, tabView.TabPages.Count);
+				Assert.False(tabView.TabPages.Contains(files));
+				Assert.Equal("General", tabView.SelectedTab.Text);
 			}
 		}
 	}

@@ -236,16 +236,13 @@ namespace DataDynamics.Shared
 		Popup		= 2,
 		Standard	= 3,
 		Office2003	= 4,
-		Themer		= 5,	// the system's visual styles (XP themes)
+		WindowsXP	= 5,	// the system's visual styles (XP themes)
 		VisualStudio	= 6,
 		Office2007	= 7,
 		Outlook		= 8,
 		Flat2000	= 9,
 		Stanza		= 10,
-		Custom		= 11,
-		// The same looks under the names the control libraries use.
-		FromManager = System, Default = System, Disable = System, Table = System,
-		WindowsXP = Themer, XP = Themer
+		Custom		= 11
 	}
 
 	/// <summary>
