@@ -303,6 +303,9 @@ namespace DataDynamics.InternalClasses
 	public enum ProductType
 	{
 		SharpUI	= 0,
-		DataDynamics_ActiveReports	= 1
+		DataDynamics_ActiveReports	= 1,
+
+		// The name the toolbars use.
+		SharpUIToolbars = SharpUI
 	}
 }
