@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Panels
 			dr.DrawBorders(g, gs, group.ClientBounds);
 
 			// Skips all header work when the header lies outside the clip region of this paint.
-			if (group.ShowHeader && g.IsVisible(group.HeaderBounds))
+			if (group.ShowHeader && rcClip.IntersectsWith(group.HeaderBounds))
 			{
 				back = (group.Special) ? SystemColors.ActiveCaption : SystemColors.Control;
 				fore = (group.Special) ? SystemColors.ActiveCaptionText : SystemColors.ControlText;

@@ -123,7 +123,7 @@ namespace DataDynamics.SharpUI.Panels
 			ControlPaint.DrawBorder( g, group.ClientBounds, SystemColors.ControlLightLight, ButtonBorderStyle.Solid); 
 			if (group.Special)
 			{
-				if (group.ShowHeader && g.IsVisible(group.HeaderBounds))
+				if (group.ShowHeader && rcClip.IntersectsWith(group.HeaderBounds))
 				{
                     //draw special header
 					if (_xpSpecialHeader == null)
@@ -219,7 +219,7 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			else
 			{
-				if (group.ShowHeader && g.IsVisible(group.HeaderBounds))
+				if (group.ShowHeader && rcClip.IntersectsWith(group.HeaderBounds))
 				{
 					if (_xpNormalHeader == null)
 					{

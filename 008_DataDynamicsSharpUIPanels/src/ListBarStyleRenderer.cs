@@ -142,7 +142,7 @@ namespace DataDynamics.SharpUI.Panels
 
             // Headers outside the clip region are skipped entirely, including their text and focus
             // rectangle.
-            if (g.IsVisible(group.HeaderBounds))
+            if (rcClip.IntersectsWith(group.HeaderBounds))
             {
                 UiStyle p1 = (UiStyle) ps.Clone();
                 p1.BackColor = backColor;
@@ -301,7 +301,7 @@ namespace DataDynamics.SharpUI.Panels
                     break;
             }
 
-            if (g.IsVisible(group.HeaderBounds))
+            if (rcClip.IntersectsWith(group.HeaderBounds))
             {
                 UiStyle ps1 = (UiStyle) ps.Clone();
                 ps1.BackColor = backColor;
@@ -412,7 +412,7 @@ namespace DataDynamics.SharpUI.Panels
 
             Color darkdark = ControlPaint.DarkDark(backColor);
 
-            if (g.IsVisible(group.HeaderBounds))
+            if (rcClip.IntersectsWith(group.HeaderBounds))
             {
                 UiStyle ps1 = (UiStyle) ps.Clone();
                 ps1.BackColor = backColor;

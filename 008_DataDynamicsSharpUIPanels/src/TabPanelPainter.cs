@@ -799,9 +799,9 @@ namespace DataDynamics.SharpUI.Panels
 					d.DrawBorders(bg, style, rc);
 				}
 
-				// The page is composed in an off-screen bitmap and then copied to the visible clip
-				// origin, taking only the rcClip part of the bitmap as the source.
-				g.DrawImage(buffer, g.VisibleClipBounds.X, g.VisibleClipBounds.Y, rcClip, GraphicsUnit.Pixel);
+				// The page is composed in an off-screen bitmap and then its rcClip part is copied to
+				// the same place on the page.
+				g.DrawImage(buffer, rcClip.X, rcClip.Y, rcClip, GraphicsUnit.Pixel);
 			}
 		}
 		#endregion

@@ -821,10 +821,9 @@ namespace DataDynamics.SharpUI.Panels
 
             tabDc.Dispose();
 
-            // Copy the rcClip part of the bitmap to the top-left of the visible clip bounds; the
-            // source rectangle is in bitmap pixels, so rcClip must be in client coordinates of the
-            // page.
-            g.DrawImage(tab, g.VisibleClipBounds.X, g.VisibleClipBounds.Y, rcClip, GraphicsUnit.Pixel);
+            // Copy the rcClip part of the bitmap to the same place on the page; the source
+            // rectangle is in bitmap pixels, so rcClip must be in client coordinates of the page.
+            g.DrawImage(tab, rcClip.X, rcClip.Y, rcClip, GraphicsUnit.Pixel);
             tab.Dispose();
         }
 

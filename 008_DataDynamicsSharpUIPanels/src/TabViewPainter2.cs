@@ -807,7 +807,7 @@ namespace DataDynamics.SharpUI.Panels
 			paintGraphics.Dispose();
 
 			// copy memory bitmap to screen at correct point
-			g.DrawImage(bmpBuf, g.VisibleClipBounds.X, g.VisibleClipBounds.Y, rcClip, GraphicsUnit.Pixel);
+			g.DrawImage(bmpBuf, rcClip.X, rcClip.Y, rcClip, GraphicsUnit.Pixel);
 
 			// release temp bitmap
 			bmpBuf.Dispose();

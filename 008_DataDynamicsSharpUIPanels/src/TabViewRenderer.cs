@@ -434,10 +434,9 @@ namespace DataDynamics.SharpUI.Panels
             drawing.DrawBorders(gBack, ds, rc);
             gBack.Dispose();
 
-            // Copy the rcClip part of the off-screen image to the top-left corner of the visible
-            // clip. This relies on rcClip and the visible clip covering the same area.
+            // Copy the rcClip part of the off-screen image to the same place on the page.
             g.DrawImage(bmpBack,
-                g.VisibleClipBounds.X, g.VisibleClipBounds.Y,
+                rcClip.X, rcClip.Y,
                 rcClip, GraphicsUnit.Pixel);
             bmpBack.Dispose();
 		}

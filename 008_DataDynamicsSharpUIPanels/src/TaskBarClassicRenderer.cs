@@ -52,12 +52,12 @@ namespace DataDynamics.SharpUI.Panels
             Drawing d = new Drawing(m_gdi);
 
 			// The client area is skipped when it lies outside the clip region.
-			if (g.IsVisible(group.ClientBounds))
+			if (rcClip.IntersectsWith(group.ClientBounds))
 			{
 				d.DrawBackground(g, style, group.ClientBounds);
                 d.DrawBorders(g, style, group.ClientBounds);
 			}
-			if (group.ShowHeader && (g.IsVisible(group.HeaderBounds)))
+			if (group.ShowHeader && (rcClip.IntersectsWith(group.HeaderBounds)))
 			{
                 d.DrawBackground(g, style, group.HeaderBounds);
                 d.DrawBorders(g, style, group.HeaderBounds);

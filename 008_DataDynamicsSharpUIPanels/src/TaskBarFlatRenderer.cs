@@ -73,7 +73,7 @@ namespace DataDynamics.SharpUI.Panels
                 d.DrawBackground(g, style, group.ClientBounds);
                 d.DrawBorders(g, style, group.ClientBounds);
             }
-			if (group.ShowHeader && (g.IsVisible(group.HeaderBounds)))
+			if (group.ShowHeader && (rcClip.IntersectsWith(group.HeaderBounds)))
             {
                 d.DrawBackground(g, style, group.HeaderBounds);
                 d.DrawBorders(g, style, group.HeaderBounds);

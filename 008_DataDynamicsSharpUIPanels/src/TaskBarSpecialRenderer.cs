@@ -111,7 +111,7 @@ namespace DataDynamics.SharpUI.Panels
             d.DrawBackground(g, style, group.ClientBounds);
             d.DrawBorders(g, style, group.ClientBounds);
 
-            if (group.ShowHeader && (g.IsVisible(group.HeaderBounds)))
+            if (group.ShowHeader && (rcClip.IntersectsWith(group.HeaderBounds)))
 			{
 				Rectangle rc2 = group.HeaderBounds;
 

@@ -91,7 +91,7 @@ namespace DataDynamics.SharpUI.Panels
 			# region body
 
 			// Headers outside the clip are skipped; only the header is painted here.
-			if(g.IsVisible(group.HeaderBounds))
+			if(rcClip.IntersectsWith(group.HeaderBounds))
 			{
 				UiStyle sh = ss.Clone() as UiStyle;
 				sh.BackColor = backColor;

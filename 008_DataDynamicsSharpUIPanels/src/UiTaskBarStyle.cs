@@ -78,8 +78,6 @@ namespace DataDynamics.SharpUI.Panels
 
 			this.specialGroupStyle = new UiPanelStyle("TaskBar.SpecialGroup", ButtonPart.All);
 			specialGroupStyle.Normal.BaseStyle = groupStyle.Normal;
-			specialGroupStyle.Normal.BackColor = SystemColors.Highlight;
-			specialGroupStyle.Normal.ForeColor = SystemColors.HighlightText;
 
 			this.selectedSpecialGroupStyle = new UiPanelStyle("TaskBar.SelectedSpecialGroup", ButtonPart.All);
 			selectedSpecialGroupStyle.Normal.BaseStyle = specialGroupStyle.Normal;
