@@ -200,14 +200,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			return m_nNextIndex++;
 		}
 
-		/// <summary>
-		/// The name the tool windows use for ReleaseImage.
-		/// </summary>
-		internal void RemoveImageAt(int id)
-		{
-			ReleaseImage(id);
-		}
-
 		internal void ReleaseImage(int id)
 		{
 			if (!m_ImageMap.ContainsKey(id))

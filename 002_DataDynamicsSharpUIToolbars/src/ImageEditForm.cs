@@ -176,27 +176,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			set { LastImageEditorBounds = value; }
 		}
 
-		/// <summary>
-		/// The names the tool windows use for Image, LastImagePath and LastImageEditorBounds.
-		/// </summary>
-		internal Bitmap m_editorBitmap
-		{
-			get { return Image; }
-			set { Image = value; }
-		}
-
-		internal string m_fileName
-		{
-			get { return LastImagePath; }
-			set { LastImagePath = value; }
-		}
-
-		internal Rectangle m_dialogBounds
-		{
-			get { return LastImageEditorBounds; }
-			set { LastImageEditorBounds = value; }
-		}
-
 		protected override void OnLoad(EventArgs e)
 		{
 			if (!lastBounds.IsEmpty)
