@@ -34,6 +34,7 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 				Assert.NotNull(top);
 				Assert.Equal(0, top.Top);
 				Assert.True(top.Height > 0);
+				manager.Dispose();
 			}
 		}
 	}
