@@ -1175,7 +1175,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									point = this.hostControl.PointToClient( Control.MousePosition );
 								}
-								HandlePopupMouseUp( point );
+								HandlePopupMouseUp( point, msg.MessageId == WmLButtonUp );
 							}
 								break;
 							case WmKeyDown:

@@ -725,6 +725,15 @@ namespace DataDynamics.SharpUI.Toolbars
     /// <param name="pt"></param>
     internal void HandlePopupMouseUp (Point pt)
     {
+      HandlePopupMouseUp (pt, Control.MouseButtons == MouseButtons.Left);
+    }
+
+    /// <summary>
+    /// bLeftButton tells whether the release is the left button's; the menu loop knows it from
+    /// the message, where the window system may already report the button up.
+    /// </summary>
+    internal void HandlePopupMouseUp (Point pt, bool bLeftButton)
+    {
       // A press on a floating window that never turned into a move ends here. The band gets the
       // mouse up and the press state is cleared.
       if (dragPending)
@@ -877,7 +886,7 @@ namespace DataDynamics.SharpUI.Toolbars
         else
           dock = FindControlAt (pt);
 
-        ProcessToolHit (b, pt, dock, ptBand, (Control.MouseButtons == MouseButtons.Left));
+        ProcessToolHit (b, pt, dock, ptBand, bLeftButton);
       }
 
       // The grabbed band is kept while either customize mode is active and cleared otherwise.

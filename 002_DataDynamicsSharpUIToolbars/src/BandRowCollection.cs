@@ -205,20 +205,17 @@ namespace DataDynamics.SharpUI.Toolbars
 		#endregion
 
 		/// <summary>
-		/// Puts the band first in placement order so it wins over other bands during the next
-		/// layout.
-		/// </summary>
-		/// <summary>
-		/// Repaints the dock that shows this row.
+		/// Lays the row out again: each band's own layout, then their places in the row.
 		/// </summary>
 		internal void Invalidate()
 		{
-			if (Owner != null && Owner.DockHost != null)
-			{
-				Owner.DockHost.Invalidate();
-			}
+			SortBands();
 		}
 
+		/// <summary>
+		/// Puts the band first in placement order so it wins over other bands during the next
+		/// layout.
+		/// </summary>
 		internal void MoveToFront(DockableBand bndFocus)
 		{
 			if (bndFocus != null)

@@ -1377,11 +1377,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					// set height
 					int iPreviousHeight	= Height;
 					// Example: two rows of total height 50 with a 4px border give 50 + 2×4 = 58.
-					Height				= Rows.TotalHeight + Rows.Count * iVertBorder; // don't count first (implicit) row spacing
+					int iNewHeight		= Rows.TotalHeight + Rows.Count * iVertBorder; // don't count first (implicit) row spacing
 					// A status bar in the first row supplies its own spacing, so one border is
-					// taken off.
+					// taken off. The height is set once: each change resizes the dock again.
 					if (rows.FirstRowIsStatusbar)
-						Height		-= iVertBorder; // tool right aligned, client will act as spacer
+						iNewHeight		-= iVertBorder; // tool right aligned, client will act as spacer
+					Height				= iNewHeight;
 					
 					if(iPreviousHeight != Height)
 					{

@@ -118,6 +118,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			private static readonly Type xplatUI = typeof(Form).Assembly.GetType("System.Windows.Forms.XplatUI");
 			private static readonly Type msgType = typeof(Form).Assembly.GetType("System.Windows.Forms.MSG");
 			private static readonly BindingFlags statics = BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic;
+			private static readonly BindingFlags fields = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
 			private static readonly MethodInfo startLoop = xplatUI.GetMethod("StartLoop", statics);
 			private static readonly MethodInfo getMessage = xplatUI.GetMethod("GetMessage", statics);
 			private static readonly MethodInfo peekMessage = xplatUI.GetMethod("PeekMessage", statics);
@@ -181,12 +182,18 @@ namespace DataDynamics.SharpUI.Toolbars
 					hasWaiting = !remove;
 					return true;
 				}
-				object[] args = new object[] { queueId, Activator.CreateInstance(msgType), IntPtr.Zero, 0, 0, remove ? PM_REMOVE : 0u };
+				// The driver only takes messages off its queue: one looked at without removing it
+				// is kept here and handed out first.
+				object[] args = new object[] { queueId, Activator.CreateInstance(msgType), IntPtr.Zero, 0, 0, PM_REMOVE };
 				if (!(bool)peekMessage.Invoke(null, args))
 				{
 					return false;
 				}
 				msg = FromMono(args[1]);
+				if (!remove)
+				{
+					PutBack(msg);
+				}
 				return true;
 			}
 
@@ -205,23 +212,23 @@ namespace DataDynamics.SharpUI.Toolbars
 			private static NativeMessage FromMono(object monoMsg)
 			{
 				NativeMessage msg = new NativeMessage();
-				msg.Hwnd = (IntPtr)msgType.GetField("hwnd").GetValue(monoMsg);
-				msg.MessageId = Convert.ToInt32(msgType.GetField("message").GetValue(monoMsg));
-				msg.WParam = (IntPtr)msgType.GetField("wParam").GetValue(monoMsg);
-				msg.LParam = (IntPtr)msgType.GetField("lParam").GetValue(monoMsg);
-				msg.Time = unchecked((int)(uint)msgType.GetField("time").GetValue(monoMsg));
+				msg.Hwnd = (IntPtr)msgType.GetField("hwnd", fields).GetValue(monoMsg);
+				msg.MessageId = Convert.ToInt32(msgType.GetField("message", fields).GetValue(monoMsg));
+				msg.WParam = (IntPtr)msgType.GetField("wParam", fields).GetValue(monoMsg);
+				msg.LParam = (IntPtr)msgType.GetField("lParam", fields).GetValue(monoMsg);
+				msg.Time = unchecked((int)(uint)msgType.GetField("time", fields).GetValue(monoMsg));
 				return msg;
 			}
 
 			private static object ToMono(NativeMessage msg)
 			{
 				object monoMsg = Activator.CreateInstance(msgType);
-				FieldInfo message = msgType.GetField("message");
-				msgType.GetField("hwnd").SetValue(monoMsg, msg.Hwnd);
+				FieldInfo message = msgType.GetField("message", fields);
+				msgType.GetField("hwnd", fields).SetValue(monoMsg, msg.Hwnd);
 				message.SetValue(monoMsg, Enum.ToObject(message.FieldType, msg.MessageId));
-				msgType.GetField("wParam").SetValue(monoMsg, msg.WParam);
-				msgType.GetField("lParam").SetValue(monoMsg, msg.LParam);
-				msgType.GetField("time").SetValue(monoMsg, unchecked((uint)msg.Time));
+				msgType.GetField("wParam", fields).SetValue(monoMsg, msg.WParam);
+				msgType.GetField("lParam", fields).SetValue(monoMsg, msg.LParam);
+				msgType.GetField("time", fields).SetValue(monoMsg, unchecked((uint)msg.Time));
 				return monoMsg;
 			}
 		}
