@@ -161,6 +161,40 @@ namespace DataDynamics.SharpUI.Input
 			brush.Dispose();
 			pattern.Dispose();
 		}
+		/// <summary>
+		/// Fills a triangle pointing as the glyph says, centred in rc: width across its base and
+		/// height from the base to the tip. An arrow 7 by 4 in a 17 by 17 button spans x 5 to 11
+		/// and y 6 to 9 pointing down. ArrowGlyph.None draws nothing.
+		/// </summary>
+		internal static void DrawArrowGlyph(System.Drawing.Graphics g, System.Drawing.Rectangle rc, int width, int height, ArrowGlyph arrowGlyph, System.Drawing.Color color){
+			int cx = rc.Left + (rc.Width - 1) / 2;
+			int cy = rc.Top + (rc.Height - 1) / 2;
+			int half = width / 2;
+			System.Drawing.Point[] points;
+			switch (arrowGlyph)
+			{
+			case ArrowGlyph.Up:
+				points = new System.Drawing.Point[] { new System.Drawing.Point(cx - half, cy + height / 2), new System.Drawing.Point(cx + half, cy + height / 2), new System.Drawing.Point(cx, cy + height / 2 - (height - 1)) };
+				break;
+			case ArrowGlyph.Down:
+				points = new System.Drawing.Point[] { new System.Drawing.Point(cx - half, cy - height / 2), new System.Drawing.Point(cx + half, cy - height / 2), new System.Drawing.Point(cx, cy - height / 2 + (height - 1)) };
+				break;
+			case ArrowGlyph.Left:
+				points = new System.Drawing.Point[] { new System.Drawing.Point(cx + height / 2, cy - half), new System.Drawing.Point(cx + height / 2, cy + half), new System.Drawing.Point(cx + height / 2 - (height - 1), cy) };
+				break;
+			case ArrowGlyph.Right:
+				points = new System.Drawing.Point[] { new System.Drawing.Point(cx - height / 2, cy - half), new System.Drawing.Point(cx - height / 2, cy + half), new System.Drawing.Point(cx - height / 2 + (height - 1), cy) };
+				break;
+			default:
+				return;
+			}
+			System.Drawing.SolidBrush brush = ButtonPainter.DefaultGdiCache.GetSolidBrush(color);
+			g.FillPolygon(brush, points);
+			System.Drawing.Pen pen = ButtonPainter.DefaultGdiCache.GetPen(color, 1);
+			g.DrawPolygon(pen, points);
+			ButtonPainter.DefaultGdiCache.ReleasePen(pen);
+			ButtonPainter.DefaultGdiCache.ReleaseSolidBrush(brush);
+		}
 		internal static void DrawSmallArrow(System.Drawing.Graphics g, System.Drawing.Rectangle rc, ArrowGlyph arrowGlyph, System.Drawing.Color backColor){
 			ButtonPainter.DrawArrowGlyph(g, rc, 5, 3, arrowGlyph, backColor);
 		}

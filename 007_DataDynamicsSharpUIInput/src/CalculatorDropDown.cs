@@ -63,6 +63,24 @@ namespace DataDynamics.SharpUI.Input
 		#endregion
 
 		/// <summary>
+		/// Builds the calculator for a combo, drawn in the host's flat style and, when given, with
+		/// the background style on the window and its buttons.
+		/// </summary>
+		public CalculatorDropDown(UiComboBase hostControl, UiControlStyle backgroundStyle) : base(hostControl)
+		{
+			m_backgroundStyle = backgroundStyle;
+			m_flatStyle = hostControl.GetEffectiveFlatStyle();
+			m_decimalSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
+			m_value = "0";
+			m_buttons = new UiButton[CalcButtonCount];
+			m_opButtons = new UiButton[OpButtonCount];
+			m_memoryButtons = new UiButton[MemoryButtonCount];
+			// The memory mark sits left of the Back, CE and C row, above the memory buttons.
+			m_memoryRectangle = new Rectangle(CalcButtonPadding, CalcButtonPadding, CalcButton_XPos - 2 * CalcButtonPadding, m_opSize.Height);
+			InitializeComponent();
+		}
+
+		/// <summary>
 		/// Creates and lays out the calculator buttons.
 		/// </summary>
 		private void InitializeComponent()

@@ -630,12 +630,12 @@ namespace DataDynamics.SharpUI.Input
 			// An arrow is drawn only when its side flag and the Visible flag are both set.
 			if ((position & HeaderPosition.Left) != 0 && (position & HeaderPosition.Visible) != 0)
 			{
-				ButtonPainter.DrawArrow(g, new Rectangle(rc.Left, rc.Top, width, rc.Height), arrowSize.Width, arrowSize.Height, ArrowGlyph.Left, color);
+				ButtonPainter.DrawArrowGlyph(g, new Rectangle(rc.Left, rc.Top, width, rc.Height), arrowSize.Width, arrowSize.Height, ArrowGlyph.Left, color);
 			}
 
 			if ((position & HeaderPosition.Right) != 0 && (position & HeaderPosition.Visible) != 0)
 			{
-				ButtonPainter.DrawArrow(g, new Rectangle(rc.Right - width, rc.Top, width, rc.Height), arrowSize.Width, arrowSize.Height, ArrowGlyph.Right, color);
+				ButtonPainter.DrawArrowGlyph(g, new Rectangle(rc.Right - width, rc.Top, width, rc.Height), arrowSize.Width, arrowSize.Height, ArrowGlyph.Right, color);
 			}
 		}
 

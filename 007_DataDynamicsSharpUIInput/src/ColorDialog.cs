@@ -164,7 +164,7 @@ namespace DataDynamics.SharpUI.Input
 			// 
 			// btnSelect
 			// 
-			this.btnSelect.ImageAlign = ImageAlignment.BottomCenter;
+			this.btnSelect.ImageAlign = DataDynamics.Shared.ImageAlignment.BottomCenter;
 			this.btnSelect.Location = new Point(384, 148);
 			this.btnSelect.Name = "btnSelect";
 			this.btnSelect.Size = new Size(104, 28);

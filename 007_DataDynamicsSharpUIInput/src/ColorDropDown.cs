@@ -112,7 +112,7 @@ namespace DataDynamics.SharpUI.Input
 		    	page.Load(this.mTabView);
 		        page.Host = this;
 		        bases.Add(page);
-                this.mTabView.Tabs.Add("Custom");
+                this.mTabView.Tabs.AddPage("Custom");
 			} //if
 			
 			if ((this.colorPanels & ColorPanels.Web) != 0) 
@@ -123,7 +123,7 @@ namespace DataDynamics.SharpUI.Input
 		    	page.Load(this.mTabView);
 		        page.Host = this;
 		        bases.Add(page);
-                this.mTabView.Tabs.Add("Web");
+                this.mTabView.Tabs.AddPage("Web");
 			} //if
 
 			if ((this.colorPanels & ColorPanels.System) != 0) 
@@ -134,13 +134,73 @@ namespace DataDynamics.SharpUI.Input
 		    	page.Load(this.mTabView);
 		        page.Host = this;
 		        bases.Add(page);
-                this.mTabView.Tabs.Add("System");
+                this.mTabView.Tabs.AddPage("System");
 			} //if
 
 			this.mTabView.Visible = true;
 
 			this.ResumeLayout(false);			
 		}
+
+        /// <summary>
+        /// The single-panel layout: one panel fills the window, without tabs. The honeycomb
+        /// stands for the custom colors; otherwise the one panel asked for is shown, the custom
+        /// swatches when none is.
+        /// </summary>
+        private void InitializeComponentMinus()
+        {
+            this.SuspendLayout();
+            this.Name = "uiColorDropDown";
+
+            IColorDropDown page;
+            string title;
+            if ((this.colorPanels & ColorPanels.HoneyComb) != 0)
+            {
+                page = new ColorPanelEditor();
+                title = "Custom";
+            }
+            else if ((this.colorPanels & ColorPanels.Web) != 0)
+            {
+                page = new ColorNameDropDown();
+                title = "Web";
+            }
+            else if ((this.colorPanels & ColorPanels.System) != 0)
+            {
+                page = new SystemColorListBox();
+                title = "System";
+            }
+            else
+            {
+                page = new ColorSwatchGrid();
+                title = "Custom";
+            }
+            page.FlatStyle = this.HostControl.GetEffectiveFlatStyle();
+            page.PanelTitle = title;
+            page.Load(this);
+            page.Host = this;
+            bases.Add(page);
+            this.mCurrentContent = page;
+
+            SetDropDownSize();
+            this.ClientSize = this.mSize;
+            page.PanelBounds = new Rectangle(Point.Empty, this.mSize);
+
+            this.ResumeLayout(false);
+        }
+
+        /// <summary>
+        /// The size of the single-panel window: the honeycomb and the swatch grid keep their own
+        /// size, a color list is as wide as the combo.
+        /// </summary>
+        private void SetDropDownSize()
+        {
+            if (this.mCurrentContent is ColorPanelEditor)
+                this.mSize = new Size(244, 256);
+            else if (this.mCurrentContent is ColorSwatchGrid)
+                this.mSize = new Size(164, 163);
+            else
+                this.mSize = new Size(Math.Max(this.HostControl.Width, 128), 150);
+        }
 
         #region SystemStyle
         /// <summary>

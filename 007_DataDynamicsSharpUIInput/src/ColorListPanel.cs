@@ -402,7 +402,7 @@ namespace DataDynamics.SharpUI.Input
         /// </summary>
         public virtual bool SetCurrentColor(Color color)
         {
-            this.mItemList.SelectedItem = this.mItemList.Items.FindByText(color.Name);
+            this.mItemList.SelectedItem = this.mItemList.Items.FindItemByText(color.Name);
             this.SelectedColor = color;
             return true;
         }

@@ -273,7 +273,7 @@ namespace DataDynamics.SharpUI.Input
 			switch(drawState)
 			{
 				case DrawState.Normal:
-					style.Border.Style = BorderStyle.Flat;
+					style.Border.Style = DataDynamics.Shared.BorderStyle.Flat;
 					style.BackOptions.Style = FillStyle.Solid;
 					style.ForeColor = Color.Black;
 					style.BackColor = Color.White;

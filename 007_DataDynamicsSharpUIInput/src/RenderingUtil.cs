@@ -609,6 +609,8 @@ internal sealed class NativeMethods2
 		Metric80 = 80,
 		Metric81 = 81,
 		Metric83 = 83,
+
+		HSCROLL = Metric3, SM_CXHTHUMB = Metric10
 	}
 	
 	/// <summary>

@@ -465,6 +465,23 @@ namespace DataDynamics.SharpUI.Input
             }
         }
 
+
+        #region IScrollBarLayout
+
+        // The scroll bar names the parts by what it does with them: the track before the thumb
+        // pages back, the track after it pages on, and the thumb blinks while focused.
+        Rectangle IScrollBarLayout.FirstArrowBounds { get { return FirstButtonRectangle; } }
+        Rectangle IScrollBarLayout.SecondArrowBounds { get { return SecondButtonRectangle; } }
+        Rectangle IScrollBarLayout.ThumbBounds { get { return TrackBeforeThumbRectangle; } }
+        Rectangle IScrollBarLayout.TrackBounds { get { return TrackAfterThumbRectangle; } }
+        Rectangle IScrollBarLayout.PageBounds { get { return ThumbRectangle; } }
+        int IScrollBarLayout.ThumbLength { get { return ThumbLength2; } }
+        int IScrollBarLayout.PageLength { get { return ThumbPosition; } }
+        UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle3; } set { FlatStyle3 = value; } }
+        ScrollBarMode IScrollBarLayout.Mode { get { return HotPart; } set { HotPart = value; } }
+
+        #endregion
+
         #endregion // Private methods
     }
 

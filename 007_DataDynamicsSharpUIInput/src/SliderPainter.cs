@@ -89,6 +89,15 @@ namespace DataDynamics.SharpUI.Input
             }
         }
 
+        // Named as the slider uses them: the track before the thumb takes a page off, the track
+        // after it adds one.
+        Rectangle ISliderRenderer.TrackBounds { get { return FilledTrackRect; } }
+        Rectangle ISliderRenderer.ThumbBounds { get { return UnfilledTrackRect; } }
+        Rectangle ISliderRenderer.TrackRegion { get { return ThumbRect; } }
+        int ISliderRenderer.ThumbLength { get { return ThumbWidth; } }
+        int ISliderRenderer.ThumbOffset { get { return ThumbX; } }
+        UiFlatStyle ISliderRenderer.FlatStyle { get { return FlatStyle5; } set { FlatStyle5 = value; } }
+
         public Rectangle FilledTrackRect
         {
             get

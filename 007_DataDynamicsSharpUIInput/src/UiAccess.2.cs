@@ -33,8 +33,8 @@ namespace DataDynamics.SharpUI.Input
 			{
 				if(base.Owner is UiColorCombo)
 					return ((UiColorCombo)base.Owner).Value.ToString();				
-				// Memo and picture combos report an empty value instead of their text.
-				if(base.Owner is UiMemoCombo || base.Owner is UiPictureCombo)
+				// Picture combos report an empty value instead of their text.
+				if(base.Owner is UiPictureCombo)
 					return string.Empty;
 				return base.Owner.Text;
 			}

@@ -10,6 +10,7 @@ using DataDynamics.Shared;
 using DataDynamics.Shared.Native;
 using DataDynamics.InternalClasses;
 using DataDynamics.Shared.SharpGrid;
+using BlockProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

@@ -7,6 +7,7 @@ using System.Windows.Forms;
 using DataDynamics.Shared;
 
 using DataDynamics.SharpUI.Input.Design;
+using UiStyleProperty = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

@@ -92,7 +92,7 @@ namespace DataDynamics.SharpUI.Input
                 this.mEditBox.TabIndex = 0;
                 this.mEditBox.Text = this.Text;
                 this.mEditBox.TextAlign = HorizontalAlignment.Left;
-                this.mEditBox.BorderStyle = BorderStyle.None;
+                this.mEditBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
                 this.mEditBox.ForeColor = this.ForeColor;
                 //
                 this.mEditBox.KeyDown += this.mEditBox_KeyDown;

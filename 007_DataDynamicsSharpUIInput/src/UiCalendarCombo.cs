@@ -74,7 +74,7 @@ namespace DataDynamics.SharpUI.Input
                 m_edit.MouseLeave += new EventHandler(m_edit_MouseHover);
                 m_edit.Leave += new EventHandler(m_edit_Leave);
                 
-                m_edit.BorderStyle = BorderStyle.None;
+                m_edit.BorderStyle = System.Windows.Forms.BorderStyle.None;
                 m_edit.ForeColor = this.ForeColor;
                 m_edit.ContextMenu = ContextMenu;
 
@@ -440,6 +440,40 @@ namespace DataDynamics.SharpUI.Input
         
         #endregion
         
+        /// <summary>
+        /// Opens the calendar below the control, set up as the control is, showing its value (or
+        /// today when it has none). Browsing the calendar changes the value; Escape undoes that.
+        /// </summary>
+        [Description("Opens control's drop down.")]
+        public override void OpenDropDown()
+        {
+            if (IsDropDownOpened) return;
+
+            m_oldCalendarValue = this.Value;
+            m_calUI = new DateDropDown(this);
+            this.DropDownWindow = m_calUI;
+            m_calUI.CloseWindow += new EventHandler(this.OnCloseCalendarUI);
+            m_calUI.Disposed += new EventHandler(this.OnCalendarDispose);
+
+            UiCalendar calendar = m_calUI.Calendar;
+            calendar.Styles = this.Styles.DropDownStyles as UiCalendarStyles;
+            calendar.DateStyles = m_dateStyles;
+            calendar.FirstDayOfWeek = m_firstDayOfWeek;
+            calendar.ShowWeekNumbers = m_showWeekNumbers;
+            calendar.SpecialDates = m_specialDates;
+            calendar.Dimensions = m_dimensions;
+            calendar.MinDate = m_min;
+            calendar.MaxDate = m_max;
+            calendar.Value = IsValueEmpty() ? DateTime.Today : this.Value;
+            // Hooked after the calendar is set up, so only the user's browsing changes the value.
+            m_calUI.Changed += new EventHandler(this.OnCalendarUIChanged);
+
+            m_calUI.Open();
+            IsDropDownOpened = true;
+            m_calUI.IsShown = true;
+            this.OnDropDown(EventArgs.Empty);
+        }
+
         /// <summary>
         /// Closes the drop down ui. If undoChanges is true
         /// then the changes to the value are discarded.

@@ -30,6 +30,23 @@ namespace DataDynamics.SharpUI.Input
 
         #region Helper methods
 
+        /// <summary>
+        /// The cell is a hexagon standing on a point, centred on (x, y) and width across its
+        /// flat sides: points 0 to 5 are the upper left, top, upper right, lower right, bottom
+        /// and lower left corners. A cell 18 wide has corners 10 above and below the centre.
+        /// </summary>
+        void MakeCheckCoords(int x, int y, int width)
+        {
+            float half = width / 2f;
+            float radius = width / (float)Math.Sqrt(3);
+            checkCoords[0] = new Point(GetNear(x - half), GetNear(y - radius / 2));
+            checkCoords[1] = new Point(x, GetNear(y - radius));
+            checkCoords[2] = new Point(GetNear(x + half), GetNear(y - radius / 2));
+            checkCoords[3] = new Point(GetNear(x + half), GetNear(y + radius / 2));
+            checkCoords[4] = new Point(x, GetNear(y + radius));
+            checkCoords[5] = new Point(GetNear(x - half), GetNear(y + radius / 2));
+        }
+
         int GetNear(float near)
         {
             int intpart = (int)Math.Abs(near);

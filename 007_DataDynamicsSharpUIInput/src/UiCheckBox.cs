@@ -456,7 +456,7 @@ namespace DataDynamics.SharpUI.Input
 
             // Transparency is updated only when the alpha level itself changed. Any alpha below
             // 255 turns transparency on.
-            if ((e.ChangedProperties & StyleChanged.TransparencyAlphaLevel) != 0)
+            if ((e.ChangedProperties & StyleProperties.BackAlphaLevel) != 0)
                this.UseTransparency = backStyle.BackOptions.AlphaLevel != 255;
 
             // A Default text alignment leaves TextAlign unchanged.
@@ -466,9 +466,9 @@ namespace DataDynamics.SharpUI.Input
                     this.TextAlign = ButtonPainter.TextAlignToContentAlignment(backStyle.TextFormat.TextAlignment);
             }
 
-            const StyleChanged ChangedProps = 
-                StyleChanged.FontMask | StyleChanged.FontName | StyleChanged.FontSize |
-                 StyleChanged.FontSyle | StyleChanged.DefaultFont;
+            const StyleProperties ChangedProps = 
+                StyleProperties.FontData | StyleProperties.FontName | StyleProperties.FontSize |
+                 StyleProperties.FontStyle | StyleProperties.FontGdiCharSet;
 
             // fontUpdating blocks re-entry: setting Font can raise another style change that would
             // start this block again.
@@ -773,7 +773,7 @@ namespace DataDynamics.SharpUI.Input
                 rc = Rectangle.Intersect(rc, rect);
                 if (flag)
                 {
-                    m_DrawingHelper.DrawTextItemEx(gr, style, rc, displayStr);
+                    m_DrawingHelper.DrawTextItem(gr, style, rc, displayStr);
                 }
                 else
                 {

@@ -9,6 +9,7 @@ using DataDynamics.Shared.SharpGrid;
 using DataDynamics.Shared.PropertyGridInternals;
 using DataDynamics.InternalClasses;
 using DataDynamics.SharpUI.Input.Design;
+using UiStylePropertyMask = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -70,7 +71,7 @@ namespace DataDynamics.SharpUI.Input
 				m_ctlEditor.Text = ColorText;
 				m_ctlEditor.Enabled = true;
 				m_ctlEditor.AutoSize = false;
-				m_ctlEditor.BorderStyle = BorderStyle.None;
+				m_ctlEditor.BorderStyle = System.Windows.Forms.BorderStyle.None;
 				m_ctlEditor.BackColor = this.BackColor;          
 				m_ctlEditor.KeyDown += new KeyEventHandler(this._ctl_KeyDown);
 				m_ctlEditor.KeyUp += new KeyEventHandler(this._ctl_KeyUp);

@@ -397,7 +397,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			this.license = LicenseManager.Validate(typeof(UiColorPanel),this);
 			System.Diagnostics.Debug.Assert(this.license!=null);
-			if (!DataDynamicsLicenseProvider.cos(this.license.LicenseKey))
+			if (!DataDynamicsLicenseProvider.IsValidLicenseKey(this.license.LicenseKey))
 			{
 				if (FormHelper.EvaluationShown)
 					return;
@@ -421,6 +421,31 @@ namespace DataDynamics.SharpUI.Input
 			DrawSelection(g);
 		}
 		
+		/// <summary>
+		/// Lays the 127 web colors out as a honeycomb centred in rc: thirteen rows of 7 to 13 to 7
+		/// cells, CELL_SIZE apart across and 15 pixels apart down, each row shifted half a cell
+		/// against the next. The colors fill the rows from the top, left to right.
+		/// </summary>
+		private void CreateColorCells(Rectangle rc)
+		{
+			int centerX = (rc.Left + rc.Right)/2;
+			int centerY = (rc.Top + rc.Bottom)/2;
+			int a = 0;
+			for (int row = -6; row <= 6; row++)
+			{
+				int count = 13 - Math.Abs(row);
+				int x = centerX - (count - 1)*CELL_SIZE/2;
+				int y = centerY + row*15;
+				for (int i = 0; i < count; i++)
+				{
+					cells[a] = new TickShape(x,y,CELL_SIZE);
+					cells[a].Color = webColors[a];
+					x += CELL_SIZE;
+					a++;
+				}
+			}
+		}
+
 		private void CreateGrayCells(Rectangle rc)
         {
             // For the strip rectangle (0,214,244,42) the center is (122,235). The large white cell

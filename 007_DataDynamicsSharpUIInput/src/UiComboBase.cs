@@ -4,6 +4,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using DataDynamics.InternalClasses;
+using UiStyleChanges = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

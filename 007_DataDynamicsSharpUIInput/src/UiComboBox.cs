@@ -1382,7 +1382,7 @@ namespace DataDynamics.SharpUI.Input
 			if (m_editBox == null)
 				return;
 
-			m_editBox.BorderStyle = BorderStyle.None;
+			m_editBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			m_editBox.BackColor = (ButtonPainter.IsTransparentColor(BackColor))?SystemColors.Window:BackColor;
 			m_editBox.ForeColor = ForeColor;
 		}

@@ -290,7 +290,7 @@ namespace DataDynamics.SharpUI.Input
 					UiStyle normalStyle = ButtonPainter.ResolveControlStyle(styles[0],dstNormal,this,true,PartFlags.All);
 					if (normalStyle != null)
 					{
-						if (normalStyle.Border.Style == BorderStyle.None)
+						if (normalStyle.Border.Style == DataDynamics.Shared.BorderStyle.None)
 						{
 							normalStyle.Dispose();
 							return ClientRectangle;

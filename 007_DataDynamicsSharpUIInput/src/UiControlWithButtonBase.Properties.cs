@@ -8,6 +8,7 @@ namespace DataDynamics.SharpUI.Input {
 	using System.Windows.Forms;
 
 	using DataDynamics.Shared;
+	using RoundedCornersMode = DataDynamics.Shared.RoundedCornerFlags;
 
 
 	#endregion

@@ -26,8 +26,27 @@ namespace DataDynamics.SharpUI.Input
 		private Color _color;
 		private string _customColorsXml;
 
+		/// <summary>
+		/// The grid holds the 48 basic colors in six rows of eight, then two rows of custom
+		/// slots, empty until a color not in the grid is set.
+		/// </summary>
 		public ColorSwatchGrid()
 		{
+			int[] basic = new int[]
+			{
+				0xFF8080, 0xFFFF80, 0x80FF80, 0x00FF80, 0x80FFFF, 0x0080FF, 0xFF80C0, 0xFF80FF,
+				0xFF0000, 0xFFFF00, 0x80FF00, 0x00FF40, 0x00FFFF, 0x0080C0, 0x8080C0, 0xFF00FF,
+				0x804040, 0xFF8040, 0x00FF00, 0x008080, 0x004080, 0x8080FF, 0x800040, 0xFF0080,
+				0x800000, 0xFF8000, 0x008000, 0x008040, 0x0000FF, 0x0000A0, 0x800080, 0x8000FF,
+				0x400000, 0x804000, 0x004000, 0x004040, 0x000080, 0x000040, 0x400040, 0x400080,
+				0x000000, 0x808000, 0x808040, 0x808080, 0x408080, 0xC0C0C0, 0x400040, 0xFFFFFF
+			};
+			_colors = new Color[64];
+			for (int i = 0; i < basic.Length; i++)
+			{
+				_colors[i] = Color.FromArgb(255, Color.FromArgb(basic[i]));
+			}
+			_colorFormControl = SystemColors.Control;
 		}
 
 		/// <summary>
@@ -680,6 +699,41 @@ namespace DataDynamics.SharpUI.Input
 				_container = value;
 			}
 		}
+
+		Color IColorDropDown.PanelColor
+		{
+			get { return this.CurrentColor; }
+			set { this.CurrentColor = value; }
+		}
+
+		string IColorDropDown.PanelTitle
+		{
+			get { return this.Label; }
+			set { this.Label = value; }
+		}
+
+		Rectangle IColorDropDown.PanelBounds
+		{
+			get { return this.Bounds; }
+			set { this.Bounds = value; }
+		}
+
+		UiFlatStyle IColorDropDown.FlatStyle
+		{
+			get { return this.Style; }
+			set { this.Style = value; }
+		}
+
+		object IColorDropDown.Tag
+		{
+			get { return this.ControlStyle; }
+			set { this.ControlStyle = value; }
+		}
+
+		IColorPickerHost IColorDropDown.Host
+		{
+			set { this.Host2 = value; }
+		}
 		#endregion
 	}
 
@@ -830,6 +884,41 @@ namespace DataDynamics.SharpUI.Input
 			{
 				_container = value;
 			}
+		}
+
+		Color IColorDropDown.PanelColor
+		{
+			get { return this.CurrentColor; }
+			set { this.CurrentColor = value; }
+		}
+
+		string IColorDropDown.PanelTitle
+		{
+			get { return this.Label; }
+			set { this.Label = value; }
+		}
+
+		Rectangle IColorDropDown.PanelBounds
+		{
+			get { return this.Bounds; }
+			set { this.Bounds = value; }
+		}
+
+		UiFlatStyle IColorDropDown.FlatStyle
+		{
+			get { return this.Style; }
+			set { this.Style = value; }
+		}
+
+		object IColorDropDown.Tag
+		{
+			get { return this.ControlStyle; }
+			set { this.ControlStyle = value; }
+		}
+
+		IColorPickerHost IColorDropDown.Host
+		{
+			set { this.Host3 = value; }
 		}
 	}
 }

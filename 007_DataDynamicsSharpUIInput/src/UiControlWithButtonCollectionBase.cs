@@ -7,6 +7,7 @@ using System.Windows.Forms;
 using System.Reflection;
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input.Design;
+using RoundRectCorners = DataDynamics.Shared.RoundedCornerFlags;
 
 namespace DataDynamics.SharpUI.Input
 {

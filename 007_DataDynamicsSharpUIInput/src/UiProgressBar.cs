@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using DataDynamics.SharpUI.Input.Design;
 using DataDynamics.Shared;
 using DataDynamics.Shared.SharpGrid;
+using UiStyleChangedProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

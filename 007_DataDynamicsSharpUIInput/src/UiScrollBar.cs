@@ -11,6 +11,7 @@ using System.Drawing.Drawing2D;
 
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input.Design;
+using UiStylePropertyFlags = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

@@ -1317,6 +1317,16 @@ namespace DataDynamics.SharpUI.Input
             get { return ThumbRect; }
         }
 
+        int ISliderRenderer.ThumbLength
+        {
+            get { return ThumbHeight; }
+        }
+
+        int ISliderRenderer.ThumbOffset
+        {
+            get { return ThumbTop; }
+        }
+
         DataDynamics.Shared.UiFlatStyle ISliderRenderer.FlatStyle
         {
             get { return PaintFlatStyle; }

@@ -10,6 +10,7 @@ using DataDynamics.Shared;
 using System.Timers;
 using System.Security;
 using System.Security.Permissions;
+using UiStyleProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {

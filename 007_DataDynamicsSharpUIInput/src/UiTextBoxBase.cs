@@ -56,7 +56,7 @@ namespace DataDynamics.SharpUI.Input
         #region Extended Members
 		
         [EditorBrowsable(EditorBrowsableState.Never),DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden),Browsable(false)]		
-		public new BorderStyle BorderStyle
+		public new System.Windows.Forms.BorderStyle BorderStyle
 		{
 			get{return base.BorderStyle;}
 			set{base.BorderStyle = value;}
@@ -211,7 +211,7 @@ namespace DataDynamics.SharpUI.Input
 			m_host = host;
 			m_cache = host.GDIObjectCache;
 			
-			this.BorderStyle = BorderStyle.None;
+			this.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			base.Name = "UiTextBoxCellEditor";
 			this.TabIndex = 0;
 			this.Text="";

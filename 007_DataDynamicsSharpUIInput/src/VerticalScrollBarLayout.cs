@@ -391,5 +391,21 @@ namespace DataDynamics.SharpUI.Input
 		    }
 		}
 		#endregion
+
+		#region IScrollBarLayout
+
+		// Named as the scroll bar uses them: the track above the thumb pages back, the track
+		// below it pages on, and the thumb blinks while focused.
+		Rectangle IScrollBarLayout.FirstArrowBounds { get { return FirstButtonRect; } }
+		Rectangle IScrollBarLayout.SecondArrowBounds { get { return SecondButtonRect; } }
+		Rectangle IScrollBarLayout.ThumbBounds { get { return FirstTrackRect; } }
+		Rectangle IScrollBarLayout.TrackBounds { get { return SecondTrackRect; } }
+		Rectangle IScrollBarLayout.PageBounds { get { return ThumbRect; } }
+		int IScrollBarLayout.ThumbLength { get { return ThumbLength3; } }
+		int IScrollBarLayout.PageLength { get { return ThumbTop; } }
+		UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle4; } set { FlatStyle4 = value; } }
+		ScrollBarMode IScrollBarLayout.Mode { get { return ActivePart; } set { ActivePart = value; } }
+
+		#endregion
 	}
 }

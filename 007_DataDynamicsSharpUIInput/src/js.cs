@@ -13,6 +13,9 @@ namespace DataDynamics.SharpUI.Input
 		Option1 = 1,
 		Option2 = 2,
 		Option3 = 3,
+
+		// The parts of a slider a point can hit.
+		None = Option0, Thumb = Option1, UpperBody = Option2, LowerBody = Option3
 	}
 
 	#endregion
@@ -93,7 +96,9 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// All is the union of the six single-bit flags, 0x3F.
 		/// </summary>
-		All		= 0x0000003F
+		All		= 0x0000003F,
+
+		Hot = Flag2, Focused = Flag4, Disabled = Flag8
 	}
 
 	#endregion
@@ -102,7 +107,9 @@ namespace DataDynamics.SharpUI.Input
 
 	internal enum DisplayMode
 	{
-		Mode1 = 0x00000001,  
+		Mode1 = 0x00000001,
+
+		Overflow = Mode1
 	}
 
 	#endregion
@@ -189,7 +196,10 @@ namespace DataDynamics.SharpUI.Input
 		Part2 = 2,
 		Part3 = 3,
 		Part4 = 4,
-		Part5 = 5
+		Part5 = 5,
+
+		// The parts of a scroll bar a point can hit.
+		None = Part0, LowerRightArrow = Part1, UpperLeftArrow = Part2, LowerRightTrack = Part3, UpperLeftTrack = Part4, Thumb = Part5
 	}
 
 	#endregion HeaderPart
@@ -205,7 +215,12 @@ namespace DataDynamics.SharpUI.Input
 		Position0 = 0,
 		Position1 = 1,
 		Position2 = 2,
-		Position4 = 4
+		Position4 = 4,
+
+		// Which arrows a month's header shows: the left one, the right one, any at all.
+		Left = Position1, Right = Position2, Visible = Position4,
+		SingleCalendar = Left | Right | Visible, FirstInRow = Left | Visible, LastInRow = Right | Visible,
+		MiddleInRow = Visible, NotFirstInRow = Position0
 	}
 
 	#endregion
@@ -350,7 +365,11 @@ namespace DataDynamics.SharpUI.Input
 		Step2 = 2,
 		Step3 = 3,
 		Step4 = 4,
-		Step5 = 5
+		Step5 = 5,
+
+		// The kinds of calendar cells.
+		Normal = Step0, CurrentMonth = Step0, Selected = Step1, InFocus = Step1, PreviousMonth = Step2, NextMonth = Step3,
+		WeakDay = Step4, DayCaption = Step4, Week = Step5, WeekCaption = Step5
 	}
 
 	#endregion
@@ -390,7 +409,10 @@ namespace DataDynamics.SharpUI.Input
 	{
 		Mode0 = 0,
 		Mode1 = 1,
-		Mode2 = 2
+		Mode2 = 2,
+
+		// The page of a scroll bar's track being paged.
+		None = Mode0, First = Mode1, LowerRightTrack = Mode1, Second = Mode2, UpperLeftTrack = Mode2
 	}
 
 	#endregion
@@ -477,7 +499,9 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// This is the union of the four edge bits, so masking with it keeps only defined edges.
 		/// </summary>
-		AllEdges = 0x0000000F
+		AllEdges = 0x0000000F,
+
+		Left = Edge1, Top = Edge2, Right = Edge4, Bottom = Edge8, All = AllEdges
 	}
 
 	#endregion
@@ -510,7 +534,11 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// The arrow is directed right.
 		/// </summary>
-		Right
+		Right,
+		/// <summary>
+		/// No arrow is shown.
+		/// </summary>
+		None
 	}
 
 	/// <summary>
@@ -575,7 +603,9 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// HoneyComb panel is visible.
 		/// </summary>
-		HoneyComb	= 0x00000008
+		HoneyComb	= 0x00000008,
+
+		None = 0, Default = Custom | Web | System
 	}
 
 	/// <summary>
@@ -783,7 +813,9 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// Shows the button always.
 		/// </summary>
-		ShowButtonAlways
+		ShowButtonAlways,
+
+		ShowButtonNever = HideButton, None = HideButton, Default = ShowButtonAlways
 	}
 
 	/// <summary>

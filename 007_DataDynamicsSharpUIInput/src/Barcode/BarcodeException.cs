@@ -215,7 +215,9 @@ namespace Barcode
 			/// <summary>
 			/// 内部エラー(PDF417:CodeConv)
 			/// </summary>
-			InternalPdf417Error
+			InternalPdf417Error,
+
+			DataTooLong = InvalidLength, Overflow = InvalidLength, InvalidDpi = InvalidValue, InternalError = InternalPdf417Error
 		}
 	}
 }

@@ -17,7 +17,10 @@ namespace Base
 
 		Quadrant3 = 3,
 
-		Quadrant4 = 4
+		Quadrant4 = 4,
+
+		// Units, in the order of BarcodeRenderer.UnitNames.
+		mm = Quadrant1, inch = Quadrant2, point = Quadrant3, twip = Quadrant4
 	}
 
 	#endregion	// Quadrant
@@ -34,7 +37,9 @@ namespace Base
 
 		Index3 = 3,
 
-		Index4 = 4
+		Index4 = 4,
+
+		Center = Index1, Right = Index2, Equal = Index3
 	}
 
 	#endregion	// Placement
@@ -80,7 +85,9 @@ namespace Base
 		/// <summary>
 		/// Represents a 270 degree angle.
 		/// </summary>
-		Angle270 = 270
+		Angle270 = 270,
+
+		Rotate90 = Angle90, Rotate180 = Angle180, Rotate270 = Angle270
 	}
 
 	#endregion	// Rotation

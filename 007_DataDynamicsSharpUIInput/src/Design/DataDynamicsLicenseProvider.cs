@@ -115,6 +115,20 @@ namespace DataDynamics.SharpUI.Input.Design
 				key = null; 
 			}  
 		}
+		/// <summary>
+		/// Tells whether a licence key unlocks the controls. This build holds no licence key, so
+		/// every key, the empty one included, is refused and the controls run as an evaluation.
+		/// </summary>
+		internal static bool IsValidLicenseKey(string key)
+		{
+			return false;
+		}
+
+		private bool ValidateLicense(string key)
+		{
+			return IsValidLicenseKey(key);
+		}
+
 		internal static byte[] EncodeToBytes(string s)
 		{
 			char[] charArray = s.ToCharArray(); 

@@ -78,6 +78,17 @@ namespace DataDynamics.SharpUI.Input.Design
 			}
 		}
 
+		/// <summary>
+		/// A moved slider sets its part of the time; the label shows the new time.
+		/// </summary>
+		private void slider_ValueChanged(object sender, EventArgs e)
+		{
+			m_time = new DateTime(m_time.Year, m_time.Month, m_time.Day,
+				m_hourSlider.Value, m_minuteSlider.Value, m_secondSlider.Value, m_time.Millisecond);
+			m_timeLabel.Text = m_time.ToLongTimeString();
+			OnValueChanged(EventArgs.Empty);
+		}
+
 		protected virtual void OnValueChanged(EventArgs e)
 		{
 			if (ValueChanged != null)

@@ -7,7 +7,7 @@ using System.Drawing.Imaging;
 using System.Windows.Forms.Design;
 using DataDynamics.Shared;
 using DataDynamics.SharpUI;
-using ListBoxView=DataDynamics.SharpUI.ListBoxView;
+using ListBoxView=DataDynamics.SharpUI.Input.ListBoxView;
 using BorderStyle = DataDynamics.Shared.BorderStyle;
 
 namespace DataDynamics.SharpUI.Input.Design

@@ -569,7 +569,7 @@ namespace DataDynamics.SharpUI.Input.Design
 									return new System.ComponentModel.Design.Serialization.InstanceDescriptor(ci, new object[] { item.Key, item.ButtonType, item.ButtonAlignment, item.Value, item.Shortcut, item.Cursor}, true);
 								}
 							}
-							else if ((item.ButtonAlignment == ButtonAlignment.Right) && (item.ButtonType == ControlButtonType.NormalButton))
+							else if ((item.ButtonAlignment == ButtonAlignment.Right) && (item.ButtonType == ControlButtonType.ComboDown))
 							{
 								//Just make the key name
 								System.Reflection.ConstructorInfo ci = typeof(UiControlButton).GetConstructor(new Type[] { typeof(string) });

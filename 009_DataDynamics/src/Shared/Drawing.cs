@@ -96,7 +96,7 @@ namespace DataDynamics.Shared
 		}
 
 		/// <summary>
-		/// None draws a left-to-right gradient; the other gradient styles spread from the center
+		/// None draws a left-to-right gradient, Reverse a right-to-left one; the other gradient styles spread from the center
 		/// outwards. Empty start or end colors take the back color; a middle color, if set, lies
 		/// half way.
 		/// </summary>
@@ -106,8 +106,15 @@ namespace DataDynamics.Shared
 			Color end = WithAlpha(gradient.EndColor.IsEmpty ? backColor : gradient.EndColor, alpha);
 			Color middle = gradient.MiddleColor;
 
-			if (gradient.Style == GradientStyle.None)
+			if (gradient.Style == GradientStyle.None || gradient.Style == GradientStyle.Reverse)
 			{
+				// Reverse runs the same gradient from right to left.
+				if (gradient.Style == GradientStyle.Reverse)
+				{
+					Color first = start;
+					start = end;
+					end = first;
+				}
 				LinearGradientBrush brush = m_cache.GetLinearGradientBrush(start, end, rc, LinearGradientMode.Horizontal);
 				if (!middle.IsEmpty)
 					brush.InterpolationColors = CreateBlend(start, WithAlpha(middle, alpha), end);
@@ -288,9 +295,7 @@ namespace DataDynamics.Shared
 		#region Text
 
 		/// <summary>
-		/// Draws background and borders, then, inside the margins and borders, the foreground
-		/// image and the text in the style's font, color and format. Text needs a font: a style
-		/// whose font data give none raises DDException.
+		/// Draws background and borders, then the foreground (see <see cref="DrawForeground"/>).
 		/// </summary>
 		public void DrawTextItem(Graphics g, UiStyle style, Rectangle rc, string text)
 		{
@@ -299,6 +304,18 @@ namespace DataDynamics.Shared
 
 			DrawBackground(g, style, rc);
 			DrawBorders(g, style, rc);
+			DrawForeground(g, style, rc, text);
+		}
+
+		/// <summary>
+		/// Draws, inside the margins and borders of rc, the foreground image and the text in the
+		/// style's font, color and format. Text needs a font: a style whose font data give none
+		/// raises DDException.
+		/// </summary>
+		public void DrawForeground(Graphics g, UiStyle style, Rectangle rc, string text)
+		{
+			if (g == null || style == null)
+				return;
 
 			Rectangle content = style.Info.GetContentRectangle(rc);
 			if (content.Width <= 0 || content.Height <= 0)

@@ -71,7 +71,34 @@ namespace DataDynamics.Shared
 		FormatWordWrap				= 0x0008000000000000,
 
 		/// <summary>Every bit of both halves.</summary>
-		All							= -1
+		All							= -1,
+
+		// Names the input controls use.
+		Underline = FontUnderline, Bold = FontBold, Italic = FontItalic, Strikeout = FontStrikeout,
+		Name = FontName, FontFamily = FontName, GdiCharSet = FontGdiCharSet, NameOrCharSet = FontName | FontGdiCharSet,
+		Size = FontSize, SizeInPoints = FontSize, FontWidth = FontSize, FontWeight = FontBold,
+		FontStyle = FontBold | FontItalic | FontUnderline | FontStrikeout,
+		FontData = FontName | FontSize | FontStyle | FontGdiCharSet,
+		AlphaLevel = BackAlphaLevel, BackgroundAlignment = BackImageAlignment,
+		BackOptions = BackAlphaLevel | BackFillStyle | BackHatchStyle | BackCustomBrush | BackImage | BackImageAlignment | BackColorBlending | BackGradientStyle | BackGradientStartColor | BackGradientMiddleColor | BackGradientEndColor,
+		Color2 = BackGradientEndColor, Image = ForeImage, ImageAlignment = ForeImageAlignment,
+		BorderWidth = BorderLeftWidth | BorderTopWidth | BorderRightWidth | BorderBottomWidth,
+		BorderColor = BorderLeftColor | BorderTopColor | BorderRightColor | BorderBottomColor,
+		Border = BorderWidth | BorderColor | BorderLeftStyle | BorderTopStyle | BorderRightStyle | BorderBottomStyle,
+		TextAlignment = FormatTextAlignment, Alignment = FormatTextAlignment, TextTrimming = FormatTextTrimming, WordWrap = FormatWordWrap,
+		CustomFormat = FormatCustom, Format = FormatType | FormatCustom,
+		FormatInfo = FormatType | FormatCustom | FormatTextAlignment | FormatTextTrimming | FormatAlignmentCustom | FormatDbNull | FormatTrueText | FormatFalseText | FormatTrimStart | FormatTrimEnd | FormatWordWrap,
+		// Values the styles here do not hold: no property is meant.
+		ForeColorEmpty = None, BackColorEmpty = None, BackgroundTransparentColor = None, Tag = None, Shadow = None, ShadowColor = None,
+		TextEffect = None, TypeAndEffect = None, UseTransparency = None, CustomCaption = None, StyleManagerProperties = None,
+		Alpha = BackAlphaLevel, TransparencyModifier = BackAlphaLevel, Font = FontData, FontOptions = FontStyle, FontStrike = FontStrikeout,
+		FontScale = FontSize, FontHeight = FontSize, FontUnit = FontSize, FontColor = ForeColor, FontAngles = None,
+		BackgroundOptions = BackOptions, BackImageOptions = BackImage | BackImageAlignment,
+		Margin = MarginLeftWidth | MarginTopWidth | MarginRightWidth | MarginBottomWidth, Margins = Margin, Padding = Margin, Space = Margin, Edges = Border,
+		ContentAlignment = FormatTextAlignment, HorizontalAlignment = FormatTextAlignment, VerticalAlignment = FormatTextAlignment,
+		LineAlignment = FormatTextAlignment, Trimming = FormatTextTrimming, FormatFlags = FormatWordWrap,
+		ImageAlign = ForeImageAlignment, ImageAlpha = None, ImagePadding = None, ImageSpacing = None
+
 	}
 
 	#endregion
@@ -89,7 +116,12 @@ namespace DataDynamics.Shared
 		Dotted				= 3,
 		Double				= 4,
 		ThreeDOutset		= 5,
-		ThreeDLightOutset	= 6
+		ThreeDLightOutset	= 6,
+
+		// Names the input controls use.
+		Single = Solid, Flat = Solid, All = Solid, OutsetPen = Solid, InlineFilleted = Solid, Gradient = Solid, Gradient2 = Solid,
+		Dash = Dashed, Outset = ThreeDOutset, Etched = ThreeDLightOutset
+
 	}
 
 	/// <summary>
@@ -115,7 +147,10 @@ namespace DataDynamics.Shared
 		TopLeft		= 1,
 		TopRight	= 2,
 		BottomLeft	= 4,
-		BottomRight	= 8
+		BottomRight	= 8,
+
+		// Names the input controls use.
+		RectTopLeft = TopLeft, RectBottomLeft = BottomLeft, RoundedTopLeft = TopLeft, RoundedBottomLeft = BottomLeft
 	}
 
 	/// <summary>
@@ -127,7 +162,11 @@ namespace DataDynamics.Shared
 		Solid		= 1,
 		Hatched		= 2,
 		Gradient	= 3,
-		Custom		= 4
+		Custom		= 4,
+
+		// Names the input controls use.
+		Single = Solid, Linear = Gradient, TwoColorHorzLinear = Gradient, Image = Gradient
+
 	}
 
 	/// <summary>
@@ -138,7 +177,11 @@ namespace DataDynamics.Shared
 		None		= 0,
 		Rectangular	= 1,
 		Elliptical	= 2,
-		Circular	= 3
+		Circular	= 3,
+
+		// Names the input controls use.
+		Linear = None, Reverse = 4
+
 	}
 
 	/// <summary>
@@ -166,7 +209,13 @@ namespace DataDynamics.Shared
 		FarCenter		= 6,
 		NearBottom		= 7,
 		CenterBottom	= 8,
-		FarBottom		= 9
+		FarBottom		= 9,
+
+		// Names the input controls use.
+		TopLeft = NearTop, Top = CenterTop, TopRight = FarTop, MiddleLeft = NearCenter, Middle = CenterCenter, MiddleCenter = CenterCenter,
+		MiddleRight = FarCenter, BottomLeft = NearBottom, Bottom = CenterBottom, BottomRight = FarBottom,
+		None = Default, NoAlignment = Default, Unknown = Default, Left = Default
+
 	}
 
 	/// <summary>
@@ -185,7 +234,13 @@ namespace DataDynamics.Shared
 		CenterBottom	= 8,
 		FarBottom		= 9,
 		Stretch			= 10,
-		Tile			= 11
+		Tile			= 11,
+
+		// Names the input controls use.
+		TopLeft = NearTop, TopCenter = CenterTop, TopRight = FarTop, MiddleLeft = NearCenter, MiddleCenter = CenterCenter,
+		MiddleRight = FarCenter, BottomLeft = NearBottom, BottomCenter = CenterBottom, BottomRight = FarBottom,
+		None = Default, OffSet = Default, StretchAll = Stretch, Fit = Stretch, TileFrame = Tile, TileCenter = Tile
+
 	}
 
 	/// <summary>
@@ -203,7 +258,11 @@ namespace DataDynamics.Shared
 	public enum WordWrapping
 	{
 		Disabled	= 0,
-		Enabled		= 1
+		Enabled		= 1,
+
+		// Names the input controls use.
+		Wrap = Enabled, None = Disabled, NoWrap = Disabled
+
 	}
 
 	/// <summary>
@@ -211,7 +270,12 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public enum FormatType
 	{
-		Default	= 0
+		Default	= 0,
+
+		// Names the input controls use.
+		General = Default, Normal = Default,
+		Custom, CustomFormat = Custom, CustomWithMultiColumnCompatibility = Custom
+
 	}
 
 	/// <summary>
@@ -219,7 +283,18 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public enum UiFlatStyle
 	{
-		System	= 0
+		System	= 0,
+
+		// Names the input controls use.
+		Default, Flat, Standard, Popup, Office2003,
+		XP = System, XPThemes = System, Raised = System, UltraFlat = System, Profile = System, StandardWithEdge = System, Gradient = System, Office2010 = System,
+		Cell = Default, Inherit = Default, Cutter = Default, WXPStandard = Default, Optimistic = Default, UseVisualStyleBackground = Default,
+		ISFlat = Flat, Simplified = Flat,
+		Sunken = Standard, IS3D = Standard, Dot = Standard, Native = Standard, NoBorder = Standard, WindowsXP = Standard,
+		PopUp = Popup, ISStandard = Popup, Light = Popup, ExplorerBar = Popup, WXPComboButton = Popup, Office2000 = Popup, ClassicBorder = Popup,
+		Office2007 = Office2003, ISShade = Office2003, Embedded = Office2003, Ice = Office2003, Gray = Office2003, Web = Office2003, Dual = Office2003,
+		WXPScrollBar = Office2003, Themed = Office2003, OfficeXp = Office2003, Delphi = Office2003
+
 	}
 
 	/// <summary>
@@ -279,6 +354,10 @@ namespace DataDynamics.InternalClasses
 	/// </summary>
 	public enum ProductType
 	{
-		SharpUI	= 0
+		SharpUI	= 0,
+
+		// Names the input controls use.
+		RTClass = SharpUI
+
 	}
 }

@@ -165,6 +165,26 @@ namespace DataDynamics.Shared
 		}
 
 		/// <summary>
+		/// The text a value shows in this format: a null or DBNull value shows the null text, a
+		/// value under a custom format shows through that format, a bool its true or false text
+		/// where one is set, and any other value its own text.
+		/// </summary>
+		public string Format(object value)
+		{
+			if (value == null || System.Convert.IsDBNull(value))
+				return NullText == null ? "" : NullText;
+			if (value is bool)
+			{
+				string text = (bool)value ? TrueText : FalseText;
+				if (text != null && text.Length > 0)
+					return text;
+			}
+			if (Type == FormatType.Custom && value is System.IFormattable && CustomFormat != null && CustomFormat.Length > 0)
+				return ((System.IFormattable)value).ToString(CustomFormat, System.Globalization.CultureInfo.CurrentCulture);
+			return value.ToString();
+		}
+
+		/// <summary>
 		/// Called after the style data was loaded from XML. Every property reads the data
 		/// directly, so nothing is cached here that would need refreshing.
 		/// </summary>
