@@ -340,6 +340,58 @@ namespace DataDynamics.SharpUI.Input
         }
 
         /// <summary>
+        /// Gives the list its row height: that of the items' pictures or its own.
+        /// </summary>
+        private void SetListSize()
+        {
+            if (lb == null)
+                return;
+            lb.ItemHeight = GetListItemHeight();
+        }
+
+        /// <summary>
+        /// Sizes the window to its list: as many rows as the combo's MaxDropDownItems allows (at
+        /// least one), and as wide as the combo, its DropDownWidth or its columns, whichever is
+        /// widest. Tab-separated columns are each as wide as their widest text.
+        /// </summary>
+        internal void CalculateFormSize()
+        {
+            if (lb == null)
+                return;
+            SetListSize();
+
+            UiComboBox combo = HostControl as UiComboBox;
+            int rows = Math.Max(1, Math.Min(lb.Items.Count, combo == null ? 8 : combo.MaxDropDownItems));
+            int width = HostControl.Width;
+            if (combo != null && combo.DropDownWidth > width)
+                width = combo.DropDownWidth;
+
+            elementWidths = new int[numColumns];
+            if (numColumns > 1)
+            {
+                using (Graphics g = lb.CreateGraphics())
+                {
+                    foreach (UiListItem item in lb.Items)
+                    {
+                        string[] elements = item.Text.Split(new char[] { '\t' }, numColumns);
+                        for (int i = 0; i < elements.Length; i++)
+                        {
+                            int w = (int)Math.Ceiling(g.MeasureString(elements[i], lb.Font).Width) + 6;
+                            elementWidths[i] = Math.Max(elementWidths[i], w);
+                        }
+                    }
+                }
+                int columnsWidth = 0;
+                foreach (int w in elementWidths)
+                    columnsWidth += w;
+                width = Math.Max(width, columnsWidth + SystemInformation.VerticalScrollBarWidth + 4);
+            }
+
+            int borders = lb.Height - lb.ClientRectangle.Height + 4;
+            Size = new Size(width, rows * lb.ItemHeight + borders);
+        }
+
+        /// <summary>
         /// An image height between 14 and 99 pixels sets the row height; other heights, including
         /// zero, keep the list's own item height.
         /// </summary>

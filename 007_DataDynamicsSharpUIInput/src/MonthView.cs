@@ -87,6 +87,68 @@ namespace DataDynamics.SharpUI.Input
 
 		#endregion
 
+		#region Construction
+
+		/// <summary>
+		/// A month on its own, at the origin, showing the days of the months before and after it.
+		/// </summary>
+		internal CalendarDayCollection(int year, int month, DayOfWeek firstDayOfWeek, CalendarLayout settings)
+			: this(year, month, Point.Empty, true, true, firstDayOfWeek, settings)
+		{
+		}
+
+		/// <summary>
+		/// A month of a calendar whose block starts at location. Only the first month shows the
+		/// days of the month before it and only the last one the days of the month after it, so
+		/// no date stands twice and the cells run in date order from month to month.
+		/// </summary>
+		internal CalendarDayCollection(int year, int month, Point location, bool first, bool last, DayOfWeek firstDayOfWeek, CalendarLayout settings)
+		{
+			_year = year;
+			_month = month;
+			_coordinate = location;
+			_showWeakDay = first;
+			_showWeek = last;
+			_firstDayOfWeek = firstDayOfWeek;
+			_settings = settings;
+			CalendarCellPainter.NormalizeMonth(ref _year, ref _month);
+			Reset();
+		}
+
+		/// <summary>
+		/// Builds the cells of the month: six weeks of seven days from the first day of the week
+		/// on or before the 1st, the weekday captions above them and a week number before each
+		/// week that holds days of the month.
+		/// </summary>
+		internal void Reset()
+		{
+			List.Clear();
+			Size cell = _settings.dayNormalDimension;
+			DateTime first = new DateTime(_year, _month, 1);
+			int offset = ((int)first.DayOfWeek - (int)_firstDayOfWeek + 7) % 7;
+			DateTime start = first.AddDays(-offset);
+			int left = _coordinate.X + _settings.ShiftDayTable.X;
+			int top = _coordinate.Y + _settings.ShiftDayTable.Y;
+
+			for (int row = 0; row < 6; row++)
+			{
+				for (int column = 0; column < 7; column++)
+				{
+					DateTime date = start.AddDays(row * 7 + column);
+					ButtonPart kind = (date.Month == _month) ? ButtonPart.Normal : (date < first ? ButtonPart.PreviousMonth : ButtonPart.NextMonth);
+					if ((kind == ButtonPart.PreviousMonth && !_showWeakDay) || (kind == ButtonPart.NextMonth && !_showWeek))
+						continue;
+					AddDayAt(date, kind, left + column * cell.Width, top + row * cell.Height);
+				}
+			}
+			_area = new Rectangle(left, top, 7 * cell.Width, 6 * cell.Height);
+
+			CreateWeakDays(_firstDayOfWeek);
+			CreateWeeks((short)((offset + DateTime.DaysInMonth(_year, _month) + 6) / 7));
+		}
+
+		#endregion
+
 		#region Base
 
 		[IndexerName("TheMapping")]

@@ -74,6 +74,29 @@ namespace DataDynamics.SharpUI.Input
 		private int borderTop;
 		private int borderRight;
 		
+		/// <summary>
+		/// Initializes a new instance of the UiCalendar class, showing one month with today
+		/// selected.
+		/// </summary>
+		[Description("Initializes a new instance of the UiCalendar class.")]
+		public UiCalendar() : this(true)
+		{
+		}
+
+		/// <summary>
+		/// A calendar that can take the focus or, inside a drop-down, one that cannot.
+		/// </summary>
+		internal UiCalendar(bool selectable)
+		{
+			firstDayOfWeek=DayOfWeek.Monday;
+			minDate=new DateTime(1753,1,1);
+			maxDate=new DateTime(9998,12,31);
+			maxSelectionCount=7;
+			dimensions=new Size(1,1);
+			InitializeCalendar();
+			SetStyle(ControlStyles.Selectable,selectable);
+		}
+
 		private void InitializeCalendar()
 		{
 			ValidateLicense(typeof(UiCalendar));

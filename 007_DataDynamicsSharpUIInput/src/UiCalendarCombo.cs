@@ -867,6 +867,23 @@ namespace DataDynamics.SharpUI.Input
         }
         
         /// <summary>
+        /// Typed text that reads as a date within MinDate and MaxDate becomes the value, without
+        /// rewriting the text being typed; other text leaves the value as it is.
+        /// </summary>
+        private void m_edit_TextChanged(object sender, EventArgs e)
+        {
+            if (m_initializing) return;
+
+            DateTime date;
+            if (DateTime.TryParse(m_edit.Text, CultureInfo.CurrentCulture, DateTimeStyles.None, out date)
+                && date >= m_min && date <= m_max && date != m_value)
+            {
+                m_value = date;
+                OnValueChanged(EventArgs.Empty);
+            }
+        }
+
+        /// <summary>
         /// Handles KeyPress for the edit box
         /// </summary>
         private void OnSGDatePickerKeyPress(object sender, KeyPressEventArgs e)

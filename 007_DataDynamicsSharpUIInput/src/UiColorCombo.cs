@@ -6,7 +6,6 @@ using System.Drawing.Design;
 using System.Security.Permissions;
 using DataDynamics.Shared;
 using DataDynamics.Shared.SharpGrid;
-using DataDynamics.Shared.PropertyGridInternals;
 using DataDynamics.InternalClasses;
 using DataDynamics.SharpUI.Input.Design;
 using UiStylePropertyMask = DataDynamics.Shared.StyleProperties;

@@ -1283,6 +1283,24 @@ namespace DataDynamics.SharpUI.Input
 			return base.IsInputChar (charCode);
 		}
 
+		/// <summary>
+		/// Places the edit box in the editor area, as wide as the area and centred in its height.
+		/// Without the focus the box stands out of sight, for the combo draws its caption then;
+		/// OnGotFocus and OnLostFocus move it between the two places.
+		/// </summary>
+		private void UpdateEditRectangle()
+		{
+			if (m_editBox == null)
+				return;
+
+			Rectangle rc = EditorRectangle;
+			int height = Math.Min(m_editBox.Height, Math.Max(rc.Height, 1));
+			m_editBox.Width = Math.Max(rc.Width, 1);
+			m_editBoxFocusedLocation = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
+			m_editBoxLocation = new Point(-(ClientRectangle.Width + 5), m_editBoxFocusedLocation.Y);
+			m_editBox.Location = Focused ? m_editBoxFocusedLocation : m_editBoxLocation;
+		}
+
 		protected override void OnLayout(LayoutEventArgs e)
 		{
 			// Layout caused by a parent change does not recompute the edit area.

@@ -555,6 +555,16 @@ namespace DataDynamics.SharpUI.Input
 		#region Private Methods
 
 		/// <summary>
+		/// The button's place in its control, as the control's layout set it.
+		/// </summary>
+		[Browsable(false)]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public Rectangle Bounds
+		{
+			get { return m_bounds; }
+		}
+
+		/// <summary>
 		/// Bounds are set by the owning control's layout and not by the button itself.
 		/// </summary>
 		internal void SetBounds(Rectangle bounds)

@@ -148,6 +148,16 @@ namespace DataDynamics.SharpUI.Input
 		}
 
 		/// <summary>
+		/// The data of the selected item; null when none is selected.
+		/// </summary>
+		[Browsable(false)]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public object SelectedValue
+		{
+			get { return SelectedItem == null ? null : SelectedItem.ItemData; }
+		}
+
+		/// <summary>
 		/// The items shown as selected: the checked items of a check-box list, else the selected
 		/// item.
 		/// </summary>

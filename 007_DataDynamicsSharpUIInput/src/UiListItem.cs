@@ -477,6 +477,22 @@ namespace DataDynamics.SharpUI.Input
 					}
 				}
 			}
+			/// <summary>
+			/// A disposed source leaves the store empty: the source, its managers and the check
+			/// marks are dropped, and the list is reset.
+			/// </summary>
+			private void DataSource_Disposed(object sender, EventArgs e)
+			{
+				DataSource2 = null;
+				bindingManagerBase = null;
+				currencyManager = null;
+				if (bindingList != null)
+					bindingList.ListChanged -= new ListChangedEventHandler(BindingList_ListChanged);
+				bindingList = null;
+				itemsChecked = new ArrayList();
+				OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Reset, -1));
+			}
+
 			public BindingMemberInfo DisplayMember2
 			{
 				get{return displayMember;}

@@ -106,7 +106,7 @@ namespace DataDynamics.SharpUI.Input
 		[Description("Indicates whether the Styles property should be persisted.")]
 		public bool ShouldSerializeStyles()
 		{
-			return Styles.ShouldSerialize();
+			return Styles.HasSaveFlags();
 		}
 		
 		[Description("Load a image from the file.")]

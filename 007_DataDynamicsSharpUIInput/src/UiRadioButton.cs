@@ -33,7 +33,7 @@ namespace DataDynamics.SharpUI.Input
 		private ContentAlignment checkAlign;
 		private bool isChecked;
 		private UiCheckBoxStyles styles;
-		private eh renderer;
+		private ICheckBoxRenderer renderer;
 
         [
             Description("Determines the location of the radio button inside the control."),

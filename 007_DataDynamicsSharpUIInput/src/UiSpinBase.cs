@@ -861,6 +861,19 @@ namespace DataDynamics.SharpUI.Input
 			private DrawState m_upperState;
 			private DrawState m_lowerState;
 
+			/// <summary>
+			/// The buttons of a spin area: the upper one takes the top half, the lower one the
+			/// rest; both start in the normal state.
+			/// </summary>
+			public SpinButtonLayout(int x, int y, int width, int height)
+			{
+				m_buttonRectangle = new Rectangle(x, y, width, height);
+				m_upperButtonRectangle = new Rectangle(x, y, width, height / 2);
+				m_lowerButtonRectangle = new Rectangle(x, y + height / 2, width, height - height / 2);
+				m_upperState = DrawState.Normal;
+				m_lowerState = DrawState.Normal;
+			}
+
 			#region public Rectangle ButtonArea
 
 			public Rectangle ButtonArea
