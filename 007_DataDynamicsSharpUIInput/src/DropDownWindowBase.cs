@@ -318,6 +318,14 @@ namespace DataDynamics.SharpUI.Input
 
 		#region Display
 		/// <summary>
+		/// The window is shown without taking the activation from the host's form.
+		/// </summary>
+		protected override bool ShowWithoutActivation
+		{
+			get { return true; }
+		}
+
+		/// <summary>
 		/// Gets and sets whether the window is shown. Showing it does not
 		/// activate it.
 		/// </summary>

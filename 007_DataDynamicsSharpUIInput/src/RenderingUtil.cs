@@ -620,19 +620,39 @@ internal sealed class NativeMethods2
 	internal static extern IntPtr SendMessage(IntPtr hWnd, int msg, int wParam, int lParam);
 
 	/// <summary>
-	/// Helper method. Collects information about a system metric.
+	/// Helper method. Collects information about a system metric: the height of a horizontal
+	/// scroll bar or the width of its thumb, as the system reports them to Windows Forms (user32
+	/// itself is not there on every platform the controls run on); other metrics give 0.
 	/// </summary>
-	[DllImport("user32.dll", CharSet = CharSet.Auto, EntryPoint = "GetSystemMetrics")]
-	internal static extern int GetSystemMetrics(NativeMethods2.SystemMetric code);
+	internal static int GetSystemMetrics(NativeMethods2.SystemMetric code)
+	{
+		switch (code)
+		{
+			case SystemMetric.HSCROLL:
+				return Forms.SystemInformation.HorizontalScrollBarHeight;
+			case SystemMetric.SM_CXHTHUMB:
+				return Forms.SystemInformation.HorizontalScrollBarThumbWidth;
+			default:
+				return 0;
+		}
+	}
 
 	/// <summary>
-	/// Sets the specified window's show state.
+	/// Sets the specified window's show state: 0 hides the window, any other command shows it.
+	/// The window is found among the Windows Forms controls by its handle.
 	/// </summary>
 	/// <param name="hWnd">A handle to the window.</param>
 	/// <param name="uCmdShow">Controls how the window is to be shown.</param>
 	/// <returns>true if the window was previously visible; false if the window was previously hidden.</returns>
-	[DllImport("user32.dll")]
-	internal static extern bool ShowWindow(IntPtr hWnd, uint uCmdShow);
+	internal static bool ShowWindow(IntPtr hWnd, uint uCmdShow)
+	{
+		Forms.Control control = Forms.Control.FromHandle(hWnd);
+		if (control == null)
+			return false;
+		bool wasVisible = control.Visible;
+		control.Visible = (uCmdShow != 0);
+		return wasVisible;
+	}
 
 	private NativeMethods2(){}
 

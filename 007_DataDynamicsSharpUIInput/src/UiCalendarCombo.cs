@@ -46,6 +46,15 @@ namespace DataDynamics.SharpUI.Input
         
         #endregion
 
+        /// <summary>
+        /// A date combo showing today.
+        /// </summary>
+        [Description("Initializes a new instance of the UiCalendarCombo class.")]
+        public UiCalendarCombo() : base()
+        {
+            Initialize();
+        }
+
 		private void Initialize()
 		{
             Type type = typeof( UiCalendarCombo );

@@ -28,6 +28,19 @@ namespace DataDynamics.SharpUI.Input
     {
         #region Fields
 
+        /// <summary>
+        /// An unchecked check box 104 by 24, its box on the middle left, drawn in its flat style.
+        /// </summary>
+        [Description("Initializes a new instance of the UiCheckBox class.")]
+        public UiCheckBox() : base()
+        {
+            ValidateLicense(typeof(UiCheckBox));
+            _checkAlign = ContentAlignment.MiddleLeft;
+            Size = new Size(104, 24);
+            Styles = new UiCheckBoxStyles();
+            FlateStyleChanged();
+        }
+
         private EventHandler _checkedChangedEventHandler;
         private EventHandler _checkStateChangedEventHandler;
         private Rectangle _checkBoxRectangle;

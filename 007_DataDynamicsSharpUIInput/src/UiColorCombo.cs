@@ -51,6 +51,15 @@ namespace DataDynamics.SharpUI.Input
 
 		#region Construction & Destruction
 
+		/// <summary>
+		/// A color combo showing the custom, web and system panels, set to Transparent.
+		/// </summary>
+		[Description("Initializes a new instance of the UiColorCombo class.")]
+		public UiColorCombo() : base()
+		{
+			_InitializeComponent();
+		}
+
 		private void _InitializeComponent()
 		{
 			ValidateLicense(typeof(UiColorCombo));

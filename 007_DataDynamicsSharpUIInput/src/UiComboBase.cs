@@ -40,6 +40,19 @@ namespace DataDynamics.SharpUI.Input
 
 		#region Constructor
 
+		/// <summary>
+		/// A combo starts with its drop-down 187 by 157, styles with a list drop-down (a control
+		/// with another drop-down sets its own), and the renderer of its flat style.
+		/// </summary>
+		protected UiComboBase() : base()
+		{
+			m_dropDownSize = new Size(187, 157);
+			UiComboBoxStyles styles = new UiComboBoxStyles();
+			styles.DropDownStyles = new UiListBoxStyles();
+			BaseStyles = styles;
+			AdjustManager();
+		}
+
 		~UiComboBase()
 		{
 			this.Dispose(false);

@@ -33,6 +33,16 @@ namespace DataDynamics.SharpUI.Input {
 		private ShowButton _showButton			=	ShowButton.ShowButtonAlways;
 		#endregion
 
+		/// <summary>
+		/// AutoSize, kept in the FixedHeight style, starts on, and the control is as wide as a
+		/// combo box.
+		/// </summary>
+		public UiControlWithButtonBase() : base()
+		{
+			SetStyle(ControlStyles.FixedHeight, true);
+			Width = 121;
+		}
+
 		#region Public Control properties
 		/// <summary>
 		/// Returns or sets whether the control is automatically resized to display its entire contents.
@@ -269,7 +279,7 @@ namespace DataDynamics.SharpUI.Input {
 					ImageAlignment backImageAlign = (commonStyle == null ? ImageAlignment.TopLeft : commonStyle.ImageAlignment);
 					// The style is dereferenced without a null check on both branches, so a null
 					// DesignTimeStyle throws here.
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedTopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedBottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;
@@ -292,7 +302,7 @@ namespace DataDynamics.SharpUI.Input {
 				else
 				{
 					UiStyle commonStyle = this.DesignTimeStyle;
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedTopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedBottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;

@@ -29,6 +29,17 @@ namespace DataDynamics.SharpUI.Input
 		private UiControlButtonCollection m_buttons = null;
 		private ImageList m_imageList = null;
 
+		/// <summary>
+		/// Starts with no buttons and with AutoSize on; a change to the buttons lays the control
+		/// out again.
+		/// </summary>
+		public UiControlWithButtonCollectionBase() : base()
+		{
+			m_buttons = new UiControlButtonCollection();
+			m_buttons.CollectionChanged += new EventHandler(OnButtonsChanged);
+			SetStyle(ControlStyles.FixedHeight, true);
+		}
+
 		#region Settable Properties
 
 		/// <summary>
@@ -222,8 +233,8 @@ namespace DataDynamics.SharpUI.Input
 					UiStyle style = GetStyle();
 					ImageAlignment ialign = style==null?ImageAlignment.MiddleLeft:style.ImageAlignment;
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.RectTopLeft)>0 || 
-                       (style.Corners.RoundedCorners & RoundRectCorners.RectBottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
+                       (style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
 						{
 							rect.Width -= style.Corners.RadiusX;
 							rect.X +=style.Corners.RadiusX;
@@ -245,8 +256,8 @@ namespace DataDynamics.SharpUI.Input
 				{
 					UiStyle style = GetStyle();
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.RectTopLeft)>0 || 
-						(style.Corners.RoundedCorners & RoundRectCorners.RectBottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
+						(style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
 					{
 						rect.Width -= style.Corners.RadiusX;
 						rect.X +=style.Corners.RadiusX;

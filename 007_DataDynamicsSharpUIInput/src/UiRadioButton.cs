@@ -29,6 +29,20 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		private const long FontChangedFlags = 75366400L;
 
+		/// <summary>
+		/// An unchecked radio button 104 by 24, its button on the middle left, drawn in its flat
+		/// style.
+		/// </summary>
+		[Description("Initializes a new instance of the UiRadioButton class.")]
+		public UiRadioButton() : base()
+		{
+			ValidateLicense(typeof(UiRadioButton));
+			checkAlign = ContentAlignment.MiddleLeft;
+			Size = new Size(104, 24);
+			Styles = new UiCheckBoxStyles();
+			CreateRenderer();
+		}
+
 		private EventHandler checkedChanged;
 		private ContentAlignment checkAlign;
 		private bool isChecked;

@@ -110,7 +110,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 			catch(Exception e)
 			{
-				throw e;
+				throw;
 			}
 
 			ResumeLayout(false);

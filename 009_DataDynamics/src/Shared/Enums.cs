@@ -147,10 +147,7 @@ namespace DataDynamics.Shared
 		TopLeft		= 1,
 		TopRight	= 2,
 		BottomLeft	= 4,
-		BottomRight	= 8,
-
-		// Names the input controls use.
-		RectTopLeft = TopLeft, RectBottomLeft = BottomLeft, RoundedTopLeft = TopLeft, RoundedBottomLeft = BottomLeft
+		BottomRight	= 8
 	}
 
 	/// <summary>
