@@ -515,6 +515,21 @@ namespace DataDynamics.SharpUI.Input
 
         #endregion
 
+        #region OnResize
+
+        /// <summary>
+        /// Lays the edit box out in the editor area; without the focus, and with the calculator
+        /// closed, it stands out of sight and the combo draws the value.
+        /// </summary>
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            if (mEditBox == null) return;
+            PlaceEditor(mEditBox, out _mEditorPosition, out _mEditPosition);
+            mEditBox.Location = (Focused || IsDropDownOpened) ? _mEditorPosition : _mEditPosition;
+        }
+        #endregion
+
         #region OnGotFocus
 
         /// <summary>

@@ -668,6 +668,26 @@ namespace DataDynamics.SharpUI.Input
         }
             
         /// <summary>
+        /// Lays the edit box out in the editor area; without the focus it stands out of sight.
+        /// </summary>
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            if (null == m_edit) return;
+            PlaceEditor(m_edit, out m_editLocation, out m_emptyLocation);
+            m_edit.Location = Focused ? m_editLocation : m_emptyLocation;
+        }
+
+        /// <summary>
+        /// The edit box is put back in place by the next paint after the control is shown.
+        /// </summary>
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            m_isVisibilityChanged = true;
+            base.OnVisibleChanged(e);
+        }
+
+        /// <summary>
         /// Transfer the focus to the edit box
         /// </summary>
         protected override void  OnGotFocus(EventArgs e)

@@ -500,6 +500,21 @@ namespace DataDynamics.SharpUI.Input
 			}
 		}
 
+		/// <summary>
+		/// Lays the editor out in the editor area; without the focus it stands off screen and the
+		/// combo draws the color's text there.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (m_ctlEditor == null)
+			{
+				return;
+			}
+			PlaceEditor(m_ctlEditor, out m_originalEditorLocation, out m_offscreenEditorLocation);
+			m_ctlEditor.Location = Focused ? m_originalEditorLocation : m_offscreenEditorLocation;
+		}
+
 		protected override void OnGotFocus (EventArgs e)
 		{
 			if (m_ctlEditor==null)

@@ -1293,11 +1293,7 @@ namespace DataDynamics.SharpUI.Input
 			if (m_editBox == null)
 				return;
 
-			Rectangle rc = EditorRectangle;
-			int height = Math.Min(m_editBox.Height, Math.Max(rc.Height, 1));
-			m_editBox.Width = Math.Max(rc.Width, 1);
-			m_editBoxFocusedLocation = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
-			m_editBoxLocation = new Point(-(ClientRectangle.Width + 5), m_editBoxFocusedLocation.Y);
+			PlaceEditor(m_editBox, out m_editBoxFocusedLocation, out m_editBoxLocation);
 			m_editBox.Location = Focused ? m_editBoxFocusedLocation : m_editBoxLocation;
 		}
 

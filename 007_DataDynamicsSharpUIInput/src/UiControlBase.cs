@@ -538,8 +538,9 @@ namespace DataDynamics.SharpUI.Input
 
 		protected override void OnParentChanged(EventArgs e)
 		{
-			// Re-lays out children only when there are children to place.
-			if (this.Controls.Count>0)
+			// Re-lays out children only when there are children to place, and not while the
+			// control is being disposed, for its styles are gone by then.
+			if (this.Controls.Count>0 && !Disposing)
 				OnLayout(new LayoutEventArgs(this,"All"));
 			base.OnParentChanged(e);
 		}

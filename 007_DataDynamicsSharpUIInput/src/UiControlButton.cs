@@ -555,13 +555,15 @@ namespace DataDynamics.SharpUI.Input
 		#region Private Methods
 
 		/// <summary>
-		/// The button's place in its control, as the control's layout set it.
+		/// The button's place in its control, as the control's layout set it; it is as wide as
+		/// its image needs (17 pixels at least).
 		/// </summary>
 		[Browsable(false)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public Rectangle Bounds
 		{
-			get { return m_bounds; }
+			// The width follows the button's image.
+			get { return new Rectangle(m_bounds.X, m_bounds.Y, CalcWidthFromImage(), m_bounds.Height); }
 		}
 
 		/// <summary>

@@ -502,6 +502,22 @@ namespace DataDynamics.SharpUI.Input {
 		}
 
 
+		/// <summary>
+		/// Sizes an inner edit box to the editor area: as wide as the area and one line of its
+		/// font high, centred. Gives where the box stands while the control has the focus and,
+		/// out of sight, while the control draws the text itself.
+		/// </summary>
+		internal void PlaceEditor(Control editor, out Point focused, out Point unfocused)
+		{
+			Rectangle rc = EditorRectangle;
+			TextBoxBase textBox = editor as TextBoxBase;
+			int lineHeight = (textBox != null) ? textBox.PreferredHeight : editor.Font.Height;
+			int height = Math.Max(1, Math.Min(rc.Height, lineHeight));
+			editor.Size = new Size(Math.Max(1, rc.Width), height);
+			focused = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
+			unfocused = new Point(-(ClientRectangle.Width + 5), focused.Y);
+		}
+
 		private UiStyle DesignTimeStyle
 		{
 			get 

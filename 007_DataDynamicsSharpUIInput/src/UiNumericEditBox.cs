@@ -481,6 +481,18 @@ namespace DataDynamics.SharpUI.Input
 		/// Set focus on text portion and set the format back to the current so
 		/// the incomplete entry can still be parsed correctly.
 		/// </summary>
+		/// <summary>
+		/// Lays the inner box out in the editor area, beside the spin buttons; without the focus
+		/// it stands out of sight and the control draws the formatted value.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (_numericTextBox == null) return;
+			PlaceEditor(_numericTextBox, out _inPlaceControlOnFocusLocation, out _inPlaceControlOnLostFocusLocation);
+			_numericTextBox.Location = Focused ? _inPlaceControlOnFocusLocation : _inPlaceControlOnLostFocusLocation;
+		}
+
 		protected override void OnGotFocus(EventArgs e)
 		{
 			if (_numericTextBox == null) return;

@@ -594,6 +594,72 @@ namespace DataDynamics.SharpUI.Input
 			}
 		}
 		
+		/// <summary>
+		/// A press on the thumb starts dragging it; a press on the track before or after it
+		/// takes a page off or adds one, and repeats while the button is held.
+		/// </summary>
+		protected override void OnMouseDown(MouseEventArgs e)
+		{
+			base.OnMouseDown(e);
+			if (e.Button != MouseButtons.Left)
+			{
+				return;
+			}
+			if (CanSelect && !Focused)
+			{
+				Focus();
+			}
+			Point pt = new Point(e.X, e.Y);
+			ItemState hit = HitTest(pt);
+			if (hit == ItemState.Thumb)
+			{
+				m_blockPainting = true;
+				Capture = true;
+				m_thumbDrawState = DrawState.Focused;
+				m_lastMousePos = pt;
+				// The drag starts from the thumb's place on the track, in pixels from its
+				// Minimum end: the left one, or the bottom one of a vertical slider.
+				int trackLength = (m_orientation == Orientation.Horizontal)
+					? m_painter.TrackBounds.Width + m_painter.TrackRegion.Width + m_painter.ThumbBounds.Width
+					: m_painter.TrackBounds.Height + m_painter.TrackRegion.Height + m_painter.ThumbBounds.Height;
+				int offset = (m_orientation == Orientation.Horizontal) ? Value - Minimum : Maximum - Value;
+				logicalPosition = (Range == 0) ? 0 : offset * trackLength / Range;
+				Invalidate();
+			}
+			else if (hit == ItemState.UpperBody || hit == ItemState.LowerBody)
+			{
+				SetValueByInputCoordinates(hit == ItemState.UpperBody ? Value - LargeChange : Value + LargeChange);
+				SetupTimer(hit);
+			}
+		}
+
+		/// <summary>
+		/// While the thumb is dragged it follows the mouse; otherwise it lights up under it.
+		/// </summary>
+		protected override void OnMouseMove(MouseEventArgs e)
+		{
+			Point pt = new Point(e.X, e.Y);
+			if (m_blockPainting && e.Button == MouseButtons.Left)
+			{
+				m_painter.UpdatePosition(e);
+				m_lastMousePos = pt;
+				if (m_scrollHandler != null)
+				{
+					m_scrollHandler(this, new UiSlider.SliderScrollEventArgs(this.m_value));
+				}
+			}
+			else if (!m_blockPainting)
+			{
+				DrawState state = (HitTest(pt) == ItemState.Thumb) ? DrawState.Hot : DrawState.Normal;
+				if (state != m_thumbDrawState)
+				{
+					m_thumbDrawState = state;
+					Invalidate();
+				}
+			}
+			base.OnMouseMove(e);
+		}
+
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
 			base.OnMouseUp(e);

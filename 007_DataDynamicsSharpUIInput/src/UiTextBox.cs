@@ -1353,6 +1353,26 @@ namespace DataDynamics.SharpUI.Input
 		}
 
 		/// <summary>
+		/// Lays the edit box out in the editor area: as wide as the area and one line high,
+		/// centred, or as high as the area when multi-line. Without the focus, or while the hint
+		/// shows, it stands out of sight and the control draws the text.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (m_TextBox == null) return;
+
+			Rectangle rc = EditorRectangle;
+			m_EditorRectangle = rc;
+			int height = m_TextBox.Multiline ? rc.Height : Math.Min(rc.Height, m_TextBox.PreferredHeight);
+			height = Math.Max(1, height);
+			m_TextBox.Size = new Size(Math.Max(1, rc.Width), height);
+			m_PosEditShow = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
+			m_PosEditHide = new Point(-(ClientRectangle.Width + 5), -(ClientRectangle.Height + 5));
+			m_TextBox.Location = (Focused && !m_IsPaitingHintText) ? m_PosEditShow : m_PosEditHide;
+		}
+
+		/// <summary>
 		/// OnEnter
 		/// </summary>
 		/// <param name="e"></param>

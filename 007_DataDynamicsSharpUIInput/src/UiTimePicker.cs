@@ -372,6 +372,19 @@ namespace DataDynamics.SharpUI.Input
 			base.OnLowerButtonClick();
 		}
 
+		/// <summary>
+		/// Lays the inner box out in the editor area, beside the spin buttons; without the focus
+		/// it stands out of sight and the control draws the time.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (textbox == null)
+				return;
+			PlaceEditor(textbox, out prevPoint, out innerPoint);
+			textbox.Location = Focused ? prevPoint : innerPoint;
+		}
+
 		protected override void OnGotFocus(EventArgs e)
 		{
             if (textbox == null)

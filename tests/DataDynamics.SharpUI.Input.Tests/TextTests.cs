@@ -1,0 +1,122 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using DataDynamics.SharpUI.Input;
+using Xunit;
+
+namespace DataDynamics.SharpUI.Input.Tests
+{
+	/// <summary>
+	/// Text boxes, masks and combo boxes on a form.
+	/// </summary>
+	public class TextTests : FormTests
+	{
+		[Fact]
+		public void TextBoxTakesTypedTextInItsInnerBoxAndKeepsIt()
+		{
+			UiTextBox box = new UiTextBox();
+			UiButton other = new UiButton();
+			int changes = 0;
+			box.TextChanged += delegate { changes++; };
+			Form form = Ui.Show(box, other);
+			try
+			{
+				Control inner = box.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				Assert.True(box.Focused);
+				Assert.True(box.ClientRectangle.Contains(inner.Bounds));
+
+				Ui.Type(inner, "index");
+				Assert.Equal("index", box.Text);
+				Assert.Equal(5, changes);
+
+				// Without the focus the box draws its text itself and keeps it.
+				other.Focus();
+				Ui.Pump();
+				Assert.False(box.ClientRectangle.IntersectsWith(inner.Bounds));
+				Assert.Equal("index", box.Text);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void MaskTakesOnlyTheCharactersItsPlacesAllowAndSkipsItsLiterals()
+		{
+			UiTextBox box = new UiTextBox();
+			box.Mask = ">??-##";
+			Form form = Ui.Show(box);
+			try
+			{
+				Control inner = box.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				Assert.Equal("__-__", inner.Text);
+
+				Ui.Type(inner, "1ab2x3");
+				Assert.Equal("AB-23", inner.Text);
+				Assert.Equal("AB23", box.Value);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void ComboBoxSelectsByKeysAndFromItsDropDownList()
+		{
+			UiComboBox combo = new UiComboBox();
+			combo.DropDownStyle = ComboBoxStyle.DropDownList;
+			combo.Items.Add("Archive");
+			combo.Items.Add("In place");
+			combo.Items.Add("Copy");
+			int changes = 0;
+			combo.SelectedIndexChanged += delegate { changes++; };
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.Focus();
+				Ui.DialogKey(combo, Keys.Down);
+				Assert.Equal(0, combo.SelectedIndex);
+				Assert.Equal("Archive", combo.Text);
+				Ui.DialogKey(combo, Keys.End);
+				Assert.Equal("Copy", combo.Text);
+				Assert.Equal(2, changes);
+
+				combo.OpenDropDown();
+				Ui.Pump();
+				UiListBox list = FindList();
+				Assert.NotNull(list);
+				Assert.Equal(3, list.Items.Count);
+				Point item = list.GetItemBounds(1, list.ClientRectangle).Location;
+				item.Offset(10, 3);
+				Ui.Click(list, item);
+				Assert.Equal(1, combo.SelectedIndex);
+				Assert.Equal("In place", combo.Text);
+				Assert.False(list.Visible && list.FindForm().Visible);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		private static UiListBox FindList()
+		{
+			foreach (Form open in Application.OpenForms)
+			{
+				foreach (Control control in open.Controls)
+				{
+					if (control is UiListBox)
+						return (UiListBox)control;
+				}
+			}
+			return null;
+		}
+	}
+}
