@@ -7,6 +7,8 @@ using System.Windows.Forms;
 
 using DataDynamics.Shared;
 using DataDynamics.InternalClasses;
+using UiRound = DataDynamics.Shared.RoundedCornerFlags;
+using UiTabStyle = DataDynamics.SharpUI.Panels.TabStyle;
 #endregion
 
 namespace DataDynamics.SharpUI.Panels
@@ -805,7 +807,7 @@ namespace DataDynamics.SharpUI.Panels
 			paintGraphics.Dispose();
 
 			// copy memory bitmap to screen at correct point
-			g.DrawImage(bmpBuf, g.VisibleClipBounds.X, g.VisibleClipBounds.Y, rcClip, GraphicsUnit.Pixel);
+			g.DrawImage(bmpBuf, rcClip.X, rcClip.Y, rcClip, GraphicsUnit.Pixel);
 
 			// release temp bitmap
 			bmpBuf.Dispose();

@@ -117,11 +117,13 @@ namespace DataDynamics.Shared
 		Double				= 4,
 		ThreeDOutset		= 5,
 		ThreeDLightOutset	= 6,
-
-		// Names the input controls use.
-		Single = Solid, Flat = Solid, All = Solid, OutsetPen = Solid, InlineFilleted = Solid, Gradient = Solid, Gradient2 = Solid,
-		Dash = Dashed, Outset = ThreeDOutset, Etched = ThreeDLightOutset
-
+		Inset				= 7,	// sunken: the left and top sides shaded, the right and bottom lit
+		Etched				= 8,	// a groove: a shaded line, then a lit one
+		Separator			= 9,	// a line on the bottom side only
+		// The same styles under the names the control libraries use.
+		Single = Solid, Custom = Solid, HasinBorders = Solid,
+		Outset = ThreeDOutset, Raised = ThreeDOutset, ThreeDSimple = ThreeDLightOutset, InsetDouble = Inset,
+		Flat = Solid, All = Solid, OutsetPen = Solid, InlineFilleted = Solid, Gradient = Solid, Gradient2 = Solid, Dash = Dashed
 	}
 
 	/// <summary>
@@ -160,10 +162,10 @@ namespace DataDynamics.Shared
 		Hatched		= 2,
 		Gradient	= 3,
 		Custom		= 4,
-
-		// Names the input controls use.
-		Single = Solid, Linear = Gradient, TwoColorHorzLinear = Gradient, Image = Gradient
-
+		GradientVertical	= 5,	// a top-to-bottom gradient
+		// The same fills under the names the control libraries use.
+		Default = Solid, False = Solid, HorizontalGradient = Gradient, Image = None,
+		Single = Solid, Linear = Gradient, TwoColorHorzLinear = Gradient
 	}
 
 	/// <summary>
@@ -256,10 +258,9 @@ namespace DataDynamics.Shared
 	{
 		Disabled	= 0,
 		Enabled		= 1,
-
-		// Names the input controls use.
-		Wrap = Enabled, None = Disabled, NoWrap = Disabled
-
+		// The same settings under the names the control libraries use.
+		None = Disabled, Default = Disabled, False = Disabled, NoWrap = Disabled, Truncate = Disabled, Clip = Disabled,
+		True = Enabled, Wrap = Enabled, WordBreak = Enabled, EmergencyBreak = Enabled
 	}
 
 	/// <summary>
@@ -280,18 +281,28 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public enum UiFlatStyle
 	{
-		System	= 0,
+		System	= 0,	// the look of the style manager, else the themed look where themes are supported
+		Flat		= 1,
+		Popup		= 2,
+		Standard	= 3,
+		Office2003	= 4,
+		WindowsXP	= 5,	// the system's visual styles (XP themes)
+		VisualStudio	= 6,
+		Office2007	= 7,
+		Outlook		= 8,
+		Flat2000	= 9,
+		Stanza		= 10,
+		Custom		= 11,
+		Default		= 12,	// a control's own: the style manager's look, else the themed or the flat one
 
-		// Names the input controls use.
-		Default, Flat, Standard, Popup, Office2003,
+		// The same looks under the names the input controls use.
 		XP = System, XPThemes = System, Raised = System, UltraFlat = System, Profile = System, StandardWithEdge = System, Gradient = System, Office2010 = System,
 		Cell = Default, Inherit = Default, Cutter = Default, WXPStandard = Default, Optimistic = Default, UseVisualStyleBackground = Default,
 		ISFlat = Flat, Simplified = Flat,
-		Sunken = Standard, IS3D = Standard, Dot = Standard, Native = Standard, NoBorder = Standard, WindowsXP = Standard,
+		Sunken = Standard, IS3D = Standard, Dot = Standard, Native = Standard, NoBorder = Standard,
 		PopUp = Popup, ISStandard = Popup, Light = Popup, ExplorerBar = Popup, WXPComboButton = Popup, Office2000 = Popup, ClassicBorder = Popup,
-		Office2007 = Office2003, ISShade = Office2003, Embedded = Office2003, Ice = Office2003, Gray = Office2003, Web = Office2003, Dual = Office2003,
+		ISShade = Office2003, Embedded = Office2003, Ice = Office2003, Gray = Office2003, Web = Office2003, Dual = Office2003,
 		WXPScrollBar = Office2003, Themed = Office2003, OfficeXp = Office2003, Delphi = Office2003
-
 	}
 
 	/// <summary>
@@ -352,9 +363,9 @@ namespace DataDynamics.InternalClasses
 	public enum ProductType
 	{
 		SharpUI	= 0,
+		DataDynamics_ActiveReports	= 1,
 
-		// Names the input controls use.
-		RTClass = SharpUI
-
+		// The names the toolbars and the input controls use.
+		SharpUIToolbars = SharpUI, RTClass = SharpUI
 	}
 }
