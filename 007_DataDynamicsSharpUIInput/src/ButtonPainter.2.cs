@@ -1018,7 +1018,7 @@ namespace DataDynamics.SharpUI.Input
 				borderColor = borderColor == System.Drawing.Color.Empty ? System.Drawing.SystemColors.ControlDark : borderColor;
 				ButtonPainter.DrawBorderAndBackground(g, rc, style, cache, borderColor);
 				return;
-			case DataDynamics.Shared.UiFlatStyle.Web:
+			case DataDynamics.Shared.UiFlatStyle.Office2003:
 				borderColor = borderColor == System.Drawing.Color.Empty ? System.Drawing.SystemColors.Control : borderColor;
 				ButtonPainter.DrawSunkenBorder(g, rc, style, cache, borderColor);
 				return;
@@ -1026,7 +1026,7 @@ namespace DataDynamics.SharpUI.Input
 				borderColor = borderColor == System.Drawing.Color.Empty ? drawState == DrawState.Disabled ? System.Drawing.SystemColors.ControlDark : System.Drawing.SystemColors.Highlight : borderColor;
 				ButtonPainter.DrawPenBorder(g, rc, style, cache, borderColor);
 				return;
-			case DataDynamics.Shared.UiFlatStyle.Cutter:
+			case DataDynamics.Shared.UiFlatStyle.Default:
 				ButtonPainter.DrawFrameAndGetContent(g, rc, style, cache);
 				return;
 			default:
@@ -1065,7 +1065,7 @@ namespace DataDynamics.SharpUI.Input
 			bool enabled = control.Enabled;
 			drawState = enabled ? drawState : DrawState.Disabled;
 			DataDynamics.Shared.UiStyle style = ButtonPainter.ResolveControlStyle(cs, drawState, control, true, PartFlags.Hot | PartFlags.Focused | PartFlags.Disabled);
-			if ((((flatStyle == DataDynamics.Shared.UiFlatStyle.Flat) || (flatStyle == DataDynamics.Shared.UiFlatStyle.Web)) || (flatStyle == DataDynamics.Shared.UiFlatStyle.Popup)) && ((style == null) || ((drawState != DrawState.Normal) && (drawState != DrawState.Disabled) && (style.Image == null))))
+			if ((((flatStyle == DataDynamics.Shared.UiFlatStyle.Flat) || (flatStyle == DataDynamics.Shared.UiFlatStyle.Office2003)) || (flatStyle == DataDynamics.Shared.UiFlatStyle.Popup)) && ((style == null) || ((drawState != DrawState.Normal) && (drawState != DrawState.Disabled) && (style.Image == null))))
 			{
 				// The first resolved style is disposed before being replaced.
 				ButtonPainter.DisposeStyle(style);
@@ -1578,7 +1578,7 @@ namespace DataDynamics.SharpUI.Input
 		/// Web uses a 1-pixel border; every other flat style reserves 3 pixels.
 		/// </summary>
 		internal static System.Int32 GetFlatStyleBorderWidth(DataDynamics.Shared.UiFlatStyle flatStyle){
-			if (flatStyle == DataDynamics.Shared.UiFlatStyle.Web)
+			if (flatStyle == DataDynamics.Shared.UiFlatStyle.Office2003)
 			{
 				return 1;
 			}

@@ -103,7 +103,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				case UiFlatStyle.Flat:
 				case UiFlatStyle.Popup:
-				case UiFlatStyle.Gray:
+				case UiFlatStyle.Office2003:
 					FormBorderStyle = FormBorderStyle.FixedDialog;
 					break;
 		

@@ -271,7 +271,7 @@ namespace DataDynamics.SharpUI.Input
                 if(this.HasMultiplePanels)
                 {
                     UiFlatStyle sTyle = this.HostControl.GetEffectiveFlatStyle();
-                    if(sTyle == UiFlatStyle.XP) 
+                    if(sTyle == UiFlatStyle.System) 
                         return new Size(178,196);
                     else
                         return new Size(174,196);

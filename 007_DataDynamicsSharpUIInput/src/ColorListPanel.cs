@@ -25,7 +25,7 @@ namespace DataDynamics.SharpUI.Input
         #region Private Data
         private UiListBox mItemList = null;
         private IColorPickerHost mColorHost;
-        private UiFlatStyle mFlatStyle = UiFlatStyle.XP;
+        private UiFlatStyle mFlatStyle = UiFlatStyle.System;
         private string mName = "";
         #endregion
         #region Properties

@@ -40,7 +40,7 @@ namespace DataDynamics.SharpUI.Input
 
         private ScrollBarMode hoveredButton = ScrollBarMode.None;
 
-        private UiFlatStyle flatStyle = UiFlatStyle.WXPStandard;
+        private UiFlatStyle flatStyle = UiFlatStyle.Default;
 
         #endregion // Fields
 
@@ -73,8 +73,8 @@ namespace DataDynamics.SharpUI.Input
             // FirstButtonStyle/SecondButtonStyle.
             //
             bool isScrollButtonHot =
-                this.FlatStyle3 == UiFlatStyle.WXPComboButton ||
-                this.FlatStyle3 == UiFlatStyle.WXPScrollBar;
+                this.FlatStyle3 == UiFlatStyle.Popup ||
+                this.FlatStyle3 == UiFlatStyle.Office2003;
 
             // The track background follows only the enabled flag; hot or pressed states never
             // change it.
@@ -391,7 +391,7 @@ namespace DataDynamics.SharpUI.Input
 
             switch (flatStyle)
             {
-                case UiFlatStyle.WXPStandard:
+                case UiFlatStyle.Default:
                 {
                     // The XP theme renderer is built from the owner's window handle, so reaching
                     // this creates the handle if needed; the others draw with the shared GDI
@@ -399,12 +399,12 @@ namespace DataDynamics.SharpUI.Input
                     this.renderer = new XPThemeScrollBarRenderer(this.owner.Handle);
                     return;
                 }
-                case UiFlatStyle.WXPScrollBar:
+                case UiFlatStyle.Office2003:
                 {
                     this.renderer = new FlatPainter(this.owner.GDICache);
                     return;
                 }
-                case UiFlatStyle.WXPComboButton:
+                case UiFlatStyle.Popup:
                 {
                     this.renderer = new DefaultColorPainter(this.owner.GDICache);
                     return;

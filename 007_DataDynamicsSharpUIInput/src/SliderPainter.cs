@@ -51,7 +51,7 @@ namespace DataDynamics.SharpUI.Input
             if(slider.Enabled)
             {
                 // Flat and Office2000 never show a hot or focused thumb.
-                thumbDrawState = this.FlatStyle5 == UiFlatStyle.Flat || this.FlatStyle5 == UiFlatStyle.Office2000 ? DrawState.Normal : thumbDrawState;
+                thumbDrawState = this.FlatStyle5 == UiFlatStyle.Flat || this.FlatStyle5 == UiFlatStyle.Popup ? DrawState.Normal : thumbDrawState;
                 style = ButtonPainter.GetControlStyle(slider.Styles.ThumbStyle,thumbDrawState,slider,true);
                 sliderPainter.DrawThumb(g,this.ThumbRect,style,Orientation.Horizontal,thumbDrawState);
                 ButtonPainter.DisposeStyle(style);
@@ -205,11 +205,11 @@ namespace DataDynamics.SharpUI.Input
                 case UiFlatStyle.Office2003:
                     sliderPainter = new XpSliderPainter(slider);
                     break;
-                case UiFlatStyle.Office2000:
+                case UiFlatStyle.Popup:
                 case UiFlatStyle.Flat:
                     sliderPainter = new ClassicSliderPainter(slider);
                     break;
-                case UiFlatStyle.Office2010:
+                case UiFlatStyle.System:
                     sliderPainter = new ClassicSliderRenderer(slider);
                     break;
                 case UiFlatStyle.Standard:

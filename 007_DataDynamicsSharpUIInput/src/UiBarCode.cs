@@ -579,7 +579,7 @@ namespace DataDynamics.SharpUI.Input
 
 			switch (this.GetEffectiveFlatStyle())
 			{
-				case UiFlatStyle.UseVisualStyleBackground:
+				case UiFlatStyle.Default:
 				{
 					XPThemes xpPainter = new XPThemes();
 					xpPainter.DrawProgressBar(this.Handle, g, rect,
@@ -590,13 +590,13 @@ namespace DataDynamics.SharpUI.Input
 					rect.Inflate(-2, -2);
 					break;
 				}
-				case UiFlatStyle.Simplified:
+				case UiFlatStyle.Flat:
 					{
 						rect = ButtonPainter.DrawSunkenBorder(g, rect, 
 							style, GDICache, SystemColors.Control);
 						break;
 					}
-				case UiFlatStyle.Themed:
+				case UiFlatStyle.Office2003:
 					{
 						rect = ButtonPainter.DrawFocusedBorder(g,rect,style, GDICache, SystemColors.Control);
 						break;
@@ -624,7 +624,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 			// The window region is reset on every paint. It follows the rounded shape of the
 			// current style unless the visual-style background is in use.
-			if (this.GetEffectiveFlatStyle() != UiFlatStyle.UseVisualStyleBackground)
+			if (this.GetEffectiveFlatStyle() != UiFlatStyle.Default)
 			{
 				this.Region = DataDynamics.Shared.Drawing.CreateRoundedRegion(base.ClientRectangle, style);
 			}
@@ -652,7 +652,7 @@ namespace DataDynamics.SharpUI.Input
 
 				Region prevRegion = g.Clip;
 				Region region;
-				if (this.GetEffectiveFlatStyle() != UiFlatStyle.UseVisualStyleBackground)
+				if (this.GetEffectiveFlatStyle() != UiFlatStyle.Default)
 				{
 					region = DataDynamics.Shared.Drawing.CreateRoundedRegion(rect, style);
 				}
@@ -686,7 +686,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				Region prev = g.Clip;
 				Region region;
-				if (this.GetEffectiveFlatStyle() != UiFlatStyle.UseVisualStyleBackground)
+				if (this.GetEffectiveFlatStyle() != UiFlatStyle.Default)
 				{
 					region = DataDynamics.Shared.Drawing.CreateRoundedRegion(rect, style);
 				}
@@ -738,7 +738,7 @@ namespace DataDynamics.SharpUI.Input
 				// Themed painting keeps 2 pixels for the frame on every side. A 100x40 control
 				// yields 96x36 at (2,2). This member hides Control.ClientRectangle, so callers
 				// typed as Control still get the base value.
-				if (this.GetEffectiveFlatStyle() == UiFlatStyle.UseVisualStyleBackground)
+				if (this.GetEffectiveFlatStyle() == UiFlatStyle.Default)
 				{
 					return Rectangle.Inflate(base.ClientRectangle, -2, -2);
 				}

@@ -272,7 +272,7 @@ namespace DataDynamics.SharpUI.Input
 			base.OnPaint (e);
 
             UiFlatStyle fs = GetEffectiveFlatStyle();
-            if ( fs!=UiFlatStyle.XP )
+            if ( fs!=UiFlatStyle.System )
             {
                 // Only non-XP styles clip the control to the style's rounded shape; XP uses the
                 // full rectangle, which resets any earlier rounded region.
@@ -353,19 +353,19 @@ namespace DataDynamics.SharpUI.Input
 		{
 			switch (GetEffectiveFlatStyle())
 			{
-				case UiFlatStyle.XP:
+				case UiFlatStyle.System:
 					_drawer = new ThemedButtonDrawer(this);
 					break;
-				case UiFlatStyle.IS3D:
+				case UiFlatStyle.Standard:
 					_drawer = new FlatButtonDrawer(this);
 					break;
-				case UiFlatStyle.ISStandard:
+				case UiFlatStyle.Popup:
 					_drawer = new StandardButtonDrawer(this);
 					break;
-				case UiFlatStyle.ISShade:
+				case UiFlatStyle.Office2003:
 					_drawer = new ThemedButtonPainter(this);
 					break;
-				case UiFlatStyle.ISFlat:
+				case UiFlatStyle.Flat:
 					_drawer = new FlatButtonPainter(this);
 					break;
 				default:

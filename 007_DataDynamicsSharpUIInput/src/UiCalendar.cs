@@ -1502,7 +1502,7 @@ namespace DataDynamics.SharpUI.Input
 					case DataDynamics.Shared.UiFlatStyle.Standard:
 						SetBorderWidths(2);
 						break;
-					case DataDynamics.Shared.UiFlatStyle.Dual:
+					case DataDynamics.Shared.UiFlatStyle.Office2003:
 						SetBorderWidths(1);
 						break;
 					default:
@@ -1669,7 +1669,7 @@ namespace DataDynamics.SharpUI.Input
 	               case DataDynamics.Shared.UiFlatStyle.Popup:
 	                   headerRenderer=new FlatHeaderPainter();
 	                   break;
-	               case DataDynamics.Shared.UiFlatStyle.Dual:
+	               case DataDynamics.Shared.UiFlatStyle.Office2003:
 	                   headerRenderer=new RaisedHeaderPainter();
 	                   break;
 	               default:

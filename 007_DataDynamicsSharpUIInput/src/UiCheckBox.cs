@@ -685,7 +685,7 @@ namespace DataDynamics.SharpUI.Input
         class CellEditorPainter : ICellEditorPainter
         {
             private ICheckBoxRenderer m_CurrentPainter;
-            private UiFlatStyle m_CurrentStyle = UiFlatStyle.Cell;
+            private UiFlatStyle m_CurrentStyle = UiFlatStyle.Default;
 
             private UiStyle m_CheckStyle = null;
             private ValueItems m_ValueItems = null;

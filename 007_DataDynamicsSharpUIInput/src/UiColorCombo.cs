@@ -446,7 +446,7 @@ namespace DataDynamics.SharpUI.Input
 
 			this.DrawColorSwatch(e.Graphics,Value,m_buttonRectangle,editorRectangle);
 
-			if (GetEffectiveFlatStyle() != UiFlatStyle.StandardWithEdge)
+			if (GetEffectiveFlatStyle() != UiFlatStyle.System)
 			{
 				Region = Shared.Drawing.CreateRoundedRegion (ClientRectangle, drawStyle);
 			}

@@ -552,7 +552,7 @@ namespace DataDynamics.SharpUI.Input
 			// The effective flat style decides the draw state: Popup and Delphi use
 			// BackgroundDrawState, and Flat uses the hover and focus state for both the background
 			// and the button.
-			if (GetEffectiveFlatStyle() == UiFlatStyle.Popup || GetEffectiveFlatStyle() == UiFlatStyle.Delphi)
+			if (GetEffectiveFlatStyle() == UiFlatStyle.Popup || GetEffectiveFlatStyle() == UiFlatStyle.Office2003)
 			{
 				drawState = this.BackgroundDrawState;
 			}
@@ -666,7 +666,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			// In Delphi and Flat styles the button state is worked out from hover and focus
 			// elsewhere, so it is not forced to Hot on release.
-			if (GetEffectiveFlatStyle() != UiFlatStyle.Delphi &&
+			if (GetEffectiveFlatStyle() != UiFlatStyle.Office2003 &&
 				GetEffectiveFlatStyle() != UiFlatStyle.Flat)
 			{
 				m_buttonState = DrawState.Hot;
@@ -990,7 +990,7 @@ namespace DataDynamics.SharpUI.Input
 							drawState = DrawState.Hot;
 						m_buttonState = this.ButtonDrawState;
 						break;
-					case UiFlatStyle.Profile:
+					case UiFlatStyle.System:
 						if (IsDropDownOpened)
 							drawState = DrawState.Focused;
 						else
@@ -1027,7 +1027,7 @@ namespace DataDynamics.SharpUI.Input
 					case UiFlatStyle.Flat:
 						return this.BackgroundDrawState;
 					case UiFlatStyle.Standard:
-					case UiFlatStyle.Profile:
+					case UiFlatStyle.System:
 					case UiFlatStyle.Office2003:
 						return m_buttonState;
 				}
@@ -1087,7 +1087,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			switch (GetEffectiveFlatStyle())
 			{
-				case UiFlatStyle.Profile:
+				case UiFlatStyle.System:
 					// The themed renderer needs a window handle, so this call creates the handle
 					// if it does not exist yet.
 					m_drawManager = new ThemedSpinRenderer(this.Handle, this.GDICache);

@@ -187,13 +187,13 @@ namespace DataDynamics.SharpUI.Input
 				switch(GetEffectiveFlatStyle())
 				{
 					case UiFlatStyle.Flat:
-					case UiFlatStyle.Raised:
+					case UiFlatStyle.System:
                     case UiFlatStyle.Popup:
                     case UiFlatStyle.Office2007:
 						if(hasBorders)
 							rect.Inflate(-1,-1);
 						return OffsetContentRectangle(rect);
-					case UiFlatStyle.Sunken:
+					case UiFlatStyle.Standard:
 						if(hasBorders)
 							rect.Inflate(-2,-2);
 						return OffsetContentRectangle(rect);
@@ -453,7 +453,7 @@ namespace DataDynamics.SharpUI.Input
 
             UiStyle style = GetStyle();
             // These offsets are used when there is no style: 2 for Sunken and 1 otherwise.
-            int offsetLeft = (GetEffectiveFlatStyle() == UiFlatStyle.Sunken) ? 2 : 1;
+            int offsetLeft = (GetEffectiveFlatStyle() == UiFlatStyle.Standard) ? 2 : 1;
             int offsetTop = offsetLeft;
             int offsetBottom = offsetLeft;
             int offsetRight = offsetLeft;
@@ -463,7 +463,7 @@ namespace DataDynamics.SharpUI.Input
             {
                 switch (GetEffectiveFlatStyle())
                 {
-                    case UiFlatStyle.Sunken:
+                    case UiFlatStyle.Standard:
                         // The border width on the resolved style is clamped before the offsets are
                         // read, so thick style borders cannot shrink the button area beyond the
                         // flat-style border.

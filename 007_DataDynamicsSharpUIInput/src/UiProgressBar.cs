@@ -426,7 +426,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			switch ( GetEffectiveFlatStyle() )
 			{
-				case UiFlatStyle.Native:
+				case UiFlatStyle.Standard:
 					m_renderer = new ProgressBarLayeredPainter();
 					break;
 				case UiFlatStyle.System:
@@ -440,7 +440,7 @@ namespace DataDynamics.SharpUI.Input
 				case UiFlatStyle.Office2003:
 					m_renderer = new ProgressBarBarOnlyPainter();
 					break;
-				case UiFlatStyle.Light:
+				case UiFlatStyle.Popup:
 					m_renderer = new SegmentedProgressRenderer(true);
 					break;
 				default:
@@ -690,7 +690,7 @@ namespace DataDynamics.SharpUI.Input
 				m_flatStyle = flatStyle;
 				switch ( m_flatStyle )
 				{
-					case UiFlatStyle.Native:
+					case UiFlatStyle.Standard:
 						m_renderer = new ProgressBarLayeredPainter();
 						break;
 					case UiFlatStyle.System:
@@ -704,7 +704,7 @@ namespace DataDynamics.SharpUI.Input
 					case UiFlatStyle.Office2003:
 						m_renderer = new ProgressBarBarOnlyPainter();
 						break;
-					case UiFlatStyle.Light:
+					case UiFlatStyle.Popup:
 						m_renderer = new SegmentedProgressRenderer(true);
 						break;
 					default:
@@ -720,7 +720,7 @@ namespace DataDynamics.SharpUI.Input
 			void ICellEditorPainter.Draw(Graphics gr,Value data, object displayValue, UiStyle style, UiFlatStyle flatStyle, Rectangle rc)
 			{
 				// The progress bar's own FlatStyle wins over the cell's unless it is Inherit.
-				flatStyle = m_progressBar.FlatStyle == UiFlatStyle.Inherit ? flatStyle : m_progressBar.FlatStyle;
+				flatStyle = m_progressBar.FlatStyle == UiFlatStyle.Default ? flatStyle : m_progressBar.FlatStyle;
 				CreateRenderer(flatStyle);
 				try
 				{

@@ -261,7 +261,7 @@ namespace DataDynamics.SharpUI.Input
 
 			// Every themed-look paint resets Region to the full client rectangle; the other looks
 			// clip the control to the rounded shape from the background style.
-			if (GetEffectiveFlatStyle() != UiFlatStyle.XPThemes)
+			if (GetEffectiveFlatStyle() != UiFlatStyle.System)
 			{
 			    Region = DataDynamics.Shared.Drawing.CreateRoundedRegion(ClientRectangle, bkStyle);
 			}
@@ -354,11 +354,11 @@ namespace DataDynamics.SharpUI.Input
         {
 			switch (GetEffectiveFlatStyle())
             {
-				case UiFlatStyle.XPThemes :
+				case UiFlatStyle.System :
 					renderer = new ThemedRadioPainter(this);
 					break;
 				case UiFlatStyle.Standard :
-				case UiFlatStyle.Embedded :
+				case UiFlatStyle.Office2003 :
 					renderer = new SystemRadioPainter(this);
 					break;
 				case UiFlatStyle.Popup :

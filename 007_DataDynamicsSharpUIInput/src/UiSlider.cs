@@ -1256,7 +1256,7 @@ namespace DataDynamics.SharpUI.Input
                 // Office2003 and Light styles always draw the thumb in its normal state, ignoring
                 // hover.
                 thumbDrawState = (flatStyle == DataDynamics.Shared.UiFlatStyle.Office2003 ||
-                   flatStyle == DataDynamics.Shared.UiFlatStyle.Light)
+                   flatStyle == DataDynamics.Shared.UiFlatStyle.Popup)
                    ? DrawState.Normal : thumbDrawState;
                 style = ButtonPainter.GetControlStyle(slider.Styles.ThumbStyle, thumbDrawState, slider, true);
                 unit.DrawThumb(g, ThumbRect, style, Orientation.Vertical, thumbDrawState);
@@ -1455,11 +1455,11 @@ namespace DataDynamics.SharpUI.Input
                 case DataDynamics.Shared.UiFlatStyle.Flat:
                     this.unit = new XpSliderPainter(slider);
                     break;
-                case DataDynamics.Shared.UiFlatStyle.Light:
+                case DataDynamics.Shared.UiFlatStyle.Popup:
                 case DataDynamics.Shared.UiFlatStyle.Office2003:
                     this.unit = new ClassicSliderPainter(slider);
                     break;
-                case DataDynamics.Shared.UiFlatStyle.Optimistic:
+                case DataDynamics.Shared.UiFlatStyle.Default:
                     this.unit = new ClassicSliderRenderer(slider);
                     break;
                 case DataDynamics.Shared.UiFlatStyle.System:

@@ -340,7 +340,7 @@ namespace DataDynamics.SharpUI.Input
 			// This is at direct odds with the way controls are supposed
 			// to work. Whatever
 			//
-			if(GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat || GetEffectiveFlatStyle() == UiFlatStyle.Flat || GetEffectiveFlatStyle() == UiFlatStyle.Office2007)
+			if(GetEffectiveFlatStyle() == UiFlatStyle.System || GetEffectiveFlatStyle() == UiFlatStyle.Flat || GetEffectiveFlatStyle() == UiFlatStyle.Office2007)
 			{
 				drawState = BackgroundDrawState;
 			}
@@ -555,9 +555,9 @@ namespace DataDynamics.SharpUI.Input
 
 			if(Enabled == false)
 				newDrawState = DrawState.Disabled;
-			else if (GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat)
+			else if (GetEffectiveFlatStyle() == UiFlatStyle.System)
 			{}
-			else if(GetEffectiveFlatStyle() == UiFlatStyle.ExplorerBar)
+			else if(GetEffectiveFlatStyle() == UiFlatStyle.Popup)
 			{}
 			else if((GetEffectiveFlatStyle() == UiFlatStyle.Flat)||(GetEffectiveFlatStyle() == UiFlatStyle.Standard))
 			{
@@ -730,11 +730,11 @@ namespace DataDynamics.SharpUI.Input
 					m_backgroundObject = new ArrowGlyphSpinButtonPainter (GDICache);
 					break;
 
-				case UiFlatStyle.ExplorerBar:
+				case UiFlatStyle.Popup:
 					m_backgroundObject = new FlatSpinRenderer (GDICache);
 					break;
 
-				case UiFlatStyle.UltraFlat:
+				case UiFlatStyle.System:
 					m_backgroundObject = new PressableSpinButtonPainter (GDICache);
 					break;
 

@@ -33,7 +33,7 @@ namespace DataDynamics.SharpUI.Input
 
 		private UiControlStyle m_styleSheet;
 
-		private UiFlatStyle m_flatStyle = UiFlatStyle.Gradient;
+		private UiFlatStyle m_flatStyle = UiFlatStyle.System;
 
 		private EventHandler m_tabChanged;
 
@@ -137,7 +137,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 		}
 
-		[ DefaultValue(UiFlatStyle.Gradient), 
+		[ DefaultValue(UiFlatStyle.System), 
 		 Description("Determines the display of the control when users move the mouse over the control and click."),
 		 Category("Appearance")]
 		public UiFlatStyle FlatStyle
@@ -156,7 +156,7 @@ namespace DataDynamics.SharpUI.Input
 				{
 					m_flatStyle = value;
 
-					if (m_flatStyle == UiFlatStyle.Gradient)
+					if (m_flatStyle == UiFlatStyle.System)
 					{
 						m_tabPainter = new ThemedTabPainter(this.Handle);
 					}
@@ -164,15 +164,15 @@ namespace DataDynamics.SharpUI.Input
 					{
 						m_tabPainter = new BeveledTabPainter();
 					}
-					else if (m_flatStyle == UiFlatStyle.NoBorder)
+					else if (m_flatStyle == UiFlatStyle.Standard)
 					{
 						m_tabPainter = new TabViewPainterAlt();
 					}
-					else if (m_flatStyle == UiFlatStyle.ClassicBorder)
+					else if (m_flatStyle == UiFlatStyle.Popup)
 					{
 						m_tabPainter = new FlatTabPainter();
 					}
-					else if (m_flatStyle == UiFlatStyle.OfficeXp)
+					else if (m_flatStyle == UiFlatStyle.Office2003)
 					{
 						m_tabPainter = new BeveledTabPainter();
 					}
@@ -195,7 +195,7 @@ namespace DataDynamics.SharpUI.Input
 				int cx = 3 + 3;
 				int cy = 2 + 26;
 
-				if (m_flatStyle == UiFlatStyle.Gradient)
+				if (m_flatStyle == UiFlatStyle.System)
 				{
 					cx = 4 + 4;
 				}
@@ -248,14 +248,14 @@ namespace DataDynamics.SharpUI.Input
 				{
 					// Only a change in hover state needs a repaint, and OfficeXp never repaints on
 					// hover.
-					needRefresh = (m_flatStyle != UiFlatStyle.OfficeXp && !ntp.IsHovered) ? true : false;
+					needRefresh = (m_flatStyle != UiFlatStyle.Office2003 && !ntp.IsHovered) ? true : false;
 					ntp.IsHovered = true;
 				}
 				else
 				{
 					if (ntp.IsHovered)
 					{
-						needRefresh = (m_flatStyle == UiFlatStyle.OfficeXp) ? false : true;
+						needRefresh = (m_flatStyle == UiFlatStyle.Office2003) ? false : true;
 						ntp.IsHovered = false;
 					}
 				}

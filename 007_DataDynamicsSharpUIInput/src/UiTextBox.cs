@@ -110,7 +110,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 			catch(Exception e)
 			{
-				throw;
+				throw e;
 			}
 
 			ResumeLayout(false);
@@ -1070,7 +1070,7 @@ namespace DataDynamics.SharpUI.Input
 					ButtonPainter.DrawEditorBackground(e.Graphics, this, EditorRectangle, Rectangle.Empty, style);			
 
 					// Draw border
-					if (GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat && Buttons.Count > 0)
+					if (GetEffectiveFlatStyle() == UiFlatStyle.System && Buttons.Count > 0)
 					{
 						// If render flat and background image exist we must draw 1 px border
 						// around edit buttons
@@ -1163,7 +1163,7 @@ namespace DataDynamics.SharpUI.Input
 				UiFlatStyle flatStyle = GetEffectiveFlatStyle();
 				// Flat, PopUp and UltraFlat backgrounds show only Normal or Disabled, whatever the
 				// hover or focus state. Other styles defer to the base rule.
-				if (flatStyle == UiFlatStyle.Flat || flatStyle == UiFlatStyle.PopUp || flatStyle == UiFlatStyle.UltraFlat)
+				if (flatStyle == UiFlatStyle.Flat || flatStyle == UiFlatStyle.Popup || flatStyle == UiFlatStyle.System)
 				{
 					if (!Enabled) return DrawState.Disabled;
 					return DrawState.Normal;
@@ -1598,7 +1598,7 @@ namespace DataDynamics.SharpUI.Input
 					// creates the control's handle if it does not exist yet.
 					m_EditorDrawer = new ThemedSpinRenderer(Handle, GDICache);
 					break;
-				case UiFlatStyle.PopUp:
+				case UiFlatStyle.Popup:
 					m_EditorDrawer = new FlatSpinRenderer(GDICache);
 					break;
 				case UiFlatStyle.Flat:
@@ -1607,7 +1607,7 @@ namespace DataDynamics.SharpUI.Input
 				case UiFlatStyle.Standard:
 					m_EditorDrawer = new BorderedSpinButtonPainter(GDICache);
 					break;
-				case UiFlatStyle.UltraFlat:
+				case UiFlatStyle.System:
 					m_EditorDrawer = new ArrowGlyphSpinButtonPainter(GDICache);
 					break;
 				default:
@@ -1936,7 +1936,7 @@ namespace DataDynamics.SharpUI.Input
 				}
 			}
 
-			else if (flatStyle == UiFlatStyle.PopUp && buttonRect.Top > 0) 
+			else if (flatStyle == UiFlatStyle.Popup && buttonRect.Top > 0) 
 			{
 				if (btn.ButtonAlignment == ButtonAlignment.Right)
 					return new Rectangle(buttonRect.Left - 1, buttonRect.Top + 1, buttonRect.Width, buttonRect.Height - 2);
@@ -1959,13 +1959,13 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new ThemedButtonDrawer();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new FlatButtonDrawer();
 					case UiFlatStyle.Flat:
 						return new StandardButtonDrawer();
 					case UiFlatStyle.Standard:
 						return new ThemedButtonPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatButtonPainter();
 					default:
 						return new ButtonBasePainter();
@@ -1981,9 +1981,9 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new XpCheckBoxPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatCheckBoxPainter();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new FlatCheckBoxPainter();
 					case UiFlatStyle.Flat:
 						return new StatefulCheckBoxRenderer();
@@ -2003,9 +2003,9 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new ThemedRadioPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new SystemRadioPainter();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new SystemRadioPainter();
 					case UiFlatStyle.Flat:
 						return new PopupRadioPainter();
@@ -2025,13 +2025,13 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new XPThemeScrollBarRenderer();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new DefaultColorPainter();
 					case UiFlatStyle.Flat:
 						return new DisabledAwarePainter();
 					case UiFlatStyle.Standard:
 						return new ClassicPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatPainter();
 					default:
 						return new StandardPainter();

@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Input
 
 		public void DrawScrollBar(Graphics g, DrawState firstArrowDrawState, DrawState secondArrowDrawState, DrawState thumbDrawState)
 		{
-			bool isFlatStyle = (FlatStyle4 == UiFlatStyle.Flat || FlatStyle4 == UiFlatStyle.Ice);
+			bool isFlatStyle = (FlatStyle4 == UiFlatStyle.Flat || FlatStyle4 == UiFlatStyle.Office2003);
 
 			var isEnabled = scrollBar.Enabled;
 			
@@ -373,16 +373,16 @@ namespace DataDynamics.SharpUI.Input
 			    case UiFlatStyle.System:
 				    renderer = new XPThemeScrollBarRenderer(scrollBar.Handle);
 				    break;
-			    case UiFlatStyle.Ice:
+			    case UiFlatStyle.Office2003:
 				    renderer = new FlatPainter(scrollBar.GDICache);
 				    break;
 			    case UiFlatStyle.Flat:
 				    renderer = new DefaultColorPainter(scrollBar.GDICache);
 				    break;
-			    case UiFlatStyle.PopUp:
+			    case UiFlatStyle.Popup:
 				    renderer = new DisabledAwarePainter(scrollBar.GDICache);
 				    break;
-			    case UiFlatStyle.Dot:
+			    case UiFlatStyle.Standard:
 				    renderer = new ClassicPainter(scrollBar.GDICache);
 				    break;
 			    default:

@@ -293,16 +293,7 @@ namespace DataDynamics.Shared
 		Flat2000	= 9,
 		Stanza		= 10,
 		Custom		= 11,
-		Default		= 12,	// a control's own: the style manager's look, else the themed or the flat one
-
-		// The same looks under the names the input controls use.
-		XP = System, XPThemes = System, Raised = System, UltraFlat = System, Profile = System, StandardWithEdge = System, Gradient = System, Office2010 = System,
-		Cell = Default, Inherit = Default, Cutter = Default, WXPStandard = Default, Optimistic = Default, UseVisualStyleBackground = Default,
-		ISFlat = Flat, Simplified = Flat,
-		Sunken = Standard, IS3D = Standard, Dot = Standard, Native = Standard, NoBorder = Standard,
-		PopUp = Popup, ISStandard = Popup, Light = Popup, ExplorerBar = Popup, WXPComboButton = Popup, Office2000 = Popup, ClassicBorder = Popup,
-		ISShade = Office2003, Embedded = Office2003, Ice = Office2003, Gray = Office2003, Web = Office2003, Dual = Office2003,
-		WXPScrollBar = Office2003, Themed = Office2003, OfficeXp = Office2003, Delphi = Office2003
+		Default		= 12	// a control's own: the style manager's look, else the themed or the flat one
 	}
 
 	/// <summary>
