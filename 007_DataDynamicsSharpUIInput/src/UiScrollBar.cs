@@ -601,6 +601,84 @@ namespace DataDynamics.SharpUI.Input
 			}
         }
 
+		/// <summary>
+		/// A press on an arrow steps by SmallChange, one on the track pages by LargeChange, and
+		/// both repeat while the button is held; a press on the thumb starts a drag.
+		/// </summary>
+		protected override void OnMouseDown(MouseEventArgs e)
+		{
+			base.OnMouseDown(e);
+			if(e.Button != System.Windows.Forms.MouseButtons.Left) 
+			{
+				return;
+			}
+			mouseReleased = false;
+			HeaderPart hit = HitTest(new Point(e.X, e.Y));
+			switch(hit) 
+			{
+				case HeaderPart.LowerRightArrow:
+					firstArrowState = DrawState.Focused;
+					SetValueClamped(value - SmallChange);
+					scrollEventType = ScrollEventType.SmallDecrement;
+					break;
+				case HeaderPart.UpperLeftArrow:
+					secondArrowState = DrawState.Focused;
+					SetValueClamped(value + SmallChange);
+					scrollEventType = ScrollEventType.SmallIncrement;
+					break;
+				case HeaderPart.LowerRightTrack:
+					layout.Mode = ScrollBarMode.LowerRightTrack;
+					SetValueClamped(value - LargeChange);
+					scrollEventType = ScrollEventType.LargeDecrement;
+					break;
+				case HeaderPart.UpperLeftTrack:
+					layout.Mode = ScrollBarMode.UpperLeftTrack;
+					SetValueClamped(value + LargeChange);
+					scrollEventType = ScrollEventType.LargeIncrement;
+					break;
+				case HeaderPart.Thumb:
+					// The drag runs from the thumb's place on the track.
+					thumbDragging = true;
+					thumbState = DrawState.Focused;
+					Capture = true;
+					dragOffset = layout.PageLength;
+					lastMousePosition = new Point(e.X, e.Y);
+					Invalidate();
+					return;
+				default:
+					return;
+			}
+			OnScroll();
+			StartRepeatTimer(hit);
+			Invalidate();
+		}
+
+		/// <summary>
+		/// A dragged thumb follows the mouse; otherwise the part under it lights up.
+		/// </summary>
+		protected override void OnMouseMove(MouseEventArgs e)
+		{
+			base.OnMouseMove(e);
+			if(thumbDragging) 
+			{
+				layout.UpdatePosition(e);
+				lastMousePosition = new Point(e.X, e.Y);
+				scrollEventType = ScrollEventType.ThumbTrack;
+				OnScroll();
+				return;
+			}
+			if(repeatTimer == null) 
+			{
+				ResetDrawStates();
+				HeaderPart hit = HitTest(new Point(e.X, e.Y));
+				// The page an arrow scrolls shows while the arrow is hovered.
+				layout.Mode = (hit == HeaderPart.LowerRightArrow) ? ScrollBarMode.First
+					: (hit == HeaderPart.UpperLeftArrow) ? ScrollBarMode.Second : ScrollBarMode.None;
+				SetHotState(hit);
+				Invalidate();
+			}
+		}
+
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
 			base.OnMouseUp(e);

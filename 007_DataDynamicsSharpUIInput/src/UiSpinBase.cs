@@ -884,7 +884,11 @@ namespace DataDynamics.SharpUI.Input
 				} 
 				set
 				{
+					// The buttons share the new area as the constructor splits it.
+					SpinButtonLayout layout = FromRectangle(value);
 					m_buttonRectangle = value;
+					m_upperButtonRectangle = layout.m_upperButtonRectangle;
+					m_lowerButtonRectangle = layout.m_lowerButtonRectangle;
 				}
 			}
 			#endregion // public Rectangle ButtonArea

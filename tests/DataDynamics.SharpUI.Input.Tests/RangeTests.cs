@@ -60,5 +60,89 @@ namespace DataDynamics.SharpUI.Input.Tests
 				form.Close();
 			}
 		}
+
+		[Fact]
+		public void ScrollBarStepsPagesAndDragsWithinItsRange()
+		{
+			UiScrollBar bar = new UiScrollBar();
+			bar.Width = 200;
+			bar.LargeChange = 10;
+			ScrollEventType last = ScrollEventType.EndScroll;
+			bar.Scroll += delegate(object sender, ScrollEventArgs e) { if (e.Type != ScrollEventType.EndScroll) last = e.Type; };
+			Form form = Ui.Show(bar);
+			try
+			{
+				int y = bar.Height / 2;
+				// The thumb stops one page before the end.
+				Ui.DialogKey(bar, Keys.End);
+				Assert.Equal(91, bar.Value);
+				Ui.Click(bar, new Point(3, y));
+				Assert.Equal(90, bar.Value);
+				Assert.Equal(ScrollEventType.SmallDecrement, last);
+				Ui.Click(bar, new Point(bar.Width / 4, y));
+				Assert.Equal(80, bar.Value);
+				Assert.Equal(ScrollEventType.LargeDecrement, last);
+				Ui.Call(bar, "OnMouseWheel", new MouseEventArgs(MouseButtons.None, 0, 0, 0, -240));
+				Assert.Equal(82, bar.Value);
+				Assert.Throws<RankException>(delegate { bar.Value = 101; });
+
+				// The thumb dragged to the start stops at Minimum.
+				Point thumb = new Point(bar.Width - 20, y);
+				while ((int)Ui.Call(bar, "HitTest", thumb) != 5)
+					thumb.X--;
+				Ui.Call(bar, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, thumb.X, y, 0));
+				Ui.Call(bar, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, thumb.X - 500, y, 0));
+				Assert.Equal(ScrollEventType.ThumbTrack, last);
+				Ui.Call(bar, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, thumb.X - 500, y, 0));
+				Assert.Equal(0, bar.Value);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void ProgressBarStepsToItsMaximumAndPaintsItsShare()
+		{
+			UiProgressBar bar = new UiProgressBar();
+			bar.Width = 200;
+			bar.Step = 30;
+			bar.ProgressColor = Color.Red;
+			Form form = Ui.Show(bar);
+			try
+			{
+				bar.PerformStep();
+				Assert.Equal(30, bar.Value);
+				Assert.InRange(RedShare(bar), 20, 40);
+				for (int i = 0; i < 3; i++)
+					bar.PerformStep();
+				Assert.Equal(100, bar.Value);
+				Assert.InRange(RedShare(bar), 90, 100);
+				Assert.ThrowsAny<Exception>(delegate { bar.Value = 101; });
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		/// <summary>
+		/// How far the red progress reaches along the bar's middle row, in per cent of its width.
+		/// </summary>
+		private static int RedShare(Control bar)
+		{
+			using (Bitmap bitmap = Ui.Snapshot(bar))
+			{
+				int end = 0;
+				for (int x = 0; x < bitmap.Width; x++)
+				{
+					Color c = bitmap.GetPixel(x, bitmap.Height / 2);
+					if (c.R > 180 && c.G < 120 && c.B < 120)
+						end = x + 1;
+				}
+				return end * 100 / bitmap.Width;
+			}
+		}
 	}
 }
