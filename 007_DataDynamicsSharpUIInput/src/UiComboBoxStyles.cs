@@ -159,7 +159,11 @@ namespace DataDynamics.SharpUI.Input
 			{
 				dropDownStyles = value;
 				if (dropDownStyles != null)
+				{
+					// The combo's styles own them; the drop-down's control borrows them.
+					dropDownStyles.Lent = true;
 					dropDownStyles.StyleManager = this.StyleManager;
+				}
 			}
 		}
 

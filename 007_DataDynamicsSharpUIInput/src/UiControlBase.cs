@@ -484,13 +484,17 @@ namespace DataDynamics.SharpUI.Input
 					m_styleManager = null;
 				}
 
-				// Disposed here because this class owns the style collection returned by
-				// ControlUIStyles.
-				UiControlStylesBase controlUIStyles = this.ControlUIStyles;
-				if (controlUIStyles!=null)
-					controlUIStyles.Dispose();
 			}
 			base.Dispose(disposing);
+			if (disposing)
+			{
+				// Disposed here because this class owns the style collection returned by
+				// ControlUIStyles; only after the base has taken the control off its parent,
+				// which still reads its colors. Styles lent by another control stay with it.
+				UiControlStylesBase controlUIStyles = this.ControlUIStyles;
+				if (controlUIStyles!=null && !controlUIStyles.Lent)
+					controlUIStyles.Dispose();
+			}
 		}
 
 		protected override void OnControlAdded(ControlEventArgs e)

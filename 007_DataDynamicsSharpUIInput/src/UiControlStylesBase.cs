@@ -22,6 +22,13 @@ namespace DataDynamics.SharpUI.Input
 	{
 		private UiStyleManager styleManager = null;
 
+		/// <summary>
+		/// Set on the styles a control lends to a control it shows (its drop-down's list or
+		/// calendar, its list's scroll bar): that control draws with them and leaves them to
+		/// their owner.
+		/// </summary>
+		internal bool Lent;
+
 		internal UiControlStylesBase()
 		{
 		}

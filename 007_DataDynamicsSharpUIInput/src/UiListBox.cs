@@ -100,6 +100,8 @@ namespace DataDynamics.SharpUI.Input
 				styles = value;
 				styles.StylesCreated += new UiControlStyleEventHandler(OnStylesChanged);
 				styles.StyleChanged += new UiControlStyleEventHandler(OnStylesChanged);
+				// The list's styles own those of its scroll bar.
+				styles.ScrollBarStyle.Lent = true;
 				scrollBar.Styles = styles.ScrollBarStyle;
 				ApplyStyleManager();
 				UpdateScrollBar();

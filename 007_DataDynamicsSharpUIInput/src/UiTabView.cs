@@ -215,8 +215,10 @@ namespace DataDynamics.SharpUI.Input
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			// Painters need a selected tab, so nothing is drawn until one exists.
-			if (m_selectedPage != null)
+			// Painters need a selected tab and a style sheet, so nothing is drawn until both
+			// exist; a paint run while a new tab is being selected (its owner's handler showing
+			// a panel) waits for it to be marked.
+			if (m_selectedPage != null && m_selectedPage.IsSelected && m_styleSheet != null)
 			{
 				m_tabPainter.DrawTabView (e.Graphics, this.ClientRectangle, m_pages, this.StyleSheet);
 			}

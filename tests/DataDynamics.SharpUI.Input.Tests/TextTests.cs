@@ -36,6 +36,10 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Ui.Pump();
 				Assert.False(box.ClientRectangle.IntersectsWith(inner.Bounds));
 				Assert.Equal("index", box.Text);
+
+				// Taken off the form, it lets go of its styles last.
+				box.Dispose();
+				Assert.Equal(1, form.Controls.Count);
 			}
 			finally
 			{
@@ -98,6 +102,11 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Assert.Equal(1, combo.SelectedIndex);
 				Assert.Equal("In place", combo.Text);
 				Assert.False(list.Visible && list.FindForm().Visible);
+
+				// The list borrows the combo's styles: it opens again after it was closed.
+				combo.OpenDropDown();
+				Ui.Pump();
+				Assert.Equal(3, FindList().Items.Count);
 			}
 			finally
 			{
