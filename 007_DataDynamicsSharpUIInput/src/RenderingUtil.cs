@@ -489,8 +489,10 @@ internal class ResizableDropDown : DropDownWindowBase
 	{
 		try
 		{
-			// Disabling the timer on the first tick makes it fire only once.
-			this.ResizeTimer.Enabled = false;
+			// Disabling the timer on the first tick makes it fire only once. It is the ticking
+			// timer itself: a second click may have started another in its place, and closing
+			// the window clears the field.
+			((Forms.Timer)timeObject).Enabled = false;
 			// Taking capture during teardown would act on a window that is going away.
 			if (this.Disposing)
 				return;

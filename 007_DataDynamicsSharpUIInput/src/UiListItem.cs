@@ -286,9 +286,11 @@ namespace DataDynamics.SharpUI.Input
 			private object dataSource;
 			private BindingManagerBase bindingManagerBase;
 			private IBindingList bindingList;
-			private BindingMemberInfo displayMember;
-			private BindingMemberInfo valueMember;
-			private BindingMemberInfo imageMember;
+			// No member named: an empty field, as the framework's reads an unset one (Mono's
+			// reads it as null).
+			private BindingMemberInfo displayMember = new BindingMemberInfo(string.Empty);
+			private BindingMemberInfo valueMember = new BindingMemberInfo(string.Empty);
+			private BindingMemberInfo imageMember = new BindingMemberInfo(string.Empty);
 			private CurrencyManager currencyManager;
 
 			public event UiListItemCollectionChangedEventHandler CollectionChanged;

@@ -73,7 +73,7 @@ namespace DataDynamics.SharpUI.Input.Tests
 
 				// Open, the keys move the calendar a week or a month, and the value with it.
 				Ui.DialogKey(combo, Keys.F4);
-				UiCalendar calendar = FindCalendar();
+				UiCalendar calendar = Ui.FindOpen<UiCalendar>();
 				Assert.NotNull(calendar);
 				Ui.Call(edit, "OnKeyDown", new KeyEventArgs(Keys.Down));
 				Assert.Equal(new DateTime(2024, 3, 23), combo.Value);
@@ -101,19 +101,6 @@ namespace DataDynamics.SharpUI.Input.Tests
 				combo.CloseDropDown(false);
 				form.Close();
 			}
-		}
-
-		private static UiCalendar FindCalendar()
-		{
-			foreach (Form open in Application.OpenForms)
-			{
-				foreach (Control control in open.Controls)
-				{
-					if (control is UiCalendar && control.Visible)
-						return (UiCalendar)control;
-				}
-			}
-			return null;
 		}
 
 		/// <summary>

@@ -93,7 +93,7 @@ namespace DataDynamics.SharpUI.Input.Tests
 
 				combo.OpenDropDown();
 				Ui.Pump();
-				UiListBox list = FindList();
+				UiListBox list = Ui.FindOpen<UiListBox>();
 				Assert.NotNull(list);
 				Assert.Equal(3, list.Items.Count);
 				Point item = list.GetItemBounds(1, list.ClientRectangle).Location;
@@ -106,26 +106,13 @@ namespace DataDynamics.SharpUI.Input.Tests
 				// The list borrows the combo's styles: it opens again after it was closed.
 				combo.OpenDropDown();
 				Ui.Pump();
-				Assert.Equal(3, FindList().Items.Count);
+				Assert.Equal(3, Ui.FindOpen<UiListBox>().Items.Count);
 			}
 			finally
 			{
 				combo.CloseDropDown();
 				form.Close();
 			}
-		}
-
-		private static UiListBox FindList()
-		{
-			foreach (Form open in Application.OpenForms)
-			{
-				foreach (Control control in open.Controls)
-				{
-					if (control is UiListBox)
-						return (UiListBox)control;
-				}
-			}
-			return null;
 		}
 	}
 }

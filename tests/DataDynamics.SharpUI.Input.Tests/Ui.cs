@@ -85,12 +85,26 @@ namespace DataDynamics.SharpUI.Input.Tests
 						}
 						catch (TargetInvocationException e)
 						{
-							throw e.InnerException;
+							System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.InnerException).Throw();
 						}
 					}
 				}
 			}
 			throw new MissingMethodException(target.GetType().Name, method);
+		}
+
+		/// <summary>
+		/// A private field of an object, as its own code sees it.
+		/// </summary>
+		public static object Field(object target, string name)
+		{
+			for (Type type = target.GetType(); type != null; type = type.BaseType)
+			{
+				FieldInfo field = type.GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.DeclaredOnly);
+				if (field != null)
+					return field.GetValue(target);
+			}
+			throw new MissingFieldException(target.GetType().Name, name);
 		}
 
 		public static void Click(Control control, Point point)
@@ -133,6 +147,33 @@ namespace DataDynamics.SharpUI.Input.Tests
 			bool handled = (bool)Call(control, "ProcessDialogKey", key);
 			Pump();
 			return handled;
+		}
+
+		/// <summary>
+		/// The first visible control of a kind on the open forms (a drop-down's list or calendar).
+		/// </summary>
+		public static T FindOpen<T>() where T : Control
+		{
+			foreach (Form open in Application.OpenForms)
+			{
+				T found = Find<T>(open);
+				if (found != null)
+					return found;
+			}
+			return null;
+		}
+
+		private static T Find<T>(Control parent) where T : Control
+		{
+			foreach (Control control in parent.Controls)
+			{
+				if (control is T && control.Visible)
+					return (T)control;
+				T inner = Find<T>(control);
+				if (inner != null)
+					return inner;
+			}
+			return null;
 		}
 
 		/// <summary>

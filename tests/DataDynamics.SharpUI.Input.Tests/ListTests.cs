@@ -1,0 +1,239 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using DataDynamics.SharpUI.Input;
+using Xunit;
+
+namespace DataDynamics.SharpUI.Input.Tests
+{
+	/// <summary>
+	/// The list box and the combos with their own drop-downs, on a form.
+	/// </summary>
+	public class ListTests : FormTests
+	{
+		[Fact]
+		public void ListBoxSortsSelectsChecksAndScrollsItsItems()
+		{
+			UiListBox list = new UiListBox();
+			list.Height = 80;
+			list.ListBoxView = ListBoxView.CheckBoxList;
+			for (int i = 20; i > 0; i--)
+				list.Items.Add(1 << (i % 8), "Item " + i.ToString("00"));
+			list.SortOrder = SortOrder.Ascending;
+			int checks = 0;
+			int selections = 0;
+			list.ItemCheck += delegate { checks++; };
+			list.SelectedIndexChanged += delegate { selections++; };
+			Form form = Ui.Show(list);
+			try
+			{
+				Assert.Equal("Item 01", list.Items[0].Text);
+
+				// A click on an item's check box checks and selects it; Space unchecks it.
+				Rectangle second = list.GetItemBounds(1, list.ClientRectangle);
+				Ui.Click(list, new Point(second.Left + 6, second.Top + second.Height / 2));
+				Assert.Equal(1, list.SelectedIndex);
+				Assert.True(list.GetChecked(1));
+				Assert.Equal(1 << 2, list.Value);
+				Ui.Key(list, Keys.Down);
+				Ui.Key(list, Keys.Space);
+				Assert.Equal((1 << 2) | (1 << 3), list.Value);
+				Assert.Equal(2, list.CheckedItems.Count);
+				Ui.Key(list, Keys.Space);
+				Assert.Equal(1, list.CheckedItems.Count);
+				Assert.Equal(3, checks);
+
+				// The selection stays in sight; the scroll bar moves the list back.
+				Ui.Key(list, Keys.End);
+				Assert.Equal(19, list.SelectedIndex);
+				Assert.True(list.TopIndex > 0);
+				int top = list.TopIndex;
+				UiScrollBar bar = (UiScrollBar)list.Controls[0];
+				Ui.Click(bar, new Point(bar.Width / 2, 3));
+				Assert.Equal(top - 1, list.TopIndex);
+				Assert.Equal(3, selections);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void ColorComboReadsTypedColorsAndTakesTheOnePickedInItsDropDown()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.Value = Color.Red;
+			int changes = 0;
+			combo.ValueChanged += delegate { changes++; };
+			Form form = Ui.Show(combo);
+			try
+			{
+				Assert.Equal("Red", combo.Text);
+				Control edit = combo.Controls[0];
+				edit.Focus();
+				Ui.Pump();
+				edit.Text = "0;128;255";
+				Ui.Call(edit, "OnKeyUp", new KeyEventArgs(Keys.D5));
+				Assert.Equal(Color.FromArgb(0, 128, 255).ToArgb(), combo.Value.ToArgb());
+				edit.Text = "Blue";
+				Ui.Call(edit, "OnKeyUp", new KeyEventArgs(Keys.E));
+				Assert.Equal(Color.Blue, combo.Value);
+
+				// A known color opens on the named colors; the one clicked is taken. (The list
+				// selects what the mouse moves over: it is kept away.)
+				Cursor.Position = new Point(Screen.PrimaryScreen.Bounds.Right - 1, Screen.PrimaryScreen.Bounds.Bottom - 1);
+				combo.OpenDropDown();
+				Ui.Pump();
+				UiListBox names = Ui.FindOpen<UiListBox>();
+				Assert.Equal(Color.Blue.Name, names.SelectedItem.Text);
+				Rectangle item = names.GetItemBounds(names.TopIndex + 1, names.ClientRectangle);
+				string picked = names.Items[names.TopIndex + 1].Text;
+				Ui.Click(names, new Point(item.X + 30, item.Y + item.Height / 2));
+				Assert.Equal(Color.FromName(picked), combo.Value);
+				Assert.Equal(picked, combo.Text);
+				Assert.Null(Ui.FindOpen<UiListBox>());
+				Assert.Equal(3, changes);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void PictureComboShowsTheLoadedPictureAndClearsItFromItsDropDown()
+		{
+			string file = System.IO.Path.GetTempFileName();
+			using (Bitmap red = new Bitmap(60, 40))
+			{
+				using (Graphics g = Graphics.FromImage(red))
+					g.Clear(Color.Red);
+				red.Save(file, System.Drawing.Imaging.ImageFormat.Png);
+			}
+			UiPictureCombo combo = new UiPictureCombo();
+			int opened = 0;
+			int cleared = 0;
+			combo.FileOpened += delegate { opened++; };
+			combo.ClearComplete += delegate { cleared++; };
+			Form form = Ui.Show(combo);
+			try
+			{
+				// A handler may refuse the file.
+				PictureComboCancelEventHandler refuse = delegate(object sender, PictureComboCancelEventArgs e) { e.Cancel = true; };
+				combo.FileOpening += refuse;
+				combo.Load(file);
+				Assert.Null(combo.Picture);
+				combo.FileOpening -= refuse;
+				combo.Load(file);
+				Assert.Equal(1, opened);
+				Assert.Equal(new Size(60, 40 + 29), combo.DropDownSize);
+
+				combo.OpenDropDown();
+				Ui.Pump();
+				Form popup = (Form)Application.OpenForms[Application.OpenForms.Count - 1];
+				using (Bitmap shown = Ui.Snapshot(popup))
+					Assert.Equal(Color.Red.ToArgb(), shown.GetPixel(30, 20).ToArgb());
+
+				// The third button of the row under the picture deletes it.
+				int row = popup.ClientSize.Height - 27 + 2 + 12;
+				Ui.Click(popup, new Point(2 + 2 * 26 + 8, row));
+				Assert.Null(combo.Picture);
+				Assert.Equal(1, cleared);
+				// The last button closes it.
+				Ui.Click(popup, new Point(2 + 3 * 26 + 8, row));
+				Assert.False(combo.IsDropDownOpened);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+				System.IO.File.Delete(file);
+			}
+		}
+
+		[Fact]
+		public void CalculatorComboWorksOutTheSumStartedInItsBox()
+		{
+			UiCalculatorCombo combo = new UiCalculatorCombo();
+			combo.Value = 12;
+			int changes = 0;
+			combo.ValueChanged += delegate { changes++; };
+			Form form = Ui.Show(combo);
+			try
+			{
+				Control edit = combo.Controls[0];
+				edit.Focus();
+				Ui.Pump();
+				// An operator key in the box opens the calculator with the sum begun.
+				Ui.Call(edit, "OnKeyDown", new KeyEventArgs(Keys.Add));
+				Ui.Pump();
+				foreach (string key in new string[] { "3", "=", "*", "2", "=", "MS", "C" })
+					Press(key);
+				Assert.Equal(0d, combo.Value);
+				Press("MR");
+				Assert.Equal(30d, combo.Value);
+				Assert.True(changes >= 3);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void ColorPanelTakesTheCellClickedOrMovedTo()
+		{
+			UiColorPanel panel = new UiColorPanel();
+			int changes = 0;
+			panel.ValueChanged += delegate { changes++; };
+			Form form = Ui.Show(panel);
+			try
+			{
+				Assert.Equal(Color.White.ToArgb(), panel.Value.ToArgb());
+				Point middle = new Point(panel.Width / 2, 214 / 2);
+				Color shown;
+				using (Bitmap bitmap = Ui.Snapshot(panel))
+					shown = bitmap.GetPixel(middle.X, middle.Y);
+				Assert.Equal(shown.ToArgb(), panel.HitTest(middle).ToArgb());
+				Ui.Click(panel, middle);
+				Assert.Equal(shown.ToArgb(), panel.Value.ToArgb());
+
+				Ui.DialogKey(panel, Keys.Right);
+				Assert.NotEqual(shown.ToArgb(), panel.Value.ToArgb());
+				Ui.DialogKey(panel, Keys.Left);
+				Assert.Equal(shown.ToArgb(), panel.Value.ToArgb());
+				Assert.Equal(3, changes);
+
+				// A color out of the palette selects nothing.
+				panel.Value = Color.FromArgb(1, 2, 3);
+				Assert.Equal(Color.Empty, panel.Value);
+				panel.Value = Color.Black;
+				Assert.Equal(Color.Black.ToArgb(), panel.Value.ToArgb());
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		/// <summary>
+		/// Clicks the button of the open calculator that bears the text.
+		/// </summary>
+		private static void Press(string text)
+		{
+			Form calculator = Application.OpenForms[Application.OpenForms.Count - 1];
+			foreach (Control button in calculator.Controls)
+			{
+				if (button is UiButton && button.Text == text)
+				{
+					Ui.Click(button, new Point(button.Width / 2, button.Height / 2));
+					return;
+				}
+			}
+			throw new ArgumentException(text);
+		}
+	}
+}
