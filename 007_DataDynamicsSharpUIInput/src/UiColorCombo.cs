@@ -6,9 +6,9 @@ using System.Drawing.Design;
 using System.Security.Permissions;
 using DataDynamics.Shared;
 using DataDynamics.Shared.SharpGrid;
-using DataDynamics.Shared.PropertyGridInternals;
 using DataDynamics.InternalClasses;
 using DataDynamics.SharpUI.Input.Design;
+using UiStylePropertyMask = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -51,6 +51,15 @@ namespace DataDynamics.SharpUI.Input
 
 		#region Construction & Destruction
 
+		/// <summary>
+		/// A color combo showing the custom, web and system panels, set to Transparent.
+		/// </summary>
+		[Description("Initializes a new instance of the UiColorCombo class.")]
+		public UiColorCombo() : base()
+		{
+			_InitializeComponent();
+		}
+
 		private void _InitializeComponent()
 		{
 			ValidateLicense(typeof(UiColorCombo));
@@ -70,7 +79,7 @@ namespace DataDynamics.SharpUI.Input
 				m_ctlEditor.Text = ColorText;
 				m_ctlEditor.Enabled = true;
 				m_ctlEditor.AutoSize = false;
-				m_ctlEditor.BorderStyle = BorderStyle.None;
+				m_ctlEditor.BorderStyle = System.Windows.Forms.BorderStyle.None;
 				m_ctlEditor.BackColor = this.BackColor;          
 				m_ctlEditor.KeyDown += new KeyEventHandler(this._ctl_KeyDown);
 				m_ctlEditor.KeyUp += new KeyEventHandler(this._ctl_KeyUp);
@@ -437,7 +446,7 @@ namespace DataDynamics.SharpUI.Input
 
 			this.DrawColorSwatch(e.Graphics,Value,m_buttonRectangle,editorRectangle);
 
-			if (GetEffectiveFlatStyle() != UiFlatStyle.StandardWithEdge)
+			if (GetEffectiveFlatStyle() != UiFlatStyle.System)
 			{
 				Region = Shared.Drawing.CreateRoundedRegion (ClientRectangle, drawStyle);
 			}
@@ -489,6 +498,21 @@ namespace DataDynamics.SharpUI.Input
 					base.ProcessDialogKey (keyData);
 					return false;
 			}
+		}
+
+		/// <summary>
+		/// Lays the editor out in the editor area; without the focus it stands off screen and the
+		/// combo draws the color's text there.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (m_ctlEditor == null)
+			{
+				return;
+			}
+			PlaceEditor(m_ctlEditor, out m_originalEditorLocation, out m_offscreenEditorLocation);
+			m_ctlEditor.Location = Focused ? m_originalEditorLocation : m_offscreenEditorLocation;
 		}
 
 		protected override void OnGotFocus (EventArgs e)

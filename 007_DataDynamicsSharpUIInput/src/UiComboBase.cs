@@ -4,6 +4,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using DataDynamics.InternalClasses;
+using UiStyleChanges = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -38,6 +39,19 @@ namespace DataDynamics.SharpUI.Input
 		#endregion
 
 		#region Constructor
+
+		/// <summary>
+		/// A combo starts with its drop-down 187 by 157, styles with a list drop-down (a control
+		/// with another drop-down sets its own), and the renderer of its flat style.
+		/// </summary>
+		protected UiComboBase() : base()
+		{
+			m_dropDownSize = new Size(187, 157);
+			UiComboBoxStyles styles = new UiComboBoxStyles();
+			styles.DropDownStyles = new UiListBoxStyles();
+			BaseStyles = styles;
+			AdjustManager();
+		}
 
 		~UiComboBase()
 		{
@@ -538,7 +552,7 @@ namespace DataDynamics.SharpUI.Input
 			// The effective flat style decides the draw state: Popup and Delphi use
 			// BackgroundDrawState, and Flat uses the hover and focus state for both the background
 			// and the button.
-			if (GetEffectiveFlatStyle() == UiFlatStyle.Popup || GetEffectiveFlatStyle() == UiFlatStyle.Delphi)
+			if (GetEffectiveFlatStyle() == UiFlatStyle.Popup || GetEffectiveFlatStyle() == UiFlatStyle.Office2003)
 			{
 				drawState = this.BackgroundDrawState;
 			}
@@ -652,7 +666,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			// In Delphi and Flat styles the button state is worked out from hover and focus
 			// elsewhere, so it is not forced to Hot on release.
-			if (GetEffectiveFlatStyle() != UiFlatStyle.Delphi &&
+			if (GetEffectiveFlatStyle() != UiFlatStyle.Office2003 &&
 				GetEffectiveFlatStyle() != UiFlatStyle.Flat)
 			{
 				m_buttonState = DrawState.Hot;
@@ -976,7 +990,7 @@ namespace DataDynamics.SharpUI.Input
 							drawState = DrawState.Hot;
 						m_buttonState = this.ButtonDrawState;
 						break;
-					case UiFlatStyle.Profile:
+					case UiFlatStyle.System:
 						if (IsDropDownOpened)
 							drawState = DrawState.Focused;
 						else
@@ -1013,7 +1027,7 @@ namespace DataDynamics.SharpUI.Input
 					case UiFlatStyle.Flat:
 						return this.BackgroundDrawState;
 					case UiFlatStyle.Standard:
-					case UiFlatStyle.Profile:
+					case UiFlatStyle.System:
 					case UiFlatStyle.Office2003:
 						return m_buttonState;
 				}
@@ -1073,7 +1087,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			switch (GetEffectiveFlatStyle())
 			{
-				case UiFlatStyle.Profile:
+				case UiFlatStyle.System:
 					// The themed renderer needs a window handle, so this call creates the handle
 					// if it does not exist yet.
 					m_drawManager = new ThemedSpinRenderer(this.Handle, this.GDICache);

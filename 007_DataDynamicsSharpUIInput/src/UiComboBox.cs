@@ -1283,6 +1283,20 @@ namespace DataDynamics.SharpUI.Input
 			return base.IsInputChar (charCode);
 		}
 
+		/// <summary>
+		/// Places the edit box in the editor area, as wide as the area and centred in its height.
+		/// Without the focus the box stands out of sight, for the combo draws its caption then;
+		/// OnGotFocus and OnLostFocus move it between the two places.
+		/// </summary>
+		private void UpdateEditRectangle()
+		{
+			if (m_editBox == null)
+				return;
+
+			PlaceEditor(m_editBox, out m_editBoxFocusedLocation, out m_editBoxLocation);
+			m_editBox.Location = Focused ? m_editBoxFocusedLocation : m_editBoxLocation;
+		}
+
 		protected override void OnLayout(LayoutEventArgs e)
 		{
 			// Layout caused by a parent change does not recompute the edit area.
@@ -1382,7 +1396,7 @@ namespace DataDynamics.SharpUI.Input
 			if (m_editBox == null)
 				return;
 
-			m_editBox.BorderStyle = BorderStyle.None;
+			m_editBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
 			m_editBox.BackColor = (ButtonPainter.IsTransparentColor(BackColor))?SystemColors.Window:BackColor;
 			m_editBox.ForeColor = ForeColor;
 		}

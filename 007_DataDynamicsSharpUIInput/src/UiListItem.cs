@@ -286,9 +286,11 @@ namespace DataDynamics.SharpUI.Input
 			private object dataSource;
 			private BindingManagerBase bindingManagerBase;
 			private IBindingList bindingList;
-			private BindingMemberInfo displayMember;
-			private BindingMemberInfo valueMember;
-			private BindingMemberInfo imageMember;
+			// No member named: an empty field, as the framework's reads an unset one (Mono's
+			// reads it as null).
+			private BindingMemberInfo displayMember = new BindingMemberInfo(string.Empty);
+			private BindingMemberInfo valueMember = new BindingMemberInfo(string.Empty);
+			private BindingMemberInfo imageMember = new BindingMemberInfo(string.Empty);
 			private CurrencyManager currencyManager;
 
 			public event UiListItemCollectionChangedEventHandler CollectionChanged;
@@ -477,6 +479,22 @@ namespace DataDynamics.SharpUI.Input
 					}
 				}
 			}
+			/// <summary>
+			/// A disposed source leaves the store empty: the source, its managers and the check
+			/// marks are dropped, and the list is reset.
+			/// </summary>
+			private void DataSource_Disposed(object sender, EventArgs e)
+			{
+				DataSource2 = null;
+				bindingManagerBase = null;
+				currencyManager = null;
+				if (bindingList != null)
+					bindingList.ListChanged -= new ListChangedEventHandler(BindingList_ListChanged);
+				bindingList = null;
+				itemsChecked = new ArrayList();
+				OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Reset, -1));
+			}
+
 			public BindingMemberInfo DisplayMember2
 			{
 				get{return displayMember;}

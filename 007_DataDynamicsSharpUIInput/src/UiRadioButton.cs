@@ -29,11 +29,25 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		private const long FontChangedFlags = 75366400L;
 
+		/// <summary>
+		/// An unchecked radio button 104 by 24, its button on the middle left, drawn in its flat
+		/// style.
+		/// </summary>
+		[Description("Initializes a new instance of the UiRadioButton class.")]
+		public UiRadioButton() : base()
+		{
+			ValidateLicense(typeof(UiRadioButton));
+			checkAlign = ContentAlignment.MiddleLeft;
+			Size = new Size(104, 24);
+			Styles = new UiCheckBoxStyles();
+			CreateRenderer();
+		}
+
 		private EventHandler checkedChanged;
 		private ContentAlignment checkAlign;
 		private bool isChecked;
 		private UiCheckBoxStyles styles;
-		private eh renderer;
+		private ICheckBoxRenderer renderer;
 
         [
             Description("Determines the location of the radio button inside the control."),
@@ -247,7 +261,7 @@ namespace DataDynamics.SharpUI.Input
 
 			// Every themed-look paint resets Region to the full client rectangle; the other looks
 			// clip the control to the rounded shape from the background style.
-			if (GetEffectiveFlatStyle() != UiFlatStyle.XPThemes)
+			if (GetEffectiveFlatStyle() != UiFlatStyle.System)
 			{
 			    Region = DataDynamics.Shared.Drawing.CreateRoundedRegion(ClientRectangle, bkStyle);
 			}
@@ -340,11 +354,11 @@ namespace DataDynamics.SharpUI.Input
         {
 			switch (GetEffectiveFlatStyle())
             {
-				case UiFlatStyle.XPThemes :
+				case UiFlatStyle.System :
 					renderer = new ThemedRadioPainter(this);
 					break;
 				case UiFlatStyle.Standard :
-				case UiFlatStyle.Embedded :
+				case UiFlatStyle.Office2003 :
 					renderer = new SystemRadioPainter(this);
 					break;
 				case UiFlatStyle.Popup :

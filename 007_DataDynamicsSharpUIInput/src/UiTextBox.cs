@@ -1070,7 +1070,7 @@ namespace DataDynamics.SharpUI.Input
 					ButtonPainter.DrawEditorBackground(e.Graphics, this, EditorRectangle, Rectangle.Empty, style);			
 
 					// Draw border
-					if (GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat && Buttons.Count > 0)
+					if (GetEffectiveFlatStyle() == UiFlatStyle.System && Buttons.Count > 0)
 					{
 						// If render flat and background image exist we must draw 1 px border
 						// around edit buttons
@@ -1163,7 +1163,7 @@ namespace DataDynamics.SharpUI.Input
 				UiFlatStyle flatStyle = GetEffectiveFlatStyle();
 				// Flat, PopUp and UltraFlat backgrounds show only Normal or Disabled, whatever the
 				// hover or focus state. Other styles defer to the base rule.
-				if (flatStyle == UiFlatStyle.Flat || flatStyle == UiFlatStyle.PopUp || flatStyle == UiFlatStyle.UltraFlat)
+				if (flatStyle == UiFlatStyle.Flat || flatStyle == UiFlatStyle.Popup || flatStyle == UiFlatStyle.System)
 				{
 					if (!Enabled) return DrawState.Disabled;
 					return DrawState.Normal;
@@ -1350,6 +1350,26 @@ namespace DataDynamics.SharpUI.Input
 			DrawState = DrawState.Normal;
 			Invalidate();
 			base.OnMouseLeave (e);
+		}
+
+		/// <summary>
+		/// Lays the edit box out in the editor area: as wide as the area and one line high,
+		/// centred, or as high as the area when multi-line. Without the focus, or while the hint
+		/// shows, it stands out of sight and the control draws the text.
+		/// </summary>
+		protected override void OnResize(EventArgs e)
+		{
+			base.OnResize(e);
+			if (m_TextBox == null) return;
+
+			Rectangle rc = EditorRectangle;
+			m_EditorRectangle = rc;
+			int height = m_TextBox.Multiline ? rc.Height : Math.Min(rc.Height, m_TextBox.PreferredHeight);
+			height = Math.Max(1, height);
+			m_TextBox.Size = new Size(Math.Max(1, rc.Width), height);
+			m_PosEditShow = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
+			m_PosEditHide = new Point(-(ClientRectangle.Width + 5), -(ClientRectangle.Height + 5));
+			m_TextBox.Location = (Focused && !m_IsPaitingHintText) ? m_PosEditShow : m_PosEditHide;
 		}
 
 		/// <summary>
@@ -1578,7 +1598,7 @@ namespace DataDynamics.SharpUI.Input
 					// creates the control's handle if it does not exist yet.
 					m_EditorDrawer = new ThemedSpinRenderer(Handle, GDICache);
 					break;
-				case UiFlatStyle.PopUp:
+				case UiFlatStyle.Popup:
 					m_EditorDrawer = new FlatSpinRenderer(GDICache);
 					break;
 				case UiFlatStyle.Flat:
@@ -1587,7 +1607,7 @@ namespace DataDynamics.SharpUI.Input
 				case UiFlatStyle.Standard:
 					m_EditorDrawer = new BorderedSpinButtonPainter(GDICache);
 					break;
-				case UiFlatStyle.UltraFlat:
+				case UiFlatStyle.System:
 					m_EditorDrawer = new ArrowGlyphSpinButtonPainter(GDICache);
 					break;
 				default:
@@ -1916,7 +1936,7 @@ namespace DataDynamics.SharpUI.Input
 				}
 			}
 
-			else if (flatStyle == UiFlatStyle.PopUp && buttonRect.Top > 0) 
+			else if (flatStyle == UiFlatStyle.Popup && buttonRect.Top > 0) 
 			{
 				if (btn.ButtonAlignment == ButtonAlignment.Right)
 					return new Rectangle(buttonRect.Left - 1, buttonRect.Top + 1, buttonRect.Width, buttonRect.Height - 2);
@@ -1939,13 +1959,13 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new ThemedButtonDrawer();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new FlatButtonDrawer();
 					case UiFlatStyle.Flat:
 						return new StandardButtonDrawer();
 					case UiFlatStyle.Standard:
 						return new ThemedButtonPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatButtonPainter();
 					default:
 						return new ButtonBasePainter();
@@ -1961,9 +1981,9 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new XpCheckBoxPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatCheckBoxPainter();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new FlatCheckBoxPainter();
 					case UiFlatStyle.Flat:
 						return new StatefulCheckBoxRenderer();
@@ -1983,9 +2003,9 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new ThemedRadioPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new SystemRadioPainter();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new SystemRadioPainter();
 					case UiFlatStyle.Flat:
 						return new PopupRadioPainter();
@@ -2005,13 +2025,13 @@ namespace DataDynamics.SharpUI.Input
 				{
 					case UiFlatStyle.Office2003:
 						return new XPThemeScrollBarRenderer();
-					case UiFlatStyle.PopUp:
+					case UiFlatStyle.Popup:
 						return new DefaultColorPainter();
 					case UiFlatStyle.Flat:
 						return new DisabledAwarePainter();
 					case UiFlatStyle.Standard:
 						return new ClassicPainter();
-					case UiFlatStyle.UltraFlat:
+					case UiFlatStyle.System:
 						return new FlatPainter();
 					default:
 						return new StandardPainter();

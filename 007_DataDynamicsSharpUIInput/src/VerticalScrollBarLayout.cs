@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Input
 
 		public void DrawScrollBar(Graphics g, DrawState firstArrowDrawState, DrawState secondArrowDrawState, DrawState thumbDrawState)
 		{
-			bool isFlatStyle = (FlatStyle4 == UiFlatStyle.Flat || FlatStyle4 == UiFlatStyle.Ice);
+			bool isFlatStyle = (FlatStyle4 == UiFlatStyle.Flat || FlatStyle4 == UiFlatStyle.Office2003);
 
 			var isEnabled = scrollBar.Enabled;
 			
@@ -373,16 +373,16 @@ namespace DataDynamics.SharpUI.Input
 			    case UiFlatStyle.System:
 				    renderer = new XPThemeScrollBarRenderer(scrollBar.Handle);
 				    break;
-			    case UiFlatStyle.Ice:
+			    case UiFlatStyle.Office2003:
 				    renderer = new FlatPainter(scrollBar.GDICache);
 				    break;
 			    case UiFlatStyle.Flat:
 				    renderer = new DefaultColorPainter(scrollBar.GDICache);
 				    break;
-			    case UiFlatStyle.PopUp:
+			    case UiFlatStyle.Popup:
 				    renderer = new DisabledAwarePainter(scrollBar.GDICache);
 				    break;
-			    case UiFlatStyle.Dot:
+			    case UiFlatStyle.Standard:
 				    renderer = new ClassicPainter(scrollBar.GDICache);
 				    break;
 			    default:
@@ -390,6 +390,22 @@ namespace DataDynamics.SharpUI.Input
 				    break;
 		    }
 		}
+		#endregion
+
+		#region IScrollBarLayout
+
+		// Named as the scroll bar uses them: the track above the thumb pages back, the track
+		// below it pages on, and the thumb blinks while focused.
+		Rectangle IScrollBarLayout.FirstArrowBounds { get { return FirstButtonRect; } }
+		Rectangle IScrollBarLayout.SecondArrowBounds { get { return SecondButtonRect; } }
+		Rectangle IScrollBarLayout.ThumbBounds { get { return FirstTrackRect; } }
+		Rectangle IScrollBarLayout.TrackBounds { get { return SecondTrackRect; } }
+		Rectangle IScrollBarLayout.PageBounds { get { return ThumbRect; } }
+		int IScrollBarLayout.ThumbLength { get { return ThumbLength3; } }
+		int IScrollBarLayout.PageLength { get { return ThumbTop; } }
+		UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle4; } set { FlatStyle4 = value; } }
+		ScrollBarMode IScrollBarLayout.Mode { get { return ActivePart; } set { ActivePart = value; } }
+
 		#endregion
 	}
 }

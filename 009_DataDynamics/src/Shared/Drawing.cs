@@ -128,8 +128,8 @@ namespace DataDynamics.Shared
 		}
 
 		/// <summary>
-		/// None draws a gradient along mode (left to right, or top to bottom); the other gradient
-		/// styles spread from the center outwards. Empty start or end colors take the back color; a
+		/// None draws a gradient along mode (left to right, or top to bottom), Reverse the same
+		/// one the other way; the other gradient styles spread from the center outwards. Empty start or end colors take the back color; a
 		/// middle color, if set, lies half way.
 		/// </summary>
 		private void FillGradient(Graphics g, GradientOptions gradient, Color backColor, int alpha, Rectangle rc, LinearGradientMode mode)
@@ -138,8 +138,15 @@ namespace DataDynamics.Shared
 			Color end = WithAlpha(gradient.EndColor.IsEmpty ? backColor : gradient.EndColor, alpha);
 			Color middle = gradient.MiddleColor;
 
-			if (gradient.Style == GradientStyle.None)
+			if (gradient.Style == GradientStyle.None || gradient.Style == GradientStyle.Reverse)
 			{
+				// Reverse runs the same gradient the other way.
+				if (gradient.Style == GradientStyle.Reverse)
+				{
+					Color first = start;
+					start = end;
+					end = first;
+				}
 				LinearGradientBrush brush = m_cache.GetLinearGradientBrush(start, end, rc, mode);
 				if (!middle.IsEmpty)
 					brush.InterpolationColors = CreateBlend(start, WithAlpha(middle, alpha), end);
@@ -372,9 +379,7 @@ namespace DataDynamics.Shared
 		#region Text
 
 		/// <summary>
-		/// Draws background and borders, then, inside the margins and borders, the foreground
-		/// image and the text in the style's font, color and format. Text needs a font: a style
-		/// whose font data give none raises DDException.
+		/// Draws background and borders, then the foreground (see <see cref="DrawForeground"/>).
 		/// </summary>
 		public void DrawTextItem(Graphics g, UiStyle style, Rectangle rc, string text)
 		{
@@ -383,6 +388,18 @@ namespace DataDynamics.Shared
 
 			DrawBackground(g, style, rc);
 			DrawBorders(g, style, rc);
+			DrawForeground(g, style, rc, text);
+		}
+
+		/// <summary>
+		/// Draws, inside the margins and borders of rc, the foreground image and the text in the
+		/// style's font, color and format. Text needs a font: a style whose font data give none
+		/// raises DDException.
+		/// </summary>
+		public void DrawForeground(Graphics g, UiStyle style, Rectangle rc, string text)
+		{
+			if (g == null || style == null)
+				return;
 
 			Rectangle content = style.Info.GetContentRectangle(rc);
 			if (content.Width <= 0 || content.Height <= 0)
