@@ -21,7 +21,8 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		{
 			form.FormBorderStyle = FormBorderStyle.None;
 			form.StartPosition = FormStartPosition.Manual;
-			form.Location = new Point(20, 20);
+			// Off the place the other test programs' windows open at (the top left of the display).
+			form.Location = new Point(700, 560);
 			form.ClientSize = new Size(500, 320);
 			manager.Parent = form;
 		}
@@ -106,10 +107,7 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			try
 			{
 				XInput.Press(opener);
-				for (int i = 0; i < 30 && timer.Enabled; i++)
-				{
-					XInput.Pump();
-				}
+				XInput.PumpUntil(delegate { return !timer.Enabled; });
 			}
 			finally
 			{
@@ -153,7 +151,12 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			manager.ToolClick += delegate(object sender, ToolClickEventArgs e) { clicked = e.Tool; };
 			Show();
 
-			XInput.Click(OnScreen(bar, tool));
+			// Made again when another test program on the display moved the pointer meanwhile.
+			for (int attempt = 0; attempt < 3 && executed == 0; attempt++)
+			{
+				XInput.Click(OnScreen(bar, tool));
+				XInput.PumpUntil(delegate { return executed > 0; });
+			}
 
 			Assert.Equal(1, executed);
 			Assert.Same(tool, clicked);
@@ -181,15 +184,21 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Show();
 			Point itemOnScreen = Point.Empty;
 
-			WhileMenuRuns(OnScreen(menubar, file), fileMenu,
-				delegate { XInput.Send(Cursor.Position, false); },
-				delegate
-				{
-					PopupForm menuForm = manager.BandDockManager.FindPopupForm(fileMenu);
-					itemOnScreen = menuForm.PointToScreen(new Point(item.Location.X + item.Size.Width / 2, item.Location.Y + item.Size.Height / 2));
-					XInput.Send(itemOnScreen, true);
-				},
-				delegate { XInput.Send(itemOnScreen, false); });
+			// The other test programs on the display move the pointer too; an attempt they spoil
+			// is made again.
+			for (int attempt = 0; attempt < 3 && executed == 0; attempt++)
+			{
+				WhileMenuRuns(OnScreen(menubar, file), fileMenu,
+					delegate { XInput.Send(OnScreen(menubar, file), false); },
+					delegate
+					{
+						PopupForm menuForm = manager.BandDockManager.FindPopupForm(fileMenu);
+						itemOnScreen = menuForm.PointToScreen(new Point(item.Location.X + item.Size.Width / 2, item.Location.Y + item.Size.Height / 2));
+						XInput.Send(itemOnScreen, true);
+					},
+					delegate { XInput.Send(itemOnScreen, false); });
+				XInput.Release(XInput.Outside);
+			}
 
 			Assert.Equal(1, executed);
 			Assert.False(fileMenu.Visible);
@@ -204,9 +213,15 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			int executed = 0;
 			refresh.Executed += delegate { executed++; };
 			Show();
-			XInput.Click(form.PointToScreen(new Point(250, 200)));
 
-			XInput.Key(0xFFC2);
+			// The keys go to the window under the pointer, which another test program on the
+			// display may move away: then it is made again.
+			for (int attempt = 0; attempt < 3 && executed == 0; attempt++)
+			{
+				XInput.Click(form.PointToScreen(new Point(250, 200)));
+				XInput.Key(0xFFC2);
+				XInput.PumpUntil(delegate { return executed > 0; });
+			}
 
 			Assert.Equal(1, executed);
 			Assert.Equal("F5", refresh.Shortcuts[0].DisplayText);

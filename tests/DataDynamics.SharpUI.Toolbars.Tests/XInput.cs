@@ -32,6 +32,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 
 		private static IntPtr display;
 
+		/// <summary>A place on the display off the test forms.</summary>
+		internal static readonly Point Outside = new Point(1270, 1010);
+
 		private static IntPtr Display
 		{
 			get
@@ -54,26 +57,43 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			}
 		}
 
+		/// <summary>Lets the forms take in input until the condition holds (at most 5 s).</summary>
+		internal static void PumpUntil(Func<bool> done)
+		{
+			DateTime end = DateTime.Now.AddSeconds(5);
+			while (!done() && DateTime.Now < end)
+			{
+				Thread.Sleep(10);
+				Application.DoEvents();
+			}
+		}
+
 		internal static void Move(Point screen)
 		{
 			XTestFakeMotionEvent(Display, -1, screen.X, screen.Y, IntPtr.Zero);
 			XFlush(Display);
+			PumpUntil(delegate { return Cursor.Position == screen; });
 			Pump();
 		}
 
+		/// <summary>
+		/// The pointer goes there and the button down in one request, which leaves no time for
+		/// another program on the display to move the pointer in between.
+		/// </summary>
 		internal static void Press(Point screen)
 		{
-			Move(screen);
+			XTestFakeMotionEvent(Display, -1, screen.X, screen.Y, IntPtr.Zero);
 			XTestFakeButtonEvent(Display, 1, true, IntPtr.Zero);
 			XFlush(Display);
-			Pump();
+			PumpUntil(delegate { return (Control.MouseButtons & MouseButtons.Left) != 0; });
 		}
 
 		internal static void Release(Point screen)
 		{
-			Move(screen);
+			XTestFakeMotionEvent(Display, -1, screen.X, screen.Y, IntPtr.Zero);
 			XTestFakeButtonEvent(Display, 1, false, IntPtr.Zero);
 			XFlush(Display);
+			PumpUntil(delegate { return Control.MouseButtons == MouseButtons.None; });
 			Pump();
 		}
 
@@ -100,6 +120,7 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			XTestFakeKeyEvent(Display, code, true, IntPtr.Zero);
 			XTestFakeKeyEvent(Display, code, false, IntPtr.Zero);
 			XFlush(Display);
+			Pump();
 			Pump();
 		}
 	}
