@@ -158,14 +158,39 @@ Public Class EditRecord
         End Try
     End Function
 
+    ''' <summary>
+    ''' Writes the dialog's values into the record, releases its lock and closes the dialog. Errors
+    ''' are logged and leave the dialog open.
+    ''' </summary>
+    Private Sub saveRecord()
+        Try
+            Dim s As String = "update dataentry set name = @Name, year = @Year, comments = @Comments, userfieldavalue = @UserFieldAValue, " & _
+                "userfieldbvalue = @UserFieldBValue, userfieldcvalue = @UserFieldCValue, f4 = @F4 where recordid = @RecordID"
+            Dim p As New Collection
+            p.Add(UiTextBoxName.Text, "@Name")
+            p.Add(UiTextBoxYear.Text, "@Year")
+            p.Add(UiTextBoxComments.Text, "@Comments")
+            p.Add(UiComboBoxUserValuesA.Text, "@UserFieldAValue")
+            p.Add(UiComboBoxUserValuesB.Text, "@UserFieldBValue")
+            p.Add(UiComboBoxUserValuesC.Text, "@UserFieldCValue")
+            p.Add("", "@F4")
+            p.Add(CurrentRecord.RecordID, "@RecordID")
+            ExecuteNonQuery(s, p)
+            Me.DialogResult = DialogResult.OK
+        Catch ex As Exception
+            LogError("saveRecord: " & ex.ToString)
+        End Try
+    End Sub
+
     Private Sub EditRecord_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.TitleBar1.Text = "Edit Current Record: " & CurrentRecord.Filename
+        Call loadUserValues()
     End Sub
 
     ''' <summary>
     ''' Enter saves from any control except the name box, where the key is left alone.
     ''' </summary>
-    Private Sub DEDesktop_KeyPressDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub DEDesktop_KeyPressDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If Not UiTextBoxName.Focused Then
             If e.KeyCode = System.Windows.Forms.Keys.Enter Then
                 e.SuppressKeyPress = True ' disables the bing

@@ -26,10 +26,9 @@ Public Class ExpandPDFDocument
     End Sub
 
     ''' <summary>
-    ''' This handler has no Handles clause, so it runs only if attached with AddHandler. A slider
-    ''' value of 30 gives a zoom of 60.
+    ''' A slider value of 30 gives a zoom of 60.
     ''' </summary>
-    Private Sub UiSlider1_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UiSlider1_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UiSlider1.ValueChanged
         Me.UiZoomLabel.Text = (Str(UiSlider1.Value * 2) & " %")
         Me.AxgtPDFViewerX1.Presentation.ZoomFactor = UiSlider1.Value * 2
 
@@ -40,10 +39,7 @@ Public Class ExpandPDFDocument
 
     End Sub
 
-    ''' <summary>
-    ''' Not attached by a Handles clause either.
-    ''' </summary>
-    Private Sub ExpandPDFDocument_LostFocusHide(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExpandPDFDocument_LostFocusHide(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
         Me.Hide()
     End Sub
 

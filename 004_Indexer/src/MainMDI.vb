@@ -13,10 +13,25 @@ Public Class MainMDI
         InitializeComponent()
         CurrentMDI = Me
         ListViewRecords.ListViewItemSorter = lvwColumnSorter
+        RecordMenu.DropDownItems.Add("Edit Record...", Nothing, AddressOf EditRecord_Click)
+        RecordMenu.DropDownItems.Add("Edit Multiple Records...", Nothing, Sub() ShowModal(New EditMultipleRecordsConfirm))
+        RecordMenu.DropDownItems.Add("Expand Image", Nothing, Sub() ShowView(New ExpandImage))
+        RecordMenu.DropDownItems.Add("Expand Document", Nothing, Sub() ShowView(New ExpandDocument))
+        RecordMenu.DropDownItems.Add("Expand PDF Document", Nothing, Sub() ShowView(New ExpandPDFDocument))
+        RecordMenu.DropDownItems.Add("Expand Animation", Nothing, Sub() If HasRecord() Then ShowModal(New ExpandAnimation))
+        RecordMenu.DropDownItems.Add("Report Without Images...", Nothing, Sub() RunReport())
+        RecordMenu.DropDownItems.Add("Index Statistics", Nothing, AddressOf IndexStatistics_Click)
+        RecordMenu.DropDownItems.Add("New Database...", Nothing, Sub() ShowModal(New NewDatabase))
+        RecordMenu.DropDownItems.Add("Change Drive Letter...", Nothing, Sub() ShowModal(New ChangeDriveLetter))
+        RecordMenu.DropDownItems.Add("Add Records...", Nothing, Sub() ShowModal(New AddRecordsConfirm))
+        RecordMenu.DropDownItems.Add("Add Records Results", Nothing, Sub() ShowModal(New AddRecordsResults))
+        RecordMenu.DropDownItems.Add("Confirm File Replace", Nothing, Sub() ShowModal(New ConfirmFileReplace))
+        RecordMenu.DropDownItems.Add("Send Email...", Nothing, Sub() ShowModal(New ConfirmSendEmail))
+        RecordMenu.DropDownItems.Add("Sending Mail", Nothing, Sub() Call New SendingMail().Show(Me))
+        RecordMenu.DropDownItems.Add("Venn Diagram", Nothing, Sub() ShowModal(New VennForm))
         RecordMenu.DropDownItems.Add("Copy File To...", Nothing, AddressOf CopyFile_Click)
         RecordMenu.DropDownItems.Add("Move File To...", Nothing, AddressOf MoveFile_Click)
         RecordMenu.DropDownItems.Add("Send File To Recycle Bin", Nothing, AddressOf RecycleFile_Click)
-        RecordMenu.DropDownItems.Add("Sending Mail", Nothing, AddressOf SendingMail_Click)
     End Sub
 
     ''' <summary>
@@ -41,6 +56,17 @@ Public Class MainMDI
         If File.Exists(My.Settings.MRUList1) Then
             OpenDatabase(My.Settings.MRUList1)
             FillRecords()
+        End If
+        If Not Licensing2.LicenseConfig.IsRegistered Then
+            ListViewRecords.Visible = False
+            ToolStripCheckBoxFullScreen.Checked = True
+            ToolStripComboBoxFont.Enabled = False
+            ToolStripComboBoxFontSize.Enabled = False
+            UiToolBarFormatting.Enabled = False
+            Dim firstUse As New FirstUseUnregistered
+            firstUse.MdiParent = Me
+            firstUse.WindowState = FormWindowState.Maximized
+            firstUse.Show()
         End If
     End Sub
 
@@ -135,9 +161,61 @@ Public Class MainMDI
         End If
     End Sub
 
-    Private Sub SendingMail_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim notice As New SendingMail
-        notice.Show(Me)
+    Private Sub ShowModal(ByVal dialog As Form)
+        Using dialog
+            dialog.ShowDialog(Me)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Shows the record's file in the view, which hides itself when done.
+    ''' </summary>
+    Private Sub ShowView(ByVal view As Form)
+        If Not HasRecord() Then Return
+        view.Tag = CurrentRecord.Filename
+        view.Show(Me)
+    End Sub
+
+    ''' <summary>
+    ''' Locks the record, edits it, and lists the saved values.
+    ''' </summary>
+    Private Sub EditRecord_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not HasRecord() Then Return
+        Dim p As New Collection
+        p.Add(Environment.UserName, "@F4")
+        p.Add(CurrentRecord.RecordID, "@RecordID")
+        ExecuteNonQuery("update dataentry set f4 = @F4 where recordid = @RecordID", p)
+        Using dialog As New EditRecord
+            dialog.UiLabelFilenameValue.Text = CurrentRecord.Filename
+            dialog.UiTextBoxName.Text = CurrentRecord.Name
+            dialog.UiTextBoxYear.Text = CurrentRecord.Year
+            dialog.UiTextBoxComments.Text = CurrentRecord.Comments
+            If dialog.ShowDialog(Me) = DialogResult.OK Then
+                Dim recordid As String = CurrentRecord.RecordID
+                FillRecords()
+                LoadRecord(recordid)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Asks for the report's title, then runs the report of the selected record.
+    ''' </summary>
+    Public Function RunReport() As ReportWithoutImages
+        If Not HasRecord() Then Return Nothing
+        ShowModal(New SetReportTitle)
+        Dim report As New ReportWithoutImages
+        report.Run()
+        Return report
+    End Function
+
+    ''' <summary>
+    ''' The statistics open within the main window, which they centre on.
+    ''' </summary>
+    Private Sub IndexStatistics_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim statistics As New IndexStatistics
+        statistics.MdiParent = Me
+        statistics.Show()
     End Sub
 
 End Class

@@ -1,0 +1,85 @@
+Imports System.Drawing
+
+''' <summary>
+''' The dialogs the main window opens without a record's file: statistics, first use, and those
+''' that only open and close.
+''' </summary>
+Public Class DialogTests
+
+    <Fact>
+    Public Sub IndexStatisticsCentresOnTheMainWindow()
+        Using data As New TestData
+            Dim window As MainMDI = data.ShowWindow()
+            TestData.Click(window.MdiChildren.OfType(Of FirstUseUnregistered)().Single().UiButtonClose)
+            data.ClickEntry("Index Statistics")
+            Dim statistics As IndexStatistics = window.MdiChildren.OfType(Of IndexStatistics)().Single()
+
+            Assert.Equal(New Point(window.Left + window.Width \ 2 - statistics.Width \ 2, window.Top + window.Height \ 2 - statistics.Height \ 2), statistics.Location)
+            statistics.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FirstUseShowsUnregisteredAndItsCloseResetsFullScreenAndFontBoxes()
+        Using data As New TestData
+            Dim window As MainMDI = data.ShowWindow()
+            Dim firstUse As FirstUseUnregistered = window.MdiChildren.OfType(Of FirstUseUnregistered)().Single()
+            Assert.True(window.FullScreen)
+            Assert.False(window.ToolStripComboBoxFont.Enabled)
+            Assert.False(window.ListViewRecords.Visible)
+
+            TestData.Click(firstUse.UiButtonClose)
+
+            Assert.False(firstUse.Visible)
+            Assert.False(window.FullScreen)
+            Assert.False(window.ToolStripCheckBoxFullScreen.Checked)
+            Assert.Equal(FormBorderStyle.Sizable, window.FormBorderStyle)
+            Assert.True(window.ToolStripComboBoxFont.Enabled And window.ToolStripComboBoxFontSize.Enabled And window.UiToolBarFormatting.Enabled)
+            Assert.True(window.ListViewRecords.Visible)
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("Edit Multiple Records...", GetType(EditMultipleRecordsConfirm))>
+    <InlineData("New Database...", GetType(NewDatabase))>
+    <InlineData("Change Drive Letter...", GetType(ChangeDriveLetter))>
+    <InlineData("Add Records...", GetType(AddRecordsConfirm))>
+    <InlineData("Add Records Results", GetType(AddRecordsResults))>
+    <InlineData("Confirm File Replace", GetType(ConfirmFileReplace))>
+    <InlineData("Send Email...", GetType(ConfirmSendEmail))>
+    <InlineData("Venn Diagram", GetType(VennForm))>
+    Public Sub DialogOpensAndCloses(ByVal entry As String, ByVal dialogType As Type)
+        Using data As New TestData
+            data.ShowWindow()
+            Dim shown As Boolean
+            Dim timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       Dim dialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType() Is dialogType AndAlso f.Visible)
+                                       If dialog IsNot Nothing Then
+                                           timer.Stop()
+                                           shown = True
+                                           dialog.Close()
+                                       End If
+                                   End Sub
+            timer.Start()
+            data.ClickEntry(entry)
+            timer.Dispose()
+
+            Assert.True(shown)
+            Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) f.GetType() Is dialogType)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SendingMailShowsAndCloses()
+        Using data As New TestData
+            data.ShowWindow()
+            data.ClickEntry("Sending Mail")
+            Dim notice As SendingMail = Application.OpenForms.OfType(Of SendingMail)().Single()
+            Assert.True(notice.Visible)
+            notice.Close()
+            Assert.Empty(Application.OpenForms.OfType(Of SendingMail)())
+        End Using
+    End Sub
+
+End Class
