@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Panels
 		private TabPosition _tabPosition = TabPosition.Top;
 		private bool m_bLargeIcons = false;
 		private int m_iTabSpacing = 0;
-		private UiFlatStyle m_FlatStyle = UiFlatStyle.FromManager;
+		private UiFlatStyle m_FlatStyle = UiFlatStyle.System;
 		private int m_iSelectedIndex = 0;
 		private bool m_bShowToolTips = true;
 		private bool _bLayoutEnabled = true;
@@ -566,7 +566,7 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			// A manager's flat style only matters when this control takes its look from the
 			// manager.
-			if (m_FlatStyle == UiFlatStyle.FromManager)
+			if (m_FlatStyle == UiFlatStyle.System)
 			{
 				CreateStyle();
 				this.UpdateLayout(true);
@@ -1134,7 +1134,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected bool IsFlatStyleApplied()
 		{
-			return m_FlatStyle!=UiFlatStyle.FromManager;
+			return m_FlatStyle!=UiFlatStyle.System;
 		}
 
 		/// <summary>
@@ -1142,7 +1142,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		protected void ResetFlatStyle()
 		{
-			m_FlatStyle = UiFlatStyle.FromManager;
+			m_FlatStyle = UiFlatStyle.System;
 			CreateStyle();
 			this.UpdateLayout(true);
 		}
@@ -1472,14 +1472,15 @@ namespace DataDynamics.SharpUI.Panels
 				UiTabPage selectedTab = this.SelectedTab;
 				UiTabPage tabPage;
 
-				// Borrows the device context only long enough to read the bitmap currently
-				// selected into it. That bitmap is copied into a Bitmap and passed to every
-				// DrawTabPage call. The handle has to be released before the Graphics object draws
-				// again, because GDI+ calls on a Graphics fail while its HDC is held.
-				IntPtr graphicsHandle = e.Graphics.GetHdc();
-				IntPtr objectHandle = NativeMethods2.GetCurrentObject(graphicsHandle,OBJ_BITMAP);
-				Bitmap tabPageRegion = Image.FromHbitmap(objectHandle);
-				e.Graphics.ReleaseHdc(graphicsHandle);
+				// A copy of the background painted so far, passed to every DrawTabPage call, which
+				// restores the square corners of rounded tabs from it. It is painted into a bitmap
+				// of its own, since the paint's Graphics need not draw on a device context (with
+				// double buffering under Mono it draws on a bitmap that GDI cannot hand out).
+				Bitmap tabPageRegion = new Bitmap(Math.Max(this.Width, 1), Math.Max(this.Height, 1));
+				using (Graphics backGraphics = Graphics.FromImage(tabPageRegion))
+				{
+					_renderer.DrawBackground(backGraphics, this.ClientRectangle, "TaskBar",this.Styles.BackgroundStyle,m_BarDrawState);
+				}
 
 				// ClipBounds is a float rectangle. Casting truncates it, so a clip of 10.7 wide
 				// becomes 10 and a fractional origin is rounded toward zero.

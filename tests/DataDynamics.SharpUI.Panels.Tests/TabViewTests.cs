@@ -1,0 +1,103 @@
+using System.Windows.Forms;
+using DataDynamics.SharpUI.Panels;
+using Xunit;
+
+namespace DataDynamics.SharpUI.Panels.Tests
+{
+	/// <summary>
+	/// The tab view on a form: pages are added, one is selected by code or by a click on its tab,
+	/// the selected page alone shows its controls, the events fire, and the close button closes
+	/// the selected page unless TabPageClosing cancels.
+	/// </summary>
+	public class TabViewTests
+	{
+		private static UiTabPage AddPage(UiTabView tabView, string text)
+		{
+			UiTabPage page = new UiTabPage();
+			page.Text = text;
+			Label label = new Label();
+			label.Text = text + " content";
+			page.Controls.Add(label);
+			tabView.TabPages.Add(page);
+			return page;
+		}
+
+		private static UiTabView ShowTabView(Form form)
+		{
+			UiTabView tabView = new UiTabView();
+			tabView.Dock = DockStyle.Fill;
+			form.Controls.Add(tabView);
+			form.Show();
+			return tabView;
+		}
+
+		[Fact]
+		public void SelectingByCodeOrClickShowsThatPageAndRaisesSelectedIndexChanged()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				UiTabPage general = AddPage(tabView, "General");
+				UiTabPage files = AddPage(tabView, "Files");
+				UiTabPage options = AddPage(tabView, "Options");
+				int changes = 0;
+				tabView.SelectedIndexChanged += delegate { changes++; };
+				Application.DoEvents();
+
+				Assert.Same(general, tabView.SelectedTab);
+				Assert.True(general.Visible);
+				Assert.False(files.Visible);
+
+				tabView.SelectedIndex = 1;
+				Application.DoEvents();
+				Assert.Same(files, tabView.SelectedTab);
+				Assert.True(files.Visible);
+				Assert.True(files.Controls[0].Visible);
+				Assert.False(general.Visible);
+				Assert.Equal(1, changes);
+
+				Mouse.Click(tabView, options.TabArea);
+				Assert.Same(options, tabView.SelectedTab);
+				Assert.True(options.Visible);
+				Assert.False(files.Visible);
+				Assert.Equal(2, changes);
+
+				// A disabled page's tab takes no click.
+				files.Enabled = false;
+				Mouse.Click(tabView, files.TabArea);
+				Assert.Same(options, tabView.SelectedTab);
+				Assert.Equal(2, changes);
+			}
+		}
+
+		[Fact]
+		public void TheCloseButtonClosesTheSelectedPageUnlessClosingIsCancelled()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				tabView.TabButtons = TabButtons.CloseTab;
+				AddPage(tabView, "General");
+				UiTabPage files = AddPage(tabView, "Files");
+				tabView.SelectedTab = files;
+				Application.DoEvents();
+				bool cancel = true;
+				UiTabPage closing = null, closed = null;
+				tabView.TabPageClosing += delegate(object sender, UiTabViewCancelEventArgs e) { closing = e.TabPage; e.Cancel = cancel; };
+				tabView.TabPageClosed += delegate(object sender, UiTabViewEventArgs e) { closed = e.TabPage; };
+
+				Mouse.Click(tabView, tabView.CloseButtonBounds);
+				Assert.Same(files, closing);
+				Assert.Null(closed);
+				Assert.Equal(2, tabView.TabPages.Count);
+
+				cancel = false;
+				Mouse.Click(tabView, tabView.CloseButtonBounds);
+				Assert.Same(files, closed);
+				Assert.Equal(1, tabView.TabPages.Count);
+				Assert.False(tabView.TabPages.Contains(files));
+				Assert.Equal("General", tabView.SelectedTab.Text);
+			}
+		}
+	}
+}
