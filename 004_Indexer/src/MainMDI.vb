@@ -21,7 +21,6 @@ Public Class MainMDI
         RecordMenu.DropDownItems.Add("Expand Animation", Nothing, Sub() If HasRecord() Then ShowModal(New ExpandAnimation))
         RecordMenu.DropDownItems.Add("Report Without Images...", Nothing, Sub() RunReport())
         RecordMenu.DropDownItems.Add("Index Statistics", Nothing, AddressOf IndexStatistics_Click)
-        RecordMenu.DropDownItems.Add("New Database...", Nothing, Sub() ShowModal(New NewDatabase))
         RecordMenu.DropDownItems.Add("Change Drive Letter...", Nothing, Sub() ShowModal(New ChangeDriveLetter))
         RecordMenu.DropDownItems.Add("Add Records...", Nothing, Sub() ShowModal(New AddRecordsConfirm))
         RecordMenu.DropDownItems.Add("Add Records Results", Nothing, Sub() ShowModal(New AddRecordsResults))

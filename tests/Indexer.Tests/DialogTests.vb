@@ -41,7 +41,6 @@ Public Class DialogTests
 
     <Theory>
     <InlineData("Edit Multiple Records...", GetType(EditMultipleRecordsConfirm))>
-    <InlineData("New Database...", GetType(NewDatabase))>
     <InlineData("Change Drive Letter...", GetType(ChangeDriveLetter))>
     <InlineData("Add Records...", GetType(AddRecordsConfirm))>
     <InlineData("Add Records Results", GetType(AddRecordsResults))>
