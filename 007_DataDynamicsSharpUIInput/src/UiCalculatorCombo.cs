@@ -92,7 +92,7 @@ namespace DataDynamics.SharpUI.Input
                 this.mEditBox.TabIndex = 0;
                 this.mEditBox.Text = this.Text;
                 this.mEditBox.TextAlign = HorizontalAlignment.Left;
-                this.mEditBox.BorderStyle = BorderStyle.None;
+                this.mEditBox.BorderStyle = System.Windows.Forms.BorderStyle.None;
                 this.mEditBox.ForeColor = this.ForeColor;
                 //
                 this.mEditBox.KeyDown += this.mEditBox_KeyDown;
@@ -513,6 +513,21 @@ namespace DataDynamics.SharpUI.Input
             }
         }
 
+        #endregion
+
+        #region OnResize
+
+        /// <summary>
+        /// Lays the edit box out in the editor area; without the focus, and with the calculator
+        /// closed, it stands out of sight and the combo draws the value.
+        /// </summary>
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            if (mEditBox == null) return;
+            PlaceEditor(mEditBox, out _mEditorPosition, out _mEditPosition);
+            mEditBox.Location = (Focused || IsDropDownOpened) ? _mEditorPosition : _mEditPosition;
+        }
         #endregion
 
         #region OnGotFocus

@@ -46,6 +46,15 @@ namespace DataDynamics.SharpUI.Input
         
         #endregion
 
+        /// <summary>
+        /// A date combo showing today.
+        /// </summary>
+        [Description("Initializes a new instance of the UiCalendarCombo class.")]
+        public UiCalendarCombo() : base()
+        {
+            Initialize();
+        }
+
 		private void Initialize()
 		{
             Type type = typeof( UiCalendarCombo );
@@ -74,7 +83,7 @@ namespace DataDynamics.SharpUI.Input
                 m_edit.MouseLeave += new EventHandler(m_edit_MouseHover);
                 m_edit.Leave += new EventHandler(m_edit_Leave);
                 
-                m_edit.BorderStyle = BorderStyle.None;
+                m_edit.BorderStyle = System.Windows.Forms.BorderStyle.None;
                 m_edit.ForeColor = this.ForeColor;
                 m_edit.ContextMenu = ContextMenu;
 
@@ -441,6 +450,40 @@ namespace DataDynamics.SharpUI.Input
         #endregion
         
         /// <summary>
+        /// Opens the calendar below the control, set up as the control is, showing its value (or
+        /// today when it has none). Browsing the calendar changes the value; Escape undoes that.
+        /// </summary>
+        [Description("Opens control's drop down.")]
+        public override void OpenDropDown()
+        {
+            if (IsDropDownOpened) return;
+
+            m_oldCalendarValue = this.Value;
+            m_calUI = new DateDropDown(this);
+            this.DropDownWindow = m_calUI;
+            m_calUI.CloseWindow += new EventHandler(this.OnCloseCalendarUI);
+            m_calUI.Disposed += new EventHandler(this.OnCalendarDispose);
+
+            UiCalendar calendar = m_calUI.Calendar;
+            calendar.Styles = this.Styles.DropDownStyles as UiCalendarStyles;
+            calendar.DateStyles = m_dateStyles;
+            calendar.FirstDayOfWeek = m_firstDayOfWeek;
+            calendar.ShowWeekNumbers = m_showWeekNumbers;
+            calendar.SpecialDates = m_specialDates;
+            calendar.Dimensions = m_dimensions;
+            calendar.MinDate = m_min;
+            calendar.MaxDate = m_max;
+            calendar.Value = IsValueEmpty() ? DateTime.Today : this.Value;
+            // Hooked after the calendar is set up, so only the user's browsing changes the value.
+            m_calUI.Changed += new EventHandler(this.OnCalendarUIChanged);
+
+            m_calUI.Open();
+            IsDropDownOpened = true;
+            m_calUI.IsShown = true;
+            this.OnDropDown(EventArgs.Empty);
+        }
+
+        /// <summary>
         /// Closes the drop down ui. If undoChanges is true
         /// then the changes to the value are discarded.
         /// </summary>
@@ -624,6 +667,26 @@ namespace DataDynamics.SharpUI.Input
             }
         }
             
+        /// <summary>
+        /// Lays the edit box out in the editor area; without the focus it stands out of sight.
+        /// </summary>
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            if (null == m_edit) return;
+            PlaceEditor(m_edit, out m_editLocation, out m_emptyLocation);
+            m_edit.Location = Focused ? m_editLocation : m_emptyLocation;
+        }
+
+        /// <summary>
+        /// The edit box is put back in place by the next paint after the control is shown.
+        /// </summary>
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            m_isVisibilityChanged = true;
+            base.OnVisibleChanged(e);
+        }
+
         /// <summary>
         /// Transfer the focus to the edit box
         /// </summary>
@@ -832,6 +895,23 @@ namespace DataDynamics.SharpUI.Input
             }
         }
         
+        /// <summary>
+        /// Typed text that reads as a date within MinDate and MaxDate becomes the value, without
+        /// rewriting the text being typed; other text leaves the value as it is.
+        /// </summary>
+        private void m_edit_TextChanged(object sender, EventArgs e)
+        {
+            if (m_initializing) return;
+
+            DateTime date;
+            if (DateTime.TryParse(m_edit.Text, CultureInfo.CurrentCulture, DateTimeStyles.None, out date)
+                && date >= m_min && date <= m_max && date != m_value)
+            {
+                m_value = date;
+                OnValueChanged(EventArgs.Empty);
+            }
+        }
+
         /// <summary>
         /// Handles KeyPress for the edit box
         /// </summary>

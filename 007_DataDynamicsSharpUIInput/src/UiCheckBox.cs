@@ -28,6 +28,19 @@ namespace DataDynamics.SharpUI.Input
     {
         #region Fields
 
+        /// <summary>
+        /// An unchecked check box 104 by 24, its box on the middle left, drawn in its flat style.
+        /// </summary>
+        [Description("Initializes a new instance of the UiCheckBox class.")]
+        public UiCheckBox() : base()
+        {
+            ValidateLicense(typeof(UiCheckBox));
+            _checkAlign = ContentAlignment.MiddleLeft;
+            Size = new Size(104, 24);
+            Styles = new UiCheckBoxStyles();
+            FlateStyleChanged();
+        }
+
         private EventHandler _checkedChangedEventHandler;
         private EventHandler _checkStateChangedEventHandler;
         private Rectangle _checkBoxRectangle;
@@ -456,7 +469,7 @@ namespace DataDynamics.SharpUI.Input
 
             // Transparency is updated only when the alpha level itself changed. Any alpha below
             // 255 turns transparency on.
-            if ((e.ChangedProperties & StyleChanged.TransparencyAlphaLevel) != 0)
+            if ((e.ChangedProperties & StyleProperties.BackAlphaLevel) != 0)
                this.UseTransparency = backStyle.BackOptions.AlphaLevel != 255;
 
             // A Default text alignment leaves TextAlign unchanged.
@@ -466,9 +479,9 @@ namespace DataDynamics.SharpUI.Input
                     this.TextAlign = ButtonPainter.TextAlignToContentAlignment(backStyle.TextFormat.TextAlignment);
             }
 
-            const StyleChanged ChangedProps = 
-                StyleChanged.FontMask | StyleChanged.FontName | StyleChanged.FontSize |
-                 StyleChanged.FontSyle | StyleChanged.DefaultFont;
+            const StyleProperties ChangedProps = 
+                StyleProperties.FontData | StyleProperties.FontName | StyleProperties.FontSize |
+                 StyleProperties.FontStyle | StyleProperties.FontGdiCharSet;
 
             // fontUpdating blocks re-entry: setting Font can raise another style change that would
             // start this block again.
@@ -672,7 +685,7 @@ namespace DataDynamics.SharpUI.Input
         class CellEditorPainter : ICellEditorPainter
         {
             private ICheckBoxRenderer m_CurrentPainter;
-            private UiFlatStyle m_CurrentStyle = UiFlatStyle.Cell;
+            private UiFlatStyle m_CurrentStyle = UiFlatStyle.Default;
 
             private UiStyle m_CheckStyle = null;
             private ValueItems m_ValueItems = null;
@@ -773,7 +786,7 @@ namespace DataDynamics.SharpUI.Input
                 rc = Rectangle.Intersect(rc, rect);
                 if (flag)
                 {
-                    m_DrawingHelper.DrawTextItemEx(gr, style, rc, displayStr);
+                    m_DrawingHelper.DrawTextItem(gr, style, rc, displayStr);
                 }
                 else
                 {

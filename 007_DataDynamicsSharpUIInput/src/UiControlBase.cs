@@ -290,7 +290,7 @@ namespace DataDynamics.SharpUI.Input
 					UiStyle normalStyle = ButtonPainter.ResolveControlStyle(styles[0],dstNormal,this,true,PartFlags.All);
 					if (normalStyle != null)
 					{
-						if (normalStyle.Border.Style == BorderStyle.None)
+						if (normalStyle.Border.Style == DataDynamics.Shared.BorderStyle.None)
 						{
 							normalStyle.Dispose();
 							return ClientRectangle;
@@ -538,8 +538,9 @@ namespace DataDynamics.SharpUI.Input
 
 		protected override void OnParentChanged(EventArgs e)
 		{
-			// Re-lays out children only when there are children to place.
-			if (this.Controls.Count>0)
+			// Re-lays out children only when there are children to place, and not while the
+			// control is being disposed, for its styles are gone by then.
+			if (this.Controls.Count>0 && !Disposing)
 				OnLayout(new LayoutEventArgs(this,"All"));
 			base.OnParentChanged(e);
 		}

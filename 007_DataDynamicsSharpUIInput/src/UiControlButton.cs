@@ -555,6 +555,18 @@ namespace DataDynamics.SharpUI.Input
 		#region Private Methods
 
 		/// <summary>
+		/// The button's place in its control, as the control's layout set it; it is as wide as
+		/// its image needs (17 pixels at least).
+		/// </summary>
+		[Browsable(false)]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public Rectangle Bounds
+		{
+			// The width follows the button's image.
+			get { return new Rectangle(m_bounds.X, m_bounds.Y, CalcWidthFromImage(), m_bounds.Height); }
+		}
+
+		/// <summary>
 		/// Bounds are set by the owning control's layout and not by the button itself.
 		/// </summary>
 		internal void SetBounds(Rectangle bounds)

@@ -8,6 +8,7 @@ namespace DataDynamics.SharpUI.Input {
 	using System.Windows.Forms;
 
 	using DataDynamics.Shared;
+	using RoundedCornersMode = DataDynamics.Shared.RoundedCornerFlags;
 
 
 	#endregion
@@ -31,6 +32,16 @@ namespace DataDynamics.SharpUI.Input {
 		private ButtonAlignment _buttonAlignment = ButtonAlignment.Right;
 		private ShowButton _showButton			=	ShowButton.ShowButtonAlways;
 		#endregion
+
+		/// <summary>
+		/// AutoSize, kept in the FixedHeight style, starts on, and the control is as wide as a
+		/// combo box.
+		/// </summary>
+		public UiControlWithButtonBase() : base()
+		{
+			SetStyle(ControlStyles.FixedHeight, true);
+			Width = 121;
+		}
 
 		#region Public Control properties
 		/// <summary>
@@ -268,7 +279,7 @@ namespace DataDynamics.SharpUI.Input {
 					ImageAlignment backImageAlign = (commonStyle == null ? ImageAlignment.TopLeft : commonStyle.ImageAlignment);
 					// The style is dereferenced without a null check on both branches, so a null
 					// DesignTimeStyle throws here.
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedTopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedBottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;
@@ -291,7 +302,7 @@ namespace DataDynamics.SharpUI.Input {
 				else
 				{
 					UiStyle commonStyle = this.DesignTimeStyle;
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedTopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.RoundedBottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;
@@ -490,6 +501,22 @@ namespace DataDynamics.SharpUI.Input {
 			return this.Height;
 		}
 
+
+		/// <summary>
+		/// Sizes an inner edit box to the editor area: as wide as the area and one line of its
+		/// font high, centred. Gives where the box stands while the control has the focus and,
+		/// out of sight, while the control draws the text itself.
+		/// </summary>
+		internal void PlaceEditor(Control editor, out Point focused, out Point unfocused)
+		{
+			Rectangle rc = EditorRectangle;
+			TextBoxBase textBox = editor as TextBoxBase;
+			int lineHeight = (textBox != null) ? textBox.PreferredHeight : editor.Font.Height;
+			int height = Math.Max(1, Math.Min(rc.Height, lineHeight));
+			editor.Size = new Size(Math.Max(1, rc.Width), height);
+			focused = new Point(rc.Left, rc.Top + (rc.Height - height) / 2);
+			unfocused = new Point(-(ClientRectangle.Width + 5), focused.Y);
+		}
 
 		private UiStyle DesignTimeStyle
 		{

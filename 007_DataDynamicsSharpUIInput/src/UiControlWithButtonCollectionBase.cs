@@ -7,6 +7,7 @@ using System.Windows.Forms;
 using System.Reflection;
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input.Design;
+using RoundRectCorners = DataDynamics.Shared.RoundedCornerFlags;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -27,6 +28,17 @@ namespace DataDynamics.SharpUI.Input
 		private ShowButton m_showControlButtons = ShowButton.ShowButtonAlways;
 		private UiControlButtonCollection m_buttons = null;
 		private ImageList m_imageList = null;
+
+		/// <summary>
+		/// Starts with no buttons and with AutoSize on; a change to the buttons lays the control
+		/// out again.
+		/// </summary>
+		public UiControlWithButtonCollectionBase() : base()
+		{
+			m_buttons = new UiControlButtonCollection();
+			m_buttons.CollectionChanged += new EventHandler(OnButtonsChanged);
+			SetStyle(ControlStyles.FixedHeight, true);
+		}
 
 		#region Settable Properties
 
@@ -175,13 +187,13 @@ namespace DataDynamics.SharpUI.Input
 				switch(GetEffectiveFlatStyle())
 				{
 					case UiFlatStyle.Flat:
-					case UiFlatStyle.Raised:
+					case UiFlatStyle.System:
                     case UiFlatStyle.Popup:
                     case UiFlatStyle.Office2007:
 						if(hasBorders)
 							rect.Inflate(-1,-1);
 						return OffsetContentRectangle(rect);
-					case UiFlatStyle.Sunken:
+					case UiFlatStyle.Standard:
 						if(hasBorders)
 							rect.Inflate(-2,-2);
 						return OffsetContentRectangle(rect);
@@ -221,8 +233,8 @@ namespace DataDynamics.SharpUI.Input
 					UiStyle style = GetStyle();
 					ImageAlignment ialign = style==null?ImageAlignment.MiddleLeft:style.ImageAlignment;
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.RectTopLeft)>0 || 
-                       (style.Corners.RoundedCorners & RoundRectCorners.RectBottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
+                       (style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
 						{
 							rect.Width -= style.Corners.RadiusX;
 							rect.X +=style.Corners.RadiusX;
@@ -244,8 +256,8 @@ namespace DataDynamics.SharpUI.Input
 				{
 					UiStyle style = GetStyle();
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.RectTopLeft)>0 || 
-						(style.Corners.RoundedCorners & RoundRectCorners.RectBottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
+						(style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
 					{
 						rect.Width -= style.Corners.RadiusX;
 						rect.X +=style.Corners.RadiusX;
@@ -441,7 +453,7 @@ namespace DataDynamics.SharpUI.Input
 
             UiStyle style = GetStyle();
             // These offsets are used when there is no style: 2 for Sunken and 1 otherwise.
-            int offsetLeft = (GetEffectiveFlatStyle() == UiFlatStyle.Sunken) ? 2 : 1;
+            int offsetLeft = (GetEffectiveFlatStyle() == UiFlatStyle.Standard) ? 2 : 1;
             int offsetTop = offsetLeft;
             int offsetBottom = offsetLeft;
             int offsetRight = offsetLeft;
@@ -451,7 +463,7 @@ namespace DataDynamics.SharpUI.Input
             {
                 switch (GetEffectiveFlatStyle())
                 {
-                    case UiFlatStyle.Sunken:
+                    case UiFlatStyle.Standard:
                         // The border width on the resolved style is clamped before the offsets are
                         // read, so thick style borders cannot shrink the button area beyond the
                         // flat-style border.

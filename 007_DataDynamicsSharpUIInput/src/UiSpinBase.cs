@@ -10,6 +10,7 @@ using DataDynamics.Shared;
 using System.Timers;
 using System.Security;
 using System.Security.Permissions;
+using UiStyleProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -339,7 +340,7 @@ namespace DataDynamics.SharpUI.Input
 			// This is at direct odds with the way controls are supposed
 			// to work. Whatever
 			//
-			if(GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat || GetEffectiveFlatStyle() == UiFlatStyle.Flat || GetEffectiveFlatStyle() == UiFlatStyle.Office2007)
+			if(GetEffectiveFlatStyle() == UiFlatStyle.System || GetEffectiveFlatStyle() == UiFlatStyle.Flat || GetEffectiveFlatStyle() == UiFlatStyle.Office2007)
 			{
 				drawState = BackgroundDrawState;
 			}
@@ -554,9 +555,9 @@ namespace DataDynamics.SharpUI.Input
 
 			if(Enabled == false)
 				newDrawState = DrawState.Disabled;
-			else if (GetEffectiveFlatStyle() == UiFlatStyle.UltraFlat)
+			else if (GetEffectiveFlatStyle() == UiFlatStyle.System)
 			{}
-			else if(GetEffectiveFlatStyle() == UiFlatStyle.ExplorerBar)
+			else if(GetEffectiveFlatStyle() == UiFlatStyle.Popup)
 			{}
 			else if((GetEffectiveFlatStyle() == UiFlatStyle.Flat)||(GetEffectiveFlatStyle() == UiFlatStyle.Standard))
 			{
@@ -729,11 +730,11 @@ namespace DataDynamics.SharpUI.Input
 					m_backgroundObject = new ArrowGlyphSpinButtonPainter (GDICache);
 					break;
 
-				case UiFlatStyle.ExplorerBar:
+				case UiFlatStyle.Popup:
 					m_backgroundObject = new FlatSpinRenderer (GDICache);
 					break;
 
-				case UiFlatStyle.UltraFlat:
+				case UiFlatStyle.System:
 					m_backgroundObject = new PressableSpinButtonPainter (GDICache);
 					break;
 
@@ -859,6 +860,19 @@ namespace DataDynamics.SharpUI.Input
 			private Rectangle m_buttonRectangle;
 			private DrawState m_upperState;
 			private DrawState m_lowerState;
+
+			/// <summary>
+			/// The buttons of a spin area: the upper one takes the top half, the lower one the
+			/// rest; both start in the normal state.
+			/// </summary>
+			public SpinButtonLayout(int x, int y, int width, int height)
+			{
+				m_buttonRectangle = new Rectangle(x, y, width, height);
+				m_upperButtonRectangle = new Rectangle(x, y, width, height / 2);
+				m_lowerButtonRectangle = new Rectangle(x, y + height / 2, width, height - height / 2);
+				m_upperState = DrawState.Normal;
+				m_lowerState = DrawState.Normal;
+			}
 
 			#region public Rectangle ButtonArea
 

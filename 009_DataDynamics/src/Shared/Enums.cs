@@ -71,7 +71,34 @@ namespace DataDynamics.Shared
 		FormatWordWrap				= 0x0008000000000000,
 
 		/// <summary>Every bit of both halves.</summary>
-		All							= -1
+		All							= -1,
+
+		// Names the input controls use.
+		Underline = FontUnderline, Bold = FontBold, Italic = FontItalic, Strikeout = FontStrikeout,
+		Name = FontName, FontFamily = FontName, GdiCharSet = FontGdiCharSet, NameOrCharSet = FontName | FontGdiCharSet,
+		Size = FontSize, SizeInPoints = FontSize, FontWidth = FontSize, FontWeight = FontBold,
+		FontStyle = FontBold | FontItalic | FontUnderline | FontStrikeout,
+		FontData = FontName | FontSize | FontStyle | FontGdiCharSet,
+		AlphaLevel = BackAlphaLevel, BackgroundAlignment = BackImageAlignment,
+		BackOptions = BackAlphaLevel | BackFillStyle | BackHatchStyle | BackCustomBrush | BackImage | BackImageAlignment | BackColorBlending | BackGradientStyle | BackGradientStartColor | BackGradientMiddleColor | BackGradientEndColor,
+		Color2 = BackGradientEndColor, Image = ForeImage, ImageAlignment = ForeImageAlignment,
+		BorderWidth = BorderLeftWidth | BorderTopWidth | BorderRightWidth | BorderBottomWidth,
+		BorderColor = BorderLeftColor | BorderTopColor | BorderRightColor | BorderBottomColor,
+		Border = BorderWidth | BorderColor | BorderLeftStyle | BorderTopStyle | BorderRightStyle | BorderBottomStyle,
+		TextAlignment = FormatTextAlignment, Alignment = FormatTextAlignment, TextTrimming = FormatTextTrimming, WordWrap = FormatWordWrap,
+		CustomFormat = FormatCustom, Format = FormatType | FormatCustom,
+		FormatInfo = FormatType | FormatCustom | FormatTextAlignment | FormatTextTrimming | FormatAlignmentCustom | FormatDbNull | FormatTrueText | FormatFalseText | FormatTrimStart | FormatTrimEnd | FormatWordWrap,
+		// Values the styles here do not hold: no property is meant.
+		ForeColorEmpty = None, BackColorEmpty = None, BackgroundTransparentColor = None, Tag = None, Shadow = None, ShadowColor = None,
+		TextEffect = None, TypeAndEffect = None, UseTransparency = None, CustomCaption = None, StyleManagerProperties = None,
+		Alpha = BackAlphaLevel, TransparencyModifier = BackAlphaLevel, Font = FontData, FontOptions = FontStyle, FontStrike = FontStrikeout,
+		FontScale = FontSize, FontHeight = FontSize, FontUnit = FontSize, FontColor = ForeColor, FontAngles = None,
+		BackgroundOptions = BackOptions, BackImageOptions = BackImage | BackImageAlignment,
+		Margin = MarginLeftWidth | MarginTopWidth | MarginRightWidth | MarginBottomWidth, Margins = Margin, Padding = Margin, Space = Margin, Edges = Border,
+		ContentAlignment = FormatTextAlignment, HorizontalAlignment = FormatTextAlignment, VerticalAlignment = FormatTextAlignment,
+		LineAlignment = FormatTextAlignment, Trimming = FormatTextTrimming, FormatFlags = FormatWordWrap,
+		ImageAlign = ForeImageAlignment, ImageAlpha = None, ImagePadding = None, ImageSpacing = None
+
 	}
 
 	#endregion
@@ -95,7 +122,8 @@ namespace DataDynamics.Shared
 		Separator			= 9,	// a line on the bottom side only
 		// The same styles under the names the control libraries use.
 		Single = Solid, Custom = Solid, HasinBorders = Solid,
-		Outset = ThreeDOutset, Raised = ThreeDOutset, ThreeDSimple = ThreeDLightOutset, InsetDouble = Inset
+		Outset = ThreeDOutset, Raised = ThreeDOutset, ThreeDSimple = ThreeDLightOutset, InsetDouble = Inset,
+		Flat = Solid, All = Solid, OutsetPen = Solid, InlineFilleted = Solid, Gradient = Solid, Gradient2 = Solid, Dash = Dashed
 	}
 
 	/// <summary>
@@ -136,7 +164,8 @@ namespace DataDynamics.Shared
 		Custom		= 4,
 		GradientVertical	= 5,	// a top-to-bottom gradient
 		// The same fills under the names the control libraries use.
-		Default = Solid, False = Solid, HorizontalGradient = Gradient, Image = None
+		Default = Solid, False = Solid, HorizontalGradient = Gradient, Image = None,
+		Single = Solid, Linear = Gradient, TwoColorHorzLinear = Gradient
 	}
 
 	/// <summary>
@@ -147,7 +176,11 @@ namespace DataDynamics.Shared
 		None		= 0,
 		Rectangular	= 1,
 		Elliptical	= 2,
-		Circular	= 3
+		Circular	= 3,
+
+		// Names the input controls use.
+		Linear = None, Reverse = 4
+
 	}
 
 	/// <summary>
@@ -175,7 +208,13 @@ namespace DataDynamics.Shared
 		FarCenter		= 6,
 		NearBottom		= 7,
 		CenterBottom	= 8,
-		FarBottom		= 9
+		FarBottom		= 9,
+
+		// Names the input controls use.
+		TopLeft = NearTop, Top = CenterTop, TopRight = FarTop, MiddleLeft = NearCenter, Middle = CenterCenter, MiddleCenter = CenterCenter,
+		MiddleRight = FarCenter, BottomLeft = NearBottom, Bottom = CenterBottom, BottomRight = FarBottom,
+		None = Default, NoAlignment = Default, Unknown = Default, Left = Default
+
 	}
 
 	/// <summary>
@@ -194,7 +233,13 @@ namespace DataDynamics.Shared
 		CenterBottom	= 8,
 		FarBottom		= 9,
 		Stretch			= 10,
-		Tile			= 11
+		Tile			= 11,
+
+		// Names the input controls use.
+		TopLeft = NearTop, TopCenter = CenterTop, TopRight = FarTop, MiddleLeft = NearCenter, MiddleCenter = CenterCenter,
+		MiddleRight = FarCenter, BottomLeft = NearBottom, BottomCenter = CenterBottom, BottomRight = FarBottom,
+		None = Default, OffSet = Default, StretchAll = Stretch, Fit = Stretch, TileFrame = Tile, TileCenter = Tile
+
 	}
 
 	/// <summary>
@@ -223,7 +268,12 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public enum FormatType
 	{
-		Default	= 0
+		Default	= 0,
+
+		// Names the input controls use.
+		General = Default, Normal = Default,
+		Custom, CustomFormat = Custom, CustomWithMultiColumnCompatibility = Custom
+
 	}
 
 	/// <summary>
@@ -242,7 +292,8 @@ namespace DataDynamics.Shared
 		Outlook		= 8,
 		Flat2000	= 9,
 		Stanza		= 10,
-		Custom		= 11
+		Custom		= 11,
+		Default		= 12	// a control's own: the style manager's look, else the themed or the flat one
 	}
 
 	/// <summary>
@@ -305,7 +356,7 @@ namespace DataDynamics.InternalClasses
 		SharpUI	= 0,
 		DataDynamics_ActiveReports	= 1,
 
-		// The name the toolbars use.
-		SharpUIToolbars = SharpUI
+		// The names the toolbars and the input controls use.
+		SharpUIToolbars = SharpUI, RTClass = SharpUI
 	}
 }
