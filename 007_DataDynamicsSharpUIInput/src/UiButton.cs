@@ -267,9 +267,27 @@ namespace DataDynamics.SharpUI.Input
 			// state is stored.
 			DrawState drawState = Enabled ? DrawState : DataDynamics.SharpUI.Input.DrawState.Disabled;
 			UiStyle rs = ButtonPainter.GetControlStyle(_styles.BackgroundStyle,drawState,this,false);
-			_drawer.DrawBackground(e.Graphics,ClientRectangle,Text,rs,drawState);
+			if (m_useVisualStyleBackColor)
+			{
+				_drawer.DrawBackground(e.Graphics,ClientRectangle,Text,rs,drawState);
+			}
+			else
+			{
+				using (Brush back = new SolidBrush(BackColor))
+				{
+					e.Graphics.FillRectangle(back, ClientRectangle);
+				}
+			}
 
 			base.OnPaint (e);
+
+			if (m_glow && drawState == DataDynamics.SharpUI.Input.DrawState.Hot)
+			{
+				using (Brush glow = new SolidBrush(Color.FromArgb(64, Color.White)))
+				{
+					e.Graphics.FillRectangle(glow, ClientRectangle);
+				}
+			}
 
             UiFlatStyle fs = GetEffectiveFlatStyle();
             if ( fs!=UiFlatStyle.System )
@@ -481,6 +499,101 @@ namespace DataDynamics.SharpUI.Input
 			Flag65536 = 65536,
 			Flag131072 = 131072,
 			Flag262144 = 262144,
+		}
+
+		#endregion
+
+		#region Look a form's designer sets
+
+		private ToolTip m_toolTip;
+		private bool m_glow;
+		private bool m_autoHeight;
+		private bool m_useVisualStyleBackColor = true;
+
+		/// <summary>
+		/// A transparent button shows its parent's background around and behind its face.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool Transparent
+		{
+			get { return UseTransparency; }
+			set
+			{
+				UseTransparency = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// The tip shown while the mouse rests on the button; "" shows none.
+		/// </summary>
+		[DefaultValue("")]
+		public string Tooltip
+		{
+			get { return m_toolTip == null ? "" : m_toolTip.GetToolTip(this); }
+			set
+			{
+				if (m_toolTip == null)
+				{
+					m_toolTip = new ToolTip();
+				}
+				m_toolTip.SetToolTip(this, value);
+			}
+		}
+
+		/// <summary>
+		/// A glowing button lights up while the mouse is over it.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool Glow
+		{
+			get { return m_glow; }
+			set
+			{
+				m_glow = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// With AutoHeight the button's height follows its font: a line of text and 4 pixels above
+		/// and below it.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool AutoHeight
+		{
+			get { return m_autoHeight; }
+			set
+			{
+				m_autoHeight = value;
+				if (value)
+				{
+					Height = Font.Height + 8;
+				}
+			}
+		}
+
+		protected override void OnFontChanged(EventArgs e)
+		{
+			base.OnFontChanged(e);
+			if (m_autoHeight)
+			{
+				Height = Font.Height + 8;
+			}
+		}
+
+		/// <summary>
+		/// True paints the face from the button's style; false fills it with BackColor.
+		/// </summary>
+		[DefaultValue(true)]
+		public bool UseVisualStyleBackColor
+		{
+			get { return m_useVisualStyleBackColor; }
+			set
+			{
+				m_useVisualStyleBackColor = value;
+				Invalidate();
+			}
 		}
 
 		#endregion

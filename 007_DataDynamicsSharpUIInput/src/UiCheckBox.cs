@@ -156,6 +156,46 @@ namespace DataDynamics.SharpUI.Input
             }
         }
 
+        private EnumStyle _style = EnumStyle.Normal;
+
+        /// <summary>
+        /// How the check is drawn: a box with a tick, or a switch whose knob slides right when
+        /// checked.
+        /// </summary>
+        public enum EnumStyle
+        {
+            Normal,
+            Slider
+        }
+
+        [Category("Appearance"), DefaultValue(EnumStyle.Normal)]
+        public EnumStyle Style
+        {
+            get { return _style; }
+            set
+            {
+                _style = value;
+                Invalidate();
+            }
+        }
+
+        /// <summary>
+        /// The switch: a track twice as wide as it is high at the left of the content, its knob
+        /// at the right end when checked, and the text after it.
+        /// </summary>
+        private void DrawSlider(Graphics g, Rectangle content, string text)
+        {
+            int height = Math.Min(content.Height, 12);
+            Rectangle track = new Rectangle(content.Left, content.Top + (content.Height - height) / 2, height * 2, height);
+            using (Brush trackBrush = new SolidBrush(Checked ? SystemColors.Highlight : SystemColors.ControlDark))
+                g.FillRectangle(trackBrush, track);
+            Rectangle knob = new Rectangle(Checked ? track.Right - height : track.Left, track.Top, height, height);
+            g.FillEllipse(SystemBrushes.Window, knob);
+            g.DrawEllipse(SystemPens.ControlDarkDark, knob);
+            Rectangle textBounds = Rectangle.FromLTRB(track.Right + 4, content.Top, content.Right, content.Bottom);
+            TextRenderer.DrawText(g, text, Font, textBounds, Enabled ? ForeColor : SystemColors.GrayText, TextFormatFlags.VerticalCenter | TextFormatFlags.Left);
+        }
+
         #endregion
 
         #region Style properties
@@ -358,7 +398,10 @@ namespace DataDynamics.SharpUI.Input
                 && IndeterminateImage != null && checkStyle.Tag == null)
                 checkStyle.Tag = IndeterminateImage.Clone();
 
-            _painter.DrawCheckBox(e.Graphics, rcContent, checkStyle, backStyle.BackColor, _checkState, drawState);
+            if (_style == EnumStyle.Slider)
+                DrawSlider(e.Graphics, rcContent, text);
+            else
+                _painter.DrawCheckBox(e.Graphics, rcContent, checkStyle, backStyle.BackColor, _checkState, drawState);
 
             // Non-system styles clip the control to a rounded region built from the check style;
             // the System style uses the plain client rectangle.

@@ -1215,6 +1215,52 @@ namespace DataDynamics.SharpUI.Input
 			}
 		}
 		#endregion
+
+		#region Look a form's designer sets
+
+		/// <summary>
+		/// The track's gradient starts with BeginColor and ends with EndColor.
+		/// </summary>
+		public Color BeginColor
+		{
+			get { return Styles.BackgroundStyle.Normal.BackOptions.GradientOptions.StartColor; }
+			set
+			{
+				Styles.BackgroundStyle.Normal.BackOptions.GradientOptions.StartColor = value;
+				Invalidate();
+			}
+		}
+
+		public Color EndColor
+		{
+			get { return Styles.BackgroundStyle.Normal.BackOptions.GradientOptions.EndColor; }
+			set
+			{
+				Styles.BackgroundStyle.Normal.BackOptions.GradientOptions.EndColor = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// The thumb's color.
+		/// </summary>
+		public Color BoxColor
+		{
+			get { return Styles.ThumbStyle.Normal.BackColor; }
+			set
+			{
+				Styles.ThumbStyle.Normal.BackColor = value;
+				Invalidate();
+			}
+		}
+
+		/// <summary>
+		/// The form's ToolTip that holds the slider's tip.
+		/// </summary>
+		[DefaultValue(null)]
+		public ToolTip ToolTip { get; set; }
+
+		#endregion
 		}
 
     #region VerticalSliderPainter
