@@ -160,7 +160,7 @@ Partial Class AddRecordsResults
         Me.UiButtonClose.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonClose.ForeColor = System.Drawing.Color.DarkBlue
         Me.UiButtonClose.Image = Nothing
-        Me.UiButtonClose.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonClose.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonClose.Location = New System.Drawing.Point(376, 8)
         Me.UiButtonClose.Name = "UiButtonClose"
         Me.UiButtonClose.Size = New System.Drawing.Size(72, 24)

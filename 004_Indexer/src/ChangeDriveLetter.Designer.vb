@@ -46,7 +46,7 @@ Partial Class ChangeDriveLetter
         Me.UiButtonReplace.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonReplace.ForeColor = System.Drawing.Color.Black
         Me.UiButtonReplace.Image = Nothing
-        Me.UiButtonReplace.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonReplace.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonReplace.Location = New System.Drawing.Point(224, 128)
         Me.UiButtonReplace.Name = "UiButtonReplace"
         Me.UiButtonReplace.Size = New System.Drawing.Size(72, 24)
@@ -58,7 +58,7 @@ Partial Class ChangeDriveLetter
         Me.UiButtonCancel.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonCancel.ForeColor = System.Drawing.Color.Black
         Me.UiButtonCancel.Image = Nothing
-        Me.UiButtonCancel.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonCancel.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonCancel.Location = New System.Drawing.Point(12, 128)
         Me.UiButtonCancel.Name = "UiButtonCancel"
         Me.UiButtonCancel.Size = New System.Drawing.Size(72, 24)
@@ -70,7 +70,7 @@ Partial Class ChangeDriveLetter
         Me.UiComboBoxFromDrive.Location = New System.Drawing.Point(80, 87)
         Me.UiComboBoxFromDrive.Name = "UiComboBoxFromDrive"
         Me.UiComboBoxFromDrive.Size = New System.Drawing.Size(72, 21)
-        Me.UiComboBoxFromDrive.SortStyle = System.Windows.Forms.ComboBoxStyle.Simple
+        Me.UiComboBoxFromDrive.DropDownStyle = System.Windows.Forms.ComboBoxStyle.Simple
         Me.UiComboBoxFromDrive.TabIndex = 12
         '
         'Label2
@@ -96,7 +96,7 @@ Partial Class ChangeDriveLetter
         Me.UiComboBoxToDrive.Location = New System.Drawing.Point(211, 87)
         Me.UiComboBoxToDrive.Name = "UiComboBoxToDrive"
         Me.UiComboBoxToDrive.Size = New System.Drawing.Size(72, 21)
-        Me.UiComboBoxToDrive.SortStyle = System.Windows.Forms.ComboBoxStyle.Simple
+        Me.UiComboBoxToDrive.DropDownStyle = System.Windows.Forms.ComboBoxStyle.Simple
         Me.UiComboBoxToDrive.TabIndex = 15
         '
         'TitleBar1

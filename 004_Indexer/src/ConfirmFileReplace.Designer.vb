@@ -40,7 +40,7 @@ Partial Class ConfirmFileReplace
         Me.UiButtonNo.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonNo.ForeColor = System.Drawing.Color.Black
         Me.UiButtonNo.Image = Nothing
-        Me.UiButtonNo.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonNo.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonNo.Location = New System.Drawing.Point(264, 240)
         Me.UiButtonNo.Name = "UiButtonNo"
         Me.UiButtonNo.Size = New System.Drawing.Size(72, 24)
@@ -52,7 +52,7 @@ Partial Class ConfirmFileReplace
         Me.UiButtonYes.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonYes.ForeColor = System.Drawing.Color.Black
         Me.UiButtonYes.Image = Nothing
-        Me.UiButtonYes.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonYes.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonYes.Location = New System.Drawing.Point(184, 240)
         Me.UiButtonYes.Name = "UiButtonYes"
         Me.UiButtonYes.Size = New System.Drawing.Size(72, 24)

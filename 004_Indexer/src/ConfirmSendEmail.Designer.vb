@@ -44,7 +44,7 @@ Partial Class ConfirmSendEmail
         Me.UiButtonYes.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonYes.ForeColor = System.Drawing.Color.Black
         Me.UiButtonYes.Image = Nothing
-        Me.UiButtonYes.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonYes.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonYes.Location = New System.Drawing.Point(8, 88)
         Me.UiButtonYes.Name = "UiButtonYes"
         Me.UiButtonYes.Size = New System.Drawing.Size(88, 24)
@@ -56,7 +56,7 @@ Partial Class ConfirmSendEmail
         Me.UiButtonNo.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonNo.ForeColor = System.Drawing.Color.Black
         Me.UiButtonNo.Image = Nothing
-        Me.UiButtonNo.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.UiButtonNo.ImageAlign = DataDynamics.Shared.ImageAlignment.MiddleLeft
         Me.UiButtonNo.Location = New System.Drawing.Point(256, 88)
         Me.UiButtonNo.Name = "UiButtonNo"
         Me.UiButtonNo.Size = New System.Drawing.Size(88, 24)

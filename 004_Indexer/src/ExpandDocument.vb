@@ -118,11 +118,11 @@ Public Class ExpandDocument
     ''' A checked case box adds MatchCase. Otherwise Find runs with default options.
     ''' </summary>
     Private Sub UiButtonSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UiButtonSearch.Click
-        If UiCheckBoxCaseSensitive.Value = True Then
+        If UiCheckBoxCaseSensitive.Checked = True Then
             Dim SearchTextBox As String = UiTextBoxSearch.Text
             TextControl1.Find(SearchTextBox, -1, FindOptions.MatchCase)
 
-        ElseIf UiCheckBoxCaseSensitive.Value = False Then
+        ElseIf UiCheckBoxCaseSensitive.Checked = False Then
             Dim SearchTextBox As String = UiTextBoxSearch.Text
             TextControl1.Find(SearchTextBox)
         End If
@@ -132,11 +132,11 @@ Public Class ExpandDocument
         If e.KeyCode = Keys.Enter Then
             ' Keeps Enter from also being handled as a normal keystroke in the text box.
             e.SuppressKeyPress = True
-            If UiCheckBoxCaseSensitive.Value = True Then
+            If UiCheckBoxCaseSensitive.Checked = True Then
                 Dim SearchTextBox As String = UiTextBoxSearch.Text
                 TextControl1.Find(SearchTextBox, -1, FindOptions.MatchCase)
 
-            ElseIf UiCheckBoxCaseSensitive.Value = False Then
+            ElseIf UiCheckBoxCaseSensitive.Checked = False Then
                 Dim SearchTextBox As String = UiTextBoxSearch.Text
                 TextControl1.Find(SearchTextBox)
             End If

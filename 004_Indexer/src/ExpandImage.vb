@@ -27,7 +27,7 @@ Public Class ExpandImage
     ''' Only resizes when Actual Size is checked. Unchecking leaves the current layout as it is.
     ''' </summary>
     Private Sub ImageSize()
-        If UiCheckBoxActualSize.Value = True Then
+        If UiCheckBoxActualSize.Checked = True Then
 
             ' An 800x600 image gives an 820x695 client area.
             Me.ClientSize = New System.Drawing.Size(PictureBox1.Image.Width + 20, PictureBox1.Image.Height + 95)
@@ -65,7 +65,7 @@ Public Class ExpandImage
 
     End Sub
 
-    Private Sub UiCheckBoxActualSize_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UiCheckBoxActualSize.ValueChanged
+    Private Sub UiCheckBoxActualSize_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UiCheckBoxActualSize.CheckedChanged
         ImageSize()
 
     End Sub

@@ -8,7 +8,19 @@ Public Class TestData
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "IndexerTests", Guid.NewGuid().ToString("N"))
     Public Window As MainMDI
 
+    ''' <summary>
+    ''' The control library's evaluation shows its licence form, modal, when the form its banner went
+    ''' with closes: this closes it, as the user does.
+    ''' </summary>
+    Private ReadOnly LicenceCloser As New Timer With {.Interval = 50}
+
     Public Sub New()
+        AddHandler LicenceCloser.Tick, Sub()
+                                          For Each form As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "SharpUILicenseForm" AndAlso f.Visible).ToList()
+                                              form.Close()
+                                          Next
+                                      End Sub
+        LicenceCloser.Start()
         Directory.CreateDirectory(Folder)
         OpenDatabase(Path.Combine(Folder, "Collection.vdb"))
     End Sub
@@ -108,6 +120,7 @@ Public Class TestData
         End If
         VistaDB.VistaDBConnectionManager.Connection.Dispose()
         VistaDB.VistaDBConnectionManager.Connection = Nothing
+        LicenceCloser.Dispose()
         Directory.Delete(Folder, True)
     End Sub
 

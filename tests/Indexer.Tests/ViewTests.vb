@@ -27,7 +27,7 @@ Public Class ViewTests
             Assert.Equal(GetFileSize(filename), view.FileSizeLabel.Text)
             Assert.Equal(File.GetLastWriteTime(filename).ToString(), view.FileSavedLabel.Text)
 
-            view.UiCheckBoxActualSize.Value = True
+            view.UiCheckBoxActualSize.Checked = True
             Application.DoEvents()
             Assert.Equal(New Size(820, 695), view.ClientSize)
             Assert.Equal(New Size(815, 615), view.Panel1.Size)
@@ -59,11 +59,11 @@ Public Class ViewTests
             Assert.Equal(" 20 %", view.UiZoomLabel.Text)
 
             view.UiTextBoxSearch.Text = "world"
-            view.UiCheckBoxCaseSensitive.Value = True
+            view.UiCheckBoxCaseSensitive.Checked = True
             TestData.Click(view.UiButtonSearch)
             Assert.Equal(16, view.TextControl1.SelectionStart)
             view.TextControl1.Select(0, 0)
-            view.UiCheckBoxCaseSensitive.Value = False
+            view.UiCheckBoxCaseSensitive.Checked = False
             TestData.Click(view.UiButtonSearch)
             Assert.Equal(5, view.TextControl1.SelectionStart)
             view.Close()
