@@ -36,6 +36,10 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Ui.Pump();
 				Assert.False(box.ClientRectangle.IntersectsWith(inner.Bounds));
 				Assert.Equal("index", box.Text);
+
+				// Taken off the form, it lets go of its styles last.
+				box.Dispose();
+				Assert.Equal(1, form.Controls.Count);
 			}
 			finally
 			{
@@ -89,7 +93,7 @@ namespace DataDynamics.SharpUI.Input.Tests
 
 				combo.OpenDropDown();
 				Ui.Pump();
-				UiListBox list = FindList();
+				UiListBox list = Ui.FindOpen<UiListBox>();
 				Assert.NotNull(list);
 				Assert.Equal(3, list.Items.Count);
 				Point item = list.GetItemBounds(1, list.ClientRectangle).Location;
@@ -98,25 +102,17 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Assert.Equal(1, combo.SelectedIndex);
 				Assert.Equal("In place", combo.Text);
 				Assert.False(list.Visible && list.FindForm().Visible);
+
+				// The list borrows the combo's styles: it opens again after it was closed.
+				combo.OpenDropDown();
+				Ui.Pump();
+				Assert.Equal(3, Ui.FindOpen<UiListBox>().Items.Count);
 			}
 			finally
 			{
 				combo.CloseDropDown();
 				form.Close();
 			}
-		}
-
-		private static UiListBox FindList()
-		{
-			foreach (Form open in Application.OpenForms)
-			{
-				foreach (Control control in open.Controls)
-				{
-					if (control is UiListBox)
-						return (UiListBox)control;
-				}
-			}
-			return null;
 		}
 	}
 }
