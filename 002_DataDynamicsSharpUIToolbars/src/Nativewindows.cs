@@ -85,7 +85,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			else if(msg.Msg == WM_PAINT)
 			{
 				// Paint goes straight to the base handler without any of the checks below.
-				base.WndProc(ref msg);
+				if(!onMono)
+					base.WndProc(ref msg);
 				return;
 			}
 			else if(msg.Msg == WM_WINDOWPOSCHANGING)
@@ -182,8 +183,14 @@ namespace DataDynamics.SharpUI.Toolbars
 					return;
 				}
 			}
-			base.WndProc(ref msg);
+			// On Mono each NativeWindow of a handle gets the message after the host's own window has
+			// handled it: handing it on would handle it twice (a second WM_NCCALCSIZE takes the frame
+			// off the host's client area again).
+			if(!onMono)
+				base.WndProc(ref msg);
 		}
+
+		private static readonly bool onMono = Type.GetType("Mono.Runtime") != null;
 		#endregion Message Handling
 
 		#region Constants

@@ -1523,9 +1523,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if(topDockingPanel == null) return;
 				HostControl.SuspendLayout();
-				topDockingPanel.Height  = pnMain.Top;
+				// The main pane's place in the dock area (its Top and Left are the host's).
+				topDockingPanel.Height  = pnMain.Y;
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
-				leftDockingPanel.Width   = pnMain.Left;
+				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();
@@ -1545,9 +1546,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(pnMain != null && topDockingPanel != null)				
 			{
 				HostControl.SuspendLayout();
-				topDockingPanel.Height  = pnMain.Top;
+				// The main pane's place in the dock area (its Top and Left are the host's).
+				topDockingPanel.Height  = pnMain.Y;
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
-				leftDockingPanel.Width   = pnMain.Left;
+				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();

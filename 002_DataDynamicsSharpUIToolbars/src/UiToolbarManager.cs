@@ -4629,7 +4629,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private void OnLayout(object sender, LayoutEventArgs e)
 		{
-			if (e != null && e.AffectedControl == parent)
+			// AffectedComponent: Mono's layout passes name the affected control only there.
+			if (e != null && e.AffectedComponent == parent)
 			{
 				if (this.PaneManager != null)
 				{
