@@ -105,6 +105,36 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(PinAreaTypes.Left, left.PinArea);
 		}
 
+		/// <summary>
+		/// A framed form shown with a docked window, a status bar and a control that fills it: its
+		/// own layout pass places the pane in the dock area above the status bar, the filling
+		/// control takes the client pane's place, and the form keeps its client size.
+		/// </summary>
+		[Fact]
+		public void ShownFormLaysOutItsPaneAndFillingControlBesideTheBars()
+		{
+			form.FormBorderStyle = FormBorderStyle.Sizable;
+			Statusbar status = new Statusbar();
+			status.Name = "status";
+			manager.Bands.Add(status);
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Panel fill = new Panel();
+			fill.Dock = DockStyle.Fill;
+			form.Controls.Add(fill);
+			fill.BringToFront();
+			manager.ResumeLayout(true);
+			form.Show();
+			Application.DoEvents();
+
+			Assert.Equal(new Size(600, 400), form.ClientSize);
+			Assert.NotNull(left.ToolWindowContainer);
+			Rectangle area = DockArea;
+			Assert.True(area.Bottom <= manager.BandDockManager.GetDock(DockAreaTypes.Bottom).Top);
+			Assert.Equal(new Rectangle(area.Left, area.Top, left.DockedSize.Width, area.Height), left.ToolWindowContainer.Bounds);
+			Assert.Equal(ClientPane.Bounds, fill.Bounds);
+		}
+
 		[Fact]
 		public void WindowsDockedAsTabsShareOnePaneAndTheClickedTabShows()
 		{
