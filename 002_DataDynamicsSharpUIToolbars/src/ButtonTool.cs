@@ -1444,7 +1444,10 @@ namespace DataDynamics.SharpUI.Toolbars
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            CleanUp();
+            if (disposing)
+            {
+                CleanUp();
+            }
             base.Dispose (disposing);
         }
 

@@ -1389,6 +1389,13 @@ namespace DataDynamics.SharpUI.Toolbars
         // Called when this object is being disposed
         protected override void Dispose(bool disposing)
         {
+            // The finalizer leaves the image, the shortcuts and the events, which belong to
+            // objects it may not touch.
+            if (!disposing)
+            {
+                base.Dispose(disposing);
+                return;
+            }
             if (_iconImage != null)
             {
                 _iconImage.Dispose();

@@ -1333,6 +1333,10 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private void lbToolbars_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
+			// While the list is filled the selection can move to an item whose band name is not
+			// listed yet.
+			if (lbToolbars.SelectedIndex < 0 || lbToolbars.SelectedIndex >= bandNames.Count)
+				return;
 		    // Delete and Rename are enabled only for toolbars that are not built in. Reset is
 		    // enabled only for built-in toolbars that allow reset.
 		    btnDelete.Enabled = !toolbarManager.Bands[(string)bandNames[lbToolbars.SelectedIndex]].BuiltIn;

@@ -1422,14 +1422,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// we changed our width
 						// if we are at the right, fix the left
-                        if (dockArea == DockAreaTypes.Right)
-                        {
-                            // Left is computed from the old Width before Width is set.
-                            Left = Parent.ClientRectangle.Right - Width;
-                        }
-
 						// The row index is counted outward from the edge the dock is attached to.
-						Width					= iShouldBeWidth;
+						// A right dock keeps its right edge; place and width are set in one step,
+						// since each change resizes the dock again.
+                        if (dockArea == DockAreaTypes.Right)
+                            SetBounds(Parent.ClientRectangle.Right - iShouldBeWidth, Top, iShouldBeWidth, Height);
+                        else
+							Width				= iShouldBeWidth;
                         PositionRows();
 
 						Invalidate();

@@ -5721,14 +5721,19 @@ namespace DataDynamics.SharpUI.Toolbars
 		}// RefreshDockLayout
 
 		/// <summary>
-		/// The names the docks and dockable bands use for RefreshDockLayout, ApplyLayoutChanges
-		/// and RecordBandPropertyChange.
+		/// A dock changed its thickness: the parent lays its docked controls out again.
 		/// </summary>
 		internal void UpdateParentLayout()
 		{
-			RefreshDockLayout();
+			if (parent != null)
+			{
+				parent.PerformLayout();
+			}
 		}
 
+		/// <summary>
+		/// The names the dockable bands use for ApplyLayoutChanges and RecordBandPropertyChange.
+		/// </summary>
 		internal void RedockBands()
 		{
 			ApplyLayoutChanges();

@@ -256,5 +256,95 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal("Ctrl+O", manager.Commands["cmdOpen"].Shortcuts[0].DisplayText);
 			Assert.Equal("cmdOpen", manager.Bands["standard"].Tools[0].Command.Name);
 		}
+			[Fact]
+		public void FloatedToolbarGetsItsOwnWindowAndDocksBack()
+		{
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			Show();
+
+			bar.DockingArea = DockAreaTypes.Floating;
+			XInput.Pump();
+			FloatingWindow window = manager.BandDockManager.FindFloatingForm(bar);
+			Assert.NotNull(window);
+			Assert.True(window.Visible);
+			Assert.Equal(0, manager.BandDockManager.GetDock(DockAreaTypes.Top).Height);
+
+			bar.DockingArea = DockAreaTypes.Left;
+			XInput.Pump();
+			Assert.Null(manager.BandDockManager.FindFloatingForm(bar));
+			Assert.True(manager.BandDockManager.GetDock(DockAreaTypes.Left).Width >= bar.Size.Width);
+		}
+
+		[Fact]
+		public void EachStyleHasItsOwnLook()
+		{
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			Show();
+			Dock top = manager.BandDockManager.GetDock(DockAreaTypes.Top);
+			System.Collections.Generic.List<Color> looks = new System.Collections.Generic.List<Color>();
+
+			foreach (ToolbarStyles style in new ToolbarStyles[] { ToolbarStyles.OfficeXP, ToolbarStyles.Office2003, ToolbarStyles.Office2000 })
+			{
+				manager.ToolbarStyle = style;
+				XInput.Pump();
+				using (Bitmap picture = new Bitmap(top.Width, top.Height))
+				{
+					top.DrawToBitmap(picture, new Rectangle(Point.Empty, picture.Size));
+					looks.Add(picture.GetPixel(bar.Location.X + bar.Size.Width - 3, bar.Location.Y + bar.Size.Height / 2));
+				}
+			}
+
+			Assert.Equal(3, new System.Collections.Generic.HashSet<Color>(looks).Count);
+		}
+
+		[Fact]
+		public void CustomizeDialogHidesAToolbarUncheckedInItsList()
+		{
+			Toolbar standard = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			NewToolbar("format", DockAreaTypes.Top, 1, NewButton("bold", NewCommand("cmdBold", "Bold")));
+			Show();
+
+			manager.Customization();
+			XInput.Pump();
+			Form dialog = (Form)manager.CustomizationForm;
+			CheckedListBox toolbars = (CheckedListBox)dialog.Controls.Find("lbToolbars", true)[0];
+			Assert.Equal(new object[] { "format", "standard" }, new System.Collections.ArrayList(toolbars.Items).ToArray());
+			Assert.Equal(CurrentModeTypes.Customize, manager.CurrentMode);
+
+			toolbars.SetItemChecked(toolbars.Items.IndexOf("standard"), false);
+			XInput.Pump();
+			Assert.False(standard.Visible);
+
+			dialog.Close();
+			XInput.Pump();
+			Assert.Equal(CurrentModeTypes.Normal, manager.CurrentMode);
+		}
+
+		[Fact]
+		public void DesignerFormListsTheBandsAndCommands()
+		{
+			NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			Show();
+
+			using (ToolbarsDesignerForm designer = new ToolbarsDesignerForm(manager))
+			{
+				designer.Show();
+				XInput.Pump();
+				TreeView bands = (TreeView)designer.Controls.Find("tvBands", true)[0];
+				TreeView commands = (TreeView)designer.Controls.Find("tvCommands", true)[0];
+				Assert.Contains("standard", Texts(bands.Nodes));
+				Assert.Contains("cmdOpen", Texts(commands.Nodes));
+			}
+		}
+
+		private static string Texts(TreeNodeCollection nodes)
+		{
+			string texts = string.Empty;
+			foreach (TreeNode node in nodes)
+			{
+				texts += node.Text + " " + Texts(node.Nodes);
+			}
+			return texts;
+		}
 	}
 }
