@@ -337,6 +337,42 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			}
 		}
 
+		[Fact]
+		public void EditControlAndListToolsAreLaidOutSideBySideWithTheHostedControlInPlace()
+		{
+			EditCommand editCommand = new EditCommand();
+			editCommand.Name = "cmdEdit";
+			manager.Commands.Add(editCommand);
+			EditTool edit = new EditTool(editCommand);
+			edit.Name = "edit";
+			ControlTool host = new ControlTool();
+			host.Name = "host";
+			TextBox box = new TextBox();
+			host.Control = box;
+			ListCommand listCommand = new ListCommand();
+			listCommand.Name = "cmdList";
+			manager.Commands.Add(listCommand);
+			listCommand.Items.Add(new ListItem("First", null));
+			ListTool list = new ListTool(listCommand);
+			list.Name = "list";
+			Toolbar bar = NewToolbar("kinds", DockAreaTypes.Top, 0, edit, host, list);
+			Show();
+
+			Tool previous = null;
+			foreach (Tool tool in bar.Tools)
+			{
+				Assert.True(tool.Size.Width > 0 && tool.Size.Height > 0, tool.Name + " " + tool.Size);
+				if (previous != null)
+				{
+					Assert.True(tool.Location.X >= previous.Location.X + previous.Size.Width, tool.Name + " follows " + previous.Name);
+				}
+				previous = tool;
+			}
+			Assert.Same(manager.BandDockManager.GetDock(DockAreaTypes.Top), box.Parent);
+			Rectangle hostArea = new Rectangle(bar.Location.X + host.Location.X, bar.Location.Y + host.Location.Y, host.Size.Width, host.Size.Height);
+			Assert.True(hostArea.Contains(box.Bounds), hostArea + " holds " + box.Bounds);
+		}
+
 		private static string Texts(TreeNodeCollection nodes)
 		{
 			string texts = string.Empty;
