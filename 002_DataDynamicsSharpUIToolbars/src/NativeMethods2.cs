@@ -250,12 +250,36 @@ namespace DataDynamics.SharpUI.Toolbars
 				return false;
 			}
 			bool wasVisible = control.Visible;
-			control.Visible = nCmdShow != SW_HIDE;
+			if (nCmdShow == SW_HIDE)
+			{
+				control.Visible = false;
+			}
+			else
+			{
+				ShowNoActivate(control);
+			}
 			return wasVisible;
 		}
 
 		/// <summary>
-		/// Places and sizes a window, and shows or hides it as the flags ask.
+		/// Mono's Form takes the focus when it is shown, which a disabled window can't: the window
+		/// is shown disabled, so the focus stays where it was (as with SW_SHOWNOACTIVATE).
+		/// </summary>
+		private static void ShowNoActivate(Control control)
+		{
+			if (control.Visible)
+			{
+				return;
+			}
+			bool enabled = control.Enabled;
+			control.Enabled = false;
+			control.Visible = true;
+			control.Enabled = enabled;
+		}
+
+		/// <summary>
+		/// Places and sizes a window, and shows (without activating it, the bars ask no other way) or
+		/// hides it as the flags ask.
 		/// </summary>
 		internal static bool SetWindowPos(IntPtr hWnd, int hWndInsertAfter, int x, int y, int cx, int cy, uint flags)
 		{
@@ -278,7 +302,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if ((flags & SWP_SHOWWINDOW) != 0)
 			{
-				control.Visible = true;
+				ShowNoActivate(control);
 			}
 			else if ((flags & SWP_HIDEWINDOW) != 0)
 			{

@@ -116,8 +116,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					if(ownerForm.IsMdiContainer)
 					{
 						// The WINDOWPOS data is read from LParam, so the field order of
-						// WindowPosData must match the native layout.
-						WindowPosData pos = (WindowPosData) msg.GetLParam(typeof(WindowPosData));
+						// WindowPosData must match the native layout. Mono's driver sends the
+						// message without it.
+						WindowPosData pos = msg.LParam == IntPtr.Zero ? new WindowPosData() : (WindowPosData) msg.GetLParam(typeof(WindowPosData));
 						if(~(pos.flags & SWP_FRAMECHANGED) != 0u)
 						{
 							System.Windows.Forms.Form activeChild = ownerForm.ActiveMdiChild;

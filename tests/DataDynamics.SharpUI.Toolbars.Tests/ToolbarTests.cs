@@ -84,12 +84,18 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		/// </summary>
 		private void WhileMenuRuns(Point opener, PopupBand menu, params Action[] steps)
 		{
+			WhileMenuRuns(delegate { XInput.Press(opener); }, delegate { return menu.Visible; }, steps);
+		}
+
+		/// <summary>The same, for a menu or list that opens some other way.</summary>
+		private void WhileMenuRuns(Action open, Func<bool> opened, params Action[] steps)
+		{
 			int next = 0;
 			Timer timer = new Timer();
 			timer.Interval = 100;
 			timer.Tick += delegate
 			{
-				if (next == 0 && !menu.Visible)
+				if (next == 0 && !opened())
 				{
 					return;
 				}
@@ -106,7 +112,7 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			timer.Start();
 			try
 			{
-				XInput.Press(opener);
+				open();
 				XInput.PumpUntil(delegate { return !timer.Enabled; });
 			}
 			finally
@@ -371,6 +377,186 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Same(manager.BandDockManager.GetDock(DockAreaTypes.Top), box.Parent);
 			Rectangle hostArea = new Rectangle(bar.Location.X + host.Location.X, bar.Location.Y + host.Location.Y, host.Size.Width, host.Size.Height);
 			Assert.True(hostArea.Contains(box.Bounds), hostArea + " holds " + box.Bounds);
+		}
+
+		[Fact]
+		public void EscapeClosesAContextMenu()
+		{
+			PopupMenu context = new PopupMenu();
+			context.Name = "mnuContext";
+			context.Tools.Add(NewButton("miOpen", NewCommand("cmdOpen", "Open")));
+			manager.Bands.Add(context);
+			Show();
+			bool closedByEscape = false;
+
+			// The key goes to the window under the pointer, which another test program on the
+			// display may move away: then it is made again.
+			for (int attempt = 0; attempt < 3 && !closedByEscape; attempt++)
+			{
+				XInput.Click(form.PointToScreen(new Point(100, 100)));
+				// Shown from a message the form takes in, as from a click on it.
+				WhileMenuRuns(delegate { form.BeginInvoke((MethodInvoker)delegate { context.Show(); }); }, delegate { return context.Visible; },
+					delegate { XInput.SendKey(0xFF1B); },
+					delegate { },
+					delegate { closedByEscape = !context.Visible; });
+			}
+
+			Assert.True(closedByEscape);
+		}
+
+		[Fact]
+		public void ComboTakesAPickFromItsListAndRaisesItsEvent()
+		{
+			EditTool combo = new EditTool();
+			combo.Name = "find";
+			combo.Items.Add("invoices");
+			combo.Items.Add("letters");
+			combo.Items.Add("photos");
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, combo);
+			int changed = 0;
+			combo.SelectedIndexChanged += delegate { changed++; };
+			Show();
+			// The drop-down arrow is at the right end of the tool.
+			Point arrow = OnScreen(bar, combo);
+			arrow.X += combo.Size.Width / 2 - 5;
+
+			for (int attempt = 0; attempt < 3 && changed == 0; attempt++)
+			{
+				Point letters = Point.Empty;
+				WhileMenuRuns(delegate { XInput.Press(arrow); }, delegate { return combo.DroppedDown; },
+					delegate { XInput.Send(arrow, false); },
+					delegate
+					{
+						ComboDropList list = combo.ComboDropdown;
+						letters = list.PointToScreen(new Point(10, list.ClientSize.Height / 2));
+						XInput.Send(letters, true);
+					},
+					delegate { XInput.Send(letters, false); },
+					delegate { combo.DroppedDown = false; });
+				XInput.Release(XInput.Outside);
+			}
+
+			Assert.Equal(1, changed);
+			Assert.Equal(1, combo.SelectedIndex);
+			Assert.Equal("letters", combo.TextBoxControl.Text);
+		}
+
+		[Fact]
+		public void MdiListListsTheChildFormsAndActivatesTheClickedOne()
+		{
+			form.IsMdiContainer = true;
+			MdiListCommand windows = new MdiListCommand();
+			windows.Name = "cmdWindows";
+			manager.Commands.Add(windows);
+			MdiListTool list = new MdiListTool(windows);
+			list.Name = "miWindows";
+			PopupMenu windowMenu = new PopupMenu();
+			windowMenu.Name = "mnuWindow";
+			windowMenu.Tools.Add(list);
+			manager.Bands.Add(windowMenu);
+			PopupTool window = new PopupTool();
+			window.Name = "miWindow";
+			window.Command = NewCommand("cmdWindow", "Window");
+			window.SubBand = windowMenu;
+			Menubar menubar = new Menubar();
+			menubar.Name = "menubar";
+			menubar.Tools.Add(window);
+			manager.Bands.Add(menubar);
+			int executed = 0;
+			windows.Executed += delegate { executed++; };
+			Show();
+			Form first = new Form();
+			first.Text = "First";
+			first.MdiParent = form;
+			first.Show();
+			Form second = new Form();
+			second.Text = "Second";
+			second.MdiParent = form;
+			second.Show();
+			XInput.Pump();
+			Assert.Same(second, form.ActiveMdiChild);
+			Assert.Equal(2, list.Tools.Count);
+			Tool firstItem = null;
+			foreach (Tool item in list.Tools)
+			{
+				if (item.Text.EndsWith("First"))
+				{
+					firstItem = item;
+				}
+			}
+			Assert.NotNull(firstItem);
+			Point itemOnScreen = Point.Empty;
+
+			for (int attempt = 0; attempt < 3 && executed == 0; attempt++)
+			{
+				WhileMenuRuns(OnScreen(menubar, window), windowMenu,
+					delegate { XInput.Send(OnScreen(menubar, window), false); },
+					delegate
+					{
+						itemOnScreen = OnScreen(firstItem);
+						XInput.Send(itemOnScreen, true);
+					},
+					delegate { XInput.Send(itemOnScreen, false); });
+				XInput.Release(XInput.Outside);
+			}
+
+			Form active = form.ActiveMdiChild;
+			// As the program ends: the MDI parent closes with its children.
+			form.Close();
+
+			Assert.Equal(1, executed);
+			Assert.Same(first, active);
+		}
+
+		[Fact]
+		public void AddOrRemoveButtonsHidesATool()
+		{
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			ButtonTool save = NewButton("save", NewCommand("cmdSave", "Save"));
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, open, save);
+			Show();
+			Dock top = manager.BandDockManager.GetDock(DockAreaTypes.Top);
+			Point more = top.PointToScreen(new Point(bar.Location.X + bar.MoreToolsArea.X + bar.MoreToolsArea.Width / 2,
+				bar.Location.Y + bar.MoreToolsArea.Y + bar.MoreToolsArea.Height / 2));
+			Point entry = Point.Empty;
+			Band options = null;
+
+			// The toolbar's options button opens the add/remove entry, a click on it the bands of
+			// the row, a click on the band its tools, and a click on a tool hides or shows it.
+			for (int attempt = 0; attempt < 3 && open.Visible; attempt++)
+			{
+				WhileMenuRuns(delegate { XInput.Press(more); }, delegate { return (options = manager.Bands["ToolbarOptionsPopup"]) != null && options.Visible; },
+					delegate { XInput.Send(more, false); },
+					delegate
+					{
+						entry = OnScreen(options.Tools[options.Tools.Count - 1]);
+						XInput.Send(entry, true);
+					},
+					delegate { XInput.Send(entry, false); },
+					delegate
+					{
+						entry = OnScreen(options.Tools[options.Tools.Count - 1].SubBand.Tools[0]);
+						XInput.Send(entry, true);
+					},
+					delegate { XInput.Send(entry, false); },
+					delegate
+					{
+						entry = OnScreen(options.Tools[options.Tools.Count - 1].SubBand.Tools[0].SubBand.Tools[0]);
+						XInput.Send(entry, true);
+					},
+					delegate { XInput.Send(entry, false); });
+				XInput.Release(XInput.Outside);
+			}
+
+			Assert.False(open.Visible);
+			Assert.True(save.Visible);
+		}
+
+		/// <summary>The middle of a tool of an open popup band, on the screen.</summary>
+		private Point OnScreen(Tool tool)
+		{
+			PopupForm popup = manager.BandDockManager.FindPopupForm((PopupBand)tool.ParentBand);
+			return popup.PointToScreen(new Point(tool.Location.X + tool.Size.Width / 2, tool.Location.Y + tool.Size.Height / 2));
 		}
 
 		private static string Texts(TreeNodeCollection nodes)

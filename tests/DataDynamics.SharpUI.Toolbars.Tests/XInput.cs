@@ -116,12 +116,18 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		/// <summary>Presses and releases a key (an X keysym, such as 0xFFC2 for F5).</summary>
 		internal static void Key(int keysym)
 		{
+			SendKey(keysym);
+			Pump();
+			Pump();
+		}
+
+		/// <summary>A key that is only sent: for an open menu's own message loop to take in.</summary>
+		internal static void SendKey(int keysym)
+		{
 			uint code = XKeysymToKeycode(Display, new IntPtr(keysym));
 			XTestFakeKeyEvent(Display, code, true, IntPtr.Zero);
 			XTestFakeKeyEvent(Display, code, false, IntPtr.Zero);
 			XFlush(Display);
-			Pump();
-			Pump();
 		}
 	}
 }
