@@ -2,7 +2,8 @@ Imports System.IO
 
 ''' <summary>
 ''' The main window: the records of the open database, sorted by a click on a column, and an entry
-''' in the Record menu for each dialog, which works on the selected record.
+''' in the Record menu for each dialog, which works on the selected record (NewDatabase's is in the
+''' File menu).
 ''' </summary>
 Public Class MainMDI
 
@@ -13,6 +14,7 @@ Public Class MainMDI
         InitializeComponent()
         CurrentMDI = Me
         ListViewRecords.ListViewItemSorter = lvwColumnSorter
+        FileMenu.DropDownItems.Add("New Index Or Archive...", Nothing, Sub() ShowModal(New NewDatabase))
         RecordMenu.DropDownItems.Add("Edit Record...", Nothing, AddressOf EditRecord_Click)
         RecordMenu.DropDownItems.Add("Edit Multiple Records...", Nothing, Sub() ShowModal(New EditMultipleRecordsConfirm))
         RecordMenu.DropDownItems.Add("Expand Image", Nothing, Sub() ShowView(New ExpandImage))

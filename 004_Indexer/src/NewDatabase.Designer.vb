@@ -93,8 +93,8 @@ Partial Class NewDatabase
         '
         'UiLabel1
         '
-        Me.UiLabel1.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiLabel1.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiLabel1.BackColor = System.Drawing.Color.Transparent
+        Me.UiLabel1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiLabel1.AutoSize = True
         Me.UiLabel1.Location = New System.Drawing.Point(23, 5)
         Me.UiLabel1.Name = "UiLabel1"
@@ -104,8 +104,8 @@ Partial Class NewDatabase
         '
         'UiTextBoxIndexName
         '
-        Me.UiTextBoxIndexName.Appearance.BackColor = System.Drawing.Color.White
-        Me.UiTextBoxIndexName.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiTextBoxIndexName.BackColor = System.Drawing.Color.White
+        Me.UiTextBoxIndexName.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiTextBoxIndexName.Location = New System.Drawing.Point(25, 20)
         Me.UiTextBoxIndexName.Name = "UiTextBoxIndexName"
         Me.UiTextBoxIndexName.Size = New System.Drawing.Size(230, 19)
@@ -114,8 +114,8 @@ Partial Class NewDatabase
         '
         'UiLabel2
         '
-        Me.UiLabel2.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiLabel2.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiLabel2.BackColor = System.Drawing.Color.Transparent
+        Me.UiLabel2.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiLabel2.AutoSize = True
         Me.UiLabel2.Location = New System.Drawing.Point(23, 119)
         Me.UiLabel2.Name = "UiLabel2"
@@ -135,8 +135,8 @@ Partial Class NewDatabase
         '
         'UiRadioButtonArchive
         '
-        Me.UiRadioButtonArchive.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiRadioButtonArchive.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiRadioButtonArchive.BackColor = System.Drawing.Color.Transparent
+        Me.UiRadioButtonArchive.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiRadioButtonArchive.Checked = True
         Me.UiRadioButtonArchive.Location = New System.Drawing.Point(9, 5)
         Me.UiRadioButtonArchive.Name = "UiRadioButtonArchive"
@@ -146,8 +146,8 @@ Partial Class NewDatabase
         '
         'UiRadioButtonInPlace
         '
-        Me.UiRadioButtonInPlace.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiRadioButtonInPlace.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiRadioButtonInPlace.BackColor = System.Drawing.Color.Transparent
+        Me.UiRadioButtonInPlace.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiRadioButtonInPlace.Location = New System.Drawing.Point(9, 32)
         Me.UiRadioButtonInPlace.Name = "UiRadioButtonInPlace"
         Me.UiRadioButtonInPlace.Size = New System.Drawing.Size(394, 20)
@@ -164,8 +164,8 @@ Partial Class NewDatabase
         '
         'UiLabel3
         '
-        Me.UiLabel3.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiLabel3.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiLabel3.BackColor = System.Drawing.Color.Transparent
+        Me.UiLabel3.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiLabel3.AutoSize = True
         Me.UiLabel3.Location = New System.Drawing.Point(23, 61)
         Me.UiLabel3.Name = "UiLabel3"
@@ -199,8 +199,8 @@ Partial Class NewDatabase
         Me.UiTabView1.Dock = System.Windows.Forms.DockStyle.Right
         Me.UiTabView1.Location = New System.Drawing.Point(0, 0)
         Me.UiTabView1.Name = "UiTabView1"
-        Me.UiTabView1.Pages.AddRange(New DataDynamics.SharpUI.Panels.UiTabPage() {Me.UiTabPage1, Me.UiTabPage2})
-        Me.UiTabView1.SelectedPage = Me.UiTabPage1
+        Me.UiTabView1.TabPages.AddRange(New DataDynamics.SharpUI.Panels.UiTabPage() {Me.UiTabPage1, Me.UiTabPage2})
+        Me.UiTabView1.SelectedTab = Me.UiTabPage1
         Me.UiTabView1.ShowTitleButtons = True
         Me.UiTabView1.Size = New System.Drawing.Size(520, 477)
         Me.UiTabView1.TabAppearance.FlatBorderColor = System.Drawing.Color.White
@@ -211,7 +211,7 @@ Partial Class NewDatabase
         Me.UiTabView1.TabAppearance.SelectedGradientColor2 = System.Drawing.Color.LightSteelBlue
         Me.UiTabView1.TabAppearance.SelectedHotBorderColor = System.Drawing.Color.White
         Me.UiTabView1.TabIndex = 10
-        Me.UiTabView1.TabLayoutStyle = DataDynamics.SharpUI.Panels.TabLayoutStyle.Flat
+        Me.UiTabView1.FlatStyle = DataDynamics.Shared.UiFlatStyle.Flat
         '
         'UiTabPage1
         '
@@ -240,8 +240,8 @@ Partial Class NewDatabase
         '
         'UiLabelArchive
         '
-        Me.UiLabelArchive.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiLabelArchive.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiLabelArchive.BackColor = System.Drawing.Color.Transparent
+        Me.UiLabelArchive.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiLabelArchive.AutoSize = True
         Me.UiLabelArchive.Location = New System.Drawing.Point(846, 9)
         Me.UiLabelArchive.Name = "UiLabelArchive"
@@ -252,8 +252,8 @@ Partial Class NewDatabase
         '
         'UiLabelInPlace
         '
-        Me.UiLabelInPlace.Appearance.BackColor = System.Drawing.Color.Transparent
-        Me.UiLabelInPlace.Appearance.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.UiLabelInPlace.BackColor = System.Drawing.Color.Transparent
+        Me.UiLabelInPlace.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.UiLabelInPlace.AutoSize = True
         Me.UiLabelInPlace.Location = New System.Drawing.Point(847, 100)
         Me.UiLabelInPlace.Name = "UiLabelInPlace"

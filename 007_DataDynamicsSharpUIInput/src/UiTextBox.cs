@@ -2156,6 +2156,16 @@ namespace DataDynamics.SharpUI.Input
 
 		#endregion
 
+		#region TopLabel
+
+		/// <summary>
+		/// Held for a form's designer: the text box has no label of its own.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool TopLabel { get; set; }
+
+		#endregion
+
 		#region ICellEditor Implementation
 		/// <summary>
 		/// Attach this cell editor to a cell.

@@ -254,6 +254,45 @@ namespace DataDynamics.SharpUI.Panels
 			}
 		}
 
+		/// <summary>
+		/// The width of this page's tab. -1 lets it follow its text and image; 0 or more fixes it.
+		/// </summary>
+		[DefaultValue(-1), Localizable(true)]
+		public int TabItemWidth
+		{
+			get { return m_tabItemWidth; }
+			set
+			{
+				m_tabItemWidth = value;
+				if ( m_tabView != null )
+					m_tabView.UpdateLayout(true);
+			}
+		}
+		int m_tabItemWidth = -1;
+
+		/// <summary>
+		/// A pinned page stays when the tab view's close button is clicked.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool Pinned { get; set; }
+
+		/// <summary>
+		/// Held for a form's designer: the page always fills the tab view's page area.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool Fill { get; set; }
+
+		/// <summary>
+		/// Held for a form's designer: a page has no title bar of its own; its title is on its tab.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool HideTitleBar { get; set; }
+
+		/// <summary>
+		/// Held for a form's designer, as HideTitleBar.
+		/// </summary>
+		public int TitleBarHeight { get; set; }
+
         #endregion
 
 		#region ArrangeTabPage
@@ -546,7 +585,7 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region Private Fields
 
-		string m_text;
+		string m_text = string.Empty;
 
 		string m_toolTipText;
 

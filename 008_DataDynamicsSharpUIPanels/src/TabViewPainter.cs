@@ -139,8 +139,9 @@ namespace DataDynamics.SharpUI.Panels
             }
 
             // The frame and the rounded corners share this pen so the corner curves join the frame
-            // lines in the same colour.
-            Pen borderPen = new Pen(ControlPaint.Dark(_tabView.BackColor), 1);
+            // lines in the same colour: the tab appearance's flat border colour, where one is set.
+            Color frameColor = _tabView.TabAppearance.FlatBorderColor;
+            Pen borderPen = new Pen(frameColor.IsEmpty ? ControlPaint.Dark(_tabView.BackColor) : frameColor, 1);
 
             #endregion
             //

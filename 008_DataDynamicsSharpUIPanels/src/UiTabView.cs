@@ -1357,6 +1357,59 @@ namespace DataDynamics.SharpUI.Panels
 		}
 		#endregion
 
+		#region Look a form's designer sets
+
+		private UiTabAppearance m_tabAppearance;
+		private UiPageAppearance m_pageAppearance;
+
+		/// <summary>
+		/// The tabs' fill and frame colours.
+		/// </summary>
+		[Category("Appearance"),
+		DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		public UiTabAppearance TabAppearance
+		{
+			get
+			{
+				if (m_tabAppearance == null)
+					m_tabAppearance = new UiTabAppearance(this);
+				return m_tabAppearance;
+			}
+		}
+
+		/// <summary>
+		/// The colours of the pages' titles, which stand on their tabs, and of the title buttons.
+		/// </summary>
+		[Category("Appearance"),
+		DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		public UiPageAppearance DefaultPageAppearance
+		{
+			get
+			{
+				if (m_pageAppearance == null)
+					m_pageAppearance = new UiPageAppearance(this);
+				return m_pageAppearance;
+			}
+		}
+
+		/// <summary>
+		/// Shows the close button, the title button of the selected page, among the TabButtons.
+		/// </summary>
+		[DefaultValue(false)]
+		public bool ShowTitleButtons
+		{
+			get { return (m_TabButtons & TabButtons.CloseTab) != 0; }
+			set { TabButtons = value ? m_TabButtons | TabButtons.CloseTab : m_TabButtons & ~TabButtons.CloseTab; }
+		}
+
+		/// <summary>
+		/// Held for a form's designer: tabs are not dragged between tab views.
+		/// </summary>
+		[DefaultValue(true)]
+		public bool AllowSiblingDragAndDrop { get; set; } = true;
+
+		#endregion
+
 		#region TabAtPoint
 
 		/// <summary>
@@ -2657,6 +2710,10 @@ namespace DataDynamics.SharpUI.Panels
 			else
 			{
 				UiFlatStyle flat_style = LicenseChecker.ResolveFlatStyle(this._styleManager,this.m_FlatStyle,mbSystemIsXp);
+				// A page's fixed TabItemWidth bounds its text and image, and stands in for the
+				// measured width below.
+				if (width == -1 && tabPage.TabItemWidth >= 0)
+					width = tabPage.TabItemWidth;
 				int nPadNeeded = styleInfo.ContentOffsetLeft + styleInfo.ContentOffsetRight;
 				int nPadNeeded2 = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 
@@ -2771,7 +2828,7 @@ namespace DataDynamics.SharpUI.Panels
 				nPadNeeded += leftSlope + rightSlope;
 
 				r = tabPage.TabArea;
-				r.Width = nPadNeeded + filler;
+				r.Width = (tabPage.TabItemWidth >= 0 ? tabPage.TabItemWidth : nPadNeeded) + filler;
 				if (height!=-1)
 					r.Height = height;
 				else
@@ -4584,10 +4641,10 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			else if (hit == SeparatorStyle.CloseButton)
 			{
-				// Close always acts on the selected tab, not the tab under the pointer. A
-				// TabPageClosing handler can cancel. The page is removed before TabPageClosed
-				// fires.
-				if (this.SelectedTab!=null)
+				// Close always acts on the selected tab, not the tab under the pointer, and
+				// leaves a pinned one. A TabPageClosing handler can cancel. The page is removed
+				// before TabPageClosed fires.
+				if (this.SelectedTab!=null && !this.SelectedTab.Pinned)
 				{
 					UiTabPage tab = this.SelectedTab;
 					UiTabViewCancelEventArgs e2 = new UiTabViewCancelEventArgs(tab);

@@ -77,7 +77,7 @@ namespace DataDynamics.SharpUI.Panels
 			#endregion
 
 			#region TabView Tab
-			TabStyle = new UiPanelStyle("TabView.Tab", ButtonPart.NormalOrHot);
+			TabStyle = new UiPanelStyle("TabView.Tab", ButtonPart.NormalOrHot | ButtonPart.Focused);
 
 			TabStyle.Normal.BackOptions.Style = FillStyle.Image;
 			TabStyle.Normal.ForeColor = SystemColors.ControlText;
@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Panels
 			#endregion
 
 			#region TabView Tab Button
-			TabButtonStyle = new UiPanelStyle("TabView.TabButton", ButtonPart.NormalOrHot);
+			TabButtonStyle = new UiPanelStyle("TabView.TabButton", ButtonPart.NormalOrHot | ButtonPart.Focused);
 
 			TabButtonStyle.Normal.Border.Color = Color.Black;
 			TabButtonStyle.Normal.Border.Width = 1;

@@ -6,8 +6,9 @@ namespace DataDynamics.SharpUI.Panels.Tests
 {
 	/// <summary>
 	/// The tab view on a form: pages are added, one is selected by code or by a click on its tab,
-	/// the selected page alone shows its controls, the events fire, and the close button closes
-	/// the selected page unless TabPageClosing cancels.
+	/// the selected page alone shows its controls, the events fire, the close button closes
+	/// the selected page unless TabPageClosing cancels or the page is pinned, and a page's fixed
+	/// tab width holds.
 	/// </summary>
 	public class TabViewTests
 	{
@@ -97,6 +98,45 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				Assert.Equal(1, tabView.TabPages.Count);
 				Assert.False(tabView.TabPages.Contains(files));
 				Assert.Equal("General", tabView.SelectedTab.Text);
+			}
+		}
+
+		[Fact]
+		public void AFixedTabItemWidthStandsInForTheMeasuredWidth()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				UiTabPage general = AddPage(tabView, "General");
+				UiTabPage files = AddPage(tabView, "A much longer caption");
+				Application.DoEvents();
+				int measured = files.TabArea.Width;
+
+				files.TabItemWidth = 40;
+				Assert.Equal(40, files.TabArea.Width);
+				Assert.Equal(general.TabArea.Right, files.TabArea.Left);
+
+				files.TabItemWidth = -1;
+				Assert.Equal(measured, files.TabArea.Width);
+			}
+		}
+
+		[Fact]
+		public void TitleButtonsShowTheCloseButtonWhichLeavesAPinnedPage()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				tabView.ShowTitleButtons = true;
+				UiTabPage general = AddPage(tabView, "General");
+				general.Pinned = true;
+				AddPage(tabView, "Files");
+				Application.DoEvents();
+				Assert.False(tabView.CloseButtonBounds.IsEmpty);
+
+				Mouse.Click(tabView, tabView.CloseButtonBounds);
+				Assert.Equal(2, tabView.TabPages.Count);
+				Assert.Same(general, tabView.SelectedTab);
 			}
 		}
 	}

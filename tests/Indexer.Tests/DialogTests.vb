@@ -69,6 +69,30 @@ Public Class DialogTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' NewDatabase opens from the File menu on its first page; Next (DialogResult None) leaves it
+    ''' open, Cancel closes it.
+    ''' </summary>
+    <Fact>
+    Public Sub NewDatabaseOpensOnItsFirstPageAndCancelCloses()
+        Using data As New TestData
+            Dim window As MainMDI = data.ShowWindow()
+            Dim seen As String = Nothing
+            TestData.WhenShown(Of NewDatabase)(
+                Sub(dialog)
+                    TestData.Click(dialog.UiButtonOK)
+                    seen = String.Join("|", dialog.Visible, dialog.UiTabView1.SelectedTab Is dialog.UiTabPage1, dialog.UiTabPage1.Visible, dialog.UiTabPage2.Visible,
+                                       dialog.UiRadioButtonArchive.Checked)
+                    TestData.Click(dialog.UiButtonCancel)
+                End Sub)
+            window.FileMenu.DropDownItems.Cast(Of ToolStripItem)().First(Function(item) item.Text = "New Index Or Archive...").PerformClick()
+            Application.DoEvents()
+
+            Assert.Equal("True|True|True|False|True", seen)
+            Assert.Empty(Application.OpenForms.OfType(Of NewDatabase)())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SendingMailShowsAndCloses()
         Using data As New TestData
