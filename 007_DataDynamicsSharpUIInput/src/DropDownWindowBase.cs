@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace DataDynamics.SharpUI.Input
 {
-	internal class DropDownWindowBase : Form
+	internal class DropDownWindowBase : Form, IMessageFilter
 	{
 		private Container components = null;
 		private UiComboBase hostingControl = null;
@@ -344,12 +344,44 @@ namespace DataDynamics.SharpUI.Input
 				this.Visible = false;
 			}
 		}
+
+		/// <summary>
+		/// Windows deactivates a drop-down that its host focused when the user presses a mouse
+		/// button elsewhere. Mono's Windows Forms activates no window that the program shows
+		/// itself, so a drop-down that is not the active form learns of a press outside it here
+		/// and raises Deactivate as Windows would. A press on the host is taken, so that it
+		/// closes the drop-down and does not open it again.
+		/// </summary>
+		bool IMessageFilter.PreFilterMessage(ref Message m)
+		{
+			// The presses and double-clicks of the three buttons, WM_LBUTTONDOWN (0x0201) to
+			// WM_MBUTTONDBLCLK (0x0209); every third message from 0x0202 is a release.
+			if (m.Msg < 0x0201 || m.Msg > 0x0209 || (m.Msg - 0x0202) % 3 == 0 || !this.Visible || ActiveForm == this)
+				return false;
+			Control target = Control.FromHandle(m.HWnd);
+			if (target == this || this.Contains(target))
+				return false;
+			this.OnDeactivate(EventArgs.Empty);
+			return target == this.hostingControl;
+		}
+
+		/// <summary>
+		/// Presses are watched while the window is shown.
+		/// </summary>
+		protected override void OnVisibleChanged(EventArgs e)
+		{
+			Application.RemoveMessageFilter(this);
+			if (this.Visible)
+				Application.AddMessageFilter(this);
+			base.OnVisibleChanged(e);
+		}
 		#endregion // Display
 
 		protected override void Dispose(bool disposing)
 		{
 			if (disposing)
 			{
+				Application.RemoveMessageFilter(this);
 				if (components != null)
 				{
 					components.Dispose();

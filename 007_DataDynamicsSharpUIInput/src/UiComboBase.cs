@@ -672,6 +672,9 @@ namespace DataDynamics.SharpUI.Input
 				m_buttonState = DrawState.Hot;
 				Invalidate();
 			}
+			// The press's capture is let go here, so a drop-down that takes the capture after this
+			// keeps it: Mono's Windows Forms releases the pointer after OnMouseUp whoever holds it.
+			Capture = false;
 			base.OnMouseUp(e);
 		}
 

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Input;
+using DataDynamics.SharpUI.Toolbars.Tests;
 using Xunit;
 
 namespace DataDynamics.SharpUI.Input.Tests
@@ -52,6 +53,38 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Ui.Click(bar, new Point(bar.Width / 2, 3));
 				Assert.Equal(top - 1, list.TopIndex);
 				Assert.Equal(3, selections);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		/// <summary>
+		/// A drop-down closes on a press outside it and on a second press on its arrow: the list
+		/// learns of it through its mouse capture, the calculator through its deactivation.
+		/// </summary>
+		[Fact]
+		public void ComboDropDownsCloseOnAPressOutsideThemOrOnTheirArrow()
+		{
+			UiComboBox list = new UiComboBox();
+			list.Items.Add("One");
+			list.Items.Add("Two");
+			Form form = Ui.Show(list, new UiCalculatorCombo());
+			try
+			{
+				foreach (UiComboBase combo in form.Controls)
+				{
+					Point arrow = combo.PointToScreen(new Point(combo.Width - 6, combo.Height / 2));
+					XInput.Click(arrow);
+					Assert.True(combo.IsDropDownOpened);
+					XInput.Click(form.PointToScreen(new Point(300, 250)));
+					Assert.False(combo.IsDropDownOpened);
+					XInput.Click(arrow);
+					Assert.True(combo.IsDropDownOpened);
+					XInput.Click(arrow);
+					Assert.False(combo.IsDropDownOpened);
+				}
 			}
 			finally
 			{
