@@ -1377,11 +1377,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					// set height
 					int iPreviousHeight	= Height;
 					// Example: two rows of total height 50 with a 4px border give 50 + 2×4 = 58.
-					Height				= Rows.TotalHeight + Rows.Count * iVertBorder; // don't count first (implicit) row spacing
+					int iNewHeight		= Rows.TotalHeight + Rows.Count * iVertBorder; // don't count first (implicit) row spacing
 					// A status bar in the first row supplies its own spacing, so one border is
-					// taken off.
+					// taken off. The height is set once: each change resizes the dock again.
 					if (rows.FirstRowIsStatusbar)
-						Height		-= iVertBorder; // tool right aligned, client will act as spacer
+						iNewHeight		-= iVertBorder; // tool right aligned, client will act as spacer
+					Height				= iNewHeight;
 					
 					if(iPreviousHeight != Height)
 					{
@@ -1421,14 +1422,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// we changed our width
 						// if we are at the right, fix the left
-                        if (dockArea == DockAreaTypes.Right)
-                        {
-                            // Left is computed from the old Width before Width is set.
-                            Left = Parent.ClientRectangle.Right - Width;
-                        }
-
 						// The row index is counted outward from the edge the dock is attached to.
-						Width					= iShouldBeWidth;
+						// A right dock keeps its right edge; place and width are set in one step,
+						// since each change resizes the dock again.
+                        if (dockArea == DockAreaTypes.Right)
+                            SetBounds(Parent.ClientRectangle.Right - iShouldBeWidth, Top, iShouldBeWidth, Height);
+                        else
+							Width				= iShouldBeWidth;
                         PositionRows();
 
 						Invalidate();

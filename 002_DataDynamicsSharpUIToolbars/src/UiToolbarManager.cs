@@ -4629,7 +4629,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private void OnLayout(object sender, LayoutEventArgs e)
 		{
-			if (e != null && e.AffectedControl == parent)
+			// AffectedComponent: Mono's layout passes name the affected control only there.
+			if (e != null && e.AffectedComponent == parent)
 			{
 				if (this.PaneManager != null)
 				{
@@ -5721,14 +5722,19 @@ namespace DataDynamics.SharpUI.Toolbars
 		}// RefreshDockLayout
 
 		/// <summary>
-		/// The names the docks and dockable bands use for RefreshDockLayout, ApplyLayoutChanges
-		/// and RecordBandPropertyChange.
+		/// A dock changed its thickness: the parent lays its docked controls out again.
 		/// </summary>
 		internal void UpdateParentLayout()
 		{
-			RefreshDockLayout();
+			if (parent != null)
+			{
+				parent.PerformLayout();
+			}
 		}
 
+		/// <summary>
+		/// The names the dockable bands use for ApplyLayoutChanges and RecordBandPropertyChange.
+		/// </summary>
 		internal void RedockBands()
 		{
 			ApplyLayoutChanges();
