@@ -15,10 +15,6 @@ namespace DataDynamics.InternalClasses
 				//=======================================================================
 				internal static SharpUIEvalForm evalForm;
 				/// <summary>
-				/// Only ProductType.SharpUI shows anything. While the static field is set, later
-				/// calls return without creating another banner.
-				/// </summary>
-				/// <summary>
 				/// The banner for a product whose caller has no form at hand: it goes with the
 				/// active form, if any.
 				/// </summary>
@@ -27,6 +23,10 @@ namespace DataDynamics.InternalClasses
 						ShowEvaluationForm(prodType, Form.ActiveForm);
 				}
 
+				/// <summary>
+				/// Only ProductType.SharpUI shows anything. While the static field is set, later
+				/// calls return without creating another banner.
+				/// </summary>
 				public static void ShowEvaluationForm( ProductType prodType, Form form)
 				{
 						switch(prodType)
