@@ -16,18 +16,14 @@ namespace Infralution.Licensing
 	/// </summary>
 	public class EvaluationMonitor
 	{
-		private readonly DateTime m_firstUseDate;
-		private readonly DateTime m_lastUseDate;
-		private readonly int m_usageCount;
-
 		public EvaluationMonitor(string productId)
 		{
 			string folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), productId);
 			string recordPath = Path.Combine(folder, "evaluation");
 			DateTime now = DateTime.UtcNow;
-			m_firstUseDate = now;
-			m_lastUseDate = now;
-			m_usageCount = 1;
+			DateTime firstUseDate = now;
+			DateTime lastUseDate = now;
+			int useCount = 1;
 			if (File.Exists(recordPath))
 			{
 				string[] fields = File.ReadAllText(recordPath).Split(' ');
@@ -39,44 +35,19 @@ namespace Infralution.Licensing
 					int.TryParse(fields[2], NumberStyles.None, CultureInfo.InvariantCulture, out usageCount) &&
 					firstUse <= lastUse && lastUse <= DateTime.MaxValue.Ticks)
 				{
-					m_firstUseDate = new DateTime(firstUse, DateTimeKind.Utc);
-					m_lastUseDate = new DateTime(Math.Max(lastUse, now.Ticks), DateTimeKind.Utc);
-					m_usageCount = usageCount < int.MaxValue ? usageCount + 1 : usageCount;
+					firstUseDate = new DateTime(firstUse, DateTimeKind.Utc);
+					lastUseDate = new DateTime(Math.Max(lastUse, now.Ticks), DateTimeKind.Utc);
+					useCount = usageCount < int.MaxValue ? usageCount + 1 : usageCount;
 				}
 				else
 				{
-					m_firstUseDate = DateTime.MinValue;
-					m_usageCount = int.MaxValue;
+					firstUseDate = DateTime.MinValue;
+					useCount = int.MaxValue;
 				}
 			}
 			Directory.CreateDirectory(folder);
 			File.WriteAllText(recordPath, string.Format(CultureInfo.InvariantCulture, "{0} {1} {2}",
-				m_firstUseDate.Ticks, m_lastUseDate.Ticks, m_usageCount));
-		}
-
-		/// <summary>
-		/// When the product was first used, in UTC.
-		/// </summary>
-		public DateTime FirstUseDate
-		{
-			get { return m_firstUseDate; }
-		}
-
-		/// <summary>
-		/// Whole days from the first use to the latest use seen, whichever is later of now and the
-		/// record's.
-		/// </summary>
-		public int DaysInUse
-		{
-			get { return (int)(m_lastUseDate - m_firstUseDate).TotalDays; }
-		}
-
-		/// <summary>
-		/// How many times the product has been started, this time included.
-		/// </summary>
-		public int UsageCount
-		{
-			get { return m_usageCount; }
+				firstUseDate.Ticks, lastUseDate.Ticks, useCount));
 		}
 	}
 }
