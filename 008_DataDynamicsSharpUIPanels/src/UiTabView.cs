@@ -1665,27 +1665,41 @@ namespace DataDynamics.SharpUI.Panels
 		#region IsInputKey
 
 		/// <summary>
-		/// Next or previous selection happens during key classification. Returning true also keeps
-		/// arrows and Ctrl+Tab from moving focus out of the control.
+		/// Returning true keeps arrows and Ctrl+Tab from moving focus out of the control: they
+		/// come to OnKeyDown, which selects the next or previous page.
 		/// </summary>
 		protected override bool IsInputKey(System.Windows.Forms.Keys keyData)
 		{
 			if (keyData == System.Windows.Forms.Keys.Right || keyData == (System.Windows.Forms.Keys.Tab | System.Windows.Forms.Keys.Control))
+				return true;
+			if (keyData == System.Windows.Forms.Keys.Left || keyData == (System.Windows.Forms.Keys.Tab | System.Windows.Forms.Keys.Shift | System.Windows.Forms.Keys.Control))
+				return true;
+
+			return base.IsInputKey(keyData);
+		}
+
+		#endregion
+
+		#region OnKeyDown
+
+		/// <summary>
+		/// Right or Ctrl+Tab selects the next page, Left or Ctrl+Shift+Tab the previous one.
+		/// </summary>
+		protected override void OnKeyDown(KeyEventArgs e)
+		{
+			if (e.KeyData == System.Windows.Forms.Keys.Right || e.KeyData == (System.Windows.Forms.Keys.Tab | System.Windows.Forms.Keys.Control))
 			{
 				UiTabPage tabPageNext  = this.GetNextTabPage();
 				if (tabPageNext != null)
 					SelectedTab=tabPageNext;
-				return true;
 			}
-			if (keyData == System.Windows.Forms.Keys.Left || keyData == (System.Windows.Forms.Keys.Tab | System.Windows.Forms.Keys.Shift | System.Windows.Forms.Keys.Control))
+			if (e.KeyData == System.Windows.Forms.Keys.Left || e.KeyData == (System.Windows.Forms.Keys.Tab | System.Windows.Forms.Keys.Shift | System.Windows.Forms.Keys.Control))
 			{
 				UiTabPage tabPagePrevious  = this.GetPreviousTabPage();
 				if (tabPagePrevious != null)
 					SelectedTab=tabPagePrevious;
-				return true;
 			}
-
-			return base.IsInputKey(keyData);
+			base.OnKeyDown(e);
 		}
 
 

@@ -1,3 +1,5 @@
+using System;
+using System.Reflection;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Panels;
 using Xunit;
@@ -68,6 +70,24 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				Mouse.Click(tabView, files.TabArea);
 				Assert.Same(options, tabView.SelectedTab);
 				Assert.Equal(2, changes);
+			}
+		}
+
+		[Fact]
+		public void OneRightKeyMovesOneTab()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				AddPage(tabView, "General");
+				UiTabPage files = AddPage(tabView, "Files");
+				AddPage(tabView, "Options");
+				Application.DoEvents();
+				// The key press as Mono's message loop hands it on: preprocessed, then to the window.
+				Message m = Message.Create(tabView.Handle, 0x0100, (IntPtr)Keys.Right, IntPtr.Zero);
+				if (tabView.PreProcessControlMessage(ref m) != PreProcessControlState.MessageProcessed)
+					typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(tabView, new object[] { m });
+				Assert.Same(files, tabView.SelectedTab);
 			}
 		}
 
