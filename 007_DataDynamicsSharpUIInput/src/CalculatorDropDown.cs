@@ -113,6 +113,8 @@ namespace DataDynamics.SharpUI.Input
 			}
 		
 			Name = "sgColorDropDown";
+			// The memory column and the 5 x 4 key grid, with the padding round them.
+			ClientSize = new Size(CalcButton_XPos + 5 * (CalcButton_Width + CalcButtonGap) - CalcButtonGap + CalcButtonPadding, CalcButton_YPos + 4 * (CalcButton_Height + CalcButtonGap) - CalcButtonGap + CalcButtonPadding);
 
 			for (int i = 0; i < CalcButtonCount; i++)
 			{

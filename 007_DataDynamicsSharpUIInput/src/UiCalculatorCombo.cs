@@ -741,8 +741,8 @@ namespace DataDynamics.SharpUI.Input
                 mCalculatorDropDown.Change += this.mCalculatorDropDown_Change;
                 mCalculatorDropDown.Deactivate += this.mCalculatorDropDown_Deactivate;
 
-                // The calculator is opened at a fixed 220 x 152 size.
-                mCalculatorDropDown.Open(new Size(220, 152));
+                // The calculator is opened at the size its key layout takes.
+                mCalculatorDropDown.Open(mCalculatorDropDown.Size);
 
                 Color backColor = t == null ? Color.Empty : t.BackgroundStyle.ResolvedNormal.BackColor;
                 // An empty or transparent drop-down back colour falls back to the system control

@@ -217,6 +217,26 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void CalculatorOpensLargeEnoughForEveryKey()
+		{
+			UiCalculatorCombo combo = new UiCalculatorCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				Form calculator = Application.OpenForms[Application.OpenForms.Count - 1];
+				foreach (Control button in calculator.Controls)
+					Assert.True(calculator.ClientRectangle.Contains(button.Bounds), button.Text);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void ColorPanelTakesTheCellClickedOrMovedTo()
 		{
 			UiColorPanel panel = new UiColorPanel();
