@@ -73,6 +73,8 @@ namespace DataDynamics.SharpUI.Input
 			m_tabPainter = new ThemedTabPainter(this.Handle);
 
 			m_pages.TabAdded += new EventHandler(m_pages_TabAdded);
+			m_pages.TabWidth = TAB_CAPTION_MIN_WIDTH;
+			m_pages.TabHeight = TAB_CAPTION_HEIGHT;
 		}
 
 		#endregion Ctor & Dtor
@@ -129,11 +131,8 @@ namespace DataDynamics.SharpUI.Input
 
 				m_selectedPage.IsSelected = true;
 
-				// m_displayRectangle is never assigned here, so this invalidates a 4-pixel-high
-				// strip at the origin.
-				Rectangle rr = new Rectangle (m_displayRectangle.Location, new Size (m_displayRectangle.Width, m_displayRectangle.Height + 4));
-						
-				this.Invalidate (rr);
+				// The tabs are drawn again with the new one selected.
+				this.Invalidate ();
 			}
 		}
 

@@ -136,6 +136,30 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void ColorComboTabOpensByAClickAndItsPickIsTaken()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.Value = Color.Blue;
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				UiTabView tabs = Ui.FindOpen<UiTabView>();
+				Ui.Click(tabs, new Point(20, 12));
+				Assert.Equal("Custom", tabs.SelectedTab.Caption);
+				// The custom grid's first cell of its second row is red.
+				Ui.Click(Ui.FindOpen<PictureBox>(), new Point(11, 30));
+				Assert.Equal(Color.Red.ToArgb(), combo.Value.ToArgb());
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void PictureComboShowsTheLoadedPictureAndClearsItFromItsDropDown()
 		{
 			string file = System.IO.Path.GetTempFileName();
