@@ -512,6 +512,10 @@ namespace DataDynamics.SharpUI.Input
 				return;
 			}
 			PlaceEditor(m_ctlEditor, out m_originalEditorLocation, out m_offscreenEditorLocation);
+			// The swatch takes the editor's left, 13 px and a 4 px gap, as a cell draws it.
+			m_buttonRectangle = new Rectangle(m_originalEditorLocation, new Size(13, m_ctlEditor.Height));
+			m_originalEditorLocation.X += 17;
+			m_ctlEditor.Width -= 17;
 			m_ctlEditor.Location = Focused ? m_originalEditorLocation : m_offscreenEditorLocation;
 		}
 

@@ -160,6 +160,23 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void ColorComboShowsTheSwatchOfItsColorBesideTheText()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.Value = Color.Red;
+			Form form = Ui.Show(combo);
+			try
+			{
+				using (Bitmap shown = Ui.Snapshot(combo))
+					Assert.Equal(Color.Red.ToArgb(), shown.GetPixel(9, combo.Height / 2).ToArgb());
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void PictureComboShowsTheLoadedPictureAndClearsItFromItsDropDown()
 		{
 			string file = System.IO.Path.GetTempFileName();
