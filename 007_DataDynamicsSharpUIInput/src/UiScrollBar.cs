@@ -722,6 +722,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			base.OnMouseLeave(e);
 			ResetDrawStates();
+			layout.Mode = ScrollBarMode.None;
 			Invalidate();
 		}
 

@@ -103,6 +103,30 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void ScrollBarTrackKeepsItsLookWhenThePointerLeavesAnArrow()
+		{
+			UiScrollBar bar = new UiScrollBar();
+			bar.Width = 200;
+			bar.Value = 50;
+			Form form = Ui.Show(bar);
+			try
+			{
+				Point track = new Point(bar.Width / 4, bar.Height / 2);
+				int before;
+				using (Bitmap shown = Ui.Snapshot(bar))
+					before = shown.GetPixel(track.X, track.Y).ToArgb();
+				Ui.Call(bar, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, 3, track.Y, 0));
+				Ui.Call(bar, "OnMouseLeave", EventArgs.Empty);
+				using (Bitmap shown = Ui.Snapshot(bar))
+					Assert.Equal(before, shown.GetPixel(track.X, track.Y).ToArgb());
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void ProgressBarStepsToItsMaximumAndPaintsItsShare()
 		{
 			UiProgressBar bar = new UiProgressBar();
