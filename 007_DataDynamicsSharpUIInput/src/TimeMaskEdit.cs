@@ -888,7 +888,7 @@ namespace DataDynamics.SharpUI.Input
 		private void OnTimeGroupsError(object sender, EventArgs e)
 		{
 			// The text is redrawn from the values still held, which puts back the last valid
-			// entry, and the caret returns to the start.
+			// entry.
 			UpdateFormattedText();
 			if (SelectionStart > 0)
 				SelectionStart = 0;

@@ -465,8 +465,10 @@ namespace DataDynamics.SharpUI.Input
 
 						// After writing, the caret moves past literals to the next editable slot
 						// and is capped at MaxCursorPosition, so it never passes the last input
-						// position.
-						position = FindNextValidPosition(position + 1, true);						
+						// position; a character the owner refused (its old one put back) leaves
+						// the caret where it was.
+						if (Char.ToUpper(MR.Instructions[position]) == Char.ToUpper(keyPress))
+							position = FindNextValidPosition(position + 1, true);						
 						this.SelectionStart = Math.Min(position, MaxCursorPosition);
 
 						if ((mAutoTab == true) && (MR.IsMaskFull == true))

@@ -89,6 +89,28 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		[Fact]
+		public void TimePickerLeavesTheCaretWhereARefusedDigitWasTyped()
+		{
+			UiTimePicker picker = new UiTimePicker();
+			picker.CustomFormat = "hh:mm";
+			picker.Value = new DateTime(2000, 1, 1, 18, 49, 0);
+			Form form = Ui.Show(picker);
+			try
+			{
+				TextBox inner = (TextBox)picker.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				inner.SelectionStart = 3;
+				Ui.Type(inner, "72");
+				Assert.Equal(new TimeSpan(18, 29, 0), picker.Value.TimeOfDay);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		/// <summary>
 		/// The spin buttons stand one over the other at the right end of the box.
 		/// </summary>
