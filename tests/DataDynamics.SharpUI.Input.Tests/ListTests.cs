@@ -136,6 +136,47 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void ColorComboTabOpensByAClickAndItsPickIsTaken()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.Value = Color.Blue;
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				UiTabView tabs = Ui.FindOpen<UiTabView>();
+				Ui.Click(tabs, new Point(20, 12));
+				Assert.Equal("Custom", tabs.SelectedTab.Caption);
+				// The custom grid's first cell of its second row is red.
+				Ui.Click(Ui.FindOpen<PictureBox>(), new Point(11, 30));
+				Assert.Equal(Color.Red.ToArgb(), combo.Value.ToArgb());
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void ColorComboShowsTheSwatchOfItsColorBesideTheText()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.Value = Color.Red;
+			Form form = Ui.Show(combo);
+			try
+			{
+				using (Bitmap shown = Ui.Snapshot(combo))
+					Assert.Equal(Color.Red.ToArgb(), shown.GetPixel(9, combo.Height / 2).ToArgb());
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void PictureComboShowsTheLoadedPictureAndClearsItFromItsDropDown()
 		{
 			string file = System.IO.Path.GetTempFileName();
@@ -208,6 +249,26 @@ namespace DataDynamics.SharpUI.Input.Tests
 				Press("MR");
 				Assert.Equal(30d, combo.Value);
 				Assert.True(changes >= 3);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
+		[Fact]
+		public void CalculatorOpensLargeEnoughForEveryKey()
+		{
+			UiCalculatorCombo combo = new UiCalculatorCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				Form calculator = Application.OpenForms[Application.OpenForms.Count - 1];
+				foreach (Control button in calculator.Controls)
+					Assert.True(calculator.ClientRectangle.Contains(button.Bounds), button.Text);
 			}
 			finally
 			{
