@@ -65,6 +65,7 @@ Partial Class AddRecordsConfirm
         '
         'UiButtonYes
         '
+        Me.UiButtonYes.DialogResult = System.Windows.Forms.DialogResult.Yes
         Me.UiButtonYes.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonYes.ForeColor = System.Drawing.Color.Black
         Me.UiButtonYes.Image = Nothing
@@ -77,6 +78,7 @@ Partial Class AddRecordsConfirm
         '
         'UiButtonNo
         '
+        Me.UiButtonNo.DialogResult = System.Windows.Forms.DialogResult.No
         Me.UiButtonNo.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonNo.ForeColor = System.Drawing.Color.Black
         Me.UiButtonNo.Image = Nothing

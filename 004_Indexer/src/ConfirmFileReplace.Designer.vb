@@ -37,6 +37,7 @@ Partial Class ConfirmFileReplace
         '
         'UiButtonNo
         '
+        Me.UiButtonNo.DialogResult = System.Windows.Forms.DialogResult.No
         Me.UiButtonNo.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonNo.ForeColor = System.Drawing.Color.Black
         Me.UiButtonNo.Image = Nothing
@@ -49,6 +50,7 @@ Partial Class ConfirmFileReplace
         '
         'UiButtonYes
         '
+        Me.UiButtonYes.DialogResult = System.Windows.Forms.DialogResult.Yes
         Me.UiButtonYes.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Bold)
         Me.UiButtonYes.ForeColor = System.Drawing.Color.Black
         Me.UiButtonYes.Image = Nothing

@@ -70,6 +70,31 @@ Public Class DialogTests
     End Sub
 
     ''' <summary>
+    ''' Each confirmation answers Yes by Enter (its AcceptButton) and No by its No button; Close only
+    ''' ends a dialog that no answer closed.
+    ''' </summary>
+    <Fact>
+    Public Sub ConfirmationsAnswerYesByEnterAndNoByMouse()
+        Using data As New TestData
+            data.ShowWindow()
+            Dim answers As New List(Of DialogResult)
+            Dim answer As Action(Of Form) = Sub(dialog)
+                                                dialog.AcceptButton.PerformClick()
+                                                answers.Add(dialog.DialogResult)
+                                                TestData.Click(dialog.Controls("UiButtonNo"))
+                                                answers.Add(dialog.DialogResult)
+                                                dialog.Close()
+                                            End Sub
+            TestData.WhenShown(Of AddRecordsConfirm)(answer)
+            data.ClickEntry("Add Records...")
+            TestData.WhenShown(Of ConfirmFileReplace)(answer)
+            data.ClickEntry("Confirm File Replace")
+
+            Assert.Equal(New DialogResult() {DialogResult.Yes, DialogResult.No, DialogResult.Yes, DialogResult.No}, answers.ToArray())
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' NewDatabase opens from the File menu on its first page; Next (DialogResult None) leaves it
     ''' open, Cancel closes it.
     ''' </summary>
