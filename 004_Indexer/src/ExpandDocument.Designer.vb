@@ -52,6 +52,9 @@ Partial Class ExpandDocument
         Me.Panel2.Controls.Add(Me.Panel1)
         Me.Panel2.Controls.Add(Me.UiSlider1)
         Me.Panel2.Controls.Add(Me.UiZoomLabel)
+        Me.Panel2.Controls.Add(Me.UiTextBoxSearch)
+        Me.Panel2.Controls.Add(Me.UiButtonSearch)
+        Me.Panel2.Controls.Add(Me.UiCheckBoxCaseSensitive)
         Me.Panel2.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Panel2.Location = New System.Drawing.Point(0, 0)
         Me.Panel2.Name = "Panel2"
@@ -126,9 +129,6 @@ Partial Class ExpandDocument
         Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.Panel1.Controls.Add(Me.TextControl1)
         Me.Panel1.Controls.Add(Me.PageLabel)
-        Me.Panel1.Controls.Add(Me.UiTextBoxSearch)
-        Me.Panel1.Controls.Add(Me.UiButtonSearch)
-        Me.Panel1.Controls.Add(Me.UiCheckBoxCaseSensitive)
         Me.Panel1.Location = New System.Drawing.Point(12, 68)
         Me.Panel1.Name = "Panel1"
         Me.Panel1.Size = New System.Drawing.Size(560, 304)
@@ -175,7 +175,6 @@ Partial Class ExpandDocument
         Me.UiZoomLabel.Size = New System.Drawing.Size(93, 23)
         Me.UiZoomLabel.TabIndex = 7
         Me.UiZoomLabel.Text = "UiLabel1"
-        Me.UiZoomLabel.Visible = False
         '
         'ToolTip1
         '
@@ -217,7 +216,7 @@ Partial Class ExpandDocument
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(584, 378)
+        Me.ClientSize = New System.Drawing.Size(584, 406)
         Me.Controls.Add(Me.Panel2)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.KeyPreview = True

@@ -71,6 +71,18 @@ Public Class ViewTests
     End Sub
 
     <Fact>
+    Public Sub DocumentSearchAndZoomRowShowsWithinTheView()
+        Using data As New TestData
+            Dim view As ExpandDocument = OpenView(Of ExpandDocument)(data, data.MakeFile("a.txt", 10), "Expand Document")
+
+            For Each control As Control In New Control() {view.UiCheckBoxCaseSensitive, view.UiButtonSearch, view.UiTextBoxSearch, view.UiZoomLabel, view.UiSlider1}
+                Assert.True(control.Visible AndAlso view.ClientRectangle.Contains(view.RectangleToClient(control.RectangleToScreen(control.ClientRectangle))), control.Name)
+            Next
+            view.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PdfBindsTheViewerAndZoomsBySlider()
         Using data As New TestData
             Dim view As ExpandPDFDocument = OpenView(Of ExpandPDFDocument)(data, data.MakeFile("a.pdf", 10), "Expand PDF Document")
