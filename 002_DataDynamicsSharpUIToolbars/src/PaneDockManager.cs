@@ -5047,7 +5047,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				else if(toolbarManager.ToolWindowOptions.EnableDockStickers && !ToolbarManager.DesignTimeMode)
 				{
 					ClearDragPreview(true);
-					HostControl.Refresh();
+					RefreshAll(HostControl);
 					if(pane.Parent != null && pane.Parent is FloatingPaneForm)
 					{
 						((FloatingPaneForm)pane.Parent).RepaintFrame();
@@ -5342,6 +5342,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			
 			return true;
+		}
+
+		/// <summary>
+		/// Repaints the control and every control in it, over what is left of the drag frames
+		/// where they repainted during the drag (Mono's Refresh repaints the children only).
+		/// </summary>
+		private static void RefreshAll(Control control)
+		{
+			control.Refresh();
+			foreach(Control child in control.Controls)
+				RefreshAll(child);
 		}
 
 		/// <summary>

@@ -41,6 +41,23 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		#endregion
 
+		/// <summary>
+		/// A popup of one pixel, shown just off the screen: under Mono the X server grabs the
+		/// pointer only for a window that shows, which a control without a parent does not.
+		/// </summary>
+		protected override CreateParams CreateParams
+		{
+			get
+			{
+				CreateParams cp = base.CreateParams;
+				cp.Style = unchecked((int)0x90000000); // WS_POPUP | WS_VISIBLE
+				cp.ExStyle = 0x80; // WS_EX_TOOLWINDOW
+				cp.X = cp.Y = -1;
+				cp.Width = cp.Height = 1;
+				return cp;
+			}
+		}
+
 		#region Properties
 		/// <summary>
 		///		Return _parentCtrl to caller

@@ -307,6 +307,23 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			return null;
 		}
 
+		[Fact]
+		public void DockedWindowDraggedByItsTitleFloats()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			Pane pane = left.ToolWindowContainer;
+			Point title = pane.PointToScreen(new Point(pane.Width / 2, 8));
+
+			XInput.Press(title);
+			XInput.Move(new Point(title.X + 100, title.Y + 60));
+			XInput.Release(new Point(title.X + 200, title.Y + 120));
+			Assert.True(left.Floating);
+			Assert.True(pane.Parent.Visible);
+			Assert.Equal(DockArea.Left, ClientPane.Left);
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
