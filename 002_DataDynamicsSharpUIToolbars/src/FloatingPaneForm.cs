@@ -181,7 +181,8 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// DoEvents lets pending messages finish before the manager takes over the drag.
 			Application.DoEvents();
 
-			floatingPane.PaneManager.BeginPaneDrag(floatingPane);
+			if (Control.MouseButtons != MouseButtons.None) // a click already let go drags nothing
+				floatingPane.PaneManager.BeginPaneDrag(floatingPane);
 			isDragging = false;
 		}
 

@@ -5209,6 +5209,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					toolbarManager.Parent.SuspendLayout();
 					draggedPane.PinAreaInternal = dropArea;
+					draggedPane.Parent = HostControl;
 					DockPaneFromHitTest(true, htvReturn, ref draggedPane, pcPane,out var xx);
 					draggedPane.Visible = true;
 					this.RefreshPaneLayout();
@@ -5224,7 +5225,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				//	invalidate all.		
 				RebuildSplitEdges();
 				
-				toolbarManager.RefreshDockLayout();
+				RefreshDockLayout();
 				NotifyPanesChanged();
 				return true;
 			}

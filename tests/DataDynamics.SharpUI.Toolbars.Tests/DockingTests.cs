@@ -307,6 +307,21 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			return null;
 		}
 
+		/// <summary>A point on the title bar Mono draws for a floating window.</summary>
+		private static Point Caption(ToolWindow window)
+		{
+			return window.ToolWindowContainer.Parent.PointToScreen(new Point(40, -10));
+		}
+
+		/// <summary>Floats the window at runtime, off the form.</summary>
+		private Form FloatOffTheForm(ToolWindow window)
+		{
+			window.FloatLocation = new Point(form.Right + 100, form.Top + 100);
+			window.Floating = true;
+			XInput.Pump();
+			return (Form)window.ToolWindowContainer.Parent;
+		}
+
 		[Fact]
 		public void DockedWindowDraggedByItsTitleFloats()
 		{
@@ -322,6 +337,22 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.True(left.Floating);
 			Assert.True(pane.Parent.Visible);
 			Assert.Equal(DockArea.Left, ClientPane.Left);
+		}
+
+		[Fact]
+		public void FloatingWindowDraggedByItsCaptionMovesWhereItIsLetGo()
+		{
+			ToolWindow window = Window("float");
+			window.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Form frame = FloatOffTheForm(window);
+			Point start = frame.Location, caption = Caption(window);
+
+			XInput.Press(caption);
+			XInput.Move(new Point(caption.X + 50, caption.Y + 30));
+			XInput.Release(new Point(caption.X + 100, caption.Y + 60));
+			Assert.Equal(PaneStates.Floating, window.ToolWindowContainer.PaneState);
+			Assert.Equal(new Point(start.X + 100, start.Y + 60), window.ToolWindowContainer.Parent.Location);
 		}
 
 		[Theory]
