@@ -250,9 +250,10 @@ namespace DataDynamics.SharpUI.Toolbars {
 
 			if (msg.Msg == 0x00a1)	//WM_NCLBUTTONDOWN:
 			{
-				// 2 is the caption hit test. Except in the WindowsXP style, the manager runs the
-				// drag instead of the normal window move.
-				if (((int)msg.WParam) == 2) // dragging by the title bar
+				// 2 is the caption hit test (on Mono the close box's too, which is left to close).
+				// Except in the WindowsXP style, the manager runs the drag instead of the normal
+				// window move.
+				if (((int)msg.WParam) == 2 && PointToClient(MousePosition).X < ClientSize.Width - SystemInformation.ToolWindowCaptionButtonSize.Width) // dragging by the title bar
 				{
 					if (floatingPane.UiToolbarManager.ToolbarStyle != ToolbarStyles.WindowsXP)
 					{

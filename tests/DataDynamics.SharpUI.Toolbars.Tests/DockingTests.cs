@@ -355,6 +355,20 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(new Point(start.X + 100, start.Y + 60), window.ToolWindowContainer.Parent.Location);
 		}
 
+		[Fact]
+		public void CloseBoxOfAFloatingWindowHidesIt()
+		{
+			ToolWindow window = Window("float");
+			window.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Form frame = FloatOffTheForm(window);
+
+			XInput.Click(frame.PointToScreen(new Point(frame.ClientSize.Width - 9, -10)));
+			XInput.PumpUntil(delegate { return !window.Visible; });
+			Assert.False(window.Visible);
+			Assert.False(frame.Visible);
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
