@@ -299,12 +299,14 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			}
 			ToolWindow selected = SelectedToolWindow;
+			// The content moves first: the collection would move it with the tool window still
+			// watching its parent, and the tool window would let go of it.
+			if (tw.HostedControl != null && tw.HostedControl.Parent != this)
+				tw.ReparentContent(this);
 			if (index < 0 || index >= toolWindows.Count)
 				toolWindows.Add(tw);
 			else
 				toolWindows.Insert(index, tw);
-			if (tw.HostedControl != null && tw.HostedControl.Parent != this)
-				tw.ReparentContent(this);
 			if (select || selected == null)
 				SelectedToolWindow = tw;
 			else

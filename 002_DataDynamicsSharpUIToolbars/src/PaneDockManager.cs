@@ -1126,6 +1126,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			paneNew.PinAreaInternal = paneNew.PinArea;
 			paneNew.Show();
 			paneNew.Parent = HostControl;
+			paneNew.BringToFront();
 			paneNew.RefreshDockedState();
 
 			//	destroy floating window if it is visible.		

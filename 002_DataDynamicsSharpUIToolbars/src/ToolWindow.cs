@@ -3291,7 +3291,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Floating goes through the property so a real floating pane is created.
 					// Pinned and sliding apply only to a docked pane.
 					if ((__floating) && (!__pane.Floating))
-						Floating = __floating;
+					{
+						// The stored flag is taken once: a window docked again later stays docked.
+						__floating = false;
+						Floating = true;
+					}
 					else
 					{
 						__pane.Pinned = pinnedFlag;

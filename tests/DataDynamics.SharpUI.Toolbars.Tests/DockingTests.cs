@@ -369,6 +369,30 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.False(frame.Visible);
 		}
 
+		/// <summary>
+		/// A window floated before the form was shown (the layout applied it docked first) docks
+		/// back where it was set to dock on a double click on its caption, in front of the panels.
+		/// </summary>
+		[Fact]
+		public void DoubleClickOnTheCaptionDocksAWindowFloatedBeforeItShowedWhereItWasSetToDock()
+		{
+			ToolWindow right = Window("right"), below = Window("below");
+			right.Dock(DockDirections.Right, Edges.Right);
+			below.Dock(DockDirections.Right, right, Edges.Bottom);
+			below.FloatLocation = new Point(900, 700);
+			below.Floating = true;
+			Show();
+
+			XInput.Click(Caption(below));
+			XInput.Click(Caption(below));
+			XInput.PumpUntil(delegate { return !below.Floating; });
+			Pane pane = below.ToolWindowContainer;
+			Assert.Same(form, pane.Parent);
+			Assert.Equal(right.ToolWindowContainer.Bottom, pane.Top);
+			Assert.Equal(DockArea.Right, pane.Right);
+			Assert.Same(pane, form.GetChildAtPoint(Center(pane.Bounds)));
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
