@@ -433,11 +433,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								if (Dock == DockStyle.Left)						
 									point.X -= 2;
 
-								StringFormat format = new StringFormat(StringFormatFlags.DirectionVertical);
-								g.DrawString(window.Text,
-									m_PaneManager.ToolbarManager.Font,
-									new SolidBrush(m_PaneManager.ToolbarManager.TextColor),
-									point, format);
+								DrawVertical(g, window.Text, new SolidBrush(m_PaneManager.ToolbarManager.TextColor), point, textHeight);
 							}
 						}
 						else
@@ -446,11 +442,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							if (Dock == DockStyle.Left)						
 								point.X -= 2;
 
-							StringFormat format = new StringFormat(StringFormatFlags.DirectionVertical);
-							g.DrawString(window.Text,
-								m_PaneManager.ToolbarManager.Font,
-								new SolidBrush(m_PaneManager.ToolbarManager.BackTabTextColor),
-								point, format);
+							DrawVertical(g, window.Text, new SolidBrush(m_PaneManager.ToolbarManager.BackTabTextColor), point, textHeight);
 						}
 					}
 
@@ -489,6 +481,19 @@ namespace DataDynamics.SharpUI.Toolbars
 				}				
 			}
 		}	
+
+		/// <summary>
+		/// Draws text turned a quarter clockwise, its line from point across textHeight: Mono's
+		/// GDI+ draws no text with StringFormatFlags.DirectionVertical at a point.
+		/// </summary>
+		private void DrawVertical(Graphics g, string text, Brush brush, Point point, int textHeight)
+		{
+			GraphicsState state = g.Save();
+			g.TranslateTransform(point.X + textHeight, point.Y);
+			g.RotateTransform(90);
+			g.DrawString(text, m_PaneManager.ToolbarManager.Font, brush, 0, 0);
+			g.Restore(state);
+		}
 
 		/// <summary>
 		/// Paints the channel.

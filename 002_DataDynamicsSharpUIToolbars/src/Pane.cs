@@ -990,6 +990,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					size.Width = Width;
 				if (Visible && size.Width > 0 && size.Height > 0)
 					dockedSize = size;
+				paneState = PaneStates.AutoHidden;
 			}
 			Visible = false;
 		}

@@ -1529,9 +1529,20 @@ namespace DataDynamics.SharpUI.Toolbars
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
 				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
+				HideEmptyDockingPanels();
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();
 			}
+		}
+
+		/// <summary>
+		/// A side panel of no size is hidden: Mono gives a window set to no size its former size
+		/// back when it is next restacked, and the panel would push the client control.
+		/// </summary>
+		private void HideEmptyDockingPanels()
+		{
+			foreach(Control panel in new Control[] { topDockingPanel, bottomDockingPanel, leftDockingPanel, rightDockingPanel })
+				panel.Visible = panel.Width > 0 && panel.Height > 0;
 		}
 
 		internal void UpdateSideDockingPanels()
@@ -1552,9 +1563,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
 				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
+				HideEmptyDockingPanels();
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();
 			}
+			// The slid-out pane slides out again beside its channel's new place.
+			if(prt != null)
+				prt.InsertIntoSplitter();
 		}
 
 		internal void ResizePanes()

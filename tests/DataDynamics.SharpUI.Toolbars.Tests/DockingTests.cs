@@ -307,6 +307,16 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			return null;
 		}
 
+		/// <summary>A control that fills what the panes leave, as a form's main control does.</summary>
+		private Panel Fill()
+		{
+			Panel fill = new Panel();
+			fill.Dock = DockStyle.Fill;
+			form.Controls.Add(fill);
+			fill.BringToFront();
+			return fill;
+		}
+
 		/// <summary>A point on the title bar Mono draws for a floating window.</summary>
 		private static Point Caption(ToolWindow window)
 		{
@@ -391,6 +401,40 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(right.ToolWindowContainer.Bottom, pane.Top);
 			Assert.Equal(DockArea.Right, pane.Right);
 			Assert.Same(pane, form.GetChildAtPoint(Center(pane.Bounds)));
+		}
+
+		/// <summary>
+		/// An unpinned window slides into its channel when the pointer leaves it, slides out over
+		/// the filling control at the first hover on its tab, and docks again with both its tabs
+		/// when pinned.
+		/// </summary>
+		[Fact]
+		public void UnpinnedWindowSlidesOutOnHoverAndIsPinnedBackWithItsTabs()
+		{
+			ToolWindow first = Window("first"), second = Window("second");
+			first.Dock(DockDirections.Left, Edges.Left);
+			second.Dock(DockDirections.Left, first, Edges.Right, true);
+			Panel fill = Fill();
+			Show();
+			Pane pane = first.ToolWindowContainer;
+
+			XInput.Click(pane.PointToScreen(Center(pane.PinButtonBounds)));
+			XInput.Move(form.PointToScreen(Center(fill.Bounds)));
+			XInput.PumpUntil(delegate { return !pane.Visible; });
+			Point tab = Center(pane.Channel.RectangleToScreen(pane.Channel.GetPaneBounds(pane)));
+			XInput.Move(tab);
+			XInput.Move(new Point(tab.X, tab.Y + 1));
+			XInput.PumpUntil(delegate { return pane.Visible; });
+			Assert.True(pane.Visible);
+			Assert.Equal(pane.Channel.Right, pane.Left);
+			Assert.Equal(ClientPane.Bounds, fill.Bounds);
+
+			XInput.Click(pane.PointToScreen(Center(pane.PinButtonBounds)));
+			pane = first.ToolWindowContainer;
+			Assert.Equal(PaneStates.Docked, pane.PaneState);
+			Assert.Same(pane, second.ToolWindowContainer);
+			Assert.Same(pane, second.HostedControl.Parent);
+			Assert.Equal(pane.Right, fill.Left);
 		}
 
 		[Theory]
