@@ -5282,6 +5282,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						this.paneLayout.splitLayout.UpdateWidths();
 					}
 					HostControl.ResumeLayout(true);
+					RefreshDockLayout();
 					NotifyPanesChanged();
 				}
 				return false;

@@ -437,6 +437,24 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(pane.Right, fill.Left);
 		}
 
+		[Fact]
+		public void SplitterDraggedThroughTheDisplayLaysOutTheFillingControl()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Panel fill = Fill();
+			Show();
+			Pane pane = left.ToolWindowContainer;
+			int width = pane.Width;
+			Point grip = pane.PointToScreen(new Point(width - 1, pane.Height / 2));
+
+			XInput.Press(grip);
+			XInput.Move(new Point(grip.X + 30, grip.Y));
+			XInput.Release(new Point(grip.X + 60, grip.Y));
+			Assert.Equal(width + 59, pane.Width);
+			Assert.Equal(ClientPane.Bounds, fill.Bounds);
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
