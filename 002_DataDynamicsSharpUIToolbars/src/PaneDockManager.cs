@@ -1126,6 +1126,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			paneNew.PinAreaInternal = paneNew.PinArea;
 			paneNew.Show();
 			paneNew.Parent = HostControl;
+			paneNew.BringToFront();
 			paneNew.RefreshDockedState();
 
 			//	destroy floating window if it is visible.		
@@ -1528,9 +1529,20 @@ namespace DataDynamics.SharpUI.Toolbars
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
 				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
+				HideEmptyDockingPanels();
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();
 			}
+		}
+
+		/// <summary>
+		/// A side panel of no size is hidden: Mono gives a window set to no size its former size
+		/// back when it is next restacked, and the panel would push the client control.
+		/// </summary>
+		private void HideEmptyDockingPanels()
+		{
+			foreach(Control panel in new Control[] { topDockingPanel, bottomDockingPanel, leftDockingPanel, rightDockingPanel })
+				panel.Visible = panel.Width > 0 && panel.Height > 0;
 		}
 
 		internal void UpdateSideDockingPanels()
@@ -1551,9 +1563,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				bottomDockingPanel.Height = dockBounds.Height - (topDockingPanel.Height + pnMain.Height);
 				leftDockingPanel.Width   = pnMain.X;
 				rightDockingPanel.Width  = dockBounds.Width - (leftDockingPanel.Width + pnMain.Width);
+				HideEmptyDockingPanels();
 				HostControl.ResumeLayout(true);
 				toolbarManager.RefreshDockLayout();
 			}
+			// The slid-out pane slides out again beside its channel's new place.
+			if(prt != null)
+				prt.InsertIntoSplitter();
 		}
 
 		internal void ResizePanes()
@@ -5047,7 +5063,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				else if(toolbarManager.ToolWindowOptions.EnableDockStickers && !ToolbarManager.DesignTimeMode)
 				{
 					ClearDragPreview(true);
-					HostControl.Refresh();
+					RefreshAll(HostControl);
 					if(pane.Parent != null && pane.Parent is FloatingPaneForm)
 					{
 						((FloatingPaneForm)pane.Parent).RepaintFrame();
@@ -5209,6 +5225,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					toolbarManager.Parent.SuspendLayout();
 					draggedPane.PinAreaInternal = dropArea;
+					draggedPane.Parent = HostControl;
 					DockPaneFromHitTest(true, htvReturn, ref draggedPane, pcPane,out var xx);
 					draggedPane.Visible = true;
 					this.RefreshPaneLayout();
@@ -5224,7 +5241,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				//	invalidate all.		
 				RebuildSplitEdges();
 				
-				toolbarManager.RefreshDockLayout();
+				RefreshDockLayout();
 				NotifyPanesChanged();
 				return true;
 			}
@@ -5265,6 +5282,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						this.paneLayout.splitLayout.UpdateWidths();
 					}
 					HostControl.ResumeLayout(true);
+					RefreshDockLayout();
 					NotifyPanesChanged();
 				}
 				return false;
@@ -5342,6 +5360,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			
 			return true;
+		}
+
+		/// <summary>
+		/// Repaints the control and every control in it, over what is left of the drag frames
+		/// where they repainted during the drag (Mono's Refresh repaints the children only).
+		/// </summary>
+		private static void RefreshAll(Control control)
+		{
+			control.Refresh();
+			foreach(Control child in control.Controls)
+				RefreshAll(child);
 		}
 
 		/// <summary>

@@ -307,6 +307,154 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			return null;
 		}
 
+		/// <summary>A control that fills what the panes leave, as a form's main control does.</summary>
+		private Panel Fill()
+		{
+			Panel fill = new Panel();
+			fill.Dock = DockStyle.Fill;
+			form.Controls.Add(fill);
+			fill.BringToFront();
+			return fill;
+		}
+
+		/// <summary>A point on the title bar Mono draws for a floating window.</summary>
+		private static Point Caption(ToolWindow window)
+		{
+			return window.ToolWindowContainer.Parent.PointToScreen(new Point(40, -10));
+		}
+
+		/// <summary>Floats the window at runtime, off the form.</summary>
+		private Form FloatOffTheForm(ToolWindow window)
+		{
+			window.FloatLocation = new Point(form.Right + 100, form.Top + 100);
+			window.Floating = true;
+			XInput.Pump();
+			return (Form)window.ToolWindowContainer.Parent;
+		}
+
+		[Fact]
+		public void DockedWindowDraggedByItsTitleFloats()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			Pane pane = left.ToolWindowContainer;
+			Point title = pane.PointToScreen(new Point(pane.Width / 2, 8));
+
+			XInput.Press(title);
+			XInput.Move(new Point(title.X + 100, title.Y + 60));
+			XInput.Release(new Point(title.X + 200, title.Y + 120));
+			Assert.True(left.Floating);
+			Assert.True(pane.Parent.Visible);
+			Assert.Equal(DockArea.Left, ClientPane.Left);
+		}
+
+		[Fact]
+		public void FloatingWindowDraggedByItsCaptionMovesWhereItIsLetGo()
+		{
+			ToolWindow window = Window("float");
+			window.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Form frame = FloatOffTheForm(window);
+			Point start = frame.Location, caption = Caption(window);
+
+			XInput.Press(caption);
+			XInput.Move(new Point(caption.X + 50, caption.Y + 30));
+			XInput.Release(new Point(caption.X + 100, caption.Y + 60));
+			Assert.Equal(PaneStates.Floating, window.ToolWindowContainer.PaneState);
+			Assert.Equal(new Point(start.X + 100, start.Y + 60), window.ToolWindowContainer.Parent.Location);
+		}
+
+		[Fact]
+		public void CloseBoxOfAFloatingWindowHidesIt()
+		{
+			ToolWindow window = Window("float");
+			window.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			Form frame = FloatOffTheForm(window);
+
+			XInput.Click(frame.PointToScreen(new Point(frame.ClientSize.Width - 9, -10)));
+			XInput.PumpUntil(delegate { return !window.Visible; });
+			Assert.False(window.Visible);
+			Assert.False(frame.Visible);
+		}
+
+		/// <summary>
+		/// A window floated before the form was shown (the layout applied it docked first) docks
+		/// back where it was set to dock on a double click on its caption, in front of the panels.
+		/// </summary>
+		[Fact]
+		public void DoubleClickOnTheCaptionDocksAWindowFloatedBeforeItShowedWhereItWasSetToDock()
+		{
+			ToolWindow right = Window("right"), below = Window("below");
+			right.Dock(DockDirections.Right, Edges.Right);
+			below.Dock(DockDirections.Right, right, Edges.Bottom);
+			below.FloatLocation = new Point(900, 700);
+			below.Floating = true;
+			Show();
+
+			XInput.Click(Caption(below));
+			XInput.Click(Caption(below));
+			XInput.PumpUntil(delegate { return !below.Floating; });
+			Pane pane = below.ToolWindowContainer;
+			Assert.Same(form, pane.Parent);
+			Assert.Equal(right.ToolWindowContainer.Bottom, pane.Top);
+			Assert.Equal(DockArea.Right, pane.Right);
+			Assert.Same(pane, form.GetChildAtPoint(Center(pane.Bounds)));
+		}
+
+		/// <summary>
+		/// An unpinned window slides into its channel when the pointer leaves it, slides out over
+		/// the filling control at the first hover on its tab, and docks again with both its tabs
+		/// when pinned.
+		/// </summary>
+		[Fact]
+		public void UnpinnedWindowSlidesOutOnHoverAndIsPinnedBackWithItsTabs()
+		{
+			ToolWindow first = Window("first"), second = Window("second");
+			first.Dock(DockDirections.Left, Edges.Left);
+			second.Dock(DockDirections.Left, first, Edges.Right, true);
+			Panel fill = Fill();
+			Show();
+			Pane pane = first.ToolWindowContainer;
+
+			XInput.Click(pane.PointToScreen(Center(pane.PinButtonBounds)));
+			XInput.Move(form.PointToScreen(Center(fill.Bounds)));
+			XInput.PumpUntil(delegate { return !pane.Visible; });
+			Point tab = Center(pane.Channel.RectangleToScreen(pane.Channel.GetPaneBounds(pane)));
+			XInput.Move(tab);
+			XInput.Move(new Point(tab.X, tab.Y + 1));
+			XInput.PumpUntil(delegate { return pane.Visible; });
+			Assert.True(pane.Visible);
+			Assert.Equal(pane.Channel.Right, pane.Left);
+			Assert.Equal(ClientPane.Bounds, fill.Bounds);
+
+			XInput.Click(pane.PointToScreen(Center(pane.PinButtonBounds)));
+			pane = first.ToolWindowContainer;
+			Assert.Equal(PaneStates.Docked, pane.PaneState);
+			Assert.Same(pane, second.ToolWindowContainer);
+			Assert.Same(pane, second.HostedControl.Parent);
+			Assert.Equal(pane.Right, fill.Left);
+		}
+
+		[Fact]
+		public void SplitterDraggedThroughTheDisplayLaysOutTheFillingControl()
+		{
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Panel fill = Fill();
+			Show();
+			Pane pane = left.ToolWindowContainer;
+			int width = pane.Width;
+			Point grip = pane.PointToScreen(new Point(width - 1, pane.Height / 2));
+
+			XInput.Press(grip);
+			XInput.Move(new Point(grip.X + 30, grip.Y));
+			XInput.Release(new Point(grip.X + 60, grip.Y));
+			Assert.Equal(width + 59, pane.Width);
+			Assert.Equal(ClientPane.Bounds, fill.Bounds);
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
