@@ -949,45 +949,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				return empty;
 			}
-			// num is the width of one side border and num2 is the caption plus top border.
-			// Example: Width 816, ClientSize.Width 800, Height 639, ClientSize.Height 600 give num
-			// 8 and num2 39-8 = 31.
-			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
-			Point point;
-			// A control with no parent already has its Location in screen coordinates.
-			if (this.hostControl.Parent == null)
-			{
-				point = this.hostControl.Location;
-			}
-			else if (this.hostControl is Form)
-			{
-				point = this.hostControl.Parent.PointToScreen(Point.Empty);
-				point.X += this.hostControl.Location.X;
-				point.Y += this.hostControl.Location.Y;
-			}
-			else if (this.hostControl.TopLevelControl != null)
-			{
-				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-				// Walks up to the top-level control, adding each control's location and borders;
-				// the top-level control itself is excluded because PointToScreen already covers
-				// it.
-				for (Control control = this.hostControl; control != null; control = control.Parent)
-				{
-					if (control == this.hostControl.TopLevelControl)
-					{
-						break;
-					}
-					point.X += control.Location.X;
-					point.Y += control.Location.Y;
-					num += (control.Width - control.ClientSize.Width) / 2;
-					num2 += control.Height - control.ClientSize.Height - (control.Width - control.ClientSize.Width) / 2;
-				}
-			}
-			else
-			{
-				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-			}
+			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
 			{
 			// A floating window's Location is already on screen, so only pt is added. An unknown
@@ -1010,8 +972,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = this.GetDock(band.DockingArea);
 				if (dock != null)
 				{
-					empty.X = dock.Location.X + pt.X + point.X + num;
-					empty.Y = dock.Location.Y + pt.Y + point.Y + num2;
+					empty.X = dock.Location.X + pt.X + point.X;
+					empty.Y = dock.Location.Y + pt.Y + point.Y;
 				}
 				break;
 			}
@@ -1066,35 +1028,12 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal Point GetDockedBandOffset(Point pt, DockableBand band)
 		{
-			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
 			Point empty = Point.Empty;
 			if (band == null)
 			{
 				return empty;
 			}
-			Point point;
-			if (this.hostControl.Parent == null)
-			{
-				point = this.hostControl.Location;
-			}
-			else if (this.hostControl.TopLevelControl != null)
-			{
-				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-				for (Control control = this.hostControl; control != null; control = control.Parent)
-				{
-					if (control == this.hostControl.TopLevelControl)
-					{
-						break;
-					}
-					point.X += control.Location.X;
-					point.Y += control.Location.Y;
-				}
-			}
-			else
-			{
-				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-			}
+			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
 			{
 			case DockAreaTypes.Floating:
@@ -1102,10 +1041,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				FloatingWindow floatingWindow = this.FindFloatingForm(band);
 				if (floatingWindow != null)
 				{
-					// Converts pt into host-relative coordinates by removing the host's screen
-					// origin and border sizes.
-					empty.X = pt.X + floatingWindow.Location.X - point.X - num;
-					empty.Y = pt.Y + floatingWindow.Location.Y - point.Y - num2;
+					// Converts pt into host-relative coordinates by removing the host's client
+					// origin on screen.
+					empty.X = pt.X + floatingWindow.Location.X - point.X;
+					empty.Y = pt.Y + floatingWindow.Location.Y - point.Y;
 				}
 				break;
 			}
@@ -1127,80 +1066,28 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal Point GetPopupBandOffset(Point pt, PopupBand band)
 		{
-			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
 			Point empty = Point.Empty;
 			if (band == null)
 			{
 				return empty;
 			}
-			Point point;
-			if (this.hostControl.Parent == null)
-			{
-				point = this.hostControl.Location;
-			}
-			else if (this.hostControl.TopLevelControl != null)
-			{
-				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-				for (Control control = this.hostControl; control != null; control = control.Parent)
-				{
-					if (control == this.hostControl.TopLevelControl)
-					{
-						break;
-					}
-					point.X += control.Location.X;
-					point.Y += control.Location.Y;
-				}
-			}
-			else
-			{
-				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-			}
+			Point point = this.hostControl.PointToScreen(Point.Empty);
 			PopupForm popupForm = this.FindPopupForm(band);
 			if (popupForm != null)
 			{
-				empty.X = pt.X + popupForm.Location.X - point.X - num;
-				empty.Y = pt.Y + popupForm.Location.Y - point.Y - num2;
+				empty.X = pt.X + popupForm.Location.X - point.X;
+				empty.Y = pt.Y + popupForm.Location.Y - point.Y;
 			}
 			return empty;
 		}
 		internal Point GetDockedBandReverseOffset(Point pt, DockableBand band)
 		{
-			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-			int num2 = this.hostControl.Height - this.hostControl.ClientSize.Height - num;
 			Point empty = Point.Empty;
 			if (band == null)
 			{
 				return empty;
 			}
-			Point point;
-			if (this.hostControl.Parent == null)
-			{
-				point = this.hostControl.Location;
-			}
-			else if (this.hostControl is Form)
-			{
-				point = this.hostControl.Parent.PointToScreen(Point.Empty);
-				point.X += this.hostControl.Location.X;
-				point.Y += this.hostControl.Location.Y;
-			}
-			else if (this.hostControl.TopLevelControl != null)
-			{
-				point = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-				for (Control control = this.hostControl; control != null; control = control.Parent)
-				{
-					if (control == this.hostControl.TopLevelControl)
-					{
-						break;
-					}
-					point.X += control.Location.X;
-					point.Y += control.Location.Y;
-				}
-			}
-			else
-			{
-				point = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-			}
+			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
 			{
 			case DockAreaTypes.Floating:
@@ -1209,10 +1096,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (floatingWindow != null)
 				{
 					// This is the exact inverse of the floating case in GetDockedBandOffset.
-					// Example: window X 300, host origin X 100, border 8; an offset of 10 becomes
-					// 10+300-100-8 = 202, and 202 reverses to 202-300+100+8 = 10.
-					empty.X = pt.X - (floatingWindow.Location.X - point.X) + num;
-					empty.Y = pt.Y - (floatingWindow.Location.Y - point.Y) + num2;
+					// Example: window X 300, host client origin X 108; an offset of 10 becomes
+					// 10+300-108 = 202, and 202 reverses to 202-300+108 = 10.
+					empty.X = pt.X - (floatingWindow.Location.X - point.X);
+					empty.Y = pt.Y - (floatingWindow.Location.Y - point.Y);
 				}
 				break;
 			}

@@ -8,105 +8,45 @@ namespace DataDynamics.SharpUI.Toolbars
     {
         internal Point GetPopupBandPoint(Point pt, PopupBand band)
         {
-            // Assumes the left and right frame borders are equal, so half the width difference is
-            // one side border. borderY then takes the whole height difference minus one side
-            // border, leaving title bar plus top border. For example, a 816x639 window with an
-            // 800x600 client area gives borderX 8 and borderY 39 - 8 = 31.
-            int borderX = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-            int borderY = this.hostControl.Height - this.hostControl.ClientSize.Height - borderX;
             Point result = Point.Empty;
             if (band == null)
                 return result;
 
-            Point origin;
-            if (this.hostControl.Parent == null)
-            {
-                origin = this.hostControl.Location;
-            }
-            else if (this.hostControl is Form)
-            {
-                origin = this.hostControl.Parent.PointToScreen(Point.Empty);
-                origin.X += this.hostControl.Location.X;
-                origin.Y += this.hostControl.Location.Y;
-            }
-            else if (this.hostControl.TopLevelControl != null)
-            {
-                origin = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-                // Walks from the host up to, but not including, the top-level control, adding each
-                // control's Location and border. The top-level control's own frame is left out
-                // because PointToScreen(Point.Empty) already gives its client origin. The host
-                // itself is visited by the loop, so its border is added on top of the initial
-                // value.
-                for (Control control = this.hostControl; control != null && control != this.hostControl.TopLevelControl; control = control.Parent)
-                {
-                    origin.X += control.Location.X;
-                    origin.Y += control.Location.Y;
-                    borderX += (control.Width - control.ClientSize.Width) / 2;
-                    borderY += control.Height - control.ClientSize.Height - (control.Width - control.ClientSize.Width) / 2;
-                }
-            }
-            else
-            {
-                origin = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-            }
+            Point origin = this.hostControl.PointToScreen(Point.Empty);
 
             PopupForm popupForm = this.FindPopupForm(band);
             if (popupForm != null)
             {
-                // The incoming point is relative to the host's client area. Adding origin and
-                // border gives the point on screen, and subtracting the popup form's location
-                // makes it relative to that form. This is the reverse of GetDockPoint, which takes
-                // a screen point.
-                result.X = pt.X - (popupForm.Location.X - origin.X) + borderX;
-                result.Y = pt.Y - (popupForm.Location.Y - origin.Y) + borderY;
+                // The incoming point is relative to the host's client area. Adding origin gives
+                // the point on screen, and subtracting the popup form's location makes it
+                // relative to that form. This is the reverse of GetDockPoint, which takes a
+                // screen point.
+                result.X = pt.X - (popupForm.Location.X - origin.X);
+                result.Y = pt.Y - (popupForm.Location.Y - origin.Y);
             }
             return result;
         }
 
         internal Point GetDockPoint(Point pt, Dock dock)
         {
-            int borderX = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-            int borderY = this.hostControl.Height - this.hostControl.ClientSize.Height - borderX;
-
-            Point origin;
-            if (this.hostControl.Parent == null)
-            {
-                origin = this.hostControl.Location;
-            }
-            else if (this.hostControl.TopLevelControl != null)
-            {
-                origin = this.hostControl.TopLevelControl.PointToScreen(Point.Empty);
-                for (Control control = this.hostControl; control != null && control != this.hostControl.TopLevelControl; control = control.Parent)
-                {
-                    origin.X += control.Location.X;
-                    origin.Y += control.Location.Y;
-                    borderX += (control.Width - control.ClientSize.Width) / 2;
-                    borderY += control.Height - control.ClientSize.Height - (control.Width - control.ClientSize.Width) / 2;
-                }
-            }
-            else
-            {
-                origin = this.hostControl.Parent.PointToScreen(this.hostControl.Location);
-            }
+            Point origin = this.hostControl.PointToScreen(Point.Empty);
 
             Point result = Point.Empty;
             if (dock == null)
             {
-                result.X = pt.X - origin.X - borderX;
-                result.Y = pt.Y - origin.Y - borderY;
+                result.X = pt.X - origin.X;
+                result.Y = pt.Y - origin.Y;
                 return result;
             }
             // Screen point to host client coordinates, then to the dock's own coordinates. With a
             // null dock the result is relative to the host client area only.
-            result.X = pt.X - origin.X - dock.Location.X - borderX;
-            result.Y = pt.Y - origin.Y - dock.Location.Y - borderY;
+            result.X = pt.X - origin.X - dock.Location.X;
+            result.Y = pt.Y - origin.Y - dock.Location.Y;
             return result;
         }
 
         internal Point GetDockableBandPoint(Point pt, DockableBand band)
         {
-            int borderX = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
-            int borderY = this.hostControl.Height - this.hostControl.ClientSize.Height - borderX;
             Point result = Point.Empty;
             if (band == null)
                 return result;
@@ -121,10 +61,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     Dock dock = this.GetDock(band.DockingArea);
                     if (dock != null)
                     {
-                        // Uses hostControl.Location directly as the screen origin rather than
-                        // walking the parent chain as GetDockPoint does.
-                        result.X = pt.X - this.hostControl.Location.X - dock.Location.X - borderX;
-                        result.Y = pt.Y - this.hostControl.Location.Y - dock.Location.Y - borderY;
+                        result = this.GetDockPoint(pt, dock);
                     }
                     break;
                 case DockAreaTypes.Floating:

@@ -19,7 +19,6 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 
 		public ToolbarTests()
 		{
-			form.FormBorderStyle = FormBorderStyle.None;
 			form.StartPosition = FormStartPosition.Manual;
 			// Off the place the other test programs' windows open at (the top left of the display).
 			form.Location = new Point(700, 560);
