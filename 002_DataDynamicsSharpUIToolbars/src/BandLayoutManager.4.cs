@@ -952,15 +952,16 @@ namespace DataDynamics.SharpUI.Toolbars
 			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
 			{
-			// A floating window's Location is already on screen, so only pt is added. An unknown
-			// docking area, a missing window or a missing dock all return Point.Empty.
+			// A floating window's Location is already on screen, so only the band's offset in it
+			// and pt are added. An unknown docking area, a missing window or a missing dock all
+			// return Point.Empty.
 			case DockAreaTypes.Floating:
 			{
 				FloatingWindow floatingWindow = this.FindFloatingForm(band);
 				if (floatingWindow != null)
 				{
-					empty.X = floatingWindow.Location.X + pt.X;
-					empty.Y = floatingWindow.Location.Y + pt.Y;
+					empty.X = floatingWindow.Location.X + floatingWindow.BandOffset.X + pt.X;
+					empty.Y = floatingWindow.Location.Y + floatingWindow.BandOffset.Y + pt.Y;
 				}
 				break;
 			}
@@ -1043,8 +1044,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Converts pt into host-relative coordinates by removing the host's client
 					// origin on screen.
-					empty.X = pt.X + floatingWindow.Location.X - point.X;
-					empty.Y = pt.Y + floatingWindow.Location.Y - point.Y;
+					empty.X = pt.X + floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X;
+					empty.Y = pt.Y + floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y;
 				}
 				break;
 			}
@@ -1096,10 +1097,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (floatingWindow != null)
 				{
 					// This is the exact inverse of the floating case in GetDockedBandOffset.
-					// Example: window X 300, host client origin X 108; an offset of 10 becomes
-					// 10+300-108 = 202, and 202 reverses to 202-300+108 = 10.
-					empty.X = pt.X - (floatingWindow.Location.X - point.X);
-					empty.Y = pt.Y - (floatingWindow.Location.Y - point.Y);
+					// Example: window X 300, band offset X 3, host client origin X 108; an offset
+					// of 10 becomes 10+303-108 = 205, and 205 reverses to 205-303+108 = 10.
+					empty.X = pt.X - (floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X);
+					empty.Y = pt.Y - (floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y);
 				}
 				break;
 			}

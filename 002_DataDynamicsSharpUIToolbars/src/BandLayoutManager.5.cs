@@ -68,10 +68,9 @@ namespace DataDynamics.SharpUI.Toolbars
                     FloatingWindow floatingWindow = this.FindFloatingForm(band);
                     if (floatingWindow != null)
                     {
-                        // A floating band's point is relative to the window's outer corner, with
-                        // no border subtracted.
-                        result.X = pt.X - floatingWindow.Location.X;
-                        result.Y = pt.Y - floatingWindow.Location.Y;
+                        // A floating band's point is relative to the band's corner in its window.
+                        result.X = pt.X - floatingWindow.Location.X - floatingWindow.BandOffset.X;
+                        result.Y = pt.Y - floatingWindow.Location.Y - floatingWindow.BandOffset.Y;
                     }
                     break;
             }

@@ -1192,6 +1192,9 @@ namespace DataDynamics.SharpUI.Toolbars
             }
 
 			Rectangle rcPreferredSize = ControlBounds;
+			// In a floating window the band sits at its offset, under the caption.
+			if (m_textboxControl.Parent is FloatingWindow)
+				rcPreferredSize.Offset(((FloatingWindow)m_textboxControl.Parent).BandOffset);
 			if (!m_textboxControl.Bounds.Equals(rcPreferredSize))
 			{
 				m_textboxControl.SetBounds(rcPreferredSize.X, rcPreferredSize.Y, rcPreferredSize.Width, rcPreferredSize.Height);
@@ -1232,7 +1235,7 @@ namespace DataDynamics.SharpUI.Toolbars
             m_textboxControl.BringToFront();
 
             rcTextbox = Rectangle.Empty;
-			rcTextbox.Location = m_textboxControl.Location;
+			rcTextbox.Location = ControlBounds.Location;
 			rcTextbox.Size = m_textboxControl.Size;
 			if (State == ToolState.Customize)
 			{

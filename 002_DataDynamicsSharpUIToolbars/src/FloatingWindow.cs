@@ -113,6 +113,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			int right = heldBand.AllowHide ? closeButton.Left : caption.Right;
 			bool optionsFirst = toolbarManager != null && (toolbarManager.ToolbarStyle == ToolbarStyles.IE || toolbarManager.ToolbarStyle == ToolbarStyles.Office2000);
 			optionsButton = new Rectangle(optionsFirst ? caption.Left : right - ButtonSize, y, ButtonSize, ButtonSize);
+			// The band's options open under this button (its area in band coordinates).
+			heldBand.MoreToolsArea = new Rectangle(optionsButton.X - BandOffset.X, optionsButton.Y - BandOffset.Y, ButtonSize, ButtonSize);
 		}
 
 		internal void ManualResize()
@@ -325,6 +327,22 @@ namespace DataDynamics.SharpUI.Toolbars
 				Capture = true;
 				return;
 			}
+			// The caption drags the window, which docks where it meets a dock; a double click on
+			// it docks the band where it last was.
+			if (e.Button == MouseButtons.Left && heldBand != null && LayoutManager != null && caption.Contains(pt) && !optionsButton.Contains(pt))
+			{
+				if (e.Clicks > 1)
+				{
+					DockAreaTypes area;
+					int row;
+					bool alone;
+					heldBand.RestoreCachedDockState(out area, out row, out alone);
+					heldBand.DockingArea = area;
+				}
+				else
+					LayoutManager.BeginBandDrag(heldBand, true);
+				return;
+			}
 			if (LayoutManager != null)
 				LayoutManager.OnFormMouseDown(this, ToBand(e));
 		}
@@ -365,7 +383,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						break;
 				}
 			}
-			if (LayoutManager != null && !closeButton.Contains(pt))
+			if (LayoutManager != null && LayoutManager.IsDragging && LayoutManager.PopUpForm == this)
+				LayoutManager.HandlePopupMouseMove(host.PointToClient(Control.MousePosition));
+			else if (LayoutManager != null && !closeButton.Contains(pt))
 				LayoutManager.OnFormMouseMove(this, ToBand(e));
 		}
 
@@ -389,7 +409,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					heldBand.Visible = false;
 				return;
 			}
-			if (LayoutManager != null)
+			if (LayoutManager != null && LayoutManager.IsDragging && LayoutManager.PopUpForm == this)
+				LayoutManager.HandlePopupMouseUp(host.PointToClient(Control.MousePosition), e.Button == MouseButtons.Left);
+			else if (LayoutManager != null)
 				LayoutManager.OnFormMouseUp(this, ToBand(e));
 		}
 

@@ -1986,12 +1986,10 @@ namespace DataDynamics.SharpUI.Toolbars
 							if (uiToolbarMgr.RightToLeftInternal)
 							{
 								sharedSidePlacement				= ToolbarLayoutMode.Bottom;
-								// Half the difference between the outer and client width is taken
-								// as the border thickness. The rest of the height difference is
-								// the caption. Example: width 208 and client 200 give 4; height
-								// 240 and client 210 give 240-210-4 = 26.
-								int				nClientOffset			= (floatForm.Width - floatForm.ClientSize.Width) / 2;
-								int				nWindowClientHeight		= floatForm.Height - floatForm.ClientSize.Height - nClientOffset;
+								// The band sits in the window at its offset: inside the frame and
+								// under the caption the window draws.
+								int				nClientOffset			= floatForm.BandOffset.X;
+								int				nWindowClientHeight		= floatForm.BandOffset.Y;
 								ptToolCornerUnAdj.X					= floatForm.Location.X + (nClientOffset + Location.X);
 								ptToolCorner.X						= ptToolCornerUnAdj.X;
 								ptToolCornerUnAdj.Y					= floatForm.Location.Y + (nWindowClientHeight + Location.Y);
@@ -2037,8 +2035,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							else
 							{
 								sharedSidePlacement				= ToolbarLayoutMode.Bottom;
-								int				nClientOffset			= (floatForm.Width - floatForm.ClientSize.Width) / 2;
-								int				nWindowClientHeight		= floatForm.Height - floatForm.ClientSize.Height - nClientOffset;
+								int				nClientOffset			= floatForm.BandOffset.X;
+								int				nWindowClientHeight		= floatForm.BandOffset.Y;
 								ptToolCornerUnAdj.X					= floatForm.Location.X + (nClientOffset + Location.X);
 								ptToolCorner.X						= ptToolCornerUnAdj.X;
 								ptToolCornerUnAdj.Y					= floatForm.Location.Y + (nWindowClientHeight + Location.Y);

@@ -521,6 +521,8 @@ namespace DataDynamics.SharpUI.Toolbars
            
 			if  (DockAreaTypes.Floating == this.DockingArea )
 			{
+				// A floating band is drawn from its own corner, not from the area it had docked.
+				rcBand.Location = Point.Empty;
 				int columnShift = this.Margins.Left + shadowWidth + this.ToolsHSpacing;
 				int currentRow = 0;
 				int verticalShift = this.ToolsVSpacing + this.Margins.Top + shadowWidth;
