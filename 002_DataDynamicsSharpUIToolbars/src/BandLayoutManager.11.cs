@@ -1284,10 +1284,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// The filter stays out of the way while the host form is inactive, while focus
 					// sits in a control other than a Dock, Pane or Form, and while a visible modal
-					// owned form exists.
+					// owned form exists. On Mono the ActiveControl can lag behind the focus (a user
+					// control in a pane that takes it), and no window but a control holds it.
 					if( form.Focused == false && form.ContainsFocus == false )
 						return false;
-					if( form.ActiveControl != null )
+					if( form.ActiveControl != null && !NativeMethods2.onMono )
 						if( !( form.ActiveControl is Dock ) && !( form.ActiveControl is Pane ) && !( form.ActiveControl is Form ) )
 							if( form.ActiveControl.Focused == false && form.ActiveControl.ContainsFocus == false )
 								return false;

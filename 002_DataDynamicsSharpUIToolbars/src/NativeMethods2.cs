@@ -41,7 +41,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			internal int PointY;
 		}
 
-		private static readonly bool onMono = Type.GetType("Mono.Runtime") != null;
+		internal static readonly bool onMono = Type.GetType("Mono.Runtime") != null;
 
 		#region message pump
 		/// <summary>

@@ -5327,6 +5327,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					this.parent.FindForm().Activate();
 				}
 			}
+			// Without a window manager Mono activates nothing: the form's control takes the focus.
+			if (this.parent.FindForm() != null && this.parent.FindForm().ActiveControl != null)
+				this.parent.FindForm().ActiveControl.Focus();
 					
 		}
 		private void COmmands_Changed(object sender, System.EventArgs e)

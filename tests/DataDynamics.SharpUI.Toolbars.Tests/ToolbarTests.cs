@@ -281,6 +281,45 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void FloatedToolbarShowsItsToolsAndOptionsMovesAndDocksBackOnADoubleClick()
+		{
+			NewToolbar("menu", DockAreaTypes.Top, 0, NewButton("bold", NewCommand("cmdBold", "Bold")));
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			open.CaptionStyle = ToolCaptionStyles.TextOnly;
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 1, open);
+			Show();
+
+			Dock top = manager.BandDockManager.GetDock(DockAreaTypes.Top);
+			Point grip = top.PointToScreen(new Point(bar.GrabHandleArea.X + bar.GrabHandleArea.Width / 2, bar.GrabHandleArea.Y + bar.GrabHandleArea.Height / 2));
+			XInput.Press(grip);
+			XInput.Move(new Point(grip.X + 20, grip.Y + 150));
+			XInput.Release(new Point(grip.X + 20, grip.Y + 150));
+			FloatingWindow window = manager.BandDockManager.FindFloatingForm(bar);
+			Assert.True(new Rectangle(Point.Empty, bar.Size).Contains(open.Location), "the tool lies in the band: " + open.Location);
+			Point caption = window.PointToScreen(new Point(window.CaptionArea.Left + 5, window.CaptionArea.Top + window.CaptionArea.Height / 2));
+			Point from = window.Location;
+			XInput.Press(caption);
+			XInput.Move(new Point(caption.X - 40, caption.Y + 30));
+			XInput.Release(new Point(caption.X - 40, caption.Y + 30));
+			Assert.Equal(new Point(from.X - 40, from.Y + 30), window.Location);
+			Rectangle button = window.RectangleToScreen(window.OptionsButtonArea);
+			Point more = new Point(button.X + button.Width / 2, button.Y + button.Height / 2);
+			int optionsTop = 0;
+			WhileMenuRuns(delegate { XInput.Send(more, true); }, delegate { return manager.Bands["ToolbarOptionsPopup"] != null && manager.Bands["ToolbarOptionsPopup"].Visible; },
+				delegate { XInput.Send(more, false); },
+				delegate { optionsTop = manager.BandDockManager.FindPopupForm((PopupBand)manager.Bands["ToolbarOptionsPopup"]).Top; });
+			Assert.InRange(optionsTop, button.Bottom - 2, button.Bottom + 2);
+
+			caption.Offset(-40, 30);
+			System.Threading.Thread.Sleep(SystemInformation.DoubleClickTime);
+			for (int i = 0; i < 4; i++)
+				XInput.Send(caption, i % 2 == 0);
+			XInput.PumpUntil(delegate { return bar.DockingArea == DockAreaTypes.Top; });
+			Assert.Equal(DockAreaTypes.Top, bar.DockingArea);
+			Assert.Equal(CurrentModeTypes.Normal, manager.CurrentMode);
+		}
+
+		[Fact]
 		public void EachStyleHasItsOwnLook()
 		{
 			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
@@ -401,6 +440,43 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			}
 
 			Assert.True(closedByEscape);
+		}
+
+		[Fact]
+		public void EscapeClosesAContextMenuAfterTheCustomizeDialogAndInADockedToolWindow()
+		{
+			PopupMenu context = new PopupMenu();
+			context.Name = "mnuContext";
+			context.Tools.Add(NewButton("miOpen", NewCommand("cmdOpen", "Open")));
+			manager.Bands.Add(context);
+			ToolWindow folders = new ToolWindow();
+			folders.Name = "folders";
+			manager.ToolWindows.Add(folders);
+			UserControl view = new UserControl();
+			folders.HostedControl = view;
+			folders.Dock(DockDirections.Right, Edges.Right);
+			TextBox text = new TextBox();
+			form.Controls.Add(text);
+			Show();
+			XInput.Click(form.PointToScreen(new Point(100, 100)));
+			text.Focus();
+			manager.Customization();
+			XInput.Pump();
+			((Form)manager.CustomizationForm).Close();
+			XInput.Pump();
+
+			// First with the focus where the dialog gives it back, then in the tool window's view.
+			foreach (Control focus in new Control[] { null, view })
+			{
+				if (focus != null)
+					focus.Focus();
+				bool closedByEscape = false;
+				WhileMenuRuns(delegate { form.BeginInvoke((MethodInvoker)delegate { context.Show(); }); }, delegate { return context.Visible; },
+					delegate { XInput.SendKey(0xFF1B); },
+					delegate { },
+					delegate { closedByEscape = !context.Visible; });
+				Assert.True(closedByEscape, focus == null ? "after the dialog" : "in the tool window");
+			}
 		}
 
 		[Fact]
