@@ -76,6 +76,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// CS_VREDRAW, CS_HREDRAW, CS_DBLCLKS and CS_SAVEBITS: redraw on resize, receive
 				// double clicks, and keep the pixels underneath.
 				param.ClassStyle = 0x0001 | 0x0002 | 0x0008 | 0x0800;
+				param.Style |= unchecked((int)0x80000000); // WS_POPUP, as the combo list: no window manager sizes or activates it
 
 				return param;
 			}

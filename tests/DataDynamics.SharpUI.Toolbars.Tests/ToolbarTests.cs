@@ -210,6 +210,34 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void MenuNarrowerThanAFormsLeastSizeShowsAtItsBandsSize()
+		{
+			PopupMenu fileMenu = new PopupMenu();
+			fileMenu.Name = "mnuFile";
+			fileMenu.Tools.Add(NewButton("miNew", NewCommand("cmdNew", "New")));
+			manager.Bands.Add(fileMenu);
+			PopupTool file = new PopupTool();
+			file.Name = "miFile";
+			file.Command = NewCommand("cmdFile", "File");
+			file.SubBand = fileMenu;
+			Menubar menubar = new Menubar();
+			menubar.Name = "menubar";
+			menubar.Tools.Add(file);
+			manager.Bands.Add(menubar);
+			Show();
+			Size shown = Size.Empty;
+
+			// A window manager holds a window it manages at the least size Mono gives a form.
+			WhileMenuRuns(OnScreen(menubar, file), fileMenu,
+				delegate { XInput.Send(OnScreen(menubar, file), false); },
+				delegate { },
+				delegate { shown = manager.BandDockManager.FindPopupForm(fileMenu).Size; },
+				delegate { XInput.SendKey(0xFF1B); });
+
+			Assert.Equal(fileMenu.Size, shown);
+		}
+
+		[Fact]
 		public void ShortcutKeyRunsItsCommand()
 		{
 			Command refresh = NewCommand("cmdRefresh", "Refresh");
