@@ -42,8 +42,12 @@ namespace DataDynamics.SharpUI.Toolbars
                 parentForm = this.Host.FindForm();
             if (parentForm != null)
             {
-                // Keys are left alone when the host's form neither has focus nor contains it.
-                if (!parentForm.Focused && !parentForm.ContainsFocus)
+                // Keys are left alone when neither the host's form nor one of the manager's
+                // floating windows has focus or contains it.
+                bool floatingFocused = false;
+                foreach (Form form in this.toolbarManager.OwnedPopupForms)
+                    floatingFocused |= form is FloatingWindow && form.ContainsFocus;
+                if (!parentForm.Focused && !parentForm.ContainsFocus && !floatingFocused)
                     return false; // Not our problem.
                 // An active control that is not a Dock, Pane or Form and that has no focus counts
                 // as a modal state (not on Mono, where it can lag behind the focus). The

@@ -333,10 +333,15 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Rectangle button = window.RectangleToScreen(window.OptionsButtonArea);
 			Point more = new Point(button.X + button.Width / 2, button.Y + button.Height / 2);
 			int optionsTop = 0;
+			bool closedByEscape = false;
 			WhileMenuRuns(delegate { XInput.Send(more, true); }, delegate { return manager.Bands["ToolbarOptionsPopup"] != null && manager.Bands["ToolbarOptionsPopup"].Visible; },
 				delegate { XInput.Send(more, false); },
-				delegate { optionsTop = manager.BandDockManager.FindPopupForm((PopupBand)manager.Bands["ToolbarOptionsPopup"]).Top; });
+				delegate { optionsTop = manager.BandDockManager.FindPopupForm((PopupBand)manager.Bands["ToolbarOptionsPopup"]).Top; },
+				delegate { XInput.SendKey(0xFF1B); },
+				delegate { },
+				delegate { closedByEscape = manager.Bands["ToolbarOptionsPopup"] == null || !manager.Bands["ToolbarOptionsPopup"].Visible; });
 			Assert.InRange(optionsTop, button.Bottom - 2, button.Bottom + 2);
+			Assert.True(closedByEscape, "Escape closes the options");
 
 			caption.Offset(-40, 30);
 			System.Threading.Thread.Sleep(SystemInformation.DoubleClickTime);
