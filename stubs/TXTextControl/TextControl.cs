@@ -55,6 +55,7 @@ namespace TXTextControl
 		{
 			EditMode = true;
 			AutoPageSwitch = true;
+			HideSelection = false;
 		}
 
 		/// <summary>
