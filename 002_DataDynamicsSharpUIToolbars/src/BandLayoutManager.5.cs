@@ -829,7 +829,8 @@ namespace DataDynamics.SharpUI.Toolbars
                                     this.BeginToolDrag(this.activeTool, null);
                                 else
                                     this.menuState = ToolbarDisplayMode.MenuOpen;
-                                this.activeBand = this.activeTool.SubBand;
+                                if (this.activeTool != null)
+                                    this.activeBand = this.activeTool.SubBand;
                             }
                             break;
                         case ToolHitTestValues.Normal:

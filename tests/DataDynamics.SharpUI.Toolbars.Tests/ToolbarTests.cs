@@ -352,6 +352,59 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(CurrentModeTypes.Normal, manager.CurrentMode);
 		}
 
+		/// <summary>
+		/// With the focus in a floating toolbar (its edit box), Escape closes the toolbar's options
+		/// into keyboard navigation; a click on the menu bar then opens its menu and a second click
+		/// closes it, and the program goes on.
+		/// </summary>
+		[Fact]
+		public void MenuBarClickAfterAFloatingToolbarsOptionsClosedByEscapeOpensAndClosesItsMenu()
+		{
+			PopupMenu fileMenu = new PopupMenu();
+			fileMenu.Name = "mnuFile";
+			fileMenu.Tools.Add(NewButton("miNew", NewCommand("cmdNew", "New")));
+			manager.Bands.Add(fileMenu);
+			PopupTool file = new PopupTool();
+			file.Name = "miFile";
+			file.Command = NewCommand("cmdFile", "File");
+			file.SubBand = fileMenu;
+			Menubar menubar = new Menubar();
+			menubar.Name = "menubar";
+			menubar.Tools.Add(file);
+			manager.Bands.Add(menubar);
+			EditCommand findCommand = new EditCommand();
+			findCommand.Name = "cmdFind";
+			manager.Commands.Add(findCommand);
+			EditTool find = new EditTool(findCommand);
+			find.Name = "find";
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 1, find);
+			Show();
+			bar.DockingArea = DockAreaTypes.Floating;
+			XInput.Pump();
+			FloatingWindow window = manager.BandDockManager.FindFloatingForm(bar);
+			XInput.Click(window.PointToScreen(new Point(window.BandOffset.X + find.Location.X + find.Size.Width / 2, window.BandOffset.Y + find.Location.Y + find.Size.Height / 2)));
+			Rectangle button = window.RectangleToScreen(window.OptionsButtonArea);
+			Point more = new Point(button.X + button.Width / 2, button.Y + button.Height / 2);
+			Point opener = OnScreen(menubar, file);
+
+			WhileMenuRuns(delegate { XInput.Send(more, true); }, delegate { return manager.Bands["ToolbarOptionsPopup"] != null && manager.Bands["ToolbarOptionsPopup"].Visible; },
+				delegate { XInput.Send(more, false); },
+				delegate { XInput.SendKey(0xFF1B); },
+				delegate { });
+			WhileMenuRuns(delegate { XInput.Send(opener, true); XInput.Send(opener, false); }, delegate { return fileMenu.Visible; },
+				delegate
+				{
+					System.Threading.Thread.Sleep(SystemInformation.DoubleClickTime);
+					XInput.Send(opener, true);
+				},
+				delegate { XInput.Send(opener, false); });
+			XInput.Release(XInput.Outside);
+
+			// An exception there ends the program (Application.Exit), which closes the form.
+			Assert.True(form.Visible);
+			Assert.False(fileMenu.Visible);
+		}
+
 		[Fact]
 		public void EachStyleHasItsOwnLook()
 		{
