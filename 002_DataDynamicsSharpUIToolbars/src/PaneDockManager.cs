@@ -1412,11 +1412,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			channelOffset.Height             = top;
 
 			// The panes keep their place in dock coordinates: when the band docks or the channels
-			// moved the dock area, the panes move with it.
+			// moved the dock area, the panes move with it. The host is not laid out meanwhile: it
+			// would place the panes not yet moved again, and so read their places at the new offset.
 			if(oldOffset != new Size(left + clientAreaBounds.Left, top + clientAreaBounds.Top) && toolbarManager.Panes != null)
 			{
+				hostControl.SuspendLayout();
 				foreach(Pane pane in toolbarManager.Panes)
 					pane.ApplyRect(new Size(left + clientAreaBounds.Left, top + clientAreaBounds.Top));
+				hostControl.ResumeLayout(false);
 			}
 
 			if(liveLayout)

@@ -5725,13 +5725,15 @@ namespace DataDynamics.SharpUI.Toolbars
 		}// RefreshDockLayout
 
 		/// <summary>
-		/// A dock changed its thickness: the parent lays its docked controls out again.
+		/// A dock changed its thickness: the parent lays its docked controls out again, and the
+		/// tool windows with them.
 		/// </summary>
 		internal void UpdateParentLayout()
 		{
 			if (parent != null)
 			{
 				parent.PerformLayout();
+				LayoutEverything();
 			}
 		}
 

@@ -455,6 +455,41 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(ClientPane.Bounds, fill.Bounds);
 		}
 
+		/// <summary>
+		/// A toolbar dragged off the top dock by its grip: the docked window moves up with the
+		/// filling control into the row the toolbar leaves, and back under it when it docks again.
+		/// </summary>
+		[Fact]
+		public void DockedWindowFollowsTheTopDockWhenItsToolbarFloatsAndDocksBack()
+		{
+			ButtonTool open = new ButtonTool();
+			open.Name = "open";
+			open.Command = new Command("cmdOpen", "Test", "Open");
+			manager.Commands.Add(open.Command);
+			open.CaptionStyle = ToolCaptionStyles.TextOnly;
+			Toolbar bar = new Toolbar();
+			bar.Name = "standard";
+			bar.Tools.Add(open);
+			manager.Bands.Add(bar);
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Panel fill = Fill();
+			Show();
+			Dock top = manager.BandDockManager.GetDock(DockAreaTypes.Top);
+			Point grip = top.PointToScreen(Center(bar.GrabHandleArea));
+
+			XInput.Press(grip);
+			XInput.Move(new Point(grip.X + 20, grip.Y + 150));
+			XInput.Release(new Point(grip.X + 20, grip.Y + 150));
+			Assert.Equal(0, top.Height);
+			Assert.Equal(fill.Top, left.ToolWindowContainer.Top);
+			Assert.Equal(left.ToolWindowContainer.Right, fill.Left);
+			bar.DockingArea = DockAreaTypes.Top;
+			XInput.Pump();
+			Assert.True(fill.Top >= top.Bottom);
+			Assert.Equal(fill.Top, left.ToolWindowContainer.Top);
+		}
+
 		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
