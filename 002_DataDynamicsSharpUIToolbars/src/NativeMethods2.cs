@@ -263,7 +263,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		/// <summary>
 		/// Mono's Form takes the focus when it is shown, which a disabled window can't: the window
-		/// is shown disabled, so the focus stays where it was (as with SW_SHOWNOACTIVATE).
+		/// is shown disabled, so the focus stays where it was (as with SW_SHOWNOACTIVATE), and on
+		/// top of the windows it was made before (X maps a window where it was made in the stack).
 		/// </summary>
 		private static void ShowNoActivate(Control control)
 		{
@@ -274,6 +275,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			bool enabled = control.Enabled;
 			control.Enabled = false;
 			control.Visible = true;
+			control.BringToFront();
 			control.Enabled = enabled;
 		}
 
