@@ -870,8 +870,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					this.ToolbarManager.OwnedPopupForms.Add(floatingForm);
 				}
-				// Hidden while being moved, so it shows only once, at the cursor.
+				// Hidden while being moved, so it shows only once, at the cursor, and without taking
+				// the focus from the main form.
 				floatingForm.Visible = false;
+				floatingForm.ActivateOnShow = false;
 				floatingForm.TopLevel = true;
 				Point point = Point.Empty;
 				point.X = this.draggedBand.GrabBandOffset;

@@ -202,6 +202,19 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
+		/// Mono's Form takes the focus when it is shown, whatever ShowWithoutActivation says, which a
+		/// disabled window can't: a window not to be activated is shown disabled.
+		/// </summary>
+		protected override void SetVisibleCore(bool value)
+		{
+			bool enabled = Enabled;
+			if (value && !activateOnShow)
+				Enabled = false;
+			base.SetVisibleCore(value);
+			Enabled = enabled;
+		}
+
+		/// <summary>
 		/// What the band has at a point outside its tools (band coordinates): the caption holds it
 		/// to be dragged (GrabHandle), its options button opens the toolbar options (MoreTools).
 		/// </summary>
