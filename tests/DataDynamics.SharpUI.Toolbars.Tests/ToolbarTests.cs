@@ -62,6 +62,27 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			return tool;
 		}
 
+		/// <summary>
+		/// A menu bar (added to the manager) whose one tool opens the menu of the given item; the
+		/// menu, its opener and its command are named after the text.
+		/// </summary>
+		private PopupMenu NewMenu(string text, Tool item, out PopupTool opener, out Menubar menubar)
+		{
+			PopupMenu menu = new PopupMenu();
+			menu.Name = "mnu" + text;
+			menu.Tools.Add(item);
+			manager.Bands.Add(menu);
+			opener = new PopupTool();
+			opener.Name = "mi" + text;
+			opener.Command = NewCommand("cmd" + text, text);
+			opener.SubBand = menu;
+			menubar = new Menubar();
+			menubar.Name = "menubar";
+			menubar.Tools.Add(opener);
+			manager.Bands.Add(menubar);
+			return menu;
+		}
+
 		private void Show()
 		{
 			manager.ResumeLayout(true);
@@ -172,18 +193,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		{
 			Command open = NewCommand("cmdOpen", "Open");
 			ButtonTool item = NewButton("miOpen", open);
-			PopupMenu fileMenu = new PopupMenu();
-			fileMenu.Name = "mnuFile";
-			fileMenu.Tools.Add(item);
-			manager.Bands.Add(fileMenu);
-			PopupTool file = new PopupTool();
-			file.Name = "miFile";
-			file.Command = NewCommand("cmdFile", "File");
-			file.SubBand = fileMenu;
-			Menubar menubar = new Menubar();
-			menubar.Name = "menubar";
-			menubar.Tools.Add(file);
-			manager.Bands.Add(menubar);
+			PopupTool file;
+			Menubar menubar;
+			PopupMenu fileMenu = NewMenu("File", item, out file, out menubar);
 			int executed = 0;
 			open.Executed += delegate { executed++; };
 			Show();
@@ -212,18 +224,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		[Fact]
 		public void MenuNarrowerThanAFormsLeastSizeShowsAtItsBandsSize()
 		{
-			PopupMenu fileMenu = new PopupMenu();
-			fileMenu.Name = "mnuFile";
-			fileMenu.Tools.Add(NewButton("miNew", NewCommand("cmdNew", "New")));
-			manager.Bands.Add(fileMenu);
-			PopupTool file = new PopupTool();
-			file.Name = "miFile";
-			file.Command = NewCommand("cmdFile", "File");
-			file.SubBand = fileMenu;
-			Menubar menubar = new Menubar();
-			menubar.Name = "menubar";
-			menubar.Tools.Add(file);
-			manager.Bands.Add(menubar);
+			PopupTool file;
+			Menubar menubar;
+			PopupMenu fileMenu = NewMenu("File", NewButton("miNew", NewCommand("cmdNew", "New")), out file, out menubar);
 			Show();
 			Size shown = Size.Empty;
 
@@ -360,18 +363,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		[Fact]
 		public void MenuBarClickAfterAFloatingToolbarsOptionsClosedByEscapeOpensAndClosesItsMenu()
 		{
-			PopupMenu fileMenu = new PopupMenu();
-			fileMenu.Name = "mnuFile";
-			fileMenu.Tools.Add(NewButton("miNew", NewCommand("cmdNew", "New")));
-			manager.Bands.Add(fileMenu);
-			PopupTool file = new PopupTool();
-			file.Name = "miFile";
-			file.Command = NewCommand("cmdFile", "File");
-			file.SubBand = fileMenu;
-			Menubar menubar = new Menubar();
-			menubar.Name = "menubar";
-			menubar.Tools.Add(file);
-			manager.Bands.Add(menubar);
+			PopupTool file;
+			Menubar menubar;
+			PopupMenu fileMenu = NewMenu("File", NewButton("miNew", NewCommand("cmdNew", "New")), out file, out menubar);
 			EditCommand findCommand = new EditCommand();
 			findCommand.Name = "cmdFind";
 			manager.Commands.Add(findCommand);
@@ -611,18 +605,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			manager.Commands.Add(windows);
 			MdiListTool list = new MdiListTool(windows);
 			list.Name = "miWindows";
-			PopupMenu windowMenu = new PopupMenu();
-			windowMenu.Name = "mnuWindow";
-			windowMenu.Tools.Add(list);
-			manager.Bands.Add(windowMenu);
-			PopupTool window = new PopupTool();
-			window.Name = "miWindow";
-			window.Command = NewCommand("cmdWindow", "Window");
-			window.SubBand = windowMenu;
-			Menubar menubar = new Menubar();
-			menubar.Name = "menubar";
-			menubar.Tools.Add(window);
-			manager.Bands.Add(menubar);
+			PopupTool window;
+			Menubar menubar;
+			PopupMenu windowMenu = NewMenu("Window", list, out window, out menubar);
 			int executed = 0;
 			windows.Executed += delegate { executed++; };
 			Show();
