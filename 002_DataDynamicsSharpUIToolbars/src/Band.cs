@@ -506,7 +506,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					throw new FileLoadException("Invalid Layout format");
 				}     
 
-                this.LoadXml(doc.DocumentElement);
+                XmlElement bandElement = doc.DocumentElement.FirstChild as XmlElement;
+                this.LoadXml((bandElement != null && bandElement.Name != "Tools") ? bandElement : doc.DocumentElement);
 
                 // Only the first child named Tools is read, compared case-sensitively. If that
                 // node is not an element, the tool section is skipped entirely.
@@ -582,10 +583,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			int toolCount = binReader.ReadInt32();
 			int i = 0;
 			ArrayList removeList = new ArrayList();
+			ArrayList nameList = new ArrayList();
 			string trimmedname;
 			while (i < toolCount)
 			{
 				trimmedname = binReader.ReadString();
+				nameList.Add(trimmedname);
 				// Empty names are not collected, so a tool saved without a name is never kept by
 				// the removal pass below.
 				if (trimmedname != "")
@@ -612,7 +615,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			while (i < toolCount)
 			{
 				//find that tool in the Tools collection by key
-				currnetTool = this.toolbarManager.Bands.FindTool(removeList[i].ToString());
+				currnetTool = this.toolbarManager.Bands.FindTool(nameList[i].ToString());
                 i++;
 				// The type name is always read, even for a tool that already exists, to keep the
 				// reader positioned on the next field.
