@@ -287,6 +287,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							bandName = bandName.Substring(bandName.LastIndexOf(".")+1);
 						bandName = bandName.Substring(0,1).ToLower() + bandName.Substring(1);
 						EnsureUniqueName(ref name, bandName);
+						if(IsNameInBands(name, bands, j))
+							name = GenerateUniqueName(bandName, bands, j);
 						bands[j].Name = name;
 					}
 				}
@@ -517,6 +519,32 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				strName = this.GenerateUniqueName(strBase);
 			}
+		}
+
+		private bool IsNameInBands(string strName, Band[] bands, int count)
+		{
+			for(int k = 0; k < count; k++)
+			{
+				if(bands[k] != null && strName.Equals(bands[k].Name))
+					return true;
+			}
+			return false;
+		}
+
+		private string GenerateUniqueName(string strBase, Band[] bands, int count)
+		{
+			if(strBase == null || strBase.Length == 0)
+				strBase = "band";
+			strBase = strBase.Replace(" ", "_").Replace("-", "_").Replace(".", "_").Replace("/", "_");
+			int i = 1;
+			string strName = strBase + i.ToString();
+			while(this[strName] != null || IsNameInBands(strName, bands, count) ||
+				!myUiTbarManager.IsValidComponentName(strName))
+			{
+				i++;
+				strName = strBase + i.ToString();
+			}
+			return strName;
 		}
 
 		internal string GenerateUniqueName(string strBase)
