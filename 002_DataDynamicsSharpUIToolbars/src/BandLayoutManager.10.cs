@@ -1137,7 +1137,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     }
                                 }
                             }
-                            else if (this.activeBand != null &&
+                            else if (this.activeBand is PopupMenu &&
                                 this.activeBand.State == PaneContentKind.Disabled)
                             {
                                 // A pending scheduled full-menu switch is cancelled first so the
