@@ -1078,7 +1078,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								if( targetEtMouseMove != null )
 									ptMousePos = targetEtMouseMove.PointToScreen( ptMouseMove );
 
-								Band bandUnder = FindBandAt( ptMouseMove );
+								Band bandUnder = FindBandAt( hostControl.PointToClient( ptMousePos ) );
 								bool bKeep = false;
 								if( bandUnder == null )
 								{
