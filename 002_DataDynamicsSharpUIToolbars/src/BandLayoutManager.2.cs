@@ -139,7 +139,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			// This is here basically to improve speed when opening the context menu.
 			this.toolbarManager.SuspendLayout();
 
-			BuildToolMenu();
+			if (null == BuildToolMenu())
+			{
+				this.toolbarManager.ResumeLayout(false);
+				return;
+			}
 
 		    // A declined show runs the close handler directly, as in ShowBandsMenu.
 		    if ((this.toolbarManager.RaiseCustomizeMenuShow(this.popupMenu)))
