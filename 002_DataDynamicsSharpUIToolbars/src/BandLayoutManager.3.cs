@@ -105,9 +105,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						subMenu.Tools.Add(tlRest);
 					}
 
-					// CopyToolImages reads the band from this Tag and copies images by index.
-					// Submenu tool i must stay the band's tool i, so Reset has to come after the
-					// tool entries.
+					// CopyToolImages reads the band from this Tag and copies each image from the
+					// tool held in the entry's Tag, so Reset, tagged with its band, is skipped.
 					subMenu.Tag = bndCaller;
 					subMenu.FullMenu = true;
 
@@ -750,7 +749,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Gives menu tool i a copy of band tool i's image. The tool's own image takes precedence
+		/// Gives each menu tool a copy of the image of the tool in its Tag. The tool's own image takes precedence
 		/// over its command's, and neither leaves no image.
 		/// </summary>
 		internal void CopyToolImages(object sender,
@@ -764,13 +763,17 @@ namespace DataDynamics.SharpUI.Toolbars
 					Band curBand = (Band)curMenu.Tag;
 					if (curBand != null)
 					{
-						int nCtrlsCount = curBand.Tools.Count;
+						int nCtrlsCount = curMenu.Tools.Count;
 						Bitmap bmTmp = null;
 						for (int refCtrlInd = 0;
 							refCtrlInd < nCtrlsCount;
 							refCtrlInd++)
 						{
-							Tool curTool = curBand.Tools[refCtrlInd];
+							Tool curTool = curMenu.Tools[refCtrlInd].Tag as Tool;
+							if (curTool == null)
+							{
+								continue;
+							}
 							if (curTool.Image != null)
 							{
 								bmTmp = curTool.Image as Bitmap;
@@ -791,7 +794,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						if (bmTmp != null)
 						{
-							bmTmp.Dispose();
+							bmTmp = null;
 						}
 					}
 				}
@@ -871,6 +874,10 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			HasVisibleToolWindow = false;
 
+			if (currentMdiForm == null)
+			{
+				toolbarManager.ResumeLayout(false);
+			}
 			if (currentMdiForm != null)
 			{
 				Form firstWindowShowing = null;
