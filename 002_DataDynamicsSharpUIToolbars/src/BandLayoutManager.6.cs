@@ -198,7 +198,7 @@ namespace DataDynamics.SharpUI.Toolbars
 												BeginDropdown(DropdownTool, null);
 												activeTool = null;
 												band.State = PaneContentKind.MoreToolsDropped;
-												BeginToolOpen(null, band.MoreToolsArea);
+												BeginToolOpen(null, ctrl.RectangleToScreen(band.MoreToolsArea));
 												menuState = ToolbarDisplayMode.FullMenu;
 												return bStateChanged;
 											}
