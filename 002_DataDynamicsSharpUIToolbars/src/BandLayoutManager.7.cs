@@ -792,7 +792,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							baTarget.Tools.Add(ctNew);
 						
 						NotifyBandChanged(baTarget);
-						toolbarManager.RecordToolMove(tlD.Name, baTarget.Name, baTarget.Tools.IndexOf(tlD), ToolbarFeature.Move);
+						toolbarManager.RecordToolMove(tlD.Name, baTarget.Name, baTarget.Tools.IndexOf(ctNew), ToolbarFeature.Move);
 					}
 					else
 					{
@@ -915,6 +915,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				toolbarManager.RecordToolMove(abd.Tool.Name, "", -1, ToolbarFeature.Move);
 				abd.Tool.ParentBand.Refresh();
 			}
+			else
+				toolbarManager.ResumeLayout(false);
 		}
 
 		private Tool CreateToolInstance(Tool tool, Band band, string strType, string name)
