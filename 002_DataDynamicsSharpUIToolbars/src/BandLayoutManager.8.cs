@@ -35,7 +35,7 @@ namespace DataDynamics.SharpUI.Toolbars
             ResetSelection();
           else
           {
-            if (activeTool.State != ToolState.Normal)
+            if (activeTool != null && activeTool.State != ToolState.Normal)
               activeTool.State = ToolState.Normal;
           }
         }
@@ -591,7 +591,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
         if (mouseMoved && dock != null)
         {
-          if (b != null)
+          if (b is DockableBand)
             dock.Invalidate (((DockableBand)b).BandArea);
           else
             dock.Invalidate ();
@@ -839,7 +839,7 @@ namespace DataDynamics.SharpUI.Toolbars
               if (TempRowIndex == -1)
                 TempRowIndex = 0;
 
-              DockableBand orgBand = activeBand as DockableBand;
+              DockableBand orgBand = draggedBand as DockableBand;
               dock.AddBandToRow (orgBand, TempRowIndex, TempDockFromTopOrRight);
             }
           }
