@@ -547,8 +547,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (this.toolbarManager != null)
 			{
-				foreach (Form form in this.toolbarManager.OwnedPopupForms)
+				for (int i = this.toolbarManager.OwnedPopupForms.Count - 1; i >= 0; i--)
 				{
+					Form form = this.toolbarManager.OwnedPopupForms[i] as Form;
 					if (form is FloatingWindow)
 					{
 						FloatingWindow floatingForm = form as FloatingWindow;
