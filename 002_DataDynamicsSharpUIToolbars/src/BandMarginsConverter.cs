@@ -58,7 +58,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				BandMargins margins = (BandMargins) value;
 				// Nonzero margins are written as a four-int constructor call; all-zero margins
-				// take the parameterless branch below.
+				// take the branch below.
 				if (margins.Top != 0 || margins.Bottom != 0 || margins.Left != 0 || margins.Right != 0)
 				{
 					ConstructorInfo info = typeof(BandMargins).GetConstructor(new Type[]{typeof(int),typeof(int),typeof(int),typeof(int)});
@@ -67,11 +67,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				else
 				{
-					// Structs declare no parameterless constructor, so reflection returns null
-					// here and this branch falls through to the base converter.
-					ConstructorInfo info = typeof(BandMargins).GetConstructor(new Type[]{});
+					// Structs declare no parameterless constructor, so all-zero margins are
+					// written with the four-int constructor as well.
+					ConstructorInfo info = typeof(BandMargins).GetConstructor(new Type[]{typeof(int),typeof(int),typeof(int),typeof(int)});
 					if ( info != null )
-						return new InstanceDescriptor(info,new object[]{});
+						return new InstanceDescriptor(info,new object[]{0,0,0,0});
 				}
 			}
 
