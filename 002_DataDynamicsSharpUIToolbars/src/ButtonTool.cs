@@ -311,6 +311,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ImageIndex=-1;
 					}
                     NeedsCalcSize=true;
+                    NeedsImageReload=true;
                     NeedsInvalidate=true;
                     dirtyFlag=true;
                     Refresh();
@@ -328,6 +329,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			    else
 				    ImageIndex=ToolbarManager.ImageManager.ReplaceImage(bmp, ImageIndex);
                 NeedsCalcSize=true;
+                NeedsImageReload=true;
                 NeedsInvalidate=true;
                 dirtyFlag=true;
                 Refresh();
