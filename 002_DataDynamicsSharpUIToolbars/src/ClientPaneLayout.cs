@@ -328,7 +328,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// The recursion follows the pane's own LeftSplitId, which does not depend on
 					// i. The recursive call repeats the same lookup on each pass through the loop.
 					Pane pnSSS = Panes.FindPaneByIdentity(paneId);
-					if (pnSSS != null)
+					if (pnSSS != null && pnSSS.LeftSplitId != splitId)
 					{
 						if (IsPaneInSplit(pnSSS.LeftSplitId, paneId))
 						{
@@ -1791,7 +1791,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										pChild.DimensionAlreadyAdjusted)
 									{
 										remainder = slPaneRightSplit.Left +
-											(slPaneRightSplit.Width / 2);
+											(slPaneRightSplit.Width / 2) - offset;
 									}
 								}
 							}
@@ -3305,7 +3305,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									break;
 								case ToolItemKind.TopSticker:
 									{
-										hitValues.Add(Pane.HitTestValues.RelativeHTop);
+										hitValues.Add(Pane.HitTestValues.SplitHTop);
 										if (bPaneless)
 										{
 											pinArea = PinAreaTypes.Top;
