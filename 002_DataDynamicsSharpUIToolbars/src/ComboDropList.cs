@@ -477,7 +477,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				EditTool comboEditor = ((ComboDropList)this.Owner).Tool;
 
-				// Reads the selected item directly, so a SelectedIndex of -1 makes this throw.
+				// Reads the selected item directly, and reports no value while nothing is selected.
+				if (comboEditor.SelectedIndex < 0)
+					return null;
 				return comboEditor.Items[comboEditor.SelectedIndex].ToString();
 			}
 		}
