@@ -710,6 +710,8 @@ namespace DataDynamics.SharpUI.Toolbars
             Command newItem = new Command();
             newItem._enabled = this._enabled;
             newItem._isChecked = this._isChecked;
+            newItem._canToggle = this._canToggle;
+            newItem._autoTimeRepeat = this._autoTimeRepeat;
             newItem._helpContextId = this._helpContextId;
             newItem._priority = this._priority;
             newItem._toolName = this._toolName;																// Client Defined Command Name
