@@ -284,7 +284,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// coordinates of the manager's parent and of the control's parent, for the dock
 			// manager.
 			pt1 = HostedControl.PointToScreen(pt);
-			pt  = ParentBand.UiToolbarManager.Parent.PointToClient(pt);
+			pt  = ParentBand.UiToolbarManager.Parent.PointToClient(pt1);
 			ParentBand.UiToolbarManager.BandDockManager.ProcessHitTest(ParentBand, pt, HostedControl.Parent, HostedControl.Parent.PointToClient(pt1));
 		}
 
