@@ -42,10 +42,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Empty override; base disposal never runs from here.
+		/// Passes disposal on to the base text box.
 		/// </summary>
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 	}
 }
