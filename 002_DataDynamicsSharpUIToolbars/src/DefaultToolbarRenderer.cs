@@ -917,6 +917,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		public void DrawEzMdiButtonArea(Graphics g, Pane pane, Rectangle area)
 		{
+			if(pane.PaneManager.HostControl.ClientSize.IsEmpty)
+				return;
 			LinearGradientBrush background = new LinearGradientBrush(pane.PaneManager.HostControl.ClientRectangle, colors.TitleEdgeColor, colors.HoverBackColor, LinearGradientMode.Horizontal);
 
 			// With right-side MDI tabs, 2 pixels are left unpainted at the left of the button
@@ -933,6 +935,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// The gradient spans the manager's parent client area, so every channel strip shows a
 			// slice of one shared shade.
+			if(toolbarManager.Parent.ClientSize.IsEmpty)
+				return;
 			LinearGradientBrush background = new LinearGradientBrush(toolbarManager.Parent.ClientRectangle, colors.TitleEdgeColor, colors.HoverBackColor, LinearGradientMode.Horizontal);
 
 			if(channel.Name.StartsWith(Channel.RightChannelName))
