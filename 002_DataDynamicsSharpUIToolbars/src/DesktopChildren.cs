@@ -38,6 +38,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		[DllImport("User32.dll")]
 		internal static extern int GetWindowText(IntPtr hWnd,[MarshalAs(UnmanagedType.LPTStr)]string text , int length);
 		[System.Security.SuppressUnmanagedCodeSecurity]
+		[DllImport("User32.dll", CharSet = CharSet.Auto)]
+		private static extern int GetWindowText(IntPtr hWnd, System.Text.StringBuilder text, int length);
+		[System.Security.SuppressUnmanagedCodeSecurity]
 		[DllImport("User32.dll")]
 		internal static extern int GetWindowLong(IntPtr hWnd,GetWindowLongOptions option);
 		[System.Security.SuppressUnmanagedCodeSecurity]
@@ -52,11 +55,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			get
 			{
-				// The buffer is 128 characters, so longer titles are cut off; Trim drops the
-				// unused padding.
-				string name = new string(' ',128);
+				// The buffer is 128 characters, so longer titles are cut off; Trim drops
+				// surrounding whitespace.
+				System.Text.StringBuilder name = new System.Text.StringBuilder(128);
 				GetWindowText(_handle, name, 128);
-				return name.Trim();
+				return name.ToString().Trim();
 			}
 		}
 		public int Style
