@@ -2846,7 +2846,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (++newPos >= Tools.Count)
 					{
-						newPos = 0;
+						newPos = (curPos == -1) ? -1 : 0;
 						ldDidWrap = !(lbNoWrap);
 					}
 				}
@@ -3325,12 +3325,16 @@ namespace DataDynamics.SharpUI.Toolbars
 				get
 				{
 					// moreToolsArea is in dock coordinates, so it is mapped to the screen through
-					// the dock of the current area. This fails for a floating band, which has no
-					// dock.
+					// the dock of the current area. A floating band has no dock and reports empty
+					// bounds.
 					Rectangle r = moBand.moreToolsArea;
 					Dock dock = moBand.UiToolbarManager.BandDockManager.GetDock(
 						moBand.DockingArea);
 
+					if (dock == null)
+					{
+						return Rectangle.Empty;
+					}
 					r = dock.RectangleToScreen(r);
 					return r;
 				}
