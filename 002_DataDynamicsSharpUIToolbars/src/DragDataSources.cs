@@ -311,7 +311,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			// A same-size image overwrites the slot in place and keeps the id; any other size goes
 			// through release and add, which can return a new id.
-			if (image.Size.Equals(index.ImageSize))
+			if (image != null && image.Size.Equals(index.ImageSize))
 			{
 				//if the button with this id has the same image size as previous one
 				imageList = (ImageList)m_ImageLists[index.ListIndex];
