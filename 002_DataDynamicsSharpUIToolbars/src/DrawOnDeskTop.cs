@@ -18,6 +18,10 @@ namespace DataDynamics.SharpUI.Toolbars
 	{
 		private Graphics _graphics = null;
 		private Brush _brush = null;
+		private IntPtr _hdc = IntPtr.Zero;
+		[System.Security.SuppressUnmanagedCodeSecurity]
+		[DllImport("User32.dll")]
+		internal static extern int ReleaseDC( IntPtr hwnd, IntPtr hdc );
 		[System.Security.SuppressUnmanagedCodeSecurity]
 		[DllImport("User32.dll")]
 		internal static extern IntPtr GetDCEx( IntPtr hwnd, IntPtr rgn, int flags );
@@ -30,6 +34,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// while window updates are locked.
 			int options = 0x403; //Window, Cache and Lock Window Update
 			IntPtr handle = GetDCEx( GetDesktopWindow(), IntPtr.Zero, options );
+			_hdc = handle;
 			_graphics = Graphics.FromHdc( handle );
 		}
 		public void Draw(Rectangle rc,Color color)
@@ -63,6 +68,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				_graphics.Dispose();
 			if ( _brush!=null )
 				_brush.Dispose();
+			if ( _hdc!=IntPtr.Zero )
+			{
+				ReleaseDC( GetDesktopWindow(), _hdc );
+				_hdc = IntPtr.Zero;
+			}
 		}
 		#endregion
 	}
