@@ -91,6 +91,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			graphic = Graphics.FromImage(metaFile);
 			graphic.DrawImageUnscaled(img, 0, 0);
 			graphic.Dispose();
+			metaFile.Dispose();
+			memoryStream.Seek(0L, 0);
 			return memoryStream;
 		}
 
@@ -1231,9 +1233,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					XmlCDataSection xmlCDataSection = item as XmlCDataSection;
 					if (xmlCDataSection != null)
 					{
-						// Characters outside ASCII become '?' in this step, before the bytes are
-						// decoded as UTF-8.
-						byte[] numArray = Encoding.ASCII.GetBytes(xmlCDataSection.Data);
+						// The text is encoded as UTF-8 in this step, so characters outside ASCII
+						// survive when the bytes are decoded as UTF-8.
+						byte[] numArray = Encoding.UTF8.GetBytes(xmlCDataSection.Data);
 						str = new string(Encoding.UTF8.GetChars(numArray));
 					}
 				}
