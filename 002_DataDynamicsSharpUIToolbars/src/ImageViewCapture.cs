@@ -318,6 +318,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						brush = new SolidBrush(value.GetPixel(i, j));
 						m_graphicsZoom.FillRectangle(brush, 
 							i * 7 + i + 1, j * 7 + j + 1, 7, 7);
+						brush.Dispose();
 					}
 				}
 
