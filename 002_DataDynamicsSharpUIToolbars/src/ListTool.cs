@@ -535,7 +535,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			this.dropdownTool.CaptionStyle = this.CaptionStyle;
 			
-			this.dropdownTool.Command.Enabled = true;
+			if(this.dropdownTool.Command != this.Command)
+				this.dropdownTool.Command.Enabled = true;
 
 			this.dropdownTool.NeedsCalcSize = true;
 
@@ -570,7 +571,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			this.dropdownTool.SubBand = this.SubBand;
-			this.dropdownTool.Command.Enabled = true;
+			if(this.dropdownTool.Command != this.Command)
+				this.dropdownTool.Command.Enabled = true;
 
 			// SetTools hands this tool collection to the sub band, so each tool must be
 			// re-parented to the sub band and sized again.
@@ -845,7 +847,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(null == this.dropdownTool)
 							AlignToDisplayStyle();
 						
-						this.dropdownTool.Command.Enabled = true;
+						if(this.dropdownTool.Command != this.Command)
+							this.dropdownTool.Command.Enabled = true;
 						this.dropdownTool.InvokeSetPopupWidth(graphics, width);
 						
 
@@ -919,7 +922,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(null == this.dropdownTool)
 							AlignToDisplayStyle();
 						
-						this.dropdownTool.Command.Enabled = true;
+						if(this.dropdownTool.Command != this.Command)
+							this.dropdownTool.Command.Enabled = true;
 						width = this.dropdownTool.InvokeGetTextWidth(graphics);
 						break;
 				}
@@ -998,7 +1002,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(null == this.dropdownTool)
 							AlignToDisplayStyle();
 						
-						this.dropdownTool.Command.Enabled = true;
+						if(this.dropdownTool.Command != this.Command)
+							this.dropdownTool.Command.Enabled = true;
 						this.dropdownTool.Draw(theGraphics, point);
 						break;
 				}
@@ -1080,7 +1085,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(null == this.dropdownTool)
 							AlignToDisplayStyle();
 						
-						this.dropdownTool.Command.Enabled = true;
+						if(this.dropdownTool.Command != this.Command)
+							this.dropdownTool.Command.Enabled = true;
 						htvResults = this.dropdownTool.InvokeHitTest(pt);
 						break;
 				}
@@ -1159,7 +1165,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(null == this.dropdownTool)
 							AlignToDisplayStyle();
 						
-						this.dropdownTool.Command.Enabled = true;
+						if(this.dropdownTool.Command != this.Command)
+							this.dropdownTool.Command.Enabled = true;
 						this.dropdownTool.InvokeSetLocation(pt);
 						borderAreaRect = this.dropdownTool.BorderArea;
 						textAreaRect   = this.dropdownTool.TextArea;
@@ -1269,8 +1276,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			}
 			
-			// The command's items are numbered and placed from index 0 again, so their indexes
-			// overlap those of listItems when both collections hold entries.
+			// The command's items are numbered from 1 again and placed after the items of
+			// listItems.
 			if(null != ListCommandItems)
 			{
 				cnt = ListCommandItems.Count;
@@ -1291,7 +1298,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 						lTool.Command.Image = item.Image;
 
-						if(i == index)
+						if(listItems.Count + i == index)
 						{
 							if(this.showItemNumbers)
 								lTool.Text = (1+i) + ". " + item.Text;
@@ -1331,11 +1338,11 @@ namespace DataDynamics.SharpUI.Toolbars
 						tool.Text = (1+i) + ". " + item.Text;
 
 					index = this.toolItems.IndexOf(tool);
-					if(index != i)
+					if(index != listItems.Count + i)
 					{
 						if(index != -1)
 							toolItems.Remove(tool);
-						toolItems.Insert(i,tool);
+						toolItems.Insert(listItems.Count + i,tool);
 					}
 				}
 			}
