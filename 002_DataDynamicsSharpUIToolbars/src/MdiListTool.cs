@@ -104,14 +104,43 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		protected override void CleanUp()
 		{
+			if (ownerMdiForm != null)
+			{
+				ownerMdiForm.Closed -= new EventHandler(this.OwnerMdiForm_Closed);
+				ownerMdiForm.Closing -= new System.ComponentModel.CancelEventHandler(this.OwnerMdiForm_Closing);
+				ownerMdiForm.MdiChildActivate -= new EventHandler(ToolbarManager_EzMdiChildActivate);
+			}
+			this.Click -= new EventHandler(this.OnItemClicked);
+			if ((ownerBand != null) && (ownerBand.UiToolbarManager != null) && ownerBand.UiToolbarManager.EzMdiContainer)
+			{
+				ownerBand.UiToolbarManager.EzMdiChildActivate -= new EventHandler(ToolbarManager_EzMdiChildActivate);
+				PaneCollection panes = ownerBand.UiToolbarManager.Panes;
+				Pane mdiPane = (panes.PaneCount > 0) ? panes[0] : null;
+				if (mdiPane != null)
+				{
+					for (int i = 0 ; i < mdiPane.Controls.Count ; i++)
+					{
+						TabbedPane tp = mdiPane.Controls[i] as TabbedPane;
+						if (tp != null)
+							tp.SelectedIndexChanged -= new ToolbarManagerEventHandler(ToolbarManager_EzMdiActivate);
+					}
+				}
+			}
 			ownerMdiForm = null;
 			if (windowHandleListItemMap != null)
 			{
+				foreach (IntPtr h in windowHandleListItemMap.Keys)
+				{
+					Form f = Control.FromHandle(h) as Form;
+					if (f != null)
+						UnhookChild(f);
+				}
 				windowHandleListItemMap.Clear();
 				windowHandleListItemMap = null;
 			}
 			if (ezActiveMdiChild != null)
 			{
+				UnhookChild(ezActiveMdiChild);
 				ezActiveMdiChild = null;
 			}
 			mdiActiveChild = System.IntPtr.Zero;
@@ -121,6 +150,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			
 			base.CleanUp ();
+		}
+
+		/// <summary>
+		/// Detaches this tool's handlers from a child form.
+		/// </summary>
+		private void UnhookChild(Form f)
+		{
+			f.TextChanged -= new EventHandler(mdiChild_TextChanged);
+			f.Closing -= new System.ComponentModel.CancelEventHandler(this.EzChild_Closing);
+			f.Closed -= new EventHandler(this.EzChild_Closed);
+			f.Disposed -= new EventHandler(this.childWindow_Disposed);
 		}
 
         /// <summary>
@@ -210,7 +250,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			else
 			{
 				// Mdi Window
-				ownerMdiForm.MdiChildActivate += new EventHandler(new EventHandler(ToolbarManager_EzMdiChildActivate));
+				ownerMdiForm.MdiChildActivate += new EventHandler(ToolbarManager_EzMdiChildActivate);
 			}
             
 			// Add OwnerFOrm handler.
@@ -364,6 +404,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (changingList && ezActiveMdiChild != null)
 			{
 				ezActiveMdiChild.Closing -= new System.ComponentModel.CancelEventHandler(this.EzChild_Closing);
+				ezActiveMdiChild.Closed -= new EventHandler(this.EzChild_Closed);
 				ezActiveMdiChild.TextChanged -= new EventHandler(mdiChild_TextChanged);
 				ezActiveMdiChild.Disposed -= new EventHandler(this.childWindow_Disposed);
 				ezActiveMdiChild = null;
@@ -391,12 +432,20 @@ namespace DataDynamics.SharpUI.Toolbars
 			ownerBand.UiToolbarManager.SuspendLayout();
 			// The handle and list item are captured now, while the form still has its handle; by
 			// Disposed the handle may no longer be valid for the lookup.
-			changingList = true;
 			ezActiveMdiChild = (Form)sender;
 			activeListItem = windowHandleListItemMap[ezActiveMdiChild.Handle] as ListItem;
 			mdiActiveChild = ezActiveMdiChild.Handle;
 			// Resume
 			ownerBand.UiToolbarManager.ResumeLayout(false);
+		}
+
+		/// <summary>
+		/// Event handler for when a child form has closed.
+		/// </summary>
+		private void EzChild_Closed(object sender, EventArgs e)
+		{
+			// The close can no longer be cancelled, so refreshes are held until Disposed.
+			changingList = true;
 		}
 		#endregion
 
@@ -578,6 +627,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					int activeFormIdx = -1;
 					if (wm != null && wm.Tag!=null)
 					{
+						if (((Tool)wm.Tag).Command == null)
+						{
+							((Tool)wm.Tag).Command = new Command();
+						}
 						((Tool)wm.Tag).Command.Checked = true;
 						activeFormIdx = this.toolItems.IndexOf((Tool)wm.Tag);
 						if (!ownerBand.NeedsInvalidate)
@@ -664,6 +717,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									ListItem cw = new ListItem(wTemp.Text, imgTemp);
 									wTemp.TextChanged += new EventHandler(mdiChild_TextChanged);
 									wTemp.Closing +=new System.ComponentModel.CancelEventHandler(this.EzChild_Closing);
+									wTemp.Closed +=new EventHandler(this.EzChild_Closed);
 									wTemp.Disposed +=new EventHandler(childWindow_Disposed);
 									windowHandleListItemMap.Add(wTemp.Handle, cw);
 									ownerBand.UiToolbarManager.SuspendLayout();
@@ -706,6 +760,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									ListItem cw = new ListItem(wTemp.Text, imgTemp);
 									wTemp.TextChanged +=new EventHandler(mdiChild_TextChanged);
 									wTemp.Closing +=new System.ComponentModel.CancelEventHandler(this.EzChild_Closing);
+									wTemp.Closed +=new EventHandler(this.EzChild_Closed);
 									wTemp.Disposed +=new EventHandler(childWindow_Disposed);
 									windowHandleListItemMap.Add(wTemp.Handle, cw);
 									ownerBand.UiToolbarManager.SuspendLayout();
