@@ -17,9 +17,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal const int WmPaint = 0xF;
 		internal const int WmEraseBackground = 0x14;
 		internal const int WmActivateApp = 0x1C;
-		internal const int WmGetFont = 0x1F;
 		internal const int WmSetCursor = 0x20;
 		internal const int WmMouseActivate = 0x21;
+		internal const int WmGetFont = 0x31;
 		internal const int WmWindowPosChanging = 0x46;
 		internal const int WmWindowPosChanged = 0x47;
 		internal const int WmContextMenu = 0x7B;
@@ -28,10 +28,10 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal const int WmNcActivate = 0x86;
 		internal const int WmNcMouseMove = 0xA0;
 		internal const int WmNcLButtonDown = 0xA1;
-		internal const int WmNcRButtonDown = 0xA2;
-		internal const int WmNcMButtonDown = 0xA3;
-		internal const int WmNcLButtonUp = 0xA4;
+		internal const int WmNcLButtonUp = 0xA2;
+		internal const int WmNcRButtonDown = 0xA4;
 		internal const int WmNcRButtonUp = 0xA5;
+		internal const int WmNcMButtonDown = 0xA7;
 		internal const int WmKeyDown = 0x100;
 		internal const int WmKeyUp = 0x101;
 		internal const int WmChar = 0x102;
@@ -48,19 +48,19 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal const int WmLButtonDoubleClick = 0x203;
 		internal const int WmRButtonDown = 0x204;
 		internal const int WmRButtonUp = 0x205;
-		internal const int WmRButtonDoubleClick = 0x207;
-		internal const int WmMButtonDown = 0x210;
-		internal const int WmMButtonDoubleClick = 0x215;
-		internal const int WmMButtonUp = 0x216;
-		internal const int WmXButtonDown = 0x220;
-		internal const int WmXButtonUp = 0x221;
-		internal const int WmXButtonDoubleClick = 0x222;
-		internal const int WmMouseHover = 0x230;
-		internal const int WmMouseLeave = 0x234;
-		internal const int WmEnterMenuLoop = 0x2A1;
-		internal const int WmExitMenuLoop = 0x2A3;
-		internal const int WmPrintClient = 0x317;
-		internal const int WmPrint = 0x318;
+		internal const int WmRButtonDoubleClick = 0x206;
+		internal const int WmMButtonDown = 0x207;
+		internal const int WmMButtonUp = 0x208;
+		internal const int WmMButtonDoubleClick = 0x209;
+		internal const int WmXButtonDown = 0x20B;
+		internal const int WmXButtonUp = 0x20C;
+		internal const int WmXButtonDoubleClick = 0x20D;
+		internal const int WmEnterMenuLoop = 0x211;
+		internal const int WmExitMenuLoop = 0x212;
+		internal const int WmMouseHover = 0x2A1;
+		internal const int WmMouseLeave = 0x2A3;
+		internal const int WmPrint = 0x317;
+		internal const int WmPrintClient = 0x318;
 
 		/// <summary>
 		/// Bit masks named by the bit they set; for example Bit18 is 0x40000, which is 1 shifted
