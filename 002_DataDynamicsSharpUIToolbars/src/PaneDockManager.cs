@@ -551,6 +551,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(hostControl == null || !toolbarManager.AutoRedraw) return;
 			hostNotWired = false;
 			hostControl.KeyDown += new KeyEventHandler(OnHostKeyDown);
+			paneLayout = toolbarManager.Panes.Container;
 			if(hostControl != null && (hostControl is Form))
 			{
 				Form form = (hostControl as Form);
@@ -1921,6 +1922,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				panes = new Pane[nCount];
 				objTmpPanes.CopyTo(panes,0);
+				nCountPanes = nCount;
 			}
 			else if(nCountPanes < nCountLocations)
 			{
@@ -2089,7 +2091,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(sngTop == -1)
 							sngTop = rlItemEx.Bounds.Bottom - 2;
 						else if(sngTop > rlItemEx.Bounds.Bottom)
-							sngTop = rlItemEx.Bounds.Bottom + 2;
+							sngTop = rlItemEx.Bounds.Bottom - 2;
 
 						if(!balready)
 						{
@@ -5250,10 +5252,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if(bLeftButton && splitterTracking)
 			{
+				pane.Capture = false;
+				splitterTracking = false;
 				if(toolbarManager.ToolWindowOptions.EnableSplitterTracker)
 				{
-					pane.Capture = false;
-					splitterTracking = false;
 					ClearDragPreview(true);
 					clearFrame = Rectangle.Empty;
 					dragFrame = Rectangle.Empty;
