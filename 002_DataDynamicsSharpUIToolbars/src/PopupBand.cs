@@ -543,6 +543,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						tc = 0;
 						hit = !allowWrapping;
+						if (index == -1)
+							break;
 					}
 				}
 				else
@@ -620,6 +622,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						tc = Tools.Count-1;
 						hit = !allowWrapping;
+						if (index == Tools.Count)
+							break;
 					}
 				}
 				else
