@@ -273,7 +273,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					this.UiToolbarManager.Bands.Add(band);
 				}
 				// Now add all of the subcommands.
-				int iCnt = this.commands.Count;
+				int iCnt = this.Commands.Count;
 				for (int i = 0 ; i< iCnt ; i++ )
 				{
 					Tool t = commands[i].Create();
