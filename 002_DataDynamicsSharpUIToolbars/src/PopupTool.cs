@@ -463,6 +463,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				textAreaRect=caption;
 			}
 			
+			ButtonSize=buttonSize;
 			System.Drawing.Rectangle measure=ShortcutRect;
 			
 			measure.Size=System.Drawing.Size.Empty;
@@ -528,10 +529,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				rImage.Width=rectangle2.Height-2*borderDouble;
 				rImage.Height=rectangle2.Height-2*borderDouble;
 			}
-			rImage=arrowRect;
-			rImage.Width=4;
-			rImage.Height=8;
-			arrowRect=rImage;
+			System.Drawing.Rectangle rArrow=arrowRect;
+			rArrow.Width=4;
+			rArrow.Height=8;
+			arrowRect=rArrow;
 
 			ImageAreaRect=rectangle2;
 			ImageBorderRect=rectangle2;
@@ -1041,7 +1042,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 					// A checked tool with no image of its own or from its command shows a check
 					// box instead of an image.
-					if (Image==null && Command.Image==null)
+					if (Image==null && (Command==null || Command.Image==null))
 					{
 						DrawCheckBackground(theGraphics,imageAreaRect,bar.ToolbarStyle);
 					}
