@@ -452,7 +452,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				tool = this.Tools[i];
 
-				if( tool != null && tool.Visible )
+				if( tool != null && tool.Visible && tool.InternalVisibleTool )
 				{
 					// At a row change, a group start draws a horizontal separator; inside a row it
 					// draws a vertical one.
@@ -470,8 +470,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						ToolRenderer.DrawTool(g, tool, this.toolbarManager, true);
 					} // end of else
 
-					// Every visible tool is marked shown here, which undoes priority hiding done
-					// in SetLocations.
+					// Only tools left shown by the priority hiding in SetLocations are drawn
+					// here.
 					tool.InternalVisibleTool = true;
 					// draw the tool
 					tool.Draw(g, tool.Location);
