@@ -129,6 +129,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		public StaticTool(StaticTool staticTool, Band band, string name)
 			: base(staticTool, band, name)
 		{
+			this.image = staticTool.image;
+			this.staticType = staticTool.staticType;
+			this.autoSizeType = staticTool.autoSizeType;
+			this.borderStyle = staticTool.borderStyle;
+			this.cachedSize = staticTool.cachedSize;
 		}
 
 		public override Tool Clone()
