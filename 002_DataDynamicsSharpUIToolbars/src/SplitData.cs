@@ -30,15 +30,15 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Passing -1 draws the next id from a counter shared by all splits. Passing a larger
-		/// explicit id moves the counter past it so later automatic ids do not repeat it. Ids 0 to
+		/// Passing -1 draws the next id from a counter shared by all splits. Passing an explicit
+		/// id at or above the counter moves the counter past it so later automatic ids do not repeat it. Ids 0 to
 		/// 3 are the four fixed client-edge splits and are never moved by Resize.
 		/// </summary>
 		public SplitData(int iID, ToolRowMode orientation, Rectangle rcArea)
 		{
 			if(iID == -1)
 				iID = nextId++;
-			else if(iID > nextId)
+			else if(iID >= nextId)
 				nextId = iID + 1;
 
 			id = iID;
