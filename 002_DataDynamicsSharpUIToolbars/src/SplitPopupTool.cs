@@ -694,12 +694,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				temp4.Width = temp5.Height - 2 * popupToolImageSelectedBorder;
 				temp4.Height = temp5.Height - 2 * popupToolImageSelectedBorder;
 			}
-			// temp4 is reassigned to the triangle, so the imageAreaRect set at the end has the
-			// triangle's X and Y and a 4x8 size. The image size worked out above is not used.
-			temp4 = this._dropDownTriangle;
-			temp4.Width = 4;
-			temp4.Height = 8;
-			this._dropDownTriangle = temp4;
+			// The triangle gets a fixed 4x8 size; the image size worked out above is kept in temp4.
+			Rectangle triangleFrame = this._dropDownTriangle;
+			triangleFrame.Width = 4;
+			triangleFrame.Height = 8;
+			this._dropDownTriangle = triangleFrame;
 			// ImageAreaRect (property) and imageAreaRect (field) are separate values here: the
 			// property gets the border frame.
 			this.ImageAreaRect = temp5;
