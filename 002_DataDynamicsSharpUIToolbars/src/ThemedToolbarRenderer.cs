@@ -656,7 +656,7 @@ namespace DataDynamics.SharpUI.Toolbars
             xpThemes.DrawTab(
                     pane.Handle,
                     TabGraphics,
-                    area,
+                    new Rectangle(0, 0, area.Width, area.Height),
                     NativeMethods.TabPart.TABP_PANE,
                     NativeMethods.TabState.TST_NORMAL);
             area.Inflate(-1, -1);
