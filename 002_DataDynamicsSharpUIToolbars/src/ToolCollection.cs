@@ -242,14 +242,16 @@ namespace DataDynamics.SharpUI.Toolbars
 						tool.Name = strBase;
 
 					tool.InternalBand = band;
+					this.InnerList.Add(tool);
 				}
 			}
 
 			try
 			{
-				// InnerList bypasses the CollectionBase hooks, so the whole range lands in one
-				// step.
-				this.InnerList.AddRange(tools);
+				// InnerList bypasses the CollectionBase hooks; a range joining the band was already
+				// added one by one above, so each name check saw the tools before it.
+				if (!setInternalBand)
+					this.InnerList.AddRange(tools);
 			}
 			catch (Exception exc)
 			{
