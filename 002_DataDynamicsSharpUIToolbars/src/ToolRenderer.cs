@@ -112,6 +112,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 							theGraphics.FillRectangle(new SolidBrush(SystemColors.ControlDark), rc);
 							pt.Y += 1;
 
+							rc.Location = pt;
 							theGraphics.FillRectangle(new SolidBrush(SystemColors.ControlLightLight), rc);
 							return;
 						}
@@ -130,6 +131,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 						theGraphics.FillRectangle(new SolidBrush(SystemColors.ControlDark), rc);
 						pt.Y += 1;
 
+						rc.Location = pt;
 						theGraphics.FillRectangle(new SolidBrush(SystemColors.ControlLightLight), rc);
 					}
 					else {
@@ -146,6 +148,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 						theGraphics.FillRectangle(new SolidBrush(SystemColors.ControlDark), rc);
 						pt.X += 1;
 
+						rc.Location = pt;
 						theGraphics.FillRectangle(Brushes.White, rc);
 					}
 					break;
