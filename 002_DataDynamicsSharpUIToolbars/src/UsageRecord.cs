@@ -49,9 +49,9 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		public override int GetHashCode()
 		{
-			// Throws when objectName or propertyName is null. OwnerBarProperty records never set
-			// objectName.
-			return ((this.objectName.GetHashCode() ^ this.propertyName.GetHashCode()) ^ this.recordType.GetHashCode());
+			// Throws when propertyName is null. OwnerBarProperty records never set objectName,
+			// so a null objectName hashes as 0.
+			return ((((this.objectName != null) ? this.objectName.GetHashCode() : 0) ^ this.propertyName.GetHashCode()) ^ this.recordType.GetHashCode());
 		}
 
 
