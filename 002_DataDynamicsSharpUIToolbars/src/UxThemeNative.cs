@@ -43,7 +43,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal static extern uint DrawThemeText(int hTheme, IntPtr hDC, int partId, int stateId, [MarshalAs(UnmanagedType.LPTStr)] string text, int charCount, uint textFlags, uint textFlags2, ref NativeRect rect);
 		[DllImport("uxtheme.dll")]
 		internal static extern uint DrawThemeParentBackground(IntPtr hWnd, IntPtr hDC, ref NativeRect rect);
-		[DllImport("uxtheme.dll")]
+		[DllImport("uxtheme.dll", CharSet = CharSet.Unicode)]
 		internal static extern void SetWindowTheme(IntPtr hWnd, string subAppName, string subIdList);
 
 	}
