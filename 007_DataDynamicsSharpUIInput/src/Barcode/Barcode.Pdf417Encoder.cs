@@ -369,7 +369,10 @@ namespace Barcode {
 						num = BigNumber.AddLong(BigNumber.MultiplyLong(num, 0x100), ByteData[posSymbol + pos]);
 						pos++;
 					}
-					posCode += AppendBase900(num, posCode);
+					Int32 n = AppendBase900(num, posCode);
+					Array.Copy(codewords, posCode, codewords, posCode + 5 - n, n);
+					Array.Clear(codewords, posCode, 5 - n);
+					posCode += 5;
 				}
 				for (; pos < len; pos++)
 				{
