@@ -25,19 +25,21 @@ namespace Barcode
 		}
 
 		/// <summary>
-		/// The text passed here goes to the base class only; Message is overridden to return
-		/// ErrorMessage, which stays null.
+		/// The text passed here goes to the base class and to ErrorMessage, which the overridden
+		/// Message returns.
 		/// </summary>
 		public BarcodeException(string message) : base(message)
 		{
+			this.ErrorMessage = message;
 		}
 
 		/// <summary>
-		/// Both arguments are dropped: neither the message nor the inner exception is passed on to
-		/// the base class.
+		/// Both the message and the inner exception are passed on to the base class, and the
+		/// message is kept in ErrorMessage.
 		/// </summary>
-		public BarcodeException(string message, Exception innerException)
+		public BarcodeException(string message, Exception innerException) : base(message, innerException)
 		{
+			this.ErrorMessage = message;
 		}
 
 		protected BarcodeException(SerializationInfo info, StreamingContext context)
