@@ -106,6 +106,7 @@ namespace Barcode
 			set
 			{
 				Value = value;
+				Converted = false;
 				// Throws if null is assigned, because GetType is called on the value.
 				if (Value.GetType() == typeof(byte[]))
 				{
@@ -247,12 +248,13 @@ namespace Barcode
 				upShape = DpiX == -1 ? 4000 : ConvertToDpi(4000,DpiX);	// 2次元シンボルの表示間隔
 			}
 			// The band is taken off SymbolSize before sizing and added back to ImageSize
-			// afterwards. Each call subtracts it again.
+			// afterwards. SymbolSize is restored once sizing is done.
 			SymbolSize.Height -= upShape;
 			EnsureConverted();			// 未変換なら、変換メソッドを呼び出して、バーコードデータを変換します。
 			// BaseSize does not include the text band, and ImageSize does.
 			ImageSize = BaseSize = OnAdjustSize();
 			ImageSize.Height += upShape;
+			SymbolSize.Height += upShape;
 
 			return ImageSize;
 		}
