@@ -78,10 +78,10 @@ namespace Base
 		/// <param name="broad">float which shows broad</param>
 		public ModuleSize(float narrow, float broad)
 		{
-			// The text follows the current culture, so a decimal separator written as a comma is
-			// read back by ConvertFrom as a second item.
-			this.Narrow		= narrow.ToString(System.Globalization.CultureInfo.CurrentCulture);
-			this.Broad		= broad.ToString(System.Globalization.CultureInfo.CurrentCulture);
+			// The text uses the invariant culture, so the decimal separator never collides with
+			// the comma that ConvertFrom splits on.
+			this.Narrow		= narrow.ToString(System.Globalization.CultureInfo.InvariantCulture);
+			this.Broad		= broad.ToString(System.Globalization.CultureInfo.InvariantCulture);
 		}
 
 		#endregion
@@ -254,8 +254,8 @@ namespace Base
 					char[] delimiter = {','};
 					string[] items = source.Split(delimiter);
 
-					// Parts are kept untrimmed, so "1, 2" stores " 2" as Broad with its leading
-					// space.
+					// The leading spaces of the broad part are dropped, so "1, 2" stores "2" as
+					// Broad.
 					ModuleSize uv = new ModuleSize("", "");
 					// EmptyValueText is treated as no value, so ToString output of an empty
 					// instance parses back to an empty instance.
@@ -267,7 +267,7 @@ namespace Base
 					else if(items.Length == 2)
 					{
 						uv.Narrow = items[0];
-						uv.Broad = items[1];
+						uv.Broad = items[1].TrimStart(' ');
 					}
 					return uv;
 				}
