@@ -1185,6 +1185,11 @@ namespace DataDynamics.SharpUI.Input
 			}
 			if (drawBorder)
 			{
+				if (style == null)
+				{
+					System.Windows.Forms.ControlPaint.DrawBorder(g, rc, borderColor, System.Windows.Forms.ButtonBorderStyle.Solid);
+					return rc;
+				}
 				DataDynamics.Shared.UiStyle borderStyle = style.Clone() as DataDynamics.Shared.UiStyle;
 				borderStyle.Border.Color = borderColor;
 				borderStyle.Border.Width = 1;
@@ -1233,7 +1238,18 @@ namespace DataDynamics.SharpUI.Input
 			System.Boolean drawBorder = (style == null) || (style.Border.Style != DataDynamics.Shared.BorderStyle.None);
 			if (drawBorder)
 			{
-				ButtonPainter.DrawBevelFromBorder(g, rc, System.Drawing.Color.Empty, borderColor, style);
+				if (style == null)
+				{
+					System.Drawing.Color lightLightColor = System.Windows.Forms.ControlPaint.LightLight(borderColor);
+					System.Drawing.Color shadowColor = System.Windows.Forms.ControlPaint.Light(System.Windows.Forms.ControlPaint.Dark(borderColor));
+					System.Drawing.Color darkDarkColor = System.Windows.Forms.ControlPaint.DarkDark(borderColor);
+					System.Windows.Forms.ControlPaint.DrawBorder(g, rc, darkDarkColor, 2, System.Windows.Forms.ButtonBorderStyle.Solid, darkDarkColor, 2, System.Windows.Forms.ButtonBorderStyle.Solid, borderColor, 2, System.Windows.Forms.ButtonBorderStyle.Solid, borderColor, 2, System.Windows.Forms.ButtonBorderStyle.Solid);
+					System.Windows.Forms.ControlPaint.DrawBorder(g, rc, shadowColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, shadowColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, lightLightColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, lightLightColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid);
+				}
+				else
+				{
+					ButtonPainter.DrawBevelFromBorder(g, rc, System.Drawing.Color.Empty, borderColor, style);
+				}
 				rc.Inflate(-2, -2);
 			}
 			if (style != null)
