@@ -50,6 +50,7 @@ namespace DataDynamics.SharpUI.Input {
 					Image img = new Bitmap(style.Image);
 					img.RotateFlip( RotateFlipType.Rotate270FlipNone);
 					ButtonPainter.DrawAlignedImage(g, img, style.ImageAlignment, rc);
+					img.Dispose();
 				}
 				else
 					ButtonPainter.DrawAlignedImage(g, style.Image, style.ImageAlignment, rc);
