@@ -57,6 +57,11 @@ namespace DataDynamics.SharpUI.Input
 		private EntryState m_internalEntryState = EntryState.Cleared;
 		private string m_currentOperation = "";
 		private string m_oldOperation = "";
+		/// <summary>
+		/// Set by a one-operand key: its result counts as the typed operand, but the next digit
+		/// starts a new entry instead of adding to it.
+		/// </summary>
+		private bool m_unaryResult = false;
 		private double m_memoryValue = 0.0;
 		private UiControlStyle m_backgroundStyle;
 
@@ -546,7 +551,7 @@ namespace DataDynamics.SharpUI.Input
 				{
 					// The first digit after an operator or clear replaces the display, and later
 					// digits append to it.
-					if (m_internalEntryState != EntryState.Typing)
+					if (m_internalEntryState != EntryState.Typing || m_unaryResult)
 					{
 						m_value = text;
 					}
@@ -555,15 +560,17 @@ namespace DataDynamics.SharpUI.Input
 						m_value = m_value + text;
 					}
 					m_internalEntryState = EntryState.Typing;
+					m_unaryResult = false;
 				}
 
 				else if (text == m_decimalSeparator)
 				{
 					string originalText = m_value;
-					if (m_internalEntryState != EntryState.Typing)
+					if (m_internalEntryState != EntryState.Typing || m_unaryResult)
 					{
-						m_value = m_decimalSeparator;
+						m_value = "0" + m_decimalSeparator;
 						m_internalEntryState = EntryState.Typing;
+						m_unaryResult = false;
 					}
 					else
 					{
@@ -592,8 +599,8 @@ namespace DataDynamics.SharpUI.Input
 			{
 				result = double.Parse(m_value, CultureInfo.CurrentCulture);
 				result = result * -1;
-				m_internalEntryState = EntryState.OperatorPending;
-				m_oldOperation = "";
+				m_internalEntryState = EntryState.Typing;
+				m_unaryResult = true;
 				m_value = result.ToString(CultureInfo.CurrentCulture);
 			}
 			
@@ -601,8 +608,8 @@ namespace DataDynamics.SharpUI.Input
 			{
 				result = double.Parse(m_value, CultureInfo.CurrentCulture);
 				result = Math.Sqrt(result);
-				m_internalEntryState = EntryState.OperatorPending;
-				m_oldOperation = "";
+				m_internalEntryState = EntryState.Typing;
+				m_unaryResult = true;
 				m_value = result.ToString(CultureInfo.CurrentCulture);
 			}
 
@@ -614,8 +621,8 @@ namespace DataDynamics.SharpUI.Input
 				{
 					result = 1.0/result;
 				}
-				m_internalEntryState = EntryState.OperatorPending;
-				m_oldOperation = "";
+				m_internalEntryState = EntryState.Typing;
+				m_unaryResult = true;
 				m_value = result.ToString(CultureInfo.CurrentCulture);
 			}
 
