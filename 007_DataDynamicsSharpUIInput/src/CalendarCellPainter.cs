@@ -212,8 +212,7 @@ namespace DataDynamics.SharpUI.Input
 		#endregion
 		#region Get styles for a cell
 		/// <summary>
-		/// Returns the cached entry for this special date index or builds one; new entries are
-		/// never added to ss, so they are rebuilt on every call.
+		/// Returns the cached entry for this special date index or builds one and adds it to ss.
 		/// </summary>
 		private CellStyleEntry SetRenderingIndex(UiSpecialDate sp, int index)
 		{
@@ -231,20 +230,23 @@ namespace DataDynamics.SharpUI.Input
 				// below, which falls back to the Normal style.
 				if( sp.StyleName.Length > 0 )
 				{
-					neu.style = this.calendarControl.DateStyles[sp.StyleName].ResolvedStyle;
-					neu.fontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(neu.style.FontData, NormalFont));
-					if( neu.style.ForeColor != Color.Empty )
-						neu.brush = new SolidBrush(neu.style.ForeColor);
+					UiStyle resolved = this.calendarControl.DateStyles[sp.StyleName].ResolvedStyle;
+					neu.style = this.calendarControl.DateStyles[sp.StyleName];
+					neu.fontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(resolved.FontData, NormalFont));
+					if( resolved.ForeColor != Color.Empty )
+						neu.brush = new SolidBrush(resolved.ForeColor);
+					resolved.Dispose();
 				}
 				else
 				{
-					neu.style= this.calendarControl.DateStyles["Special"].ResolvedStyle;
+					neu.style= this.calendarControl.DateStyles["Special"];
 				}
 			}
 			catch( NullReferenceException )
 			{
-				neu.style= this.calendarControl.DateStyles["Normal"].ResolvedStyle;
+				neu.style= this.calendarControl.DateStyles["Normal"];
 			}
+			ss.Add(neu);
 			return neu;
 		}
 
@@ -311,10 +313,7 @@ namespace DataDynamics.SharpUI.Input
 
 										dca.brush= (ssu.brush== null)? this.SpecialBrush: ssu.brush;
 										dca.font= (ssu.fontRef== null)? this.SpecialFont: ssu.fontRef.Font;
-										dca.style= ssu.style;
-										// The font object is read before release; the caller draws
-										// with it afterwards.
-										objectCache.ReleaseFont(ssu.fontRef);
+										dca.style= ssu.style.ResolvedStyle;
 										return dca;
 									}
 									break;
@@ -328,8 +327,7 @@ namespace DataDynamics.SharpUI.Input
 
 										dca.brush= (ssu.brush== null)? this.SpecialBrush: ssu.brush;
 										dca.font= (ssu.fontRef== null)? this.SpecialFont: ssu.fontRef.Font;
-										dca.style= ssu.style;
-										objectCache.ReleaseFont(ssu.fontRef);
+										dca.style= ssu.style.ResolvedStyle;
 										return dca;
 									}
 									break;
@@ -343,8 +341,7 @@ namespace DataDynamics.SharpUI.Input
 
 										dca.brush= (ssu.brush== null)? this.SpecialBrush: ssu.brush;
 										dca.font= (ssu.fontRef== null)? this.SpecialFont: ssu.fontRef.Font;
-										objectCache.ReleaseFont(ssu.fontRef);
-										dca.style= ssu.style;
+										dca.style= ssu.style.ResolvedStyle;
 										return dca;
 									}
 									break;
