@@ -370,6 +370,7 @@ namespace DataDynamics.SharpUI.Input
 		private void btnCancel_Click(object sender, EventArgs e)
 		{
 			this.SelectedColor = Color.Empty;
+			this._newColor = Color.Empty;
 		}
 	}
 }
