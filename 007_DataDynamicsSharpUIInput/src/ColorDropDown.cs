@@ -339,6 +339,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				case Keys.Tab:
 				case Keys.Control | Keys.Tab:
+                    if(this.mTabView == null) break;
                     // Tab indices are compared against Count and offset by one, as in
                     // OnTabChanged, which reads tab Index as one-based; the Tabs indexer takes the
                     // same value as the next tab.
@@ -352,6 +353,7 @@ namespace DataDynamics.SharpUI.Input
                     return true;
 
 				case Keys.Shift | Keys.Tab:
+                    if(this.mTabView == null) break;
                     // Reverse step: index 1 wraps to the last tab, otherwise Index - 2 selects the
                     // previous one under one-based indexing.
                     if(this.mTabView.SelectedTab.Index ==1)
