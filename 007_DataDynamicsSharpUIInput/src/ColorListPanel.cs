@@ -62,6 +62,7 @@ namespace DataDynamics.SharpUI.Input
                     tcolor = Color.FromName(i.ToString());
                     if (specifiedColor == tcolor) 
                     {
+                        this.mItemList.SelectedItem = (UiListItem)i;
                         return;
                     }
                 }
@@ -197,7 +198,7 @@ namespace DataDynamics.SharpUI.Input
         /// </summary>
         public bool IsCursorInScrollArea()
         {
-            Point cursor = Cursor.Position;
+            Point cursor = this.mItemList.Parent.PointToClient(Cursor.Position);
             Rectangle area = this.Bounds;
             if (area.Width <= this.mItemList.ClientRectangle.Width + 4)
                 return false;
