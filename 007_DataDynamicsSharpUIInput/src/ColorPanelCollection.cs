@@ -213,6 +213,11 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		protected override void OnClear() 
 		{
+			base.OnClear();
+		}
+
+		protected override void OnClearComplete() 
+		{
 			if (this.CollectionChanged != null) this.CollectionChanged(this, new EventArgs());
 		}
 		#endregion
