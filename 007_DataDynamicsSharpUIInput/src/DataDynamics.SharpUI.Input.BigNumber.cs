@@ -318,9 +318,9 @@ namespace DataDynamics.SharpUI.Input
 					result.Chunks[i  ] = (Int32)result.Chunks[i  ] % ChunkBase;
 				}
 			}
-			// Leading zero chunks are removed; a zero product ends up with no chunks at all.
+			// Leading zero chunks are removed; a zero product keeps a single zero chunk.
 			i = lenC-1;
-			while (i >= 0 && (Int32)result.Chunks[i] == 0)
+			while (i > 0 && (Int32)result.Chunks[i] == 0)
 			{
 				i --;
 				lenC --;
@@ -329,9 +329,9 @@ namespace DataDynamics.SharpUI.Input
 			{
 				result.Chunks.RemoveRange(lenC, result.Chunks.Count-lenC);
 			}
-			// The sign is negative when exactly one operand is negative, and this holds even for a
-			// zero product.
-			result.IsNegative = !(a.IsNegative == b.IsNegative);
+			// The sign is negative when exactly one operand is negative, unless the product is
+			// zero.
+			result.IsNegative = !(a.IsNegative == b.IsNegative) && !IsZero(result);
 			return result;
 		}
 
@@ -845,9 +845,9 @@ namespace DataDynamics.SharpUI.Input
 				}
 			}
 			// Leading zero chunks are removed so that Compare can keep judging size by chunk
-			// count; an equal difference leaves no chunks.
+			// count; an equal difference leaves a single zero chunk.
 			i = lenA-1;
-			while (i >= 0 && (Int32)result.Chunks[i] == 0)
+			while (i > 0 && (Int32)result.Chunks[i] == 0)
 			{
 				i --;
 				lenA --;
@@ -858,6 +858,17 @@ namespace DataDynamics.SharpUI.Input
 			}
 
 			return result;
+		}
+		private static Boolean IsZero(BigNumber a)
+		{
+			foreach (Object chunk in a.Chunks)
+			{
+				if ((Int32)chunk != 0)
+				{
+					return false;
+				}
+			}
+			return true;
 		}
 		/// <summary>
 		/// It does division. The amount (when the value of flg is true) or the remainder (flg False) is returned.
@@ -928,9 +939,9 @@ namespace DataDynamics.SharpUI.Input
 				c = AddMagnitudes(c, numD);
 			}
 			BigNumber result = (flg) ? c : d;
-			// The remainder gets the same sign rule as the quotient, so it is negative when the
-			// signs differ, not when the dividend is negative.
-			result.IsNegative = !(a.IsNegative == b.IsNegative);
+			// The quotient is negative when the signs differ, the remainder takes the sign of the
+			// dividend, and a zero result is never negative.
+			result.IsNegative = ((flg) ? !(a.IsNegative == b.IsNegative) : a.IsNegative) && !IsZero(result);
 
 			return result;
 		}
