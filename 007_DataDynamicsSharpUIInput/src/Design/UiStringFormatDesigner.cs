@@ -95,8 +95,8 @@ namespace DataDynamics.SharpUI.Input.Design
                         }
 
                         // With several controls selected no single current format exists, so an
-                        // empty string is passed; format stays empty and is returned if nothing is
-                        // picked.
+                        // empty string is passed and format stays empty; the incoming value is
+                        // returned if nothing is picked.
                         this.SetEditorProps (string.Empty, uiListBox);
                     }
 
@@ -105,7 +105,7 @@ namespace DataDynamics.SharpUI.Input.Design
                     // when the drop-down was dismissed without a pick; the original format is then
                     // handed back unchanged.
                     if (uiListBox.SelectedIndex == -1)
-                        return format;
+                        return value;
                     else
                         return (object)uiListBox.SelectedValue;
 				}
