@@ -229,8 +229,8 @@ namespace DataDynamics.SharpUI.Input
             }
 
             Color color = style.ForeColor;
-            // With no style fore color, selected rows draw black text and others white.
-            color = (color == Color.Empty) ? (((e.State & DrawItemState.Selected) != 0) ? Color.Black : Color.White) : color;
+            // With no style fore color, selected rows draw highlight text and others window text.
+            color = (color == Color.Empty) ? (((e.State & DrawItemState.Selected) != 0) ? SystemColors.HighlightText : SystemColors.WindowText) : color;
 
             SolidBrush brush = ButtonPainter.DefaultGdiCache.GetSolidBrush(color);
 
