@@ -57,9 +57,9 @@ namespace DataDynamics.SharpUI.Input
 				// Shows the first two characters of the weekday name as the column header.
 				return _day.DayOfWeek.ToString(CultureInfo.CurrentCulture).Substring(0, 2);
 			case ButtonPart.Week:
-				// Week cells are numbered from the day of the year, e.g. day 10 gives 10 / 7 + 1 =
+				// Week cells are numbered from the day of the year, e.g. day 10 gives (10 - 1) / 7 + 1 =
 				// 2.
-				int i = _day.DayOfYear / 7 + 1;
+				int i = (_day.DayOfYear - 1) / 7 + 1;
 				return i.ToString(CultureInfo.CurrentCulture);
 			default:
 				return _day.Day.ToString(CultureInfo.CurrentCulture);
