@@ -54,10 +54,10 @@ namespace DataDynamics.SharpUI.Input
                 int imgHeight = progressStyle.Image.Height;
                 // Centres the tile across the bar, but never above the top edge when the image is
                 // taller than the bar.
-                int imgTop = Math.Max(0, (rc.Height - imgHeight)/2);
-                // Tiling starts at x 0, not rc.Left, and the last tile may run past rc.Width, so
+                int imgTop = rc.Top + Math.Max(0, (rc.Height - imgHeight)/2);
+                // Tiling starts at rc.Left, and the last tile may run past rc.Right, so
                 // the caller's clip region limits what shows.
-                for(int x = 0; x < rc.Width; x += imgWidth) 
+                for(int x = rc.Left; x < rc.Right; x += imgWidth) 
                 {
                     g.DrawImage(progressStyle.Image,x,imgTop,imgWidth,imgHeight);
                 }
@@ -71,7 +71,7 @@ namespace DataDynamics.SharpUI.Input
 
                 int imgWidth = img.Width;
                 int imgHeight = img.Height;
-                int imgLeft = Math.Max(0, (rc.Width - imgWidth)/2);
+                int imgLeft = rc.Left + Math.Max(0, (rc.Width - imgWidth)/2);
 
                 for(int y = rc.Top; y < rc.Bottom; y += imgHeight) 
                 {
