@@ -34,7 +34,7 @@ namespace DataDynamics.SharpUI.Input
 			Color lightBorderColor = ColorHelper.GetBorderColor(backColor);
 
 			// Default skin requires custom colors during mouse over
-			if( drawState != DrawState.Normal )
+			if( drawState != DrawState.Normal && drawState != DrawState.Disabled )
 			{
 				// For both the hot and pressed states, the fill is lightened from the border
 				// color.
