@@ -422,10 +422,9 @@ namespace DataDynamics.SharpUI.Input
 							count ++;
 						}
 						t = t.Substring(count).Trim();
-						// Meridiem is computed from the hour already held, and reading it
-						// overwrites the AM/PM group's value to match, so a typed designator only
-						// survives if it agrees with that hour.
-						if (Meridiem != Meridiem.None)
+						// With an AM/PM group the hour is typed in 12-hour form; the designator
+						// held in that group shifts it to 24-hour form below.
+						if (FindGroup(TimeGroupType.MeridiemGroup) != null)
 						{
 							if (tg.GroupType == TimeGroupType.Hour)
 							{
@@ -452,8 +451,14 @@ namespace DataDynamics.SharpUI.Input
 
 				}
 				//In the afternoon we should add 12 to the value.
-				if (Meridiem == Meridiem.PM)
-					Hours = Hours + 12;
+				TimeGroup tgMarker = FindGroup(TimeGroupType.MeridiemGroup);
+				if (tgMarker != null)
+				{
+					if (tgMarker.Value == 2 && Hours < 12)
+						Hours = Hours + 12;
+					else if (tgMarker.Value != 2 && Hours == 12)
+						Hours = 0;
+				}
 				return true;
 			}
 
