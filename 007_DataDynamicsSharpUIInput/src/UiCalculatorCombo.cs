@@ -465,6 +465,7 @@ namespace DataDynamics.SharpUI.Input
 
                 txt = style.TextFormat.Format(mEditBox.Value);
                 ButtonPainter.DrawCaptionText(e.Graphics, this.EditorRectangle, this, style, txt);
+                ButtonPainter.DisposeStyle(style);
             }
             else
             {
