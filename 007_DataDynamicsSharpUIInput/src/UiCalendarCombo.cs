@@ -242,7 +242,7 @@ namespace DataDynamics.SharpUI.Input
                     throw new RankException(rm.GetLocalizedString("ERROR_CALENDAR_MAXMINDATE"));                    
                 }
                 m_min = value;
-                if (m_value < m_min)
+                if (m_value < m_min && !IsValueEmpty())
                 {
                     Value = m_min;
                 }
