@@ -264,7 +264,8 @@ namespace DataDynamics.SharpUI.Input
                 // OnPaint checks for it.
                 UiStyle st = _styles.CheckBoxStyle.Normal;
                 _indeterminateImage = value;
-                st.Tag = _indeterminateImage;
+                if (st != null)
+                    st.Tag = _indeterminateImage;
             }
         }
 
@@ -401,7 +402,7 @@ namespace DataDynamics.SharpUI.Input
             if (_style == EnumStyle.Slider)
                 DrawSlider(e.Graphics, rcContent, text);
             else
-                _painter.DrawCheckBox(e.Graphics, rcContent, checkStyle, backStyle.BackColor, _checkState, drawState);
+                _painter.DrawCheckBox(e.Graphics, rcContent, checkStyle, backStyle != null ? backStyle.BackColor : Color.Empty, _checkState, drawState);
 
             // Non-system styles clip the control to a rounded region built from the check style;
             // the System style uses the plain client rectangle.
@@ -693,6 +694,8 @@ namespace DataDynamics.SharpUI.Input
             set
             {
                 base.ValueItems = value;
+                if (base.ValueItems == null)
+                    return;
                 // For each item whose Value is true or false, copy its text and picture into the
                 // Normal styles as TrueText/FalseText and the checked/unchecked images. Other
                 // items are passed over.
