@@ -348,9 +348,12 @@ namespace DataDynamics.SharpUI.Input
 				this.Focus();
 				// The window's current size is kept so the next open can reuse a size the user may
 				// have changed.
-				m_dropDownSize = m_dropDownWindow.Bounds.Size;
-				m_dropDownWindow.Close();
-				m_dropDownWindow = null;
+				if (m_dropDownWindow != null)
+				{
+					m_dropDownSize = m_dropDownWindow.Bounds.Size;
+					m_dropDownWindow.Close();
+					m_dropDownWindow = null;
+				}
 			}
 			catch (Exception ex)
 			{
