@@ -294,10 +294,10 @@ namespace DataDynamics.SharpUI.Input
 				if (Items.DisplayMember.BindingMember.Equals(value))
 					return;
 				
-				// BindComboBox runs before the new DisplayMember is stored, so the binding manager
-				// is looked up with the previous member's path.
-				BindComboBox();
+				// The new DisplayMember is stored before BindComboBox runs, so the binding manager
+				// is looked up with the new member's path.
 				Items.DisplayMember = new BindingMemberInfo(value == null ? string.Empty : value);
+				BindComboBox();
 
 				UiListItem uiComboBoxItem = SelectedItem;
 				if (uiComboBoxItem != null)
@@ -1132,14 +1132,19 @@ namespace DataDynamics.SharpUI.Input
 				UnwireDropDownEvents();
 
 				IsDropDownOpened = false;
-				DropDownWindow.SetSuspended(true);
+				if (DropDownWindow != null)
+					DropDownWindow.SetSuspended(true);
 
 				Focus();
-				m_dropDownForm.ListBox.Capture = false;
+				if (m_dropDownForm != null)
+					m_dropDownForm.ListBox.Capture = false;
 				DropDownWindow = null;
-				m_dropDownForm.Close();
-				m_dropDownForm.Dispose();
-				m_dropDownForm = null;
+				if (m_dropDownForm != null)
+				{
+					m_dropDownForm.Close();
+					m_dropDownForm.Dispose();
+					m_dropDownForm = null;
+				}
 			}
 			catch (Exception e) {throw e;}
 
@@ -1629,6 +1634,9 @@ namespace DataDynamics.SharpUI.Input
 				// the bound row appear in the control.
 				pd = cm.GetItemProperties().Find(Items.DisplayMember.BindingField, true);
 				SelectedIndex = Items.BindingManager.Position;
+
+				if (Items.BindingManager.Position < 0)
+					return;
 
 				if (pd != null)
 				{
