@@ -821,15 +821,13 @@ namespace DataDynamics.SharpUI.Input
 			UiControlStylesBase controlStyles = provider.ControlStyles;
 			for (int i=0; i<controlStyles.Count; i++)
 			{
-				foreach (UiStyle style in controlStyles[i])
+				for (int j=0; j<controlStyles[i].Count; j++)
 				{
-					// Only the first style based on the disposed style is reattached before
-					// returning. Initializing must be restored on that early return as well.
+					UiStyle style = controlStyles[i][j];
+					// Every style based on the disposed style is reattached.
 					if (style!=null && ReferenceEquals(style.BaseStyle,e.Style))
 					{
 						controlStyles[i].Reattach(style);
-						Initializing = oldVal;
-						return;
 					}
 				}
 			}
