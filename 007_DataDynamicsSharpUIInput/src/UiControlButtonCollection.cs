@@ -219,7 +219,17 @@ namespace DataDynamics.SharpUI.Input
 		/// <param name="value">The UiControlButton to store in the collection.</param>
 		public void Insert(int index, UiControlButton value) 
 		{ 
+			string key = value.Key;
+			if (key.Length > 0 && this[key] != null)
+			{
+				//Throw an error - cannot add duplicate Keys.
+				ControlStringsProvider mh = new ControlStringsProvider();
+				string sErrText = mh.GetLocalizedString("ERROR_GENERAL_KEYEXIST");
+				throw new Exception(sErrText.Replace("@@@",key));
+			}
 			List.Insert(index, value);
+			value.ValueChanged += new EventHandler(ButtonStateChanged);
+			value.ItemChanged += new System.EventHandler(this.ItemChanged);
 			// Inserting shifts the buttons after index, so all positions are renumbered to match
 			// their list order.
 			this.SetRecordInfo();
