@@ -88,8 +88,17 @@ namespace DataDynamics.SharpUI.Input
         {
             get
             {
-                // Every item reports the bounds of the selected item, not of its own position.
-                Rectangle bounds = listbox.RectangleToScreen(listbox.GetItemBounds(listbox.SelectedIndex, listbox.ClientRectangle));
+                // Each item reports the bounds of its own position in the list.
+                int index = -1;
+                for (int i = 0; i < listbox.Items.Count; i++)
+                {
+                    if ((object) listbox.Items[i] == (object) item)
+                    {
+                        index = i;
+                        break;
+                    }
+                }
+                Rectangle bounds = listbox.RectangleToScreen(listbox.GetItemBounds(index, listbox.ClientRectangle));
                 return bounds;
             }
         }
