@@ -17,7 +17,7 @@ namespace DataDynamics.SharpUI.Input
 	internal class UiMaskEdit : UiTextBoxBase
 	{
 		private const int WM_KEYDOWN = 0x0100;
-		private const int WM_SYSKEYDOWN = 0x0101;
+		private const int WM_SYSKEYDOWN = 0x0104;
 		private const int WM_CHAR = 0x0102;
 		private EventHandler ValueChangedEvent;
 		private MaskEditState MR;
@@ -580,7 +580,7 @@ namespace DataDynamics.SharpUI.Input
 							}
 						}
 					}
-					break;
+					goto case WM_SYSKEYDOWN;
 				}
 			}
 			return base.ProcessKeyEventArgs(ref m);
