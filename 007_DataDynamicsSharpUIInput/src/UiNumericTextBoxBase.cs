@@ -292,7 +292,6 @@ namespace DataDynamics.SharpUI.Input
 					    break;
 					case Keys.X:
 					    Cut();
-					    Value = 0;
 					    break;
 				}
 			}
@@ -373,6 +372,10 @@ namespace DataDynamics.SharpUI.Input
 			   text == m_decimalSepStr || text=="-" + m_decimalSepStr)
 			{
 				m_value =0;
+				if (old != m_value)
+				{
+					OnValueChanged(new EventArgs());
+				}
 			}
 			else
 			{
@@ -406,10 +409,6 @@ namespace DataDynamics.SharpUI.Input
 					Text = "0";
 				}
 			}
-			if (old != m_value)
-			{
-				OnValueChanged(new EventArgs());
-			}
 			base.OnTextChanged(e);
 		}
 
@@ -421,6 +420,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 			base.Text = m_value.ToString(CultureInfo.CurrentCulture);
 			}
+			else
 			UpdateDisplay();
 			base.OnGotFocus(e);
 		}
@@ -538,7 +538,7 @@ namespace DataDynamics.SharpUI.Input
 			if (this.Text.Length != 0)
 			{
 				// An empty text gives a default Value, which is treated as no data.
-				value.V=double.Parse(this.Text, CultureInfo.CurrentCulture);
+				value.V=m_value;
 			}
 
 			return value;
