@@ -599,10 +599,10 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		protected internal override void SetData(Value data,ValueVersion version)
 		{
-			int value = 0;
+			int value = m_Minimum;
 			try
 			{
-				// Null data and unparsable text both leave value at 0, which then goes through
+				// Null data and unparsable text both leave value at Minimum, which then goes through
 				// Value's range check.
 				if ( !data.IsNull() )
 				{
@@ -805,7 +805,7 @@ namespace DataDynamics.SharpUI.Input
 					UiProgressBar progress = (UiProgressBar)Owner;
 					float dif = progress.Value-progress.Minimum;
 					float max = progress.Maximum-progress.Minimum;
-					Double value = dif/max;
+					Double value = max == 0 ? 0 : dif/max;
 					// Rounds to the nearest whole percent, unlike OnPaint, which truncates.
 					// Example: 2 of 3 gives "67 %".
 					return (Convert.ToInt32(value * 100)).ToString() + " %";
