@@ -253,9 +253,8 @@ namespace DataDynamics.SharpUI.Input
 
 			UiStyle checkBoxStyle = ButtonPainter.GetControlStyle(styles.CheckBoxStyle, currControlState, this, true);
 
-			// bkStyle is dereferenced here without the null check used above, so a null background
-			// style throws at this point.
-			renderer.DrawCheckBox(e.Graphics, rc, checkBoxStyle, bkStyle.BackColor,
+			// Without a background style the control's own BackColor is passed instead.
+			renderer.DrawCheckBox(e.Graphics, rc, checkBoxStyle, bkStyle != null ? bkStyle.BackColor : BackColor,
 				 Checked ? CheckState.Checked : CheckState.Unchecked, 
 				 currControlState);
 
