@@ -345,6 +345,8 @@ namespace DataDynamics.SharpUI.Input
 						layout = new ScrollBarController(this);
 						break;
 				}
+				layout.FlatStyle = GetEffectiveFlatStyle();
+				Invalidate();
 		    }
 	    }
 
