@@ -628,7 +628,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 			else if (hit == ItemState.UpperBody || hit == ItemState.LowerBody)
 			{
-				SetValueByInputCoordinates(hit == ItemState.UpperBody ? Value - LargeChange : Value + LargeChange);
+				SetValueByInputCoordinates((hit == ItemState.UpperBody) != (m_orientation == Orientation.Vertical) ? Value - LargeChange : Value + LargeChange);
 				SetupTimer(hit);
 			}
 		}
@@ -898,7 +898,7 @@ namespace DataDynamics.SharpUI.Input
 					if (m_painter.TrackBounds.Contains(pt))
 					{
 						m_isAutoScroll = false;
-						SetValueByInputCoordinates( Value - LargeChange);
+						SetValueByInputCoordinates(m_orientation == Orientation.Vertical ? Value + LargeChange : Value - LargeChange);
 						
 					}
 					break;
@@ -907,7 +907,7 @@ namespace DataDynamics.SharpUI.Input
 					if (m_painter.ThumbBounds.Contains(pt))
 					{
 						m_isAutoScroll = false;
-						SetValueByInputCoordinates(Value + LargeChange);
+						SetValueByInputCoordinates(m_orientation == Orientation.Vertical ? Value - LargeChange : Value + LargeChange);
 					}
 					break;
 
