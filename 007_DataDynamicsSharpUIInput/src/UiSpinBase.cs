@@ -119,6 +119,7 @@ namespace DataDynamics.SharpUI.Input
 
 			m_lastClick	   = SpinButtonLayout.FromRectangle ( ButtonRectangle );
 			m_timer		   = new System.Timers.Timer(DELAY);
+			m_timer.SynchronizingObject = this;
 			m_timer.Elapsed += new ElapsedEventHandler(timer_Elapsed);
 			ShowButton = ShowButton.ShowButtonAlways;
 		}
@@ -616,8 +617,8 @@ namespace DataDynamics.SharpUI.Input
 
 		#region private void timer_Elapsed(object sender, System.Timers.ElapsedEventArgs e)
 		/// <summary>
-		/// Runs on a thread-pool thread, since System.Timers.Timer has no SynchronizingObject set
-		/// here; OnMouseDown also calls it directly with null arguments for the first step. Each
+		/// Runs on the UI thread, since the timer's SynchronizingObject is this control;
+		/// OnMouseDown also calls it directly with null arguments for the first step. Each
 		/// tick shortens the interval by 50 ms until it is 50 or less, so holding a button repeats
 		/// faster: 450, 400, 350 … down to 50 ms.
 		/// </summary>
