@@ -1493,7 +1493,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			if (StyleManager == null)
 			{
-				AssignHintTextStyle();
+				if (m_HintTextStyle != null) AssignHintTextStyle();
 			}
 			else 
 			{
