@@ -87,7 +87,7 @@ namespace DataDynamics.SharpUI.Input
 			// focus moves to the next control instead.
 			if (this.AcceptsTab && this.Multiline && this.Parent != null && (Control.ModifierKeys==Keys.Control))
 			{
-				if ((keyData & Keys.Tab)!=0)
+				if ((keyData & Keys.KeyCode)==Keys.Tab)
 				{
 					Control activeForm = FormHelper.GetParentForm(this);
 
