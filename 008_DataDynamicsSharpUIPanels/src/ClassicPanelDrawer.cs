@@ -60,7 +60,7 @@ namespace DataDynamics.SharpUI.Panels
 			style2.Border.Style = BorderStyle.Solid;
 			style2.Border.Color = clrFore;
 
-			dr.DrawBorders(g, style, rc);
+			dr.DrawBorders(g, style2, rc);
 		} //func DrawBackground()
 
 		/// <summary>
