@@ -52,7 +52,8 @@ namespace DataDynamics.SharpUI.Panels
 			Color backColor = (style.BackColor == Color.Empty) ? _itemsView.BackColor : style.BackColor;
 			// This solid fill goes under the style's own background so a style without a fill
 			// still shows the effective back colour.
-			g.FillRectangle(new SolidBrush(backColor), rc);
+			using (SolidBrush backBrush = new SolidBrush(backColor))
+				g.FillRectangle(backBrush, rc);
 
 
 			// Draws the border, as defined in the BorderStyle property.
@@ -81,9 +82,9 @@ namespace DataDynamics.SharpUI.Panels
 			Drawing drawing = new Drawing(_cache);
 			Color backColor = (style.BackColor == Color.Empty) ? _itemsView.BackColor : style.BackColor;
 			Color foreColor = (style.ForeColor == Color.Empty) ? _itemsView.ForeColor : style.ForeColor;
-			// Writing the view fore colour back into the style makes any later consumer of the
-			// style see the same colour used for the text.
-			if (foreColor == _itemsView.ForeColor)
+			// The view fore colour is written back only when the style already holds its own
+			// colour, so an empty style colour keeps following the view.
+			if (foreColor == _itemsView.ForeColor && style.ForeColor != Color.Empty)
 				style.ForeColor = _itemsView.ForeColor;
 
 			// Determine how the text is to be drawn.
@@ -148,7 +149,9 @@ namespace DataDynamics.SharpUI.Panels
 				Rectangle textBounds = item.TextBounds;
 				if (sunken)
 					textBounds.Offset(1, 1);
-				g.DrawString(item.Text, font, new SolidBrush(foreColor), textBounds, sf);
+				using (SolidBrush textBrush = new SolidBrush(foreColor))
+					g.DrawString(item.Text, font, textBrush, textBounds, sf);
+				sf.Dispose();
 			}
 
 			// Draw the item image.
