@@ -109,7 +109,7 @@ namespace DataDynamics.SharpUI.Panels
                     if (!flag)
                     {
                         this.topLeft.Y -= y;
-                        this.bottomLeft.Y += y;
+                        this.bottomLeft.X -= x;
                     }
                     this.topRight.X += x;
                     this.bottomRight.Y += y;
