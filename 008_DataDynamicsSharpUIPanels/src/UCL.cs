@@ -59,10 +59,13 @@ namespace DataDynamics.SharpUI.Panels
 			Drawing d = new Drawing(_cache);
 			Color backColor = (ss.BackColor == Color.Empty ? _owner.BackColor : ss.BackColor);
 			Color foreColor = (ss.ForeColor == Color.Empty ? _owner.ForeColor : ss.ForeColor);
-			// Writes the owner's fore color into the selected style when the style had none, so
-			// the text drawn later gets a color.
+			// Writes the owner's fore color into a copy of the selected style when the style had
+			// none, so the text drawn later gets a color.
 			if(foreColor == _owner.ForeColor)
+			{
+				ss = (UiStyle)ss.Clone();
 				ss.ForeColor = foreColor;
+			}
 
 			Color clr2, clr3, clr4;
 			switch(drawState)
