@@ -232,6 +232,7 @@ namespace DataDynamics.SharpUI.Panels
 			this.propertyGrid1.Text = "propertyGrid1";
 			this.propertyGrid1.ViewBackColor = System.Drawing.SystemColors.Window;
 			this.propertyGrid1.ViewForeColor = System.Drawing.SystemColors.WindowText;
+			this.propertyGrid1.PropertyValueChanged += new System.Windows.Forms.PropertyValueChangedEventHandler(this.propertyGrid1_PropertyValueChanged);
 			// 
 			// button1
 			// 
