@@ -133,7 +133,8 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			// The handlers stay attached to the disposed control; only the reference is dropped so
 			// the group does not dispose it again.
-			hostedControl = null;	//	we don't want to dispose it, so just null it
+			if (hostedControl != null && hostedControl.Equals(sender))
+				hostedControl = null;	//	we don't want to dispose it, so just null it
 		}
 
 		///<summary>
