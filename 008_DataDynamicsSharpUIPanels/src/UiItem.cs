@@ -278,10 +278,16 @@ namespace DataDynamics.SharpUI.Panels
 				switch (owner.SelectionType)
 				{
 					case SelectionType.Single:
-						owner.SelectedItem = this;
+						if (value)
+							owner.SelectedItem = this;
+						else if (owner.SelectedItem == this)
+							owner.SelectedItem = null;
 						break;
 					case SelectionType.Multiple:
-						owner.SelectedItems.Add(this);
+						if (value)
+							owner.SelectedItems.Add(this);
+						else if (owner.SelectedItems.Contains(this))
+							owner.SelectedItems.Remove(this);
 						break;
 				}
 			}
