@@ -45,6 +45,14 @@ namespace DataDynamics.SharpUI.Panels
 			set
 			{
 				List[index] = value;
+				if(value != null)
+				{
+					value.Items = this;
+				}
+				if(_itemsView != null)
+				{
+					_itemsView.RefreshLayout(true);
+				}
 			}
 		}
 
