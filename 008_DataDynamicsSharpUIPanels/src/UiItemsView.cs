@@ -1805,10 +1805,10 @@ namespace DataDynamics.SharpUI.Panels
 				}
 			}
 
-			// item.Bounds already includes the current offset, so its Top is taken as the new
-			// offset.
+			// item.Bounds already includes the current offset, so that offset is added to its Top
+			// to get the new offset.
 			if( !ClientRectangle.Contains( item.Bounds ) )
-				LayoutItems( item.Bounds.Top, true );
+				LayoutItems( fCurrentOffset + item.Bounds.Top, true );
 		}
 		#endregion //EnsureItemVisible
 
@@ -2884,6 +2884,9 @@ namespace DataDynamics.SharpUI.Panels
 							}
 							else if( this.fSelectedItems.Count == 0)
 							{
+								if( fItems.Count == 0 )
+									break;
+
 								// set the selection to us...
 								if (null!=fCurrentFocusedItem)
 									fSelectedItems.Add(fCurrentFocusedItem);
@@ -3034,6 +3037,9 @@ namespace DataDynamics.SharpUI.Panels
 							}
 							else if( this.fSelectedItems.Count == 0)
 							{
+								if( fItems.Count == 0 )
+									break;
+
 								fSelectedItems.Add(fItems[0]);
 								AccessibilityNotifyClients(AccessibleEvents.Focus,0);
 								if(null!=fCurrentFocusedItem)
