@@ -274,6 +274,14 @@ namespace DataDynamics.SharpUI.Panels
                             base.StyleManager.StylesLoaded -= new EventHandler(this.OnStylesLoaded);
                             base.StyleManager.FlatStyleChanged -= new EventHandler(this.OnFlatStyleChanged);
                         }
+
+                        // Subscribe only adds the handler to the Changed event of the named style.
+                        UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(this.OnStyleChanged);
+                        foreach (string oldName in new string[] { m_styles.BackgroundStyle.Normal.Name, m_styles.GroupStyle.Normal.Name, m_styles.SelectedGroupStyle.Normal.Name })
+                        {
+                            UiStyle oldStyle = base.StyleManager[oldName];
+                            if (oldStyle != null) oldStyle.Changed -= oldHandler;
+                        }
                     }
 
 					base.StyleManager = value; 
