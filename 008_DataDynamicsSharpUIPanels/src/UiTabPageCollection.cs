@@ -167,6 +167,12 @@ namespace DataDynamics.SharpUI.Panels
 		{
 			if (_tabview != null)
 			{				
+                ((UiTabPage)newValue).TabView = _tabview;
+				if (oldValue != newValue && (_tabview.Site == null || !_tabview.Site.DesignMode))
+				{
+					_tabview.Controls.Remove((UiTabPage)oldValue);
+				}
+
                 _tabview.UpdateLayout(true);
 			}
 		}
