@@ -2059,9 +2059,9 @@ namespace DataDynamics.SharpUI.Panels
 
 			public bool PreFilterMessage(ref System.Windows.Forms.Message m) 
 			{
-				// 513 is WM_LBUTTONDOWN. Any left click in the application commits the edit that
-				// is in progress, and the message is still passed on.
-				if (m.Msg == 513)
+				// 513 is WM_LBUTTONDOWN. Any left click outside the edit text box commits the edit
+				// that is in progress, and the message is still passed on.
+				if (m.Msg == 513 && (this.taskBar.m_txtbox == null || m.HWnd != this.taskBar.m_txtbox.Handle))
 				{
 					this.taskBar.EndLabelEdit(false);
 				}
