@@ -143,8 +143,16 @@ public class UiTaskBarGroupCollection : CollectionBase
 	{
 		if (owner != null)
 		{
+			if (newValue is UiTaskBarGroup)
+			{
+				((UiTaskBarGroup) newValue).TaskBar = owner;
+			}
 			if (owner.Site == null || !owner.Site.DesignMode)
 			{
+				if (oldValue != newValue && oldValue is UiTaskBarGroup && ((UiTaskBarGroup) oldValue).HostedControl != null)
+				{
+					owner.Controls.Remove(((UiTaskBarGroup) oldValue).HostedControl);
+				}
 				owner.UpdateLayout(true);
 			}
 		}
