@@ -435,7 +435,7 @@ namespace DataDynamics.InternalClasses
 				// 64 for min 40. A capacity of 0 skips the loop, and overflow turns negative, so
 				// either case falls back to exactly min.
 				for(;presize<min && presize>0; presize*=2) ;
-				if(presize < 0)
+				if(presize < min)
 					presize = min;
 				this.Capacity = presize;
 			}
