@@ -56,6 +56,7 @@ namespace DataDynamics.Shared.Design
 
             list.EditedStyle = EditedStyle;
             list.EditedProperty = EditedProperty;
+            list.LabelItems = LabelItems;
             list.EnumValue = EnumValue;
             list.SampleWidth = SampleWidth;
             list.StylePropertyChanged += new UiStyleChangedEventHandler(OnItemPicked);
