@@ -566,11 +566,11 @@ namespace DataDynamics.Shared.Native
 					if (orientation == Orientation.Horizontal)
 					{
 						// Track part ids are literal values, one for each orientation.
-						iPartId = 11;
+						iPartId = 1;
 					}
 					else
 					{
-						iPartId = 12;
+						iPartId = 2;
 					}
 
 					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
