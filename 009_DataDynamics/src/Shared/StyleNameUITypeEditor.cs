@@ -72,7 +72,8 @@ namespace DataDynamics.Shared
 						_lbox.Height = 160;
 						_lbox.IntegralHeight = true;
 						_lbox.BorderStyle = System.Windows.Forms.BorderStyle.None;
-						// This handler is added again on each EditValue call to the same list box.
+						// The handler is removed first so the same list box never holds it twice.
+						_lbox.Click -= new System.EventHandler(this.ListBoxClick);
 						_lbox.Click += new System.EventHandler(this.ListBoxClick);
 					
 						UiStyleManagerBase manager = style.StyleManager;
