@@ -422,7 +422,7 @@ namespace DataDynamics.Shared
                     // listeners are told.
                     if (CheckPredefinedStyles(value))
                     {
-                        SetStyles(value);
+                        if (!object.ReferenceEquals(value, styles)) SetStyles(value);
                         AttachStyles(styles);
                         RaiseStylesChanged();
                     }
