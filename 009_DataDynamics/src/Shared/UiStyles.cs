@@ -938,7 +938,7 @@ namespace DataDynamics.Shared
 		public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, Object value, Type destinationType)
 		{
 			object oRetval = null;
-			if(destinationType != null)
+			if(destinationType == typeof(string) || destinationType == typeof(byte[]))
 			{
 				UiStyles styles	= value as UiStyles;
 
@@ -967,7 +967,7 @@ namespace DataDynamics.Shared
 			} 
 			else
 			{
-				// Only a null destination type reaches the base converter.
+				// Types other than string and byte arrays are handled by the base converter.
 				oRetval			= base.ConvertTo(context, culture, value, destinationType);
 			}
 
