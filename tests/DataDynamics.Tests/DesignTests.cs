@@ -220,6 +220,77 @@ namespace DataDynamics.Tests
 		}
 
 		[Fact]
+		public void StyleNameEditorTakesTheClickAfterADropDownClosedWithoutOne()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			{
+				UiStyle edited = manager["Hot.Button"];
+				UITypeEditor editor = (UITypeEditor)TypeDescriptor.GetProperties(edited)["BaseStyle"].GetEditor(typeof(UITypeEditor));
+				EditorService service = new EditorService();
+				service.Instance = edited;
+
+				// The first drop-down closes without a click, as by Escape.
+				service.OnDropDown = delegate(Control control) { };
+				editor.EditValue(service, service, edited.BaseStyle);
+
+				service.OnDropDown = delegate(Control control)
+				{
+					ListBox list = (ListBox)control;
+					list.SelectedItem = "Disabled";
+					Invoke(list, "OnClick", EventArgs.Empty);
+				};
+				object value = editor.EditValue(service, service, edited.BaseStyle);
+
+				Assert.Same(manager["Disabled"], value);
+			}
+		}
+
+		[Fact]
+		public void LabelButtonListShowsTheLabelsWithTheValueSelected()
+		{
+			using (Form host = new Form())
+			{
+				UiLabelButtonCtrl button = new UiLabelButtonCtrl();
+				button.EditedStyle = new UiStyle();
+				button.LabelItems = new Hashtable();
+				button.LabelItems.Add(1, "One");
+				button.LabelItems.Add(2, "Two");
+				button.EnumValue = 2;
+				host.Controls.Add(button);
+				host.Show();
+				Application.DoEvents();
+
+				int rows = -1;
+				string selected = null;
+				Timer timer = new Timer();
+				timer.Interval = 50;
+				timer.Tick += delegate(object s, EventArgs e)
+				{
+					ListBox list = button.HostedControl as ListBox;
+					if (list != null)
+					{
+						timer.Stop();
+						rows = list.Items.Count;
+						selected = list.SelectedItem == null ? null : list.SelectedItem.ToString();
+						Form dropDown = list.FindForm();
+						list.SelectedIndex = list.FindStringExact("One");
+						Invoke(list, "OnClick", EventArgs.Empty);
+						if (dropDown.Visible)
+							dropDown.Close();
+					}
+				};
+				timer.Start();
+				Invoke(button, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, button.Width - 5, button.Height / 2, 0));
+				timer.Stop();
+
+				Assert.Equal(2, rows);
+				Assert.Equal("Two", selected);
+				Assert.Equal(1, button.EnumValue);
+				host.Close();
+			}
+		}
+
+		[Fact]
 		public void FontNameEditorListsTheInstalledFonts()
 		{
 			UiStyle style = new UiStyle();

@@ -214,6 +214,19 @@ namespace DataDynamics.Tests
 		}
 
 		[Fact]
+		public void AssigningTheCurrentStylesBackKeepsThemInUse()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			{
+				int count = manager.Styles.Count;
+				manager.Styles = manager.Styles;
+
+				Assert.Equal(count, manager.Styles.Count);
+				Assert.NotNull(manager["Hot"]);
+			}
+		}
+
+		[Fact]
 		public void UpdateBracketRaisesOneChangeForAllAtTheOuterEnd()
 		{
 			UiStyle style = new UiStyle();
