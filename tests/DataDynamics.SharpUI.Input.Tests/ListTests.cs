@@ -257,6 +257,36 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// A one-operand key works on the entry and leaves the sum begun before it pending; the
+		/// next digit starts a new entry. An entry begun with the separator reads as 0.
+		/// </summary>
+		[Fact]
+		public void CalculatorKeepsTheSumPendingAcrossAOneOperandKey()
+		{
+			UiCalculatorCombo combo = new UiCalculatorCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				foreach (string key in new string[] { "5", "+", "9", "sqr", "=" })
+					Press(key);
+				Assert.Equal(8d, combo.Value);
+				foreach (string key in new string[] { "9", "sqr", "4", "+", "1", "=" })
+					Press(key);
+				Assert.Equal(5d, combo.Value);
+				foreach (string key in new string[] { "C", ".", "+/-", ".", "5" })
+					Press(key);
+				Assert.Equal(0.5d, combo.Value);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void CalculatorOpensLargeEnoughForEveryKey()
 		{
