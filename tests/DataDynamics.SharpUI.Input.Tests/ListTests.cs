@@ -159,6 +159,48 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// Tab in a drop-down of one panel (no tabs) goes on as a dialog key; Cancel in the color
+		/// dialog picks no color.
+		/// </summary>
+		[Fact]
+		public void ColorComboOfOnePanelTakesTabAndItsDialogCancelPicksNoColor()
+		{
+			UiColorCombo combo = new UiColorCombo();
+			combo.ColorPanels = ColorPanels.Web;
+			combo.Value = Color.Blue;
+			Form form = Ui.Show(combo);
+			try
+			{
+				Cursor.Position = new Point(Screen.PrimaryScreen.Bounds.Right - 1, Screen.PrimaryScreen.Bounds.Bottom - 1);
+				combo.OpenDropDown();
+				Ui.Pump();
+				Control dropDown = Ui.FindOpen<UiListBox>().FindForm();
+				Ui.DialogKey(dropDown, Keys.Tab);
+				Ui.DialogKey(dropDown, Keys.Shift | Keys.Tab);
+				Assert.Equal(Color.Blue, combo.Value);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+
+			ColorDialog dialog = new ColorDialog(Color.Red);
+			dialog.Show();
+			try
+			{
+				Ui.Pump();
+				Control cancel = (Control)Ui.Field(dialog, "btnCancel");
+				Ui.Click(cancel, new Point(5, 5));
+				Assert.Equal(Color.Empty, dialog.SelectedColor);
+			}
+			finally
+			{
+				dialog.Close();
+			}
+		}
+
 		[Fact]
 		public void ColorComboShowsTheSwatchOfItsColorBesideTheText()
 		{
