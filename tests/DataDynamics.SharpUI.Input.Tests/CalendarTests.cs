@@ -54,6 +54,31 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// Week numbers count seven-day blocks from the 1st of January: in 2023 the row of the
+		/// 1st of April (the 91st day) is week 13.
+		/// </summary>
+		[Fact]
+		public void CalendarNumbersTheWeekOfEachRowFromTheFirstOfJanuary()
+		{
+			UiCalendar calendar = new UiCalendar();
+			calendar.ShowWeekNumbers = true;
+			Form form = Ui.Show(calendar);
+			try
+			{
+				calendar.Value = new DateTime(2023, 4, 1);
+				Ui.Pump();
+				Assert.Equal(new DateTime(2023, 4, 1), Shown(calendar));
+				object months = typeof(UiCalendar).GetField("months", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(calendar);
+				CalendarDayCollection month = (CalendarDayCollection)months.GetType().GetProperty("Item").GetValue(months, new object[] { 0 });
+				Assert.Equal(new string[] { "13", "14", "15", "16", "17" }, Array.ConvertAll(month.WeekNumberCells, cell => cell.ToString()));
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void CalendarComboStepsItsDateAndTakesTheDayClickedInItsDropDown()
 		{
