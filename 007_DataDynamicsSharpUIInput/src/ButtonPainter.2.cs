@@ -1271,7 +1271,19 @@ namespace DataDynamics.SharpUI.Input
 			System.Boolean drawBorder = (style == null) || (style.Border.Style != DataDynamics.Shared.BorderStyle.None);
 			if (drawBorder)
 			{
-				ButtonPainter.DrawFlatFaceByState(g, rc, borderColor, DrawState.Focused, style);
+				if (style == null)
+				{
+					System.Drawing.Color lightLightColor = System.Windows.Forms.ControlPaint.LightLight(borderColor);
+					System.Drawing.Color shadowColor = System.Windows.Forms.ControlPaint.Light(System.Windows.Forms.ControlPaint.Dark(borderColor));
+					System.Drawing.SolidBrush brush = gdiCache.GetSolidBrush(borderColor);
+					g.FillRectangle(brush, rc);
+					gdiCache.ReleaseSolidBrush(brush);
+					System.Windows.Forms.ControlPaint.DrawBorder(g, rc, shadowColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, shadowColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, lightLightColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid, lightLightColor, 1, System.Windows.Forms.ButtonBorderStyle.Solid);
+				}
+				else
+				{
+					ButtonPainter.DrawFlatFaceByState(g, rc, borderColor, DrawState.Focused, style);
+				}
 				rc.Inflate(-1, -1);
 			}
 			if (style != null)
