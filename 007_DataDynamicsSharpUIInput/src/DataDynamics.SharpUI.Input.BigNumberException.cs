@@ -12,9 +12,12 @@ namespace DataDynamics.SharpUI.Input {
 		public BigNumberException(System.String message)
 			: base(message)
 		{
+			this.ErrorText = message;
 		}
 		public BigNumberException(System.String message, System.Exception innerException)
+			: base(message, innerException)
 		{
+			this.ErrorText = message;
 		}
 		protected BigNumberException(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
 		{
@@ -41,8 +44,8 @@ namespace DataDynamics.SharpUI.Input {
 			this.ErrorText = "Error = " + cd;
 		}
 		/// <summary>
-		/// Message always returns ErrorText, which only the DisplayMode constructor sets; the other
-		/// constructors leave it null.
+		/// Message always returns ErrorText, which the message and DisplayMode constructors set; the
+		/// others leave it null.
 		/// </summary>
 		public override System.String Message
 		{
