@@ -258,10 +258,10 @@ namespace DataDynamics.SharpUI.Input
             }
 
             Color textColor = itemStyle.ForeColor;
-            // Fallback text color when the style supplies none: black on selected rows, white
-            // otherwise.
+            // Fallback text color when the style supplies none: highlight text on selected rows,
+            // window text otherwise.
             if (textColor == Color.Empty)
-                textColor = selected == DrawItemState.Selected ? Color.Black : Color.White;
+                textColor = selected == DrawItemState.Selected ? SystemColors.HighlightText : SystemColors.WindowText;
 
             SolidBrush textBrush = ButtonPainter.DefaultGdiCache.GetSolidBrush(textColor);
             FontRef fontRef = ButtonPainter.DefaultGdiCache.GetFont(itemStyle.FontData);
