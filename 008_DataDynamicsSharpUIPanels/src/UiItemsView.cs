@@ -447,6 +447,13 @@ namespace DataDynamics.SharpUI.Panels
 						fStyleManager.StylesLoaded -= new EventHandler( OnStylesLoaded );
 						fStyleManager.FlatStyleChanged -=new EventHandler( OnFlatStyleChanged);
 						fStyleManager.Disposed -=new EventHandler( OnStyleManagerDisposed);
+
+						UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(OnStyleChanged);
+						foreach (string oldName in new string[] { fStyle.BackgroundStyle.Normal.Name, fStyle.ItemStyle.Normal.Name, fStyle.SelectedItemStyle.Normal.Name, fStyle.ScrollButtonStyle.Normal.Name })
+						{
+							UiStyle oldStyle = fStyleManager[oldName];
+							if (oldStyle != null) oldStyle.Changed -= oldHandler;
+						}
 					}
 
 					fStyleManager = value;
