@@ -48,7 +48,8 @@ namespace DataDynamics.SharpUI.Panels
 			// color.
 			Color clrBack = style.BackColor == Color.Empty ? SystemColors.Window : style.BackColor;
 			Color clrFore = style.ForeColor == Color.Empty ? _taskBar.ForeColor : style.ForeColor;
-			g.FillRectangle(new SolidBrush(clrBack), rc);
+			using (SolidBrush backBrush = new SolidBrush(clrBack))
+				g.FillRectangle(backBrush, rc);
 
 			Drawing dr = new Drawing(_gdiCache);
 
@@ -225,7 +226,8 @@ namespace DataDynamics.SharpUI.Panels
 					if (!font.Bold)
 						font = new Font(font, FontStyle.Bold);
 
-					g.DrawString(group.Text, font, new SolidBrush(fore), group.TextBounds);
+					using (SolidBrush textBrush = new SolidBrush(fore))
+						g.DrawString(group.Text, font, textBrush, group.TextBounds);
 				}
 
 				if (group.Image != null)
