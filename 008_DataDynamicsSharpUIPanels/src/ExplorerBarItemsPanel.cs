@@ -90,7 +90,9 @@ namespace DataDynamics.SharpUI.Panels
                 Rectangle rc2 = item.TextBounds;
                 if (sunken)
                     rc2.Offset(1, 1);
-                g.DrawString(item.Text, fnt, new SolidBrush(clrFore), rc2, sf);
+                using (SolidBrush brush = new SolidBrush(clrFore))
+                    g.DrawString(item.Text, fnt, brush, rc2, sf);
+                sf.Dispose();
                 if (fc)
                     fnt.Dispose();
             }
