@@ -33,7 +33,8 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle ss = TabPainter.SelectStyle(styleSheet, drawState);
 			Color backColor = (ss.BackColor == Color.Empty ? _owner.BackColor : ss.BackColor);
 			Color foreColor = (ss.ForeColor == Color.Empty ? _owner.ForeColor : ss.ForeColor);
-			g.FillRectangle(new SolidBrush(backColor), rc);
+			using (SolidBrush backBrush = new SolidBrush(backColor))
+				g.FillRectangle(backBrush, rc);
 
 			Drawing d = new Drawing(_cache);
 			d.DrawBackground(g, ss, rc);
@@ -231,6 +232,8 @@ namespace DataDynamics.SharpUI.Panels
 				sf.FormatFlags |= StringFormatFlags.DirectionRightToLeft | StringFormatFlags.DirectionVertical;
 
 			g.DrawString(group.Text, f, br, group.TextBounds, sf);
+			br.Dispose();
+			sf.Dispose();
 
 			if(group.Image != null)
 				g.DrawImageUnscaled(group.Image, group.ImageBounds);
