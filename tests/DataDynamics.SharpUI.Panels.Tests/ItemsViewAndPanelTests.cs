@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Panels;
 using Xunit;
@@ -44,6 +45,91 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				Mouse.Click(itemsView, videos.Bounds);
 				Assert.Null(clicked);
 				Assert.Same(documents, itemsView.SelectedItem);
+			}
+		}
+
+		private static UiItemsView ShowItems(Form form, SelectionType selection, int count)
+		{
+			UiItemsView itemsView = new UiItemsView();
+			itemsView.Bounds = new Rectangle(0, 0, 150, 80);
+			itemsView.SelectionType = selection;
+			form.Controls.Add(itemsView);
+			for (int i = 0; i < count; i++)
+			{
+				UiItem item = new UiItem();
+				item.Text = "Item " + i;
+				itemsView.Items.Add(item);
+			}
+			form.Show();
+			Application.DoEvents();
+			return itemsView;
+		}
+
+		[Fact]
+		public void UpAndDownOnAnEmptyMultipleSelectionViewSelectNothing()
+		{
+			using (Form form = new Form())
+			{
+				UiItemsView itemsView = ShowItems(form, SelectionType.Multiple, 0);
+				MethodInfo onKeyDown = typeof(UiItemsView).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic);
+				foreach (Keys key in new Keys[] { Keys.Up, Keys.Down })
+					onKeyDown.Invoke(itemsView, new object[] { new KeyEventArgs(key) });
+				Assert.Equal(0, itemsView.SelectedItems.Count);
+			}
+		}
+
+		[Fact]
+		public void SettingSelectedToFalseDeselectsTheItem()
+		{
+			using (Form form = new Form())
+			{
+				UiItemsView single = ShowItems(form, SelectionType.Single, 2);
+				single.Items[0].Selected = true;
+				single.Items[0].Selected = false;
+				Assert.False(single.Items[0].Selected);
+				Assert.Null(single.SelectedItem);
+
+				UiItemsView multiple = ShowItems(form, SelectionType.Multiple, 2);
+				multiple.Items[0].Selected = true;
+				multiple.Items[1].Selected = true;
+				multiple.Items[0].Selected = false;
+				multiple.Items[0].Selected = false;
+				Assert.False(multiple.Items[0].Selected);
+				Assert.True(multiple.Items[1].Selected);
+			}
+		}
+
+		[Fact]
+		public void EnsureVisibleBringsAnItemIntoViewWhenTheViewIsScrolled()
+		{
+			using (Form form = new Form())
+			{
+				UiItemsView itemsView = ShowItems(form, SelectionType.Single, 30);
+				foreach (int index in new int[] { 20, 25, 10 })
+				{
+					UiItem item = itemsView.Items[index];
+					item.EnsureVisible();
+					Assert.True(itemsView.ClientRectangle.Contains(item.Bounds), index.ToString());
+				}
+			}
+		}
+
+		[Fact]
+		public void AnItemPutInPlaceOfAnotherIsLaidOutAndTakesClicks()
+		{
+			using (Form form = new Form())
+			{
+				UiItemsView itemsView = ShowItems(form, SelectionType.Single, 2);
+				UiItem clicked = null;
+				itemsView.ItemClick += delegate(object sender, UiItemEventArgs e) { clicked = e.Item; };
+				UiItem music = new UiItem();
+				music.Text = "Music";
+				itemsView.Items[1] = music;
+				Application.DoEvents();
+
+				Assert.True(itemsView.Items[0].Bounds.Bottom <= music.Bounds.Top);
+				Mouse.Click(itemsView, music.Bounds);
+				Assert.Same(music, clicked);
 			}
 		}
 
