@@ -1,3 +1,5 @@
+using System;
+using System.Reflection;
 using System.Windows.Forms;
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Panels;
@@ -135,6 +137,88 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				taskBar.StyleManager = styleManager;
 				styleManager.Dispose();
 				Assert.Null(taskBar.StyleManager);
+			}
+		}
+
+		[Fact]
+		public void AGroupKeepsItsHostedControlWhenOneMovedOutOfItIsDisposed()
+		{
+			using (Form form = new Form())
+			{
+				UiTaskBar taskBar = new UiTaskBar();
+				form.Controls.Add(taskBar);
+				UiTaskBarGroup group = new UiTaskBarGroup();
+				Panel first = new Panel();
+				group.HostedControl = first;
+				taskBar.Groups.Add(group);
+				// Moved elsewhere, the first control leaves the group.
+				form.Controls.Add(first);
+				Panel second = new Panel();
+				group.HostedControl = second;
+
+				first.Dispose();
+				Assert.Same(second, group.HostedControl);
+			}
+		}
+
+		[Fact]
+		public void AGroupPutInPlaceOfAnotherHostsItsControlInsteadOfIt()
+		{
+			using (Form form = new Form())
+			{
+				UiTaskBar taskBar = new UiTaskBar();
+				taskBar.Dock = DockStyle.Fill;
+				form.Controls.Add(taskBar);
+				UiTaskBarGroup tasks = new UiTaskBarGroup();
+				Panel tasksPanel = new Panel();
+				tasks.HostedControl = tasksPanel;
+				taskBar.Groups.Add(tasks);
+				form.Show();
+
+				UiTaskBarGroup details = new UiTaskBarGroup();
+				details.Text = "Details";
+				taskBar.Groups[0] = details;
+				Panel detailsPanel = new Panel();
+				details.HostedControl = detailsPanel;
+				Application.DoEvents();
+
+				Assert.Same(taskBar, detailsPanel.Parent);
+				Assert.False(taskBar.Controls.Contains(tasksPanel));
+				Assert.True(detailsPanel.Top >= details.HeaderBounds.Bottom);
+			}
+		}
+
+		[Fact]
+		public void AClickInTheLabelEditBoxKeepsEditingAndAClickElsewhereCommits()
+		{
+			using (Form form = new Form())
+			{
+				UiTaskBar taskBar = new UiTaskBar();
+				taskBar.Dock = DockStyle.Fill;
+				form.Controls.Add(taskBar);
+				UiTaskBarGroup group = new UiTaskBarGroup();
+				group.Text = "Tasks";
+				taskBar.Groups.Add(group);
+				form.Show();
+				Application.DoEvents();
+
+				group.BeginEdit();
+				TextBox editBox = null;
+				foreach (Control control in taskBar.Controls)
+					if (control is TextBox)
+						editBox = (TextBox)control;
+				editBox.Text = "Jobs";
+				// The left button press as the message loop hands it to the application's filters.
+				IMessageFilter filter = (IMessageFilter)typeof(UiTaskBar).GetField("m_EditMessageFilter", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(taskBar);
+				Message press = Message.Create(editBox.Handle, 0x0201, IntPtr.Zero, IntPtr.Zero);
+				filter.PreFilterMessage(ref press);
+				Assert.False(editBox.IsDisposed);
+				Assert.Equal("Tasks", group.Text);
+
+				press = Message.Create(taskBar.Handle, 0x0201, IntPtr.Zero, IntPtr.Zero);
+				filter.PreFilterMessage(ref press);
+				Assert.True(editBox.IsDisposed);
+				Assert.Equal("Jobs", group.Text);
 			}
 		}
 	}

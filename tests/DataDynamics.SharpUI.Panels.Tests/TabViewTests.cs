@@ -159,5 +159,27 @@ namespace DataDynamics.SharpUI.Panels.Tests
 				Assert.Same(general, tabView.SelectedTab);
 			}
 		}
+
+		[Fact]
+		public void APagePutInPlaceOfAnotherIsShownInsteadOfIt()
+		{
+			using (Form form = new Form())
+			{
+				UiTabView tabView = ShowTabView(form);
+				UiTabPage general = AddPage(tabView, "General");
+				AddPage(tabView, "Files");
+				Application.DoEvents();
+
+				UiTabPage summary = new UiTabPage();
+				summary.Text = "Summary";
+				tabView.TabPages[0] = summary;
+				tabView.SelectedIndex = 0;
+				Application.DoEvents();
+
+				Assert.Same(tabView, summary.Parent);
+				Assert.True(summary.Visible);
+				Assert.False(tabView.Controls.Contains(general));
+			}
+		}
 	}
 }
