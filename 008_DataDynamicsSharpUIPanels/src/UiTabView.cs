@@ -774,6 +774,13 @@ namespace DataDynamics.SharpUI.Panels
 						_styleManager.StylesLoaded -= new EventHandler(this._StylesLoaded);
 						_styleManager.FlatStyleChanged -= new EventHandler(this._FlatStyleChanged);
 						_styleManager.Disposed -= new EventHandler(this._StyleManagerDisposed);
+
+						UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(_ChangeStyle);
+						foreach (string oldName in new string[] { this.m_Style.BackgroundStyle.Normal.Name, this.m_Style.SelectedTabStyle.Normal.Name, this.m_Style.TabButtonStyle.Normal.Name, this.m_Style.TabPageStyle.Normal.Name, this.m_Style.TabStyle.Normal.Name })
+						{
+							UiStyle oldStyle = _styleManager[oldName];
+							if (oldStyle != null) oldStyle.Changed -= oldHandler;
+						}
 					}
 					_styleManager = value;
 					if (_styleManager != null)
