@@ -2902,7 +2902,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (--newPos < 0)
 					{
-						newPos = Tools.Count - 1;
+						newPos = (curPos == Tools.Count) ? curPos : Tools.Count - 1;
 						ldDidWrap = !(lbNoWrap);
 					}
 				}
