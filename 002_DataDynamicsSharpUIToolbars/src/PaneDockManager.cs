@@ -394,6 +394,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				settingUpMdi = false;
 				return;
 			}
+			if(paneLayout == null)
+				paneLayout = toolbarManager.Panes.Container;
 			Pane p = paneLayout.Panes.FindPaneByIdentity(0);
 			if(p == null)
 			{
