@@ -235,6 +235,48 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void SplitterLetGoWithoutTheTrackerNoLongerFollowsThePointer()
+		{
+			manager.ToolWindowOptions.EnableSplitterTracker = false;
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			Pane pane = left.ToolWindowContainer;
+
+			Point grip = new Point(pane.Width - 1, pane.Height / 2);
+			Docking.HandlePaneMouseDown(grip, pane, true);
+			Docking.HandlePaneMouseMove(new Point(grip.X + 60, grip.Y), pane);
+			Docking.HandlePaneMouseUp(new Point(grip.X + 60, grip.Y), pane, true);
+			Docking.HandlePaneMouseMove(new Point(grip.X + 100, grip.Y), pane);
+			LayOut();
+
+			Assert.Equal(grip.X + 60, pane.Width);
+			Assert.Equal(pane.Right, ClientPane.Left);
+		}
+
+		/// <summary>
+		/// A manager that holds the child forms as tabs (Ez MDI) goes on an MDI form, as a form's
+		/// designer code puts it there.
+		/// </summary>
+		[Fact]
+		public void EzMdiManagerGoesOnAnMdiFormWithItsClientPane()
+		{
+			Form mdi = new Form();
+			mdi.IsMdiContainer = true;
+			UiToolbarManager ez = new UiToolbarManager();
+			ez.EzMdiContainer = true;
+			try
+			{
+				ez.Parent = mdi;
+				Assert.NotNull(ez.Panes.FindPaneByIdentity(0));
+			}
+			finally
+			{
+				mdi.Dispose();
+			}
+		}
+
+		[Fact]
 		public void ClosedWindowIsShownAgainWhereItWas()
 		{
 			ToolWindow left = Window("left");

@@ -165,6 +165,105 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal(bottom.ClientSize, status.BandArea.Size);
 		}
 
+		/// <summary>
+		/// Moving to the next or previous tool with none current, on a menu bar or a menu whose
+		/// tools are all hidden, ends with no tool.
+		/// </summary>
+		[Fact]
+		public void NextAndPreviousToolOverOnlyHiddenToolsEnd()
+		{
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			PopupTool opener;
+			Menubar menubar;
+			PopupMenu menu = NewMenu("File", open, out opener, out menubar);
+			manager.AdaptiveMenus = false;
+			open.Visible = false;
+			opener.Visible = false;
+			Show();
+
+			foreach (Band band in new Band[] { menubar, menu })
+			{
+				Tool next = open, previous = open;
+				System.Threading.Thread walk = new System.Threading.Thread(delegate ()
+				{
+					next = band.GetNextTool(null);
+					previous = band.GetPreviousTool(null);
+				});
+				walk.IsBackground = true;
+				walk.Start();
+				Assert.True(walk.Join(5000), band.Name + " goes round for ever");
+				Assert.Null(next);
+				Assert.Null(previous);
+			}
+		}
+
+		[Fact]
+		public void UnnamedToolsAddedTogetherGetNamesOfTheirOwn()
+		{
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0);
+			ButtonTool first = new ButtonTool(), second = new ButtonTool();
+			bar.Tools.AddRange(new Tool[] { first, second });
+			Assert.NotEqual(first.Name, second.Name);
+		}
+
+		/// <summary>
+		/// A list tool shown as a menu keeps the state the program gave its command, and lists its
+		/// own items before those of its command.
+		/// </summary>
+		[Fact]
+		public void PopupListToolListsItsOwnItemsFirstAndStaysDisabled()
+		{
+			ListCommand listCommand = new ListCommand();
+			listCommand.Name = "cmdRecent";
+			manager.Commands.Add(listCommand);
+			listCommand.Items.Add(new ListItem("Shared", null));
+			ListTool list = new ListTool(listCommand);
+			list.Name = "recent";
+			list.Items.Add(new ListItem("Own", null));
+			list.DisplayAs = ListToolDisplayTypes.PopupMenu;
+			listCommand.Enabled = false;
+			NewToolbar("standard", DockAreaTypes.Top, 0, list);
+			Show();
+			form.Refresh();
+
+			Assert.False(listCommand.Enabled);
+			Assert.Equal(2, list.Tools.Count);
+			Assert.EndsWith("Own", list.Tools[0].Text);
+			Assert.EndsWith("Shared", list.Tools[1].Text);
+		}
+
+		[Fact]
+		public void MdiListListsANewChildFormAfterACloseWasCancelled()
+		{
+			form.IsMdiContainer = true;
+			MdiListCommand windows = new MdiListCommand();
+			windows.Name = "cmdWindows";
+			manager.Commands.Add(windows);
+			MdiListTool list = new MdiListTool(windows);
+			list.Name = "miWindows";
+			PopupTool window;
+			Menubar menubar;
+			NewMenu("Window", list, out window, out menubar);
+			Show();
+			Form kept = new Form();
+			kept.Text = "Kept";
+			kept.MdiParent = form;
+			System.ComponentModel.CancelEventHandler keep = delegate (object sender, System.ComponentModel.CancelEventArgs e) { e.Cancel = true; };
+			kept.Closing += keep;
+			kept.Show();
+			XInput.Pump();
+			kept.Close();
+			kept.Closing -= keep;
+			Form added = new Form();
+			added.Text = "Added";
+			added.MdiParent = form;
+			added.Show();
+			XInput.Pump();
+
+			Assert.Equal(2, list.Tools.Count);
+			form.Close();
+		}
+
 		[Fact]
 		public void ClickOnAButtonRunsItsCommand()
 		{
