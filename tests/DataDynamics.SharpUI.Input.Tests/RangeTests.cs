@@ -62,6 +62,39 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void VerticalSliderPagesTowardAClickAboveItsThumb()
+		{
+			UiSlider slider = new UiSlider();
+			slider.Orientation = Orientation.Vertical;
+			slider.Maximum = 30;
+			slider.LargeChange = 10;
+			Form form = Ui.Show(slider);
+			try
+			{
+				// Minimum stands at the bottom: the track above the thumb holds the higher values.
+				Point above = new Point(slider.Width / 2, 1);
+				while ((int)Ui.Call(slider, "HitTest", above) != 2)
+					above.Y++;
+				Cursor.Position = slider.PointToScreen(above);
+				Ui.Call(slider, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, above.X, above.Y, 0));
+				Assert.Equal(10, slider.Value);
+				// Held, it repeats until the thumb reaches the pointer.
+				DateTime end = DateTime.Now.AddSeconds(1);
+				while (DateTime.Now < end)
+				{
+					Application.DoEvents();
+					System.Threading.Thread.Sleep(10);
+				}
+				Ui.Call(slider, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, above.X, above.Y, 0));
+				Assert.Equal(30, slider.Value);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void ScrollBarStepsPagesAndDragsWithinItsRange()
 		{
 			UiScrollBar bar = new UiScrollBar();
