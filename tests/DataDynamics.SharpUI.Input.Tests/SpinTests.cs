@@ -111,6 +111,33 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		[Fact]
+		public void TimePickerKeepsTheAfternoonWhileAMinuteIsTyped()
+		{
+			UiTimePicker picker = new UiTimePicker();
+			picker.CustomFormat = "hh:mm tt";
+			picker.Value = new DateTime(2000, 1, 1, 13, 30, 0);
+			Form form = Ui.Show(picker);
+			try
+			{
+				TextBox inner = (TextBox)picker.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				inner.SelectionStart = 3;
+				Ui.Type(inner, "4");
+				Assert.Equal(new TimeSpan(13, 40, 0), picker.Value.TimeOfDay);
+				// Noon stays noon.
+				picker.Value = new DateTime(2000, 1, 1, 12, 5, 0);
+				inner.SelectionStart = 4;
+				Ui.Type(inner, "7");
+				Assert.Equal(new TimeSpan(12, 7, 0), picker.Value.TimeOfDay);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		/// <summary>
 		/// The spin buttons stand one over the other at the right end of the box.
 		/// </summary>
