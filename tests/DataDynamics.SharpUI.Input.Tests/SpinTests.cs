@@ -56,6 +56,48 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void NumericBoxKeepsTheDigitsLeftByACutAndReportsEachChangeOnce()
+		{
+			UiNumericEditBox box = new UiNumericEditBox();
+			box.Width = 200;
+			box.Value = 1234;
+			int changes = 0;
+			box.ValueChanged += delegate { changes++; };
+			UiButton other = new UiButton();
+			Form form = Ui.Show(box, other);
+			try
+			{
+				TextBox inner = (TextBox)box.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				inner.SelectionStart = 4;
+				inner.SelectionLength = 0;
+				Ui.Type(inner, "5");
+				Assert.Equal(12345d, box.Value);
+				Assert.Equal(1, changes);
+
+				inner.SelectionStart = 2;
+				inner.SelectionLength = 3;
+				Ui.Call(inner, "OnKeyDown", new KeyEventArgs(Keys.Control | Keys.X));
+				Ui.Pump();
+				Assert.Equal("12", inner.Text);
+				Assert.Equal(12d, box.Value);
+
+				// With a display format the box is edited in its plain digits.
+				box.Format = "#,##0.00";
+				other.Focus();
+				Ui.Pump();
+				inner.Focus();
+				Ui.Pump();
+				Assert.Equal("12", inner.Text);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void TimePickerSpinsThePartUnderTheCaret()
 		{
 			UiTimePicker picker = new UiTimePicker();
