@@ -98,6 +98,43 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void NumericBoxRepeatsOnTheFormsThreadWhileASpinButtonIsHeld()
+		{
+			UiNumericEditBox box = new UiNumericEditBox();
+			box.Width = 200;
+			int uiThread = System.Threading.Thread.CurrentThread.ManagedThreadId;
+			int steps = 0;
+			bool elsewhere = false;
+			box.ValueChanged += delegate
+			{
+				steps++;
+				elsewhere |= System.Threading.Thread.CurrentThread.ManagedThreadId != uiThread;
+			};
+			Form form = Ui.Show(box);
+			try
+			{
+				// The pointer stays off the box: a move over it with no button down (the test
+				// presses none on the display) would end the press.
+				Point upper = Upper(box);
+				Cursor.Position = form.PointToScreen(new Point(form.ClientSize.Width + 50, 0));
+				Ui.Call(box, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, upper.X, upper.Y, 0));
+				DateTime end = DateTime.Now.AddSeconds(1.5);
+				while (DateTime.Now < end)
+				{
+					Application.DoEvents();
+					System.Threading.Thread.Sleep(10);
+				}
+				Ui.Call(box, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, upper.X, upper.Y, 0));
+				Assert.True(steps > 2);
+				Assert.False(elsewhere);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void TimePickerSpinsThePartUnderTheCaret()
 		{
 			UiTimePicker picker = new UiTimePicker();
