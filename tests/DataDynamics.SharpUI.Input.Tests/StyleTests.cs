@@ -45,6 +45,25 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		[Fact]
+		public void DisabledOffice2003ButtonKeepsItsBackColor()
+		{
+			UiButton button = new UiButton();
+			button.Size = new Size(100, 30);
+			button.FlatStyle = UiFlatStyle.Office2003;
+			button.Styles.BackgroundStyle.Normal.BackColor = Color.Red;
+			button.Enabled = false;
+			Form form = Ui.Show(button);
+			try
+			{
+				Assert.Equal(Color.Red.ToArgb(), Middle(button).ToArgb());
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		[Fact]
 		public void StylesEditorEditsTheControlsOwnStylesAndFlatStyle()
 		{
 			UiCheckBox check = new UiCheckBox();
