@@ -114,5 +114,26 @@ namespace DataDynamics.SharpUI.Input.Tests
 				form.Close();
 			}
 		}
+
+		[Fact]
+		public void BoundComboBoxLetsItsListBecomeEmpty()
+		{
+			System.ComponentModel.BindingList<string> places = new System.ComponentModel.BindingList<string>();
+			places.Add("Archive");
+			UiComboBox combo = new UiComboBox();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.DataSource = places;
+				Assert.Equal(0, combo.SelectedIndex);
+				places.RemoveAt(0);
+				Ui.Pump();
+				Assert.Equal(-1, combo.SelectedIndex);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
 	}
 }
