@@ -135,5 +135,25 @@ namespace DataDynamics.SharpUI.Input.Tests
 				form.Close();
 			}
 		}
+
+		[Fact]
+		public void ClearedDateComboStaysEmptyWhenItsMinimumIsSet()
+		{
+			UiCalendarCombo combo = new UiCalendarCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.Text = "";
+				int changes = 0;
+				combo.ValueChanged += delegate { changes++; };
+				combo.MinDate = new DateTime(2000, 1, 1);
+				Assert.Equal("", combo.Text);
+				Assert.Equal(0, changes);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
 	}
 }
