@@ -2132,7 +2132,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										pChild.DimensionAlreadyAdjusted)
 									{
 										remainder = slPaneRightSplit.Left +
-											(slPaneRightSplit.Width / 2);
+											(slPaneRightSplit.Width / 2) - offset;
 									}
 								}
 							}
