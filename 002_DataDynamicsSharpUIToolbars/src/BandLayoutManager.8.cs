@@ -282,7 +282,7 @@ namespace DataDynamics.SharpUI.Toolbars
       if (ProcessBandMouseDown (b, ptDesktop, dock, ptMouse, (Control.MouseButtons == MouseButtons.Left)))
       {
         // Only the band's area is repainted, not the whole dock.
-        if (b != null)
+        if (b is DockableBand)
           dock.Invalidate (((DockableBand)b).BandArea);
       }
     }
