@@ -813,5 +813,64 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			}
 			return texts;
 		}
+
+		[Fact]
+		public void BandSavedAsXmlLoadsBackItsCaption()
+		{
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			bar.Text = "Standard";
+			Show();
+			MemoryStream saved = new MemoryStream();
+			bar.Save(saved, FileFormat.Xml);
+
+			bar.Text = "Changed";
+			bar.Load(new MemoryStream(saved.ToArray()), FileFormat.Xml);
+
+			Assert.Equal("Standard", bar.Text);
+		}
+
+		[Fact]
+		public void BandsAddedTogetherWithoutNamesGetNamesOfTheirOwn()
+		{
+			Show();
+			Toolbar first = new Toolbar();
+			Toolbar second = new Toolbar();
+
+			manager.Bands.AddRange(new Band[] { first, second });
+
+			Assert.NotEqual(first.Name, second.Name);
+		}
+
+		[Fact]
+		public void ImageSetWhileTheLayoutIsSuspendedShowsOnResume()
+		{
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, open);
+			open.Image = Solid(Color.Red);
+			Show();
+
+			manager.SuspendLayout();
+			open.Image = Solid(Color.Blue);
+			manager.ResumeLayout(true);
+			XInput.Pump();
+
+			Dock top = manager.BandDockManager.GetDock(DockAreaTypes.Top);
+			using (Bitmap picture = new Bitmap(top.Width, top.Height))
+			{
+				top.DrawToBitmap(picture, new Rectangle(Point.Empty, picture.Size));
+				Color middle = picture.GetPixel(bar.Location.X + open.Location.X + open.Size.Width / 2, bar.Location.Y + open.Location.Y + open.Size.Height / 2);
+				Assert.Equal(Color.Blue.ToArgb(), middle.ToArgb());
+			}
+		}
+
+		private static Bitmap Solid(Color color)
+		{
+			Bitmap picture = new Bitmap(16, 16);
+			using (Graphics g = Graphics.FromImage(picture))
+			{
+				g.Clear(color);
+			}
+			return picture;
+		}
 	}
 }
