@@ -872,5 +872,50 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			}
 			return picture;
 		}
+
+		[Fact]
+		public void DeleteInTheMenuOfTheSelectedToolHidesIt()
+		{
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			ButtonTool save = NewButton("save", NewCommand("cmdSave", "Save"));
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, open, save);
+			Show();
+			// The tool's menu reads the clipboard, of which Mono gives no data object while it is empty.
+			Clipboard.SetDataObject("text");
+			manager.Customization();
+			XInput.Pump();
+			Form dialog = (Form)manager.CustomizationForm;
+			((TabControl)dialog.Controls.Find("tcTabs", true)[0]).SelectedIndex = 1;
+			XInput.Pump();
+			XInput.Click(OnScreen(bar, open));
+			Button modify = (Button)dialog.Controls.Find("btnModifySelection", true)[0];
+			Point delete = Point.Empty;
+			Band menu = null;
+
+			WhileMenuRuns(delegate { XInput.Click(modify.PointToScreen(new Point(modify.Width / 2, modify.Height / 2))); }, delegate { return (menu = ToolMenu()) != null && menu.Visible; },
+				delegate
+				{
+					delete = OnScreen(menu.Tools[1]);
+					XInput.Send(delete, true);
+				},
+				delegate { XInput.Send(delete, false); });
+			XInput.Release(XInput.Outside);
+			dialog.Close();
+			XInput.Pump();
+
+			Assert.False(open.Visible);
+			Assert.True(save.Visible);
+		}
+
+		/// <summary>The menu of a tool in customizing: the band whose second item deletes.</summary>
+		private Band ToolMenu()
+		{
+			foreach (Band band in manager.Bands)
+			{
+				if (band is PopupMenu && band.Tools.Count > 1 && band.Tools[1].Command != null && band.Tools[1].Command.Name == "DD_CmdDelete")
+					return band;
+			}
+			return null;
+		}
 	}
 }
