@@ -138,10 +138,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ChevronWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.DropdownWidth;
+                    return ToolbarPainting.Office2003Painter.DropdownWidth;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric06;
+                    return ToolbarPainting.IEPainter.LayoutMetric06;
             }
             return 0;
         }
@@ -157,10 +157,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ChevronOffset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.FocusInset;
+                    return ToolbarPainting.Office2003Painter.FocusInset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric12;
+                    return ToolbarPainting.IEPainter.LayoutMetric12;
             }
             return 0;
         }
@@ -176,10 +176,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ChevronShift;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.HoverShift;
+                    return ToolbarPainting.Office2003Painter.HoverShift;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric13;
+                    return ToolbarPainting.IEPainter.LayoutMetric13;
             }
             return 0;
         }
@@ -213,11 +213,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintPlainToolBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintPlainToolBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.FillButtonBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.FillButtonBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
             }
         }
@@ -235,11 +235,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintPlainToolBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintPlainToolBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawButtonBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
             }
         }
@@ -257,11 +257,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintPlainToolArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintPlainToolArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonGripImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawButtonGripImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
             }
         }
@@ -279,11 +279,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintPlainToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+                    ToolbarPainting.Office2003Painter.PaintPlainToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
                     return;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+                    ToolbarPainting.IEPainter.DrawButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
                     return;
             }
         }

@@ -2196,9 +2196,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.DockGripGap;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.GradientSpan;
+					return ToolbarPainting.Office2003Painter.GradientSpan;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric40;
+					return ToolbarPainting.IEPainter.LayoutMetric40;
 				default:
 					return 0;
 			}
@@ -2213,9 +2213,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.FloatGripGap;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.FloatingBorderWidth;
+					return ToolbarPainting.Office2003Painter.FloatingBorderWidth;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric42;
+					return ToolbarPainting.IEPainter.LayoutMetric42;
 				default:
 					return 0;
 			}
@@ -2230,9 +2230,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.DockGripWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ToolbarEdgeGap;
+                    return ToolbarPainting.Office2003Painter.ToolbarEdgeGap;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric39;
+                    return ToolbarPainting.IEPainter.LayoutMetric39;
                 default:
                     return 0;
             }
@@ -2247,9 +2247,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.FloatGripWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.GradientStep;
+                    return ToolbarPainting.Office2003Painter.GradientStep;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric41;
+                    return ToolbarPainting.IEPainter.LayoutMetric41;
                 default:
                     return 0;
             }
@@ -2264,9 +2264,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.DropDownInset;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.IconSize;
+                    return ToolbarPainting.Office2003Painter.IconSize;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric22;
+                    return ToolbarPainting.IEPainter.LayoutMetric22;
                 default:
                     return 0;
             }
@@ -2281,9 +2281,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ScrollbarWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.OptionsIconSpan;
+                    return ToolbarPainting.Office2003Painter.OptionsIconSpan;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric23;
+                    return ToolbarPainting.IEPainter.LayoutMetric23;
                 default:
 					return 0;
 			}
@@ -2298,9 +2298,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ButtonMinWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ToolHeight;
+                    return ToolbarPainting.Office2003Painter.ToolHeight;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric17;
+                    return ToolbarPainting.IEPainter.LayoutMetric17;
                 default:
 					return 0;
 			}
@@ -2315,9 +2315,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.HighlightExtraWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ButtonSize;
+                    return ToolbarPainting.Office2003Painter.ButtonSize;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric24;
+                    return ToolbarPainting.IEPainter.LayoutMetric24;
                 default:
 					return 0;
 			}
@@ -2332,9 +2332,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.SeparatorThickness;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.SeparatorInset;
+                    return ToolbarPainting.Office2003Painter.SeparatorInset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric26;
+                    return ToolbarPainting.IEPainter.LayoutMetric26;
                 default:
 					return 0;
 			}
@@ -2349,9 +2349,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ResizeGripInset;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboArrowSize;
+                    return ToolbarPainting.Office2003Painter.ComboArrowSize;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric44;
+					return ToolbarPainting.IEPainter.LayoutMetric44;
 				default:
 					return 0;
 			}
@@ -2366,9 +2366,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.SplitMargin;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboArrowOffset;
+                    return ToolbarPainting.Office2003Painter.ComboArrowOffset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric45;
+                    return ToolbarPainting.IEPainter.LayoutMetric45;
                 default:
 					return 0;
 			}
@@ -2383,9 +2383,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.ResizeGripSize;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.FloatingBorderInset;
+                    return ToolbarPainting.Office2003Painter.FloatingBorderInset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric43;
+                    return ToolbarPainting.IEPainter.LayoutMetric43;
                 default:
                     return 0;
             }
@@ -2400,9 +2400,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.LabelOffset;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.DockedBorderWidth;
+                    return ToolbarPainting.Office2003Painter.DockedBorderWidth;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric20;
+                    return ToolbarPainting.IEPainter.LayoutMetric20;
                 default:
 					return 0;
 			}
@@ -2417,9 +2417,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.TextPaddingX;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.PopupInset;
+                    return ToolbarPainting.Office2003Painter.PopupInset;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric14;
+					return ToolbarPainting.IEPainter.LayoutMetric14;
 				default:
 					return 0;
 			}
@@ -2434,9 +2434,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.DropDownWidth;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ItemGap;
+                    return ToolbarPainting.Office2003Painter.ItemGap;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric21;
+                    return ToolbarPainting.IEPainter.LayoutMetric21;
                 default:
 					return 0;
 			}
@@ -2451,9 +2451,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.SplitArrowSize;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboTextInset;
+                    return ToolbarPainting.Office2003Painter.ComboTextInset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric46;
+                    return ToolbarPainting.IEPainter.LayoutMetric46;
                 default:
                     return 0;
             }
@@ -2468,9 +2468,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.Office2000:
                     return ToolbarPainting.ToolButtonRenderer.SplitArrowInset;
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboTextPadding;
+                    return ToolbarPainting.Office2003Painter.ComboTextPadding;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric47;
+                    return ToolbarPainting.IEPainter.LayoutMetric47;
                 default:
                     return 0;
             }

@@ -1520,11 +1520,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintButtonCaption(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
+                    ToolbarPainting.Office2003Painter.PaintButtonCaption(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawToolCaption(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
+                    ToolbarPainting.IEPainter.DrawToolCaption(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
                     break;
             }
         }
@@ -1544,10 +1544,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ToolPaddingY;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.GripHeight;
+                    return ToolbarPainting.Office2003Painter.GripHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric02;
+                    return ToolbarPainting.IEPainter.LayoutMetric02;
 
                 default:
                     return 0;
@@ -1568,10 +1568,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ToolPaddingX;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.GripWidth;
+                    return ToolbarPainting.Office2003Painter.GripWidth;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric01;
+                    return ToolbarPainting.IEPainter.LayoutMetric01;
 
                 default:
                     return 0;
@@ -1591,11 +1591,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintButtonBackground(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintButtonBackground(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawCheckedHatch(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawCheckedHatch(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1613,11 +1613,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintButtonBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintButtonBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawButtonFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1634,10 +1634,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonPicture(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawButtonPicture(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1700,10 +1700,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
+                    ToolbarPainting.Office2003Painter.PaintButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
                     break;
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
+                    ToolbarPainting.IEPainter.DrawButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
                     break;
             }
         }
@@ -1721,11 +1721,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintCenteredGlyph(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintCenteredGlyph(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawCheckMark(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawCheckMark(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1743,10 +1743,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintCheckedButtonFill(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.Office2003Painter.PaintCheckedButtonFill(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.PaintCheckedButtonHover(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.IEPainter.PaintCheckedButtonHover(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
             }
         }
@@ -1764,11 +1764,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintCheckedButtonBorder(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.Office2003Painter.PaintCheckedButtonBorder(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.PaintCheckedButton(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.IEPainter.PaintCheckedButton(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
             }
         }
@@ -1786,11 +1786,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
+                    ToolbarPainting.Office2003Painter.PaintShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
+                    ToolbarPainting.IEPainter.DrawShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
                     break;
             }
         }
@@ -1808,11 +1808,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
+                    ToolbarPainting.Office2003Painter.PaintToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
+                    ToolbarPainting.IEPainter.DrawToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
                     break;
             }
         }
@@ -1830,11 +1830,11 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;
 					
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintToolBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintToolBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 
                 case ToolbarStyles.IE:
-                    ToolbarPainting.BandPainter2.DrawCustomizeFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawCustomizeFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1926,9 +1926,9 @@ namespace DataDynamics.SharpUI.Toolbars
                                 break;
                             }
                         }
-                        ToolbarPainting.BandPainter3.PaintBandBackground(theGraphics,rectOuter,ParentBand,manager);
+                        ToolbarPainting.Office2003Painter.PaintBandBackground(theGraphics,rectOuter,ParentBand,manager);
                     }
-                    ToolbarPainting.BandPainter3.PaintMenuItemHover(theGraphics,extraArea,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2003Painter.PaintMenuItemHover(theGraphics,extraArea,this,ParentBand.UiToolbarManager);
                     break;
 
                 case ToolbarStyles.IE:
@@ -1938,12 +1938,12 @@ namespace DataDynamics.SharpUI.Toolbars
                         if(BeginGroup)
                         {
                             rectBack.X-=1;
-                            rectBack.Y-=ToolbarPainting.BandPainter2.LayoutMetric14;
-                            rectBack.Height+=ToolbarPainting.BandPainter2.LayoutMetric14;
+                            rectBack.Y-=ToolbarPainting.IEPainter.LayoutMetric14;
+                            rectBack.Height+=ToolbarPainting.IEPainter.LayoutMetric14;
                         }
-                        ToolbarPainting.BandPainter2.FillBandBackgroundDark(theGraphics,rectBack,ParentBand,manager);
+                        ToolbarPainting.IEPainter.FillBandBackgroundDark(theGraphics,rectBack,ParentBand,manager);
                     }
-                    ToolbarPainting.BandPainter2.DrawToolHighlight(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.IEPainter.DrawToolHighlight(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
             }
         }
@@ -1963,10 +1963,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PopupItemGap;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.PopupPadding;
+                    return ToolbarPainting.Office2003Painter.PopupPadding;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric54;
+                    return ToolbarPainting.IEPainter.LayoutMetric54;
 
                 default:
                     return 0;
@@ -1984,10 +1984,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PopupEdgeMargin;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.PopupOffset;
+                    return ToolbarPainting.Office2003Painter.PopupOffset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric55;
+                    return ToolbarPainting.IEPainter.LayoutMetric55;
 
                 default:
                     return 0;
@@ -2005,10 +2005,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.DockedSpacing;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboSpacing;
+                    return ToolbarPainting.Office2003Painter.ComboSpacing;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric50;
+                    return ToolbarPainting.IEPainter.LayoutMetric50;
 
                 default:
                     return 0;
@@ -2026,10 +2026,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.FloatingSpacing;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboRowHeight;
+                    return ToolbarPainting.Office2003Painter.ComboRowHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric51;
+                    return ToolbarPainting.IEPainter.LayoutMetric51;
 
                 default:
                     return 0;
@@ -2047,10 +2047,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PopupPadding;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ArrowBaseWidth;
+                    return ToolbarPainting.Office2003Painter.ArrowBaseWidth;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric52;
+                    return ToolbarPainting.IEPainter.LayoutMetric52;
 
                 default:
                     return 0;
@@ -2068,10 +2068,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PopupBorderInset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.PopupMargin;
+                    return ToolbarPainting.Office2003Painter.PopupMargin;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric53;
+                    return ToolbarPainting.IEPainter.LayoutMetric53;
 
                 default:
                     return 0;
@@ -2089,10 +2089,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.PinIconSize;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.FloatingTitleHeight;
+                    return ToolbarPainting.Office2003Painter.FloatingTitleHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric37;
+                    return ToolbarPainting.IEPainter.LayoutMetric37;
 
                 default:
                     return 0;
@@ -2110,10 +2110,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.SeparatorMargin;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ArrowInset;
+                    return ToolbarPainting.Office2003Painter.ArrowInset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric27;
+                    return ToolbarPainting.IEPainter.LayoutMetric27;
 
                 default:
                     return 0;
@@ -2131,10 +2131,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ShadowWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ArrowStroke;
+                    return ToolbarPainting.Office2003Painter.ArrowStroke;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric28;
+                    return ToolbarPainting.IEPainter.LayoutMetric28;
 
                 default:
                     return 0;
@@ -2152,10 +2152,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.FocusWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ShadowInset;
+                    return ToolbarPainting.Office2003Painter.ShadowInset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric30;
+                    return ToolbarPainting.IEPainter.LayoutMetric30;
 
                 default:
                     return 0;
@@ -2173,10 +2173,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.HighlightWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ShadowWidth;
+                    return ToolbarPainting.Office2003Painter.ShadowWidth;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric29;
+                    return ToolbarPainting.IEPainter.LayoutMetric29;
 
                 default:
                     return 0;
@@ -2194,10 +2194,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.TitleGap;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.CaptionInset;
+                    return ToolbarPainting.Office2003Painter.CaptionInset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric32;
+                    return ToolbarPainting.IEPainter.LayoutMetric32;
 
                 default:
                     return 0;
@@ -2215,10 +2215,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.TitleOffset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ContentInset;
+                    return ToolbarPainting.Office2003Painter.ContentInset;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric31;
+                    return ToolbarPainting.IEPainter.LayoutMetric31;
 
                 default:
                     return 0;
@@ -2236,10 +2236,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.CaptionHeight;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.CaptionHeight;
+                    return ToolbarPainting.Office2003Painter.CaptionHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric33;
+                    return ToolbarPainting.IEPainter.LayoutMetric33;
 
                 default:
                     return 0;
@@ -2257,10 +2257,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.CaptionInset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.CaptionIconSize;
+                    return ToolbarPainting.Office2003Painter.CaptionIconSize;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric34;
+                    return ToolbarPainting.IEPainter.LayoutMetric34;
 
                 default:
                     return 0;
@@ -2278,10 +2278,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.ButtonMaxWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ComboHeight;
+                    return ToolbarPainting.Office2003Painter.ComboHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric18;
+                    return ToolbarPainting.IEPainter.LayoutMetric18;
 
                 default:
                     return 0;
@@ -2299,10 +2299,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.CloseIconOffset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.FloatingIconSize;
+                    return ToolbarPainting.Office2003Painter.FloatingIconSize;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric36;
+                    return ToolbarPainting.IEPainter.LayoutMetric36;
 
                 default:
                     return 0;
@@ -2320,10 +2320,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.HighlightExtraWidth;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ButtonSize;
+                    return ToolbarPainting.Office2003Painter.ButtonSize;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric24;
+                    return ToolbarPainting.IEPainter.LayoutMetric24;
 
                 default:
                     return 0;
@@ -2341,10 +2341,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.ToolButtonRenderer.MenuItemInset;
 
                 case ToolbarStyles.Office2003:
-                    return ToolbarPainting.BandPainter3.ButtonHeight;
+                    return ToolbarPainting.Office2003Painter.ButtonHeight;
 
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric25;
+                    return ToolbarPainting.IEPainter.LayoutMetric25;
 
                 default:
                     return 0;

@@ -604,9 +604,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ScrollbarWidth;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.OptionsIconSpan;
+					return ToolbarPainting.Office2003Painter.OptionsIconSpan;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric23;
+					return ToolbarPainting.IEPainter.LayoutMetric23;
 				default:
 					return 0;
 			}
@@ -621,9 +621,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ButtonMaxWidth;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.ComboHeight;
+					return ToolbarPainting.Office2003Painter.ComboHeight;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric18;
+					return ToolbarPainting.IEPainter.LayoutMetric18;
 				default:
 					return 0;
 			}
@@ -638,9 +638,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.LabelPadding;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.ToolBorderWidth;
+					return ToolbarPainting.Office2003Painter.ToolBorderWidth;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric19;
+					return ToolbarPainting.IEPainter.LayoutMetric19;
 				default:
 					return 0;
 			}
@@ -655,9 +655,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.BorderWidth;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.BorderInset;
+					return ToolbarPainting.Office2003Painter.BorderInset;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric07;
+					return ToolbarPainting.IEPainter.LayoutMetric07;
 				default:
 					return 0;
 			}
@@ -1025,10 +1025,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawToolBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawToolBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				default:
 					return;
@@ -1061,7 +1061,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.FillMenuItemHighlight(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintMenuItemHover(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintMenuItemHover(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
 					if (ParentBand.UiToolbarManager.RightToLeftInternal)
@@ -1076,7 +1076,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						rectangle.Width = Control.Left - Location.X;
 						rectangle.Width -= 5;
 					}
-					ToolbarPainting.BandPainter2.DrawToolHighlight(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawToolHighlight(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				default:
 					return;
@@ -1094,10 +1094,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawMenuItemBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintToolBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintToolBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawCustomizeFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawCustomizeFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				default:
 					return;
@@ -1115,10 +1115,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawMenuItemText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				default:
 					return;
@@ -1136,10 +1136,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawBandToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawToolCaption(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawToolCaption(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				default:
 					return;

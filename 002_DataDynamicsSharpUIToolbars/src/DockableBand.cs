@@ -2934,10 +2934,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawBandFrame(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.DrawBandBorder(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2003Painter.DrawBandBorder(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.PaintBandBorder(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.IEPainter.PaintBandBorder(theGraphics, rect, this, toolbarManager);
 					break;
 
 			}
@@ -3159,10 +3159,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawFloatingOptionsIcon(theGraphics, rect, loTest, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.DrawToolbarOptionsButton(theGraphics, rect, loTest, toolbarManager);
+					ToolbarPainting.Office2003Painter.DrawToolbarOptionsButton(theGraphics, rect, loTest, toolbarManager);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.PaintFloatOptionsIcon(theGraphics, rect, loTest, toolbarManager);
+					ToolbarPainting.IEPainter.PaintFloatOptionsIcon(theGraphics, rect, loTest, toolbarManager);
 					break;
 
 			}
@@ -3179,10 +3179,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawBandDecorations(theGraphics, rect, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintDockableBand(theGraphics, rect, this, toolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintDockableBand(theGraphics, rect, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.PaintBandChrome(theGraphics, rect, this, toolbarManager, horizontal);
+					ToolbarPainting.IEPainter.PaintBandChrome(theGraphics, rect, this, toolbarManager, horizontal);
 					break;
 
 			}
@@ -3211,10 +3211,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						ToolbarPainting.ToolButtonRenderer.FillBandBackground(theGraphics, rect, this, toolbarManager);
 						break;
 					case ToolbarStyles.Office2003:
-						ToolbarPainting.BandPainter3.FillBandBackground(theGraphics, rect, this, toolbarManager);
+						ToolbarPainting.Office2003Painter.FillBandBackground(theGraphics, rect, this, toolbarManager);
 						break;
 					case ToolbarStyles.IE:
-						ToolbarPainting.BandPainter2.FillBandBackground(theGraphics, rect, this, toolbarManager);
+						ToolbarPainting.IEPainter.FillBandBackground(theGraphics, rect, this, toolbarManager);
 						break;
 
 				}

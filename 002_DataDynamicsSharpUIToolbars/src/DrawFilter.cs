@@ -6,7 +6,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
 	internal partial class ToolbarPainting
 	{
-	internal partial class BandPainter3
+	internal partial class Office2003Painter
 	{
 		#region ButtonToolImp
 

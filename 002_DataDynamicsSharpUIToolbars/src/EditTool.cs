@@ -1275,9 +1275,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawComboArrow(theGraphics, rcArrow, this, manager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.FillComboBackground(theGraphics, rcArrow, this, manager);
-					ToolbarPainting.BandPainter3.DrawComboBorder(theGraphics, rcArrow, this, manager);
-					ToolbarPainting.BandPainter3.DrawComboArrow(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2003Painter.FillComboBackground(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2003Painter.DrawComboBorder(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2003Painter.DrawComboArrow(theGraphics, rcArrow, this, manager);
 					break;
 				case ToolbarStyles.Office2000:
                 case ToolbarStyles.IE:
@@ -1301,9 +1301,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.IconMargin;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.FocusWidth;
+					return ToolbarPainting.Office2003Painter.FocusWidth;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric11;
+                    return ToolbarPainting.IEPainter.LayoutMetric11;
 				default:
 					return 0;
 			}
@@ -1318,9 +1318,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ArrowWidth;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.ChevronAreaWidth;
+					return ToolbarPainting.Office2003Painter.ChevronAreaWidth;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.BandOffset;
+                    return ToolbarPainting.IEPainter.BandOffset;
 				default:
 					return 0;
 			}
@@ -1335,9 +1335,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ArrowInset;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.IconOffsetX;
+					return ToolbarPainting.Office2003Painter.IconOffsetX;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric09;
+                    return ToolbarPainting.IEPainter.LayoutMetric09;
 				default:
 					return 0;
 			}
@@ -1352,9 +1352,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ArrowSpacing;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.ZeroOffset;
+					return ToolbarPainting.Office2003Painter.ZeroOffset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.BandPainter2.LayoutMetric10;
+                    return ToolbarPainting.IEPainter.LayoutMetric10;
 				default:
 					return 0;
 			}

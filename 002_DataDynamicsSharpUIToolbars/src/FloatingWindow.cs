@@ -257,10 +257,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawFloatingWindow(g, frame, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.DrawFloatWindowFrame(g, frame, this, toolbarManager);
+					ToolbarPainting.Office2003Painter.DrawFloatWindowFrame(g, frame, this, toolbarManager);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.PaintFloatingWindow(g, frame, this, toolbarManager);
+					ToolbarPainting.IEPainter.PaintFloatingWindow(g, frame, this, toolbarManager);
 					break;
 			}
 			g.TranslateTransform(BandOffset.X, BandOffset.Y);

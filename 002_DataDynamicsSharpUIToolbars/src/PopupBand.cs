@@ -447,10 +447,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawPopupBandFrame(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintPopupToolbarBorder(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2003Painter.PaintPopupToolbarBorder(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.IE:	
-					ToolbarPainting.BandPainter2.PaintPopupBandBorder(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.IEPainter.PaintPopupBandBorder(theGraphics, rect, this, toolbarManager);
 					break;
 
 				default:
@@ -965,10 +965,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawPopupGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawPopupBandGrip(g, rcDrawLoc, this, toolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawPopupBandGrip(g, rcDrawLoc, this, toolbarManager, horizontal);
 					break;
 			}
 		}
@@ -1011,10 +1011,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.FillPopupBandBackground(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintPopupBandBackground(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2003Painter.PaintPopupBandBackground(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.FillPopupBackground(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.IEPainter.FillPopupBackground(theGraphics, rect, this, toolbarManager);
 					break;
 			}
 		}

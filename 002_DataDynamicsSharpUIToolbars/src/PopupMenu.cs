@@ -110,10 +110,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawPopupBandBorder(g,rectangle,this,this.toolbarManager);                
 					break;				
 				case ToolbarStyles.Office2003:   
-					ToolbarPainting.BandPainter3.PaintPopupMenuBorder(g,rectangle,this,this.toolbarManager);  
+					ToolbarPainting.Office2003Painter.PaintPopupMenuBorder(g,rectangle,this,this.toolbarManager);  
 					break;
 				case ToolbarStyles.IE:   
-					ToolbarPainting.BandPainter2.DrawPopupBorder(g,rectangle,this,this.toolbarManager); 
+					ToolbarPainting.IEPainter.DrawPopupBorder(g,rectangle,this,this.toolbarManager); 
 					break;
 			}
 		}
@@ -135,10 +135,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawPopupMenuScrollArea(g,rectangle,this,this.toolbarManager);  
 					break;				
 				case ToolbarStyles.Office2003:   
-					ToolbarPainting.BandPainter3.PaintPopupMenu(g,rectangle,this,this.toolbarManager);  
+					ToolbarPainting.Office2003Painter.PaintPopupMenu(g,rectangle,this,this.toolbarManager);  
 					break;
 				case ToolbarStyles.IE:   
-					ToolbarPainting.BandPainter2.DrawMoreToolsAndScrollArrows(g,rectangle,this,this.toolbarManager);  
+					ToolbarPainting.IEPainter.DrawMoreToolsAndScrollArrows(g,rectangle,this,this.toolbarManager);  
 					break;
 				default : break;
 			}
@@ -345,8 +345,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				case ToolbarStyles.OfficeXP: return ToolbarPainting.BandPainter.LayoutMetric37;
 				case ToolbarStyles.Office2000: return ToolbarPainting.ToolButtonRenderer.PinIconOffset;
-				case ToolbarStyles.Office2003: return ToolbarPainting.BandPainter3.FloatingCloseSize;
-				case ToolbarStyles.IE: return ToolbarPainting.BandPainter2.LayoutMetric38;
+				case ToolbarStyles.Office2003: return ToolbarPainting.Office2003Painter.FloatingCloseSize;
+				case ToolbarStyles.IE: return ToolbarPainting.IEPainter.LayoutMetric38;
 				default: return (0);
 			}
 		}

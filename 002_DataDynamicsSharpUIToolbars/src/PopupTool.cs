@@ -1000,10 +1000,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.ToolButtonRenderer.DrawDropdownArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
 					break;
 				case DataDynamics.SharpUI.Toolbars.ToolbarStyles.Office2003:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter3.PaintButtonArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2003Painter.PaintButtonArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
 					break;
 				case DataDynamics.SharpUI.Toolbars.ToolbarStyles.IE:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter2.DrawDropArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.IEPainter.DrawDropArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
 					break;
 			}
 		}
@@ -1072,10 +1072,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.ToolButtonRenderer.DrawDropDownTriangle(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter3.PaintArrowTriangle(theGraphics, rect,this,ownerBand.UiToolbarManager,horizontal);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2003Painter.PaintArrowTriangle(theGraphics, rect,this,ownerBand.UiToolbarManager,horizontal);
 					break;
 				case ToolbarStyles.IE:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter2.DrawArrowGlyph(theGraphics, rect,this,ownerBand.UiToolbarManager,horizontal);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.IEPainter.DrawArrowGlyph(theGraphics, rect,this,ownerBand.UiToolbarManager,horizontal);
 					break;
 			}
 			

@@ -589,10 +589,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawStaticToolText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
                 case ToolbarStyles.Office2003:
-                    ToolbarPainting.BandPainter3.PaintStaticText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
+                    ToolbarPainting.Office2003Painter.PaintStaticText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
                     break;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawStaticToolText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawStaticToolText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
 				default:
 					break;

@@ -494,9 +494,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.ChevronMargin;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.ToolPaddingY;
+					return ToolbarPainting.Office2003Painter.ToolPaddingY;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric05;
+					return ToolbarPainting.IEPainter.LayoutMetric05;
 			}
 			return 0;
 		}
@@ -509,9 +509,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.CloseIconSize;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.FloatingHeaderHeight;
+					return ToolbarPainting.Office2003Painter.FloatingHeaderHeight;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric35;
+					return ToolbarPainting.IEPainter.LayoutMetric35;
 			}
 			return 0;
 		}
@@ -524,9 +524,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.GripWidth;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.SeparatorThickness;
+					return ToolbarPainting.Office2003Painter.SeparatorThickness;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.LayoutMetric03;
+					return ToolbarPainting.IEPainter.LayoutMetric03;
 			}
 			return 0;
 		}
@@ -539,9 +539,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.ToolButtonRenderer.GripGap;
 				case ToolbarStyles.Office2003:
-					return ToolbarPainting.BandPainter3.RightMargin;
+					return ToolbarPainting.Office2003Painter.RightMargin;
 				case ToolbarStyles.IE:
-					return ToolbarPainting.BandPainter2.GripRightMargin;
+					return ToolbarPainting.IEPainter.GripRightMargin;
 			}
 			return 0;
 		}
@@ -953,10 +953,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.FillSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitToolPressedFill(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintSplitToolPressedFill(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -971,10 +971,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawSplitPopupSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintSplitSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawSplitPopupDivider(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawSplitPopupDivider(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -989,10 +989,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawDropdownArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintButtonArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintButtonArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawDropArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawDropArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -1056,10 +1056,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintSplitToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawSplitButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawSplitButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 			}
 		}
@@ -1074,10 +1074,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.FillCheckedButtonHatch(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitDropDownGradient(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintSplitDropDownGradient(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawCheckedHatch(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawCheckedHatch(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -1092,10 +1092,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawSplitPopupBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitDropDownBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintSplitDropDownBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawSplitPopupBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawSplitPopupBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -1110,10 +1110,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawButtonImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintSplitToolImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2003Painter.PaintSplitToolImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawButtonImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.IEPainter.DrawButtonImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 			}
 		}
@@ -1128,10 +1128,10 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.ToolButtonRenderer.DrawDropDownTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
-					ToolbarPainting.BandPainter3.PaintArrowTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2003Painter.PaintArrowTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.IE:
-					ToolbarPainting.BandPainter2.DrawArrowGlyph(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.IEPainter.DrawArrowGlyph(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 			}
 		}

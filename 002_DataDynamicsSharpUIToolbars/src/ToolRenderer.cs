@@ -22,8 +22,8 @@ namespace DataDynamics.SharpUI.Toolbars {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawToolBorderSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawMenuSeparator(theGraphics, tool, bar); return;
-				    case ToolbarStyles.Office2003: ToolbarPainting.BandPainter3.PaintSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.IE: ToolbarPainting.BandPainter2.DrawToolSeparator(theGraphics, tool, bar); return;
+				    case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.PaintSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.IE: ToolbarPainting.IEPainter.DrawToolSeparator(theGraphics, tool, bar); return;
 				}
 			}
 
@@ -32,8 +32,8 @@ namespace DataDynamics.SharpUI.Toolbars {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawToolSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawBandSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.Office2003: ToolbarPainting.BandPainter3.DrawToolSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.IE: ToolbarPainting.BandPainter2.PaintToolSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.DrawToolSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.IE: ToolbarPainting.IEPainter.PaintToolSeparator(theGraphics, tool, bar); return;
 				}
 			}
 			else {
@@ -41,8 +41,8 @@ namespace DataDynamics.SharpUI.Toolbars {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawBandSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawPopupSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.Office2003: ToolbarPainting.BandPainter3.DrawToolPlaceholder(theGraphics, tool, bar); return;
-					case ToolbarStyles.IE: ToolbarPainting.BandPainter2.PaintPopupSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.DrawToolPlaceholder(theGraphics, tool, bar); return;
+					case ToolbarStyles.IE: ToolbarPainting.IEPainter.PaintPopupSeparator(theGraphics, tool, bar); return;
 				}
 			}
 		}

@@ -8,7 +8,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
     internal partial class ToolbarPainting
     {
-        internal partial class BandPainter2
+        internal partial class IEPainter
         {
             internal static void PaintBandChrome(Graphics theGraphics, Rectangle rectangle, DockableBand band, UiToolbarManager ab, bool horizontal)
             {
@@ -595,7 +595,7 @@ namespace DataDynamics.SharpUI.Toolbars
             internal static int LayoutMetric55 = 3;
         }
 
-        internal partial class BandPainter3
+        internal partial class Office2003Painter
         {
             /*
 			 * 

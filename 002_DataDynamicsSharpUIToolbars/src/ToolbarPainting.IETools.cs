@@ -7,7 +7,7 @@ namespace DataDynamics.SharpUI.Toolbars
     internal partial class ToolbarPainting
     {
 
-        internal partial class BandPainter2
+        internal partial class IEPainter
         {
 
             internal static void DrawMoreToolsAndScrollArrows(System.Drawing.Graphics theGraphics, System.Drawing.Rectangle rectangle, PopupMenu band, UiToolbarManager manager)
@@ -69,10 +69,10 @@ namespace DataDynamics.SharpUI.Toolbars
                 System.Drawing.Point end = System.Drawing.Point.Empty;
                 // The separator sits above BorderArea, offset by LayoutMetric16, and is inset by
                 // LayoutMetric15 at both ends.
-                start.Y = (tool.BorderArea.Y - BandPainter2.LayoutMetric16);
-                start.X = (tool.BorderArea.X + BandPainter2.LayoutMetric15);
+                start.Y = (tool.BorderArea.Y - IEPainter.LayoutMetric16);
+                start.X = (tool.BorderArea.X + IEPainter.LayoutMetric15);
                 end.Y = start.Y;
-                end.X = (tool.BorderArea.Right - BandPainter2.LayoutMetric15);
+                end.X = (tool.BorderArea.Right - IEPainter.LayoutMetric15);
                 // With adaptive menus, a tool whose AdaptiveUICounter is zero or less gets a faint
                 // Control-colored upper line instead of ControlDark. Both styles draw a second,
                 // lighter line one pixel lower to form an etched groove.
@@ -206,7 +206,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 }
                 else
                 {
-                    BandPainter2.DrawCheckMark(theGraphics, rectangle, menuItem, manager);
+                    IEPainter.DrawCheckMark(theGraphics, rectangle, menuItem, manager);
                 }
             }
 

@@ -542,7 +542,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
         } // ToolButtonRenderer
 
-        internal partial class BandPainter2
+        internal partial class IEPainter
         {
             /// <summary>
             /// Only the pressed-looking states get a bevel here. Raised also uses the sunken
@@ -909,6 +909,6 @@ namespace DataDynamics.SharpUI.Toolbars
 
             } // DrawPopupBorder
 
-        } // BandPainter2
+        } // IEPainter
     }
 }

@@ -13,7 +13,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
     internal partial class ToolbarPainting
     {
-        internal partial class BandPainter3
+        internal partial class Office2003Painter
         {
             /// <summary>
             /// Paints the chevron and scroll arrows of a popup menu. The rectangle argument is not

@@ -6,7 +6,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
 	internal partial class ToolbarPainting
 	{
-		internal partial class BandPainter3
+		internal partial class Office2003Painter
 		{
             internal static int GripWidth = 4;
             internal static int GripHeight = 4;
@@ -191,11 +191,11 @@ namespace DataDynamics.SharpUI.Toolbars
                         // instead of before its left edge. For example, a tool at X=50 with width
                         // 20 and ToolOffset 4 puts the line at 73, against 46 when left-to-right.
                         p1.X += tool.Size.Width - 1;
-                        p1.X += BandPainter3.ToolOffset;
+                        p1.X += Office2003Painter.ToolOffset;
                     }
                     else
                     {
-                        p1.X -= BandPainter3.ToolOffset;
+                        p1.X -= Office2003Painter.ToolOffset;
                     }
                     // This centres the line on the tool. For example, a row of 24 shortened to 18
                     // with a 22-high tool gives (18-22)/2 = -2, so p1.Y moves 2 px down.
@@ -208,7 +208,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     p1.X = tool.Location.X;
                     p1.X -= (lineLength - tool.Size.Width) / 2;
                     p1.Y = tool.Location.Y;
-                    p1.Y -= BandPainter3.ToolOffset;
+                    p1.Y -= Office2003Painter.ToolOffset;
                     p2 = p1;
                     // The vertical case adds lineLength with no -1, so its line is one pixel
                     // longer than the horizontal one.
