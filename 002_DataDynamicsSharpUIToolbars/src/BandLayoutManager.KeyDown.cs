@@ -52,7 +52,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 // An active control that is not a Dock, Pane or Form and that has no focus counts
                 // as a modal state (not on Mono, where it can lag behind the focus). The
                 // owned-form scan below is then skipped.
-                if (parentForm.ActiveControl != null && !NativeMethods2.onMono && !(parentForm.ActiveControl is Dock) && !(parentForm.ActiveControl is Pane) &&
+                if (parentForm.ActiveControl != null && !User32.onMono && !(parentForm.ActiveControl is Dock) && !(parentForm.ActiveControl is Pane) &&
                     !(parentForm.ActiveControl is Form) && !parentForm.ActiveControl.Focused && !parentForm.ActiveControl.ContainsFocus)
                     modalDisplayed = true;
                 else

@@ -935,7 +935,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					flag = this.hostControl.SelectNextControl(this.hostControl, true, false, true, true);
 					if (!flag)
 					{
-						NativeMethods2.SetFocus(IntPtr.Zero);
+						User32.SetFocus(IntPtr.Zero);
 					}
 				}
 			}

@@ -941,15 +941,15 @@ namespace DataDynamics.SharpUI.Toolbars
 			while( bToKeepProcessing == true )
 			{
 				isStartupComplete = true;
-				if( NativeMethods2.WaitMessage() == true )
+				if( User32.WaitMessage() == true )
 				{
 					// Because we know a message is waiting, this call returns immediately
 					// and allows us to determine the type of message
-					NativeMethods2.NativeMessage msg = new NativeMethods2.NativeMessage();
+					User32.NativeMessage msg = new User32.NativeMessage();
 					// The message is only inspected here; it leaves the queue through one of the
 					// GetMessage calls further down. bMessageUnprocessed makes sure exactly one
 					// message is removed on each pass.
-					while( bToKeepProcessing == true && NativeMethods2.PeekMessage( ref msg, 0, 0, 0, 0 ) == true )
+					while( bToKeepProcessing == true && User32.PeekMessage( ref msg, 0, 0, 0, 0 ) == true )
 					{
 						bMessageUnprocessed = true;
 						ipProcWindowHandle = IntPtr.Zero;
@@ -1196,15 +1196,15 @@ namespace DataDynamics.SharpUI.Toolbars
 								// handles is never dispatched. An unhandled key is translated and
 								// dispatched normally. Clearing bMessageUnprocessed keeps the
 								// block below from removing a second message.
-								NativeMethods2.GetMessage( ref msg, 0, 0, 0 );
+								User32.GetMessage( ref msg, 0, 0, 0 );
 								bMessageUnprocessed = false;
 								// Bit 29 is the context code, 1 while Alt is held down.
 								int iTest2 = ( msg.LParam.ToInt32() >> 29 ) & 0x1;
 								bool bTest = ProcessToolKey( msg.WParam.ToInt32(), iTest2 == 1 );
 								if( bTest == false )
 								{
-									NativeMethods2.TranslateMessage( ref msg );
-									NativeMethods2.DispatchMessage( ref msg );
+									User32.TranslateMessage( ref msg );
+									User32.DispatchMessage( ref msg );
 								}
 							}
 								break;
@@ -1234,19 +1234,19 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							if( bProceed == false )
 							{
-								NativeMethods2.GetMessage( ref msg, 0, 0, 0 );
+								User32.GetMessage( ref msg, 0, 0, 0 );
 							}
 							else
 							{
-								if( NativeMethods2.GetMessage( ref msg, 0, 0, 0 ) )
+								if( User32.GetMessage( ref msg, 0, 0, 0 ) )
 								{
 									// Readdressing the message to the hosted control's window lets
 									// a click or move over a ControlTool reach that control, even
 									// when the message was addressed to the band.
 									if( ipProcWindowHandle != IntPtr.Zero )
 										msg.Hwnd = ipProcWindowHandle;
-									NativeMethods2.TranslateMessage( ref msg );
-									try{NativeMethods2.DispatchMessage( ref msg );}catch(NullReferenceException){}
+									User32.TranslateMessage( ref msg );
+									try{User32.DispatchMessage( ref msg );}catch(NullReferenceException){}
 								}
 							}
 						}
@@ -1288,7 +1288,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// control in a pane that takes it), and no window but a control holds it.
 					if( form.Focused == false && form.ContainsFocus == false )
 						return false;
-					if( form.ActiveControl != null && !NativeMethods2.onMono )
+					if( form.ActiveControl != null && !User32.onMono )
 						if( !( form.ActiveControl is Dock ) && !( form.ActiveControl is Pane ) && !( form.ActiveControl is Form ) )
 							if( form.ActiveControl.Focused == false && form.ActiveControl.ContainsFocus == false )
 								return false;

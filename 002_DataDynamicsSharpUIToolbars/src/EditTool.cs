@@ -1443,13 +1443,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			// does not return until the list closes.
 			while (m_bIsSubbandDisplayed && m_ComboDropDown.Visible)
 			{
-				if (m_bIsSubbandDisplayed && m_ComboDropDown.Visible && NativeMethods2.WaitMessage())
+				if (m_bIsSubbandDisplayed && m_ComboDropDown.Visible && User32.WaitMessage())
 				{
-					NativeMethods2.NativeMessage msg = new NativeMethods2.NativeMessage();
+					User32.NativeMessage msg = new User32.NativeMessage();
 					// PeekMessage is called with no remove flag, so each message is only inspected
 					// here. It is taken off the queue later, by the GetMessage at the bottom of
 					// the loop or by the GetMessage in the key case.
-					while (m_bIsSubbandDisplayed && (m_ComboDropDown.Visible && NativeMethods2.PeekMessage(ref msg, 0, 0, 0, 0)))
+					while (m_bIsSubbandDisplayed && (m_ComboDropDown.Visible && User32.PeekMessage(ref msg, 0, 0, 0, 0)))
 					{
 						switch (msg.MessageId)
 						{
@@ -1476,13 +1476,13 @@ namespace DataDynamics.SharpUI.Toolbars
 							case WM_SYSKEYDOWN:
 								// The key message has to leave the queue before it is handled.
 								// Otherwise the GetMessage below would fetch it a second time.
-								NativeMethods2.GetMessage(ref msg, 0, 0, 0); // removes the key message from the queue
+								User32.GetMessage(ref msg, 0, 0, 0); // removes the key message from the queue
 								// Keys the list does not consume are translated and dispatched
 								// normally, so typing still reaches the text box.
 								if (!m_ComboDropDown.HandleKeyCode(msg.WParam.ToInt32()))
 								{
-									NativeMethods2.TranslateMessage(ref msg);
-									NativeMethods2.DispatchMessage(ref msg);
+									User32.TranslateMessage(ref msg);
+									User32.DispatchMessage(ref msg);
 								}
 								// The continue skips the GetMessage at the end of the loop, which
 								// would otherwise pull and dispatch the next message without
@@ -1559,10 +1559,10 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 						}
 
-						if (NativeMethods2.GetMessage(ref msg, 0, 0, 0))
+						if (User32.GetMessage(ref msg, 0, 0, 0))
 						{
-							NativeMethods2.TranslateMessage(ref msg);
-							NativeMethods2.DispatchMessage(ref msg);
+							User32.TranslateMessage(ref msg);
+							User32.DispatchMessage(ref msg);
 						}
 					}
 				}

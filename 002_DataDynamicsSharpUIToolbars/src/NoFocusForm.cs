@@ -89,7 +89,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// Shows the window through ShowWindow with SW_SHOWNOACTIVATE, bypassing the base
 				// setter so the form does not activate.
 				if ( value )
-					NativeMethods2.ShowWindow(Handle,SwShowNoActivate);
+					User32.ShowWindow(Handle,SwShowNoActivate);
 				else
 					base.Visible = false;
 			}

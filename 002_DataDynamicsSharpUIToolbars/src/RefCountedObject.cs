@@ -691,7 +691,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case StaticToolTypes.CAPS:
 					autoSizeType = AutoSizeTypes.Content;
 					// Bit 0 of the key state is the toggle state of the lock key.
-					int capsStateOn = NativeMethods2.GetKeyState(0x14) & 1;
+					int capsStateOn = User32.GetKeyState(0x14) & 1;
 					if (capsStateOn > 0)
 						this.Text = "CAPS";
 					else
@@ -699,7 +699,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					break;
 				case StaticToolTypes.NUM:
 					autoSizeType = AutoSizeTypes.Content;
-					int numStateOn = NativeMethods2.GetKeyState(0x90) & 1;
+					int numStateOn = User32.GetKeyState(0x90) & 1;
 					if (numStateOn > 0)
 						this.Text = "NUM";
 					else
@@ -707,7 +707,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					break;
 				case StaticToolTypes.InsOvr:
 					autoSizeType = AutoSizeTypes.Content;
-					int insStateOn = NativeMethods2.GetKeyState(0x2D) & 1;
+					int insStateOn = User32.GetKeyState(0x2D) & 1;
 					if (insStateOn > 0)
 						this.Text = "INS";
 					else

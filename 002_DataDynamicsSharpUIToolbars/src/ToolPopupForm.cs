@@ -392,8 +392,8 @@ namespace DataDynamics.SharpUI.Toolbars
                             || this.m_uiToolbarManager.ToolbarStyle == ToolbarStyles.OfficeXP)
                         {
 						//shadow to be displayed at the bottom of the popup form
-						NativeMethods2.SetWindowPos(this.m_uiToolbarManager.ToolShadowBottom.Handle, HWND_NOTOPMOST, this.Left + (4), this.Bottom, this.Width -2, 4, SWP_NOACTIVATE | SWP_SHOWWINDOW);
-						NativeMethods2.SetWindowPos(this.m_uiToolbarManager.ToolShadowRight.Handle, HWND_NOTOPMOST, this.Right, this.Top + (4), 4, this.Height - 2, SWP_NOACTIVATE | SWP_SHOWWINDOW);
+						User32.SetWindowPos(this.m_uiToolbarManager.ToolShadowBottom.Handle, HWND_NOTOPMOST, this.Left + (4), this.Bottom, this.Width -2, 4, SWP_NOACTIVATE | SWP_SHOWWINDOW);
+						User32.SetWindowPos(this.m_uiToolbarManager.ToolShadowRight.Handle, HWND_NOTOPMOST, this.Right, this.Top + (4), 4, this.Height - 2, SWP_NOACTIVATE | SWP_SHOWWINDOW);
                         }
 					}
 					base.Visible = value;

@@ -13,7 +13,7 @@ namespace DataDynamics.SharpUI.Toolbars
 	/// goes to the message queue of Mono's Windows Forms driver (the same WM_ messages), and the
 	/// window calls go through the controls themselves.
 	/// </summary>
-	internal sealed class NativeMethods2
+	internal sealed class User32
 	{
 		private const uint PM_REMOVE = 1;
 		private const uint SWP_NOSIZE = 0x0001;
@@ -22,7 +22,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		private const uint SWP_HIDEWINDOW = 0x0080;
 		private const uint SW_HIDE = 0;
 
-		private NativeMethods2()
+		private User32()
 		{
 		}
 
