@@ -1002,7 +1002,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     string strImage = node.InnerText;
                     if(strImage.Length > 0)
                     {
-                        backgroundPicture = ImageSerializer.HexImageDecoder.StringToImage(strImage);
+                        backgroundPicture = ImageSerializer.HexImageCodec.StringToImage(strImage);
                         ((Bitmap)backgroundPicture).MakeTransparent();
                     }
                     break;
@@ -1254,7 +1254,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 backgroundPicture.Save(memBackImageStream, System.Drawing.Imaging.ImageFormat.Bmp);
                 memBackImageStream.Seek(0, SeekOrigin.Begin);
 
-                char[] imageChars = ImageSerializer.HexImageDecoder.StreamToHexChars(memBackImageStream, -1L);
+                char[] imageChars = ImageSerializer.HexImageCodec.StreamToHexChars(memBackImageStream, -1L);
                 // This fixed prefix is written ahead of the hex image data.
                 string strImagePrefix = "03000000";
 

@@ -1003,7 +1003,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     else if (((XmlElement)node).Name == "Image")
                     {
                         string strData = node.InnerText;
-                        Bitmap image = (Bitmap)ImageSerializer.HexImageDecoder.StringToImage(strData);
+                        Bitmap image = (Bitmap)ImageSerializer.HexImageCodec.StringToImage(strData);
                         // Bisque is the colour SaveXml paints over transparent pixels, so making
                         // it transparent again restores the saved transparency.
                         image.MakeTransparent(Color.Bisque);
@@ -1161,8 +1161,8 @@ namespace DataDynamics.SharpUI.Toolbars
                 image.Save(memStr, System.Drawing.Imaging.ImageFormat.Bmp);
 
                 memStr.Seek(0, SeekOrigin.Begin);
-                char[] data = ImageSerializer.HexImageDecoder.StreamToHexChars(memStr, -1);
-                // A fixed prefix goes before the hex image data, and HexImageDecoder.StringToImage
+                char[] data = ImageSerializer.HexImageCodec.StreamToHexChars(memStr, -1);
+                // A fixed prefix goes before the hex image data, and HexImageCodec.StringToImage
                 // in LoadXml reads it back; both sides have to agree on it.
                 string imgID = "03000000";
                 string strData = imgID + new string(data);

@@ -4,7 +4,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
 	internal partial class ImageSerializer
 	{
-		internal partial class HexImageDecoder
+		internal partial class HexImageCodec
 		{
 			private const string HexDigits = "0123456789ABCDEF";
 

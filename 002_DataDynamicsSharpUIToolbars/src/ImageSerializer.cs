@@ -28,7 +28,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			bitmap.Save(memoryStream, ImageFormat.Bmp);
 			// Rewind so the hex conversion starts at the first byte written.
 			memoryStream.Seek(0L, 0);
-			string str = new string(ImageSerializer.HexImageDecoder.StreamToHexChars(memoryStream, -1L));
+			string str = new string(ImageSerializer.HexImageCodec.StreamToHexChars(memoryStream, -1L));
 			// StringToImage skips these eight characters without decoding them and reads only the
 			// second one. '3' is the only digit that makes it load an image.
 			string encoded = string.Concat("03000000", str);
@@ -42,7 +42,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal static System.Drawing.Image LoadTransparentImage(string str)
 		{
-			System.Drawing.Image image = ImageSerializer.HexImageDecoder.StringToImage(str);
+			System.Drawing.Image image = ImageSerializer.HexImageCodec.StringToImage(str);
 			if (image != null)
 			{
 				((Bitmap)image).MakeTransparent(Color.Bisque);
@@ -542,7 +542,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 
-		internal partial class HexImageDecoder
+		internal partial class HexImageCodec
 		{
 			private static bool tableInitialized;
 
@@ -551,10 +551,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			/// <summary>
 			/// The table is filled lazily by InitializeTable on first use.
 			/// </summary>
-			static HexImageDecoder()
+			static HexImageCodec()
 			{
-				ImageSerializer.HexImageDecoder.tableInitialized = false;
-				ImageSerializer.HexImageDecoder.hexValues = new int[256];
+				ImageSerializer.HexImageCodec.tableInitialized = false;
+				ImageSerializer.HexImageCodec.hexValues = new int[256];
 			}
 
 			/// <summary>
@@ -565,25 +565,25 @@ namespace DataDynamics.SharpUI.Toolbars
 				int arr = 0;
 				while (arr < 256)
 				{
-					ImageSerializer.HexImageDecoder.hexValues[(int)((byte)arr)] = 255;
+					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = 255;
 					arr = arr + 1;
 				}
 				arr = 48;
 				while (arr <= 57)
 				{
-					ImageSerializer.HexImageDecoder.hexValues[(int)((byte)arr)] = arr - 48;
+					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 48;
 					arr = arr + 1;
 				}
 				arr = 97;
 				while (arr <= 102)
 				{
-					ImageSerializer.HexImageDecoder.hexValues[(int)((byte)arr)] = arr - 97 + 10;
+					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 97 + 10;
 					arr = arr + 1;
 				}
 				arr = 65;
 				while (arr <= 70)
 				{
-					ImageSerializer.HexImageDecoder.hexValues[(int)((byte)arr)] = arr - 65 + 10;
+					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 65 + 10;
 					arr = arr + 1;
 				}
 			}
@@ -592,10 +592,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// The table is filled before the flag is set, so a reader that sees the flag true
 				// finds a complete table.
-				if (!ImageSerializer.HexImageDecoder.tableInitialized)
+				if (!ImageSerializer.HexImageCodec.tableInitialized)
 				{
-					ImageSerializer.HexImageDecoder.InitializeTable();
-					ImageSerializer.HexImageDecoder.tableInitialized = true;
+					ImageSerializer.HexImageCodec.InitializeTable();
+					ImageSerializer.HexImageCodec.tableInitialized = true;
 				}
 				int count = il.Images.Count;
 				int width = il.ImageSize.Width;
@@ -619,10 +619,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			/// </summary>
 			internal static MemoryStream HexToStream(string buffer)
 			{
-				if (!ImageSerializer.HexImageDecoder.tableInitialized)
+				if (!ImageSerializer.HexImageCodec.tableInitialized)
 				{
-					ImageSerializer.HexImageDecoder.InitializeTable();
-					ImageSerializer.HexImageDecoder.tableInitialized = true;
+					ImageSerializer.HexImageCodec.InitializeTable();
+					ImageSerializer.HexImageCodec.tableInitialized = true;
 				}
 				MemoryStream memoryStream = new MemoryStream();
 				int num = 0;
@@ -632,7 +632,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// The cast keeps only the low 8 bits of the character, so non-ASCII characters
 					// are looked up by their low byte.
 					byte charCode = (byte)buffer[num];
-					byte value = (byte)ImageSerializer.HexImageDecoder.hexValues[charCode];
+					byte value = (byte)ImageSerializer.HexImageCodec.hexValues[charCode];
 					// Any other non-hex character ends decoding quietly and keeps the bytes read
 					// so far.
 					if (value == 255)
@@ -650,7 +650,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						value = (byte)(value << 4);
 						num++;
 						charCode = (byte)buffer[num];
-						int lowNibble = ImageSerializer.HexImageDecoder.hexValues[charCode];
+						int lowNibble = ImageSerializer.HexImageCodec.hexValues[charCode];
 						// A bad second digit rejects the whole string, unlike a bad first digit.
 						if (lowNibble == 255)
 						{
@@ -675,7 +675,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// Strings shorter than the 8-character header give null.
 				if (str != null && str.Length >= 8)
 				{
-					System.IO.Stream stream = ImageSerializer.HexImageDecoder.HexToStream(str.Substring(8));
+					System.IO.Stream stream = ImageSerializer.HexImageCodec.HexToStream(str.Substring(8));
 					// A null stream (bad hex pair) or an empty payload gives null.
 					if (stream != null && stream.Length != 0L)
 					{

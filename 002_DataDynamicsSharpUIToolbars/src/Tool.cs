@@ -399,7 +399,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (strImg.Length > 0)
 						{
 							// Convert the value into an image
-							Bitmap	bmpImage		= (Bitmap)ImageSerializer.HexImageDecoder.StringToImage(strImg);
+							Bitmap	bmpImage		= (Bitmap)ImageSerializer.HexImageCodec.StringToImage(strImg);
 							// Bisque is the transparency key; SaveXml paints the same colour back
 							// in before encoding.
 							bmpImage.MakeTransparent(Color.Bisque);
@@ -547,7 +547,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				// The encoded characters are stored after a fixed header string, and LoadXml's
 				// decoder reads that format back.
-				char []		charValues		= ImageSerializer.HexImageDecoder.StreamToHexChars(ms, -1L);
+				char []		charValues		= ImageSerializer.HexImageCodec.StreamToHexChars(ms, -1L);
 				string		strHead			= "03000000";
 				string		strFull			= strHead + new string(charValues);
 

@@ -744,7 +744,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// has no image.
 						if (hImage.Length <= 0)
 							break;
-						Bitmap bit = (Bitmap)ImageSerializer.HexImageDecoder.StringToImage(hImage);
+						Bitmap bit = (Bitmap)ImageSerializer.HexImageCodec.StringToImage(hImage);
 						bit.MakeTransparent(transparentColor: System.Drawing.Color.Bisque);
 						this.Image = bit;
 						break;
@@ -1053,9 +1053,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						stream: imgMemory,
 						format: System.Drawing.Imaging.ImageFormat.Bmp);
 					imgMemory.Seek(offset: 0, loc: SeekOrigin.Begin);
-					char[] inputData = ImageSerializer.HexImageDecoder.StreamToString(imgMemory, -1);
+					char[] inputData = ImageSerializer.HexImageCodec.StreamToString(imgMemory, -1);
 					// This fixed prefix goes in front of the hex bitmap data, and
-					// HexImageDecoder.StringToImage must accept it when the layout is loaded.
+					// HexImageCodec.StringToImage must accept it when the layout is loaded.
 					string hString = "03000000";
 					string outputData = hString + new string(inputData);
 					imgElm.InnerText = outputData;

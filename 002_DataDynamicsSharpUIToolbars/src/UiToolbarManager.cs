@@ -3013,7 +3013,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ImageSerializer.XmlAttributeHelper.TryGetInt(node, "TransColor", ref t);
 						customizeImages.TransparentColor = Color.FromArgb(t);
 
-						Image strip = ImageSerializer.HexImageDecoder.StringToImage(node.InnerText);
+						Image strip = ImageSerializer.HexImageCodec.StringToImage(node.InnerText);
 						customizeImages.Images.AddStrip(new Bitmap(strip));
 						break;
 				}/*switch*/
@@ -3711,10 +3711,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				ImageSerializer.XmlAttributeHelper.SetColorAttribute(child, "TransColor", customizeImages.TransparentColor);
 
 				// need to store the bitmap to a hex string.
-				Image ilImages = ImageSerializer.HexImageDecoder.ImageListToImage(customizeImages);
+				Image ilImages = ImageSerializer.HexImageCodec.ImageListToImage(customizeImages);
 				MemoryStream stream = ImageSerializer.ImageToMetafileStream(ilImages);
 				stream.Seek(0,SeekOrigin.Begin);
-				char[] hex = ImageSerializer.HexImageDecoder.StreamToHexChars(stream,-1);
+				char[] hex = ImageSerializer.HexImageCodec.StreamToHexChars(stream,-1);
 				// The reader's hex image decoder expects this prefix in front of the hex data.
 				string header = "03000000";
 				child.InnerText = header + new string(hex);
