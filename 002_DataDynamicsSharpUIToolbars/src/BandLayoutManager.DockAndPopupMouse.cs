@@ -27,7 +27,7 @@ namespace DataDynamics.SharpUI.Toolbars
       }
       else
       {
-        if (IsCustomizing2)
+        if (InMenuMode)
         {
           // In customize mode, choosing a tool on a dockable band clears the whole selection. On
           // other bands only the previous tool is reset.
@@ -63,7 +63,7 @@ namespace DataDynamics.SharpUI.Toolbars
     /// </summary>
     internal void SelectBand (Band b)
     {
-      if (IsCustomizing2)
+      if (InMenuMode)
       {
         if (b is DockableBand)
           ResetSelection();
@@ -890,7 +890,7 @@ namespace DataDynamics.SharpUI.Toolbars
       }
 
       // The grabbed band is kept while either customize mode is active and cleared otherwise.
-      if (!IsCustomizing2 && !IsCustomizing3)
+      if (!InMenuMode && !isKeyboardNavigating)
       {
         GrabbedBand = null;
       }
@@ -1218,7 +1218,7 @@ namespace DataDynamics.SharpUI.Toolbars
         }
       }
 
-      if (IsCustomizing2)
+      if (InMenuMode)
       {
         // With the pointer off every band in customize mode, the active band, armed band and
         // active tool all go back to Normal and are dropped.
@@ -1267,7 +1267,7 @@ namespace DataDynamics.SharpUI.Toolbars
       }
 
       // Navigation is always left in this mode, whatever the pointer is over.
-      if (IsCustomizing3)
+      if (isKeyboardNavigating)
         LeaveNavigation ();
 
       return b;

@@ -80,9 +80,9 @@ namespace DataDynamics.SharpUI.Toolbars
                         break;
                     }
             }
-            // When IsCustomizing3 is false, keys go through shortcut, Escape, Alt and F10
+            // When isKeyboardNavigating is false, keys go through shortcut, Escape, Alt and F10
             // handling. Otherwise the tool-by-tool navigation branch below runs.
-            if (!this.IsCustomizing3)
+            if (!this.isKeyboardNavigating)
             {
                 // Shortcuts win only in Normal mode. A match skips all navigation handling.
                 if (this.toolbarManager.CurrentMode == CurrentModeTypes.Normal && this.ProcessShortcutKey(iKeyCode, ctrlKeyDown, shiftKeyDown, altKeyDown))
@@ -120,7 +120,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     // out of submenus.
                                     if (this.activeBand.State == PaneContentKind.Sunken)
                                     {
-                                        if (this.IsCustomizing2)
+                                        if (this.InMenuMode)
                                             this.ResetNavigation();
                                         this.activeBand.State = PaneContentKind.Raised;
                                         this.EnterNavigation(this.activeBand);
@@ -143,7 +143,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         this.activeTool.State = ToolState.Raised;
                                     else if (this.activeTool != null && this.activeTool.State == ToolState.SunkenAway)
                                         this.activeTool.State = ToolState.Normal;
-                                    else if (this.IsCustomizing2)
+                                    else if (this.InMenuMode)
                                     {
                                         // From a submenu, Escape hides it and resumes navigation
                                         // on the owner's parent band.
@@ -325,8 +325,8 @@ namespace DataDynamics.SharpUI.Toolbars
                         case (int)Keys.Menu:
                         case (int)Keys.F10:
                             // Alt and F10 always count as handled. customizeStarted is set, after
-                            // a navigation reset, only under IsCustomizing2.
-                            if (this.IsCustomizing2)
+                            // a navigation reset, only under InMenuMode.
+                            if (this.InMenuMode)
                             {
                                 this.ResetNavigation();
                                 this.customizeStarted = true;
@@ -337,7 +337,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             break;
                         default:
                             // A tool with an input focus tool receives the key itself. Otherwise a
-                            // displayed popup swallows it, and only IsCustomizing2 tries
+                            // displayed popup swallows it, and only InMenuMode tries
                             // accelerators.
                             if (this.activeTool != null && this.activeTool.HasInputFocusTool)
                             {
@@ -347,7 +347,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             }
                             if (popupDisplayed)
                                 return true;
-                            if (this.IsCustomizing2)
+                            if (this.InMenuMode)
                             {
                                 useKey = this.ProcessAcceleratorKey(iKeyCode);
                                 keyHandled = useKey;
@@ -422,9 +422,9 @@ namespace DataDynamics.SharpUI.Toolbars
                                             this.ResetNavigation();
                                         this.activeTool.State = ToolState.Raised;
                                     }
-                                    else if (this.IsCustomizing2)
+                                    else if (this.InMenuMode)
                                     {
-                                        // An ownerless popup under IsCustomizing2 returns to
+                                        // An ownerless popup under InMenuMode returns to
                                         // DockedBand when docked. Otherwise navigation is left.
                                         if (this.menuState == ToolbarDisplayMode.Docked)
                                         {
@@ -466,7 +466,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             }
                             // With nothing left to undo, Escape leaves navigation completely.
                             this.LeaveNavigation();
-                            if (this.IsCustomizing2)
+                            if (this.InMenuMode)
                                 this.ResetNavigation();
                             useKey = true;
                             break;
@@ -478,7 +478,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // Unlike the other branch, Alt and F10 here always set
                             // customizeStarted to true.
                             this.LeaveNavigation();
-                            if (this.IsCustomizing2)
+                            if (this.InMenuMode)
                                 this.ResetNavigation();
                             useKey = true;
                             this.customizeStarted = true;
@@ -499,7 +499,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         nextBand = this.GetNextVisibleBand(this.activeBand);
                                     if (nextBand != null && nextBand != this.activeBand)
                                     {
-                                        if (this.IsCustomizing2)
+                                        if (this.InMenuMode)
                                             this.ResetNavigation();
                                         // The old tool or band is lowered and the band fires lost
                                         // focus before activeBand is replaced. Otherwise the
@@ -957,10 +957,10 @@ namespace DataDynamics.SharpUI.Toolbars
                             else if (this.activeTool.ToolHasSubBand)
                             {
                                 this.activeTool.State = ToolState.SubBandDisplayed;
-                                // With adaptive menus and IsCustomizing2 off, the sub band first
+                                // With adaptive menus and InMenuMode off, the sub band first
                                 // opens in its short form and the full form is scheduled. Up
-                                // applies this without the IsCustomizing2 check.
-                                if (!this.IsCustomizing2 && this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
+                                // applies this without the InMenuMode check.
+                                if (!this.InMenuMode && this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
                                 {
                                     ((PopupMenu)this.activeTool.SubBand).FullMenu = false;
                                     this.ScheduleFullMenu((PopupMenu)this.activeTool.SubBand);
@@ -975,7 +975,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     this.activeTool = this.activeBand.Tools[0];
                                     this.activeTool.State = ToolState.Raised;
                                     this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
-                                    if (!this.IsCustomizing2)
+                                    if (!this.InMenuMode)
                                         this.BeginToolDrag(toolLastPopup, null);
                                 }
                                 useKey = true;
@@ -1045,9 +1045,9 @@ namespace DataDynamics.SharpUI.Toolbars
                                     this.activeTool = this.activeBand.Tools[0];
                                     this.activeTool.State = ToolState.Raised;
                                     this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
-                                    // Under IsCustomizing2, menuState becomes Menu, so a later
+                                    // Under InMenuMode, menuState becomes Menu, so a later
                                     // Escape no longer takes the Docked path.
-                                    if (this.IsCustomizing2 == false)
+                                    if (this.InMenuMode == false)
                                         this.BeginToolDrag(toolLastPopup, null);
                                     else
                                         this.menuState = ToolbarDisplayMode.Menu;
@@ -1075,7 +1075,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (this.activeTool.ToolHasSubBand)
                                     {
                                         this.activeTool.State = ToolState.SubBandDisplayed;
-                                        if (!this.IsCustomizing2 && this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
+                                        if (!this.InMenuMode && this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
                                         {
                                             ((PopupMenu)this.activeTool.SubBand).FullMenu = false;
                                             this.ScheduleFullMenu((PopupMenu)this.activeTool.SubBand);
@@ -1089,7 +1089,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                             this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
                                             // Unlike Down and Up, Enter passes the sub band's
                                             // first tool to BeginToolDrag, not the opener.
-                                            if (this.IsCustomizing2 == false)
+                                            if (this.InMenuMode == false)
                                                 this.BeginToolDrag(this.activeTool, null);
                                             else
                                                 this.menuState = ToolbarDisplayMode.Menu;

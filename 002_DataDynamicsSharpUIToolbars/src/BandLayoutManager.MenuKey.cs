@@ -53,7 +53,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             if (iKeyCode == (int) Keys.Menu || iKeyCode == (int) Keys.F10)
             {
-                if (!customizeStarted && !IsCustomizing3 && !downArrowPressed)
+                if (!customizeStarted && !isKeyboardNavigating && !downArrowPressed)
                 {
                     foreach (Band b in ToolbarManager.Bands)
                     {

@@ -655,12 +655,12 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal void ResetNavigation()
 		{
-			// This only acts while IsCustomizing2 is set, and clears it first.
-			if (!this.IsCustomizing2)
+			// This only acts while InMenuMode is set, and clears it first.
+			if (!this.InMenuMode)
 			{
 				return;
 			}
-			this.IsCustomizing2 = false;
+			this.InMenuMode = false;
 			switch (this.menuState)
 			{
 			case ToolbarDisplayMode.Edit:
@@ -732,9 +732,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.DropdownTool = null;
 			this.DockedBand = null;
 			this.menuState = ToolbarDisplayMode.None;
-			// While keyboard navigation (IsCustomizing3) is still active, the active tool, capture
+			// While keyboard navigation (isKeyboardNavigating) is still active, the active tool, capture
 			// and popups are left for LeaveNavigation.
-			if (this.IsCustomizing3)
+			if (this.isKeyboardNavigating)
 			{
 				return;
 			}
@@ -833,7 +833,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				this.lastHostControl = this.GetFocusedControl();
 			}
-			this.IsCustomizing3 = true;
+			this.isKeyboardNavigating = true;
 			if (band == null)
 			{
 				// With no band given, Bands must not be empty.
@@ -846,7 +846,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// A band with no tools cancels navigation before any state is touched.
 			if (this.activeBand.Tools.Count <= 0)
 			{
-				this.IsCustomizing3 = false;
+				this.isKeyboardNavigating = false;
 				return;
 			}
 			if (this.activeTool == null)
@@ -886,7 +886,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal void LeaveNavigation()
 		{
-			this.IsCustomizing3 = false;
+			this.isKeyboardNavigating = false;
 			if (this.activeTool != null)
 			{
 				this.activeTool.State = ToolState.Normal;
@@ -900,9 +900,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.activeBand.RaiseLostFocus();
 				this.activeBand = null;
 			}
-			// While IsCustomizing2 is set, the active tool, capture and popups are left for
+			// While InMenuMode is set, the active tool, capture and popups are left for
 			// ResetNavigation.
-			if (this.IsCustomizing2)
+			if (this.InMenuMode)
 			{
 				return;
 			}

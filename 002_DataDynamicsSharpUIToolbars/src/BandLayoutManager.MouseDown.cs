@@ -229,9 +229,9 @@ namespace DataDynamics.SharpUI.Toolbars
                         ((Dock)ctrl).MouseDrag = false;
                     return false;
                 }
-                if (this.IsCustomizing2)
+                if (this.InMenuMode)
                     this.ResetNavigation();
-                if (this.IsCustomizing3)
+                if (this.isKeyboardNavigating)
                     this.LeaveNavigation();
                 if (this.activeTool != null)
                     this.activeTool.State = ToolState.Normal;
@@ -254,12 +254,12 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 if (!customizing)
                 {
-                    if (this.IsCustomizing3)
+                    if (this.isKeyboardNavigating)
                     {
                         this.LeaveNavigation();
                         needsRepaint = true;
                     }
-                    if (this.IsCustomizing2)
+                    if (this.InMenuMode)
                     {
                         this.ResetNavigation();
                         if (this.dismissTimer.Enabled)
@@ -284,7 +284,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 else
                 {
                     this.dragStartPoint = ptParentCoord;
-                    if (this.IsCustomizing2)
+                    if (this.InMenuMode)
                         this.ResetNavigation();
                     if (this.activeBand != null && this.activeBand.State != PaneContentKind.Normal)
                     {
@@ -379,7 +379,7 @@ namespace DataDynamics.SharpUI.Toolbars
             // at the end.
             if (hitTest == BandHitTestValues.MoreTools && !customizing)
             {
-                if (this.IsCustomizing2)
+                if (this.InMenuMode)
                     this.ResetNavigation();
                 this.ReleaseActiveTool();
                 this.activeBand = band;
@@ -408,7 +408,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 // The popup menu itself is never passed to the designer as a selection.
                 bool selectInDesigner = this.IsDesignTime && band != this.popupMenu && this.toolbarManager != null;
 
-                if (this.IsCustomizing2)
+                if (this.InMenuMode)
                 {
                     if (tool != null)
                     {
@@ -536,7 +536,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (ctrl.Capture)
                                         ctrl.Capture = false;
                                     this.activeTool.ShowDropdownAnimated(true);
-                                    if (this.IsCustomizing2)
+                                    if (this.InMenuMode)
                                         this.menuState = ToolbarDisplayMode.MenuOpen;
                                     else
                                         this.BeginToolDrag(this.activeTool, null);
@@ -627,7 +627,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 else
                                 {
                                     this.activeTool.ShowDropdownAnimated(true);
-                                    if (!this.IsCustomizing2)
+                                    if (!this.InMenuMode)
                                     {
                                         if (ctrl.Capture)
                                             ctrl.Capture = false;
@@ -680,7 +680,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     }
                 }
             }
-            else if (this.IsCustomizing2)
+            else if (this.InMenuMode)
             {
                 // Menu navigation is active: a press inside a popup moves the sunken highlight to
                 // the tool under the cursor.
@@ -716,7 +716,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // actually displayed.
                             if (this.activeTool != null && this.activeTool.ToolSubBandDisplayed)
                             {
-                                if (!this.IsCustomizing2)
+                                if (!this.InMenuMode)
                                 {
                                     this.BeginToolDrag(this.activeTool, null);
                                 }
@@ -734,7 +734,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         // A grab handle press stores the anchor used to move the popup.
                         this.anchorPoint = ptHitTest;
                     }
-                    else if (this.IsCustomizing3)
+                    else if (this.isKeyboardNavigating)
                     {
                         this.LeaveNavigation();
                         needsRepaint = true;
@@ -770,7 +770,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (ctrl.Capture)
                                         ctrl.Capture = false;
                                     this.activeTool.ShowDropdownAnimated(true);
-                                    if (!this.IsCustomizing2)
+                                    if (!this.InMenuMode)
                                         this.BeginToolDrag(this.activeTool, null);
                                     else
                                         this.menuState = ToolbarDisplayMode.MenuOpen;
@@ -799,7 +799,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     this.subToolArmed = true;
                 }
             }
-            else if (this.IsCustomizing3)
+            else if (this.isKeyboardNavigating)
             {
                 // Keyboard navigation ends on any press, then the press is handled like a normal
                 // tool press.
@@ -825,7 +825,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 if (ctrl.Capture)
                                     ctrl.Capture = false;
                                 this.activeTool.ShowDropdownAnimated(true);
-                                if (!this.IsCustomizing2)
+                                if (!this.InMenuMode)
                                     this.BeginToolDrag(this.activeTool, null);
                                 else
                                     this.menuState = ToolbarDisplayMode.MenuOpen;
@@ -882,7 +882,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         this.activeTool.ShowDropdownAnimated(true);
                                         if (this.activeTool != null && this.activeTool.ToolSubBandDisplayed)
                                         {
-                                            if (!this.IsCustomizing2)
+                                            if (!this.InMenuMode)
                                             {
                                                 this.BeginToolDrag(this.activeTool, null);
                                             }

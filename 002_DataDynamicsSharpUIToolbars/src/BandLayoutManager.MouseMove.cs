@@ -70,10 +70,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (band != null)
 			{
 				bool bbandok = false;
-				// While IsCustomizing3 is set with an active tool, only the tool's own band, or a
+				// While isKeyboardNavigating is set with an active tool, only the tool's own band, or a
 				// band reached by walking OwnerTool.ParentBand upward, is hit-tested. Other bands
 				// leave the open menu chain alone. The walk stops at a band with no OwnerTool.
-				if (IsCustomizing3 && activeTool != null)
+				if (isKeyboardNavigating && activeTool != null)
 				{
 					if (activeTool.ParentBand == band)
 						bbandok = true;
@@ -188,7 +188,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								case BandHitTestValues.MoreTools:
 									if (band.State != PaneContentKind.MoreToolsHot)
 									{
-										if (IsCustomizing2)
+										if (InMenuMode)
 										{
 											// With a dropdown open from this band, hovering the
 											// more-tools area swaps that dropdown for the band's
@@ -205,10 +205,10 @@ namespace DataDynamics.SharpUI.Toolbars
 											break;
 										}
 										ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("ToolbarOptions", "Toolbar Options"), "");
-										// Outside IsCustomizing3 the area hot-tracks with a hover
+										// Outside isKeyboardNavigating the area hot-tracks with a hover
 										// timer. Inside it, only the active band turns hot and
 										// releases its active tool.
-										if (!IsCustomizing3)
+										if (!isKeyboardNavigating)
 										{
 											band.State = PaneContentKind.MoreToolsHot;
 											EndBandHover();
@@ -225,26 +225,26 @@ namespace DataDynamics.SharpUI.Toolbars
 										}
 										bStateChanged = true;
 									}
-									else if (!IsCustomizing3)
+									else if (!isKeyboardNavigating)
 									{
 										EndBandHover();
 										BeginBandHover(band, ctrl.RectangleToScreen(band.MoreToolsArea));
 									}
 									break;
 								case BandHitTestValues.MdiClose:
-									// The MDI buttons ignore hovering while IsCustomizing2 is set.
+									// The MDI buttons ignore hovering while InMenuMode is set.
 									if (band.State != PaneContentKind.MdiCloseHot && band.State != PaneContentKind.MdiClosePressed)
 									{
-										if (!IsCustomizing2)
+										if (!InMenuMode)
 										{
 											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("CloseMdiChild", "Close Window"), "");
 											band.State = PaneContentKind.MdiCloseHot;
-											if (!IsCustomizing3)
+											if (!isKeyboardNavigating)
 												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiCloseArea));
 											bStateChanged = true;
 										}
 									}
-									else if (!IsCustomizing3)
+									else if (!isKeyboardNavigating)
 									{
 										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiCloseArea));
 									}
@@ -252,16 +252,16 @@ namespace DataDynamics.SharpUI.Toolbars
 								case BandHitTestValues.MdiMaxRestore:
 									if (band.State != PaneContentKind.MdiRestoreHot && band.State != PaneContentKind.MdiRestorePressed)
 									{
-										if (!IsCustomizing2)
+										if (!InMenuMode)
 										{
 											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("RestoreMdiChild", "Restore Window"), "");
 											band.State = PaneContentKind.MdiRestoreHot;
-											if (!IsCustomizing3)
+											if (!isKeyboardNavigating)
 												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiRestoreArea));
 											bStateChanged = true;
 										}
 									}
-									else if (!IsCustomizing3)
+									else if (!isKeyboardNavigating)
 									{
 										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiRestoreArea));
 									}
@@ -269,16 +269,16 @@ namespace DataDynamics.SharpUI.Toolbars
 								case BandHitTestValues.MdiMinimize:
 									if (band.State != PaneContentKind.MdiMinimizeHot && band.State != PaneContentKind.MdiMinimizePressed)
 									{
-										if (!IsCustomizing2)
+										if (!InMenuMode)
 										{
 											ToolbarManager.SetToolTipText(ctrl, Localization.ResourceStrings.GetStringOrDefault("MinimizeMdiChild", "Minimize Window"), "");
 											band.State = PaneContentKind.MdiMinimizeHot;
-											if (!IsCustomizing3)
+											if (!isKeyboardNavigating)
 												BeginBandHover(band, ctrl.RectangleToScreen(band.MdiMinArea));
 											bStateChanged = true;
 										}
 									}
-									else if (!IsCustomizing3)
+									else if (!isKeyboardNavigating)
 									{
 										BeginBandHover(band, ctrl.RectangleToScreen(band.MdiMinArea));
 									}
@@ -338,7 +338,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (bAdd)
 				{
-					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (IsCustomizing2 && isDragging2))
+					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (InMenuMode && isDragging2))
 					{
 						// A drag starts only once the pointer has moved from dragStartPoint, and
 						// even one pixel is enough. For example, a start of (10,5) and a current
@@ -473,7 +473,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 					}
 				}
-				else if (IsCustomizing2)
+				else if (InMenuMode)
 				{
 					// While a button is held in menu mode, moving off any tool closes a hot tool
 					// that has no open sub band. Moving over the expand area of a band whose
@@ -617,13 +617,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else if (!bAdd)
 			{
-				if (IsCustomizing2)
+				if (InMenuMode)
 				{
 					if (curtl == null)
 					{
 						if (band == null)
 						{
-							if (IsCustomizing3 == false && activeTool != null)
+							if (isKeyboardNavigating == false && activeTool != null)
 							{
 								if (this.activeTool.ToolSubBandDisplayed == false)
 								{
@@ -643,7 +643,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						else
 						{
-							if (IsCustomizing3 == false)
+							if (isKeyboardNavigating == false)
 							{
 								if (this.activeTool != null && activeTool.ParentBand == band)
 								{
@@ -739,7 +739,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									activeTool.State = ToolState.Raised;
 								}
 
-								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 								{
 									Rectangle rc2 = Rectangle.Empty;
 									rc2.Location = curtl.Location;
@@ -762,7 +762,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								BeginDropdown(curtl, null);
 								activeTool = curtl;
 								activeTool.State = ToolState.SubBandDisplayed;
-								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 								{
 									Rectangle rc3 = Rectangle.Empty;
 									rc3.Location = curtl.Location;
@@ -812,7 +812,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								activeTool = curtl;
 								activeTool.State = ToolState.SubBandDisplayed;
-								if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+								if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 								{
 									BeginToolHover(curtl, rc, ctrl);
 								}
@@ -837,7 +837,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							activeTool = curtl;
 							DropdownTool = curtl;
 							activeTool.State = ToolState.SubBandDisplayed;
-							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
 								Rectangle rc4 = Rectangle.Empty;
 								rc4.Location = curtl.Location;
@@ -870,7 +870,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								this.activeTool.State = ToolState.Raised;
 							}					
-							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
 								Rectangle rc6 = Rectangle.Empty;
 								rc6.Location = curtl.Location;
@@ -950,7 +950,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							if (activeTool.ToolSubBandDisplayed == false)
 							{
 								activeTool.State = ToolState.Raised;
-								if (IsCustomizing3 == false && activeTool.HasInputFocusTool == false)
+								if (isKeyboardNavigating == false && activeTool.HasInputFocusTool == false)
 								{
 									Rectangle rc = Rectangle.Empty;
 									rc.Location = activeTool.Location;
@@ -975,7 +975,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// Leaving all tools ends hover tracking. Leaving the band also hides the
 						// tooltip and releases the active tool.
-						if (IsCustomizing3 == false)
+						if (isKeyboardNavigating == false)
 						{
 							this.EndToolHover();
 							if (band == null)
@@ -1073,7 +1073,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (activeTool.ToolSubBandDisplayed == false)
 						{
 							curtl.State = ToolState.Raised;
-							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
 								Rectangle rc7 = Rectangle.Empty;
 								rc7.Location = curtl.Location;
@@ -1104,8 +1104,8 @@ namespace DataDynamics.SharpUI.Toolbars
 								BeginDropdown(activeTool, null);
 							}
 						}
-						// Under IsCustomizing3, hot-tracking is limited to tools on activeBand.
-						if (IsCustomizing3 == false || curtl.ParentBand == activeBand)
+						// Under isKeyboardNavigating, hot-tracking is limited to tools on activeBand.
+						if (isKeyboardNavigating == false || curtl.ParentBand == activeBand)
 						{
 							curtl.State = ToolState.Raised;
 							if (activeTool != null)
@@ -1130,7 +1130,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								ToolbarManager.HideToolTip();
 							}
 							bStateChanged = true;
-							if (IsCustomizing3 == false && curtl.HasInputFocusTool == false)
+							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
 								Rectangle rc8 = Rectangle.Empty;
 								rc8.Location = curtl.Location;

@@ -137,10 +137,10 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			if ( bCustomize )
 			{
-				// A drop completes only while the customization form is visible or IsCustomizing2
+				// A drop completes only while the customization form is visible or InMenuMode
 				// is set. In every case the drag state below is cleared, so a release always ends
 				// the drag.
-				if ( ( ( toolbarManager.CustomizationForm != null && toolbarManager.CustomizationForm.Visible ) || IsCustomizing2 ) )
+				if ( ( ( toolbarManager.CustomizationForm != null && toolbarManager.CustomizationForm.Visible ) || InMenuMode ) )
 				{
 					if ( isDragging2 )
 					{
@@ -176,7 +176,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else
 			{
-				if ( IsCustomizing2 )
+				if ( InMenuMode )
 				{
 					if ( tool != null )
 					{
@@ -319,7 +319,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if ( activeTool != null )
 					activeTool.InvokeMouseUp(buttons, 1, ptHitTest.X - activeTool.Location.X, ptHitTest.Y - activeTool.Location.Y, 0);
 			}
-			if ( !IsCustomizing2 && !IsCustomizing3 && activeBand != null )
+			if ( !InMenuMode && !isKeyboardNavigating && activeBand != null )
 			{
 				if ( activeBand.State != PaneContentKind.Hidden )
 				{
@@ -424,7 +424,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									}
 								}
 							}
-							else if ( IsCustomizing2 )
+							else if ( InMenuMode )
 							{
 								ResetNavigation();
 							}
@@ -453,7 +453,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						tlHit.State = ToolState.Customize;
 						tlHit.ShowDropdownAnimated(false);
-						if ( !IsCustomizing2 && !customizeDragActive )
+						if ( !InMenuMode && !customizeDragActive )
 							BeginToolDragCore(tlHit, baTarget as DockableBand, true);
 						else
 							menuState = ToolbarDisplayMode.Expanded;
@@ -466,7 +466,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					activeTool.HideDropdown();
 				}
-				if ( baTarget == null && IsCustomizing2 )
+				if ( baTarget == null && InMenuMode )
 				{
 					ResetNavigation();
 				}
@@ -861,9 +861,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				toolbarManager.ResumeLayout(false);
 
-				if ( IsCustomizing3 )
+				if ( isKeyboardNavigating )
 					LeaveNavigation();
-				if ( IsCustomizing2 )
+				if ( InMenuMode )
 					ResetNavigation();
 				// After a customize drag, every tool in the target band is returned to Normal and
 				// the popup band is closed through its owner tool when it has one.
@@ -1024,7 +1024,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 
 				}
-				if ( IsCustomizing2 )
+				if ( InMenuMode )
 					ResetNavigation();
 				if ( ed != null && propertyName != null)
 					esb.ShowCode(pcomp, ed);
@@ -1058,7 +1058,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						pm.FullMenu = true;
 						pm.Visible = false;
 						activeTool.ShowDropdownAnimated(true);
-						if ( !IsCustomizing2 )
+						if ( !InMenuMode )
 							BeginToolDrag(activeTool, null);
 					}
 					subToolArmed = false;

@@ -284,13 +284,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				floatingToolbar.ShowWithAnimation(true);
 			}
-			if (IsCustomizing3)
+			if (isKeyboardNavigating)
 			{
 				floatingToolbar.Tools[0].State = ToolState.Raised;
 				activeTool = floatingToolbar.Tools[0];
 				activeBand = activeTool.ParentBand;
 			}
-			BeginToolDragCore(null, bndCaller, !IsCustomizing2);
+			BeginToolDragCore(null, bndCaller, !InMenuMode);
 		}
 
 		/// <summary>
@@ -854,7 +854,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal void MergeToolWindowBands(ToolWindowCollection tlTWCol)
 		{
-			if (IsCustomizing2)
+			if (InMenuMode)
 			{
 				ResetNavigation();
 			}
@@ -1065,7 +1065,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal void MergeMdiChildBands()
 		{
-			if (IsCustomizing2)
+			if (InMenuMode)
 			{
 				ResetNavigation();
 			}

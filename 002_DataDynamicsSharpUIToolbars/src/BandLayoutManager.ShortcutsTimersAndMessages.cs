@@ -206,7 +206,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						if( activeTool.ToolHasSubBand == true )
 						{
-							if( IsCustomizing2 == false )
+							if( InMenuMode == false )
 								BeginToolDragCore( activeTool, null, false );
 							activeTool.State = ToolState.SubBandDisplayed;
 							// With adaptive menus the dropdown opens short, and the full-menu
@@ -227,10 +227,10 @@ namespace DataDynamics.SharpUI.Toolbars
 								activeTool = activeBand.Tools [ 0 ];
 								activeTool.State = ToolState.Raised;
 								activeTool.NotifyAccessibilityEvent( AccessibleEvents.Focus );
-								if( IsCustomizing2 == false )
+								if( InMenuMode == false )
 									BeginToolDrag( tempBase, null );
 							}
-							if( IsCustomizing3 == false )
+							if( isKeyboardNavigating == false )
 								EnterNavigation( activeBand );
 							return true;
 						}
@@ -259,7 +259,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								if( activeTool.HasInputFocusTool == true )
 								{
 									activeTool.State = ToolState.Raised;
-									if( IsCustomizing3 == false )
+									if( isKeyboardNavigating == false )
 										EnterNavigation( bSearchDropdown );
 								}
 								else
@@ -301,7 +301,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						if( t.ToolHasSubBand == true )
 						{
-							if( IsCustomizing2 == false )
+							if( InMenuMode == false )
 								BeginToolDragCore( t, null, false );
 							t.State = ToolState.SubBandDisplayed;
 							if( ToolbarManager.AdaptiveMenus == true && t.SubBand is PopupMenu )
@@ -316,10 +316,10 @@ namespace DataDynamics.SharpUI.Toolbars
 								activeTool = activeBand.Tools [ 0 ];
 								activeTool.State = ToolState.Raised;
 								activeTool.NotifyAccessibilityEvent( AccessibleEvents.Focus );
-								if( IsCustomizing2 == false )
+								if( InMenuMode == false )
 									BeginToolDrag( t, null );
 							}
-							if( IsCustomizing3 == false )
+							if( isKeyboardNavigating == false )
 								EnterNavigation( t.SubBand );
 						}
 						else
@@ -352,7 +352,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									}
 									activeTool = t;
 									activeTool.State = ToolState.Raised;
-									if( IsCustomizing3 == false )
+									if( isKeyboardNavigating == false )
 										EnterNavigation( bSearchDropdown );
 								}
 								else
@@ -974,7 +974,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								Control targetEtControl = Control.FromHandle( msg.Hwnd );
 								Point ptScreen = Control.MousePosition;
 								Band bandHover = UpdateHoverState();
-								if( IsCustomizing2 == false )
+								if( InMenuMode == false )
 								{
 									// Here the click is dispatched normally and the loop ends.
 									// UpdateHoverState has already run for it.
@@ -1217,9 +1217,9 @@ namespace DataDynamics.SharpUI.Toolbars
 								break;
 						}
 	
-						// Unless IsCustomizing2 is set, one message ends the loop, and
+						// Unless InMenuMode is set, one message ends the loop, and
 						// isStartupComplete is reset along with it.
-						if( IsCustomizing2 == false )
+						if( InMenuMode == false )
 						{
 							bToKeepProcessing = false;
 							isStartupComplete = false;

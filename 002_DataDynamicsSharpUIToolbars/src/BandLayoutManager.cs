@@ -295,11 +295,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 
-		internal bool IsDockingEnabled
+		internal bool IsKeyboardNavigating
 		{
 			get
 			{
-				return this.IsCustomizing3;
+				return this.isKeyboardNavigating;
 			}
 		}
 
@@ -1236,7 +1236,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		internal void BeginToolDragCore(Tool tool, DockableBand band, bool bCapture)
 		{
-			this.IsCustomizing2 = true;
+			this.InMenuMode = true;
 			this.DropdownTool = tool;
 			if (tool == null)
 			{
@@ -1296,8 +1296,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		private Band armedBand = null;
 		private Tool activeTool;
 		private FloatingWindow dragForm;
-		internal bool IsCustomizing2 = false;
-		private bool IsCustomizing3 = false;
+		internal bool InMenuMode = false;
+		private bool isKeyboardNavigating = false;
 		private System.Windows.Forms.Timer hoverTimer = new System.Windows.Forms.Timer();
 		private Tool hoverTargetTool = null;
 		private Control hoverOwnerControl = null;

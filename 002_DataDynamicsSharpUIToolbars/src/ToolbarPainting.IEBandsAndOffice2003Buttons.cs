@@ -615,7 +615,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         // With CustomizeShowAll set, disabled buttons still get their state border
                         // and background.
-                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsDockingEnabled)
+                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsKeyboardNavigating)
                             return;
                     }
                 }
@@ -675,7 +675,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 {
                     if((!ab.CustomizeMode && !ab.DesignTimeMode) || button.ParentBand.suppressLayout)
                     {
-                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsDockingEnabled) 
+                        if(button.State != ToolState.Customize && !ab.BandDockManager.IsKeyboardNavigating) 
                             return;
                     }
                 }

@@ -128,9 +128,9 @@ namespace DataDynamics.SharpUI.Toolbars
             internal static void DrawCustomizeFrame(System.Drawing.Graphics theGraphics, System.Drawing.Rectangle rectangle, Tool menuItem, UiToolbarManager manager)
             {
                 // This extends the usual disabled test: the frame is also kept when
-                // manager.BandDockManager.IsDockingEnabled is set, even for a disabled tool that is not in the
+                // manager.BandDockManager.IsKeyboardNavigating is set, even for a disabled tool that is not in the
                 // Customize state.
-                if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || menuItem.ParentBand.suppressLayout) && ((menuItem.State != ToolState.Customize) && !manager.BandDockManager.IsDockingEnabled))
+                if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || menuItem.ParentBand.suppressLayout) && ((menuItem.State != ToolState.Customize) && !manager.BandDockManager.IsKeyboardNavigating))
                 {
                     return;
                 }
@@ -530,9 +530,9 @@ namespace DataDynamics.SharpUI.Toolbars
 
             internal static void DrawButtonFrame(System.Drawing.Graphics theGraphics, System.Drawing.Rectangle rectangle, ButtonTool tool, UiToolbarManager manager)
             {
-                // As in DrawCustomizeFrame, manager.BandDockManager.IsDockingEnabled also keeps the frame for
+                // As in DrawCustomizeFrame, manager.BandDockManager.IsKeyboardNavigating also keeps the frame for
                 // disabled tools.
-                if ((!tool.Enabled || !tool.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || tool.ParentBand.suppressLayout) && ((tool.State != ToolState.Customize) && !manager.BandDockManager.IsDockingEnabled))
+                if ((!tool.Enabled || !tool.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || tool.ParentBand.suppressLayout) && ((tool.State != ToolState.Customize) && !manager.BandDockManager.IsKeyboardNavigating))
                 {
                     return;
                 }
@@ -585,7 +585,7 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 // The hatch is drawn only for a checked button in the Normal state. Hover and
                 // pressed states rely on the frame and picture instead.
-                if ((!tool.Enabled || !tool.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || tool.ParentBand.suppressLayout) && ((tool.State != ToolState.Customize) && !manager.BandDockManager.IsDockingEnabled))
+                if ((!tool.Enabled || !tool.ParentBand.Enabled) && ((!manager.CustomizeMode && !manager.DesignTimeMode) || tool.ParentBand.suppressLayout) && ((tool.State != ToolState.Customize) && !manager.BandDockManager.IsKeyboardNavigating))
                 {
                     return;
                 }

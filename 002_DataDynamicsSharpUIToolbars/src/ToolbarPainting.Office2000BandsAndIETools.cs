@@ -652,7 +652,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     !((ab.CustomizeMode || ab.DesignTimeMode) &&    // designtime OR cutomizing
                     !button.ParentBand.suppressLayout) &&
                     button.State != ToolState.Customize &&         // tool selected for cutomizing
-                    !ab.BandDockManager.IsDockingEnabled)
+                    !ab.BandDockManager.IsKeyboardNavigating)
                 {
                     return;
                 }
@@ -742,7 +742,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     !((ab.CustomizeMode || ab.DesignTimeMode) &&    // designtime OR cutomizing
                     !button.ParentBand.suppressLayout) &&
                     button.State != ToolState.Customize &&         // tool selected for cutomizing
-                    !ab.BandDockManager.IsDockingEnabled)
+                    !ab.BandDockManager.IsKeyboardNavigating)
                 {
                     return;
                 }

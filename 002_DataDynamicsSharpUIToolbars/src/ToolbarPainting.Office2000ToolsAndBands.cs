@@ -293,7 +293,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			internal static void DrawToolFrame(Graphics theGraphics, Rectangle rectangle, ButtonTool tool, UiToolbarManager toolbarsManager)
 			{
 
-				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsDockingEnabled) && (tool.State != ToolState.Customize))
+				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsKeyboardNavigating) && (tool.State != ToolState.Customize))
 				{
 					return;
 				}
@@ -342,7 +342,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			/// </summary>
 			internal static void DrawCheckedHatchOverlay(Graphics theGraphics, Rectangle rectangle, ButtonTool tool, UiToolbarManager toolbarsManager)
 			{
-				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsDockingEnabled) && (tool.State != ToolState.Customize))
+				if (((!tool.Enabled) || (!tool.ParentBand.Enabled)) && !((toolbarsManager.CustomizeMode || toolbarsManager.DesignTimeMode) && !tool.ParentBand.suppressLayout) && (!toolbarsManager.BandDockManager.IsKeyboardNavigating) && (tool.State != ToolState.Customize))
 				{
 					return;
 				}

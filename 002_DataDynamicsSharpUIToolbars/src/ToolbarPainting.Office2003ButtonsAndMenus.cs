@@ -85,7 +85,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     // While bands are expanding during docking, disabled tools still paint their
                     // frame, which avoids flicker gaps.
                     if (button.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.IsDockingEnabled)
+                        !baseManager.BandDockManager.IsKeyboardNavigating)
                     {
                         return;
                     }
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     button.ParentBand.suppressLayout)
                 {
                     if (button.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.IsDockingEnabled)
+                        !baseManager.BandDockManager.IsKeyboardNavigating)
                     {
                         return;
                     }
@@ -315,7 +315,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 if ((!baseManager.CustomizeMode && !baseManager.DesignTimeMode) ||
                     menuItem.ParentBand.suppressLayout) {
                     if (menuItem.State != ToolState.Customize &&
-                        !baseManager.BandDockManager.IsDockingEnabled) {
+                        !baseManager.BandDockManager.IsKeyboardNavigating) {
                         return;
                     }
                 }
@@ -402,7 +402,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         // While expanding on docking, a disabled tool that is not Normal is
                         // cleared with the popup background so that a stale hover fill is removed.
-                        if (baseManager.BandDockManager.IsDockingEnabled
+                        if (baseManager.BandDockManager.IsKeyboardNavigating
                             && menuItem.State != ToolState.Normal)
                         {
                             theGraphics.FillRectangle(

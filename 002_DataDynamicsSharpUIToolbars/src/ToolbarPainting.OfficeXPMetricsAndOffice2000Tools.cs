@@ -267,14 +267,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			#region SplitButtonDropdownHalf
 			/// <summary>
 			/// Draws borders for both halves of a split popup tool. It also paints disabled tools
-			/// whenever BandDockManager.IsDockingEnabled is set.
+			/// whenever BandDockManager.IsKeyboardNavigating is set.
 			/// </summary>
 			internal static void DrawSplitPopupBorder(Graphics theGraphics, System.Drawing.Rectangle rectangle, SplitPopupTool button, UiToolbarManager ab)
 			{
 				if ((!button.Enabled || !button.ParentBand.Enabled)
 							&& (!ab.CustomizeMode && !ab.DesignTimeMode || button.ParentBand.suppressLayout)
 							&& button.State != ToolState.Customize
-					&& !ab.BandDockManager.IsDockingEnabled)
+					&& !ab.BandDockManager.IsKeyboardNavigating)
 					return;
 
 				Rectangle rectangle2 = Rectangle.Empty;
@@ -339,7 +339,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if ((!button.Enabled || !button.ParentBand.Enabled)
 							&& (!ab.CustomizeMode && !ab.DesignTimeMode || button.ParentBand.suppressLayout)
 							&& button.State != ToolState.Customize
-							&& !ab.BandDockManager.IsDockingEnabled)
+							&& !ab.BandDockManager.IsKeyboardNavigating)
 					return;
 
 				switch (button.State)
@@ -758,7 +758,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if (ab.CustomizeMode == false && ab.DesignTimeMode == false || menuItem.ParentBand.suppressLayout)
 					{
 						if (menuItem.State != ToolState.Customize &&
-						   !ab.BandDockManager.IsDockingEnabled)
+						   !ab.BandDockManager.IsKeyboardNavigating)
 							return;
 					}
 				}
@@ -849,7 +849,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							// A disabled item is hovered only when fjm is set. In that case it
 							// gets PopupBackColor rather than the highlight.
-							if (ab.BandDockManager.IsDockingEnabled && menuItem.State != ToolState.Normal)
+							if (ab.BandDockManager.IsKeyboardNavigating && menuItem.State != ToolState.Normal)
 							{
 								theGraphics.FillRectangle(new SolidBrush(ab.PopupBackColor), rectangle);
 							}

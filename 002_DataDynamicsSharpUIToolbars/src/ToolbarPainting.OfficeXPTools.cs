@@ -11,7 +11,7 @@ internal partial class BandPainter
 /// </summary>
 internal static void DrawSplitPopupBackground(System.Drawing.Graphics theGraphics, System.Drawing.Rectangle rectangle, SplitPopupTool button, UiToolbarManager manager)
 {
-if ((!button.Enabled || !button.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout) && button.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled) return;
+if ((!button.Enabled || !button.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout) && button.State != ToolState.Customize && !manager.BandDockManager.IsKeyboardNavigating) return;
 System.Drawing.Rectangle region = System.Drawing.Rectangle.Empty;
 // The filled region spans from the button edge to the far side of the drop-down area. That area
 // lies on the left in right-to-left layout and on the right otherwise.
@@ -238,7 +238,7 @@ internal static void DrawMenuItemBorder(System.Drawing.Graphics theGraphics, Sys
 {
 rectangle.Width = rectangle.Width - 1;
 rectangle.Height = rectangle.Height - 1;
-if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || menuItem.ParentBand.suppressLayout) && menuItem.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled) return;
+if ((!menuItem.Enabled || !menuItem.ParentBand.Enabled) && (!manager.CustomizeMode && !manager.DesignTimeMode || menuItem.ParentBand.suppressLayout) && menuItem.State != ToolState.Customize && !manager.BandDockManager.IsKeyboardNavigating) return;
 switch (menuItem.State)
 {
 case ToolState.Customize:
@@ -305,7 +305,7 @@ if (menuItem.State != ToolState.Customize)
 {
 // A disabled item is normally left unpainted. With the dock manager flag set and a state other
 // than Normal, it is filled with the popup color instead of the hover color.
-if (manager.BandDockManager.IsDockingEnabled && menuItem.State != ToolState.Normal)
+if (manager.BandDockManager.IsKeyboardNavigating && menuItem.State != ToolState.Normal)
 {
 theGraphics.FillRectangle(new System.Drawing.SolidBrush(manager.PopupBackColor), rectangle);
 }

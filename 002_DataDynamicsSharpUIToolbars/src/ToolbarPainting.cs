@@ -686,12 +686,12 @@ namespace DataDynamics.SharpUI.Toolbars
 				// A disabled button, or one on a disabled band, normally gets no frame at all. A
 				// frame is still drawn when the manager is in customize or design mode and the
 				// band is not suppressing layout, or when the button is being customized, or when
-				// BandDockManager.IsDockingEnabled is set.
+				// BandDockManager.IsKeyboardNavigating is set.
 				if (!button.Enabled || !button.ParentBand.Enabled)
 				{
 					if (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout)
 					{
-						if (button.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled)
+						if (button.State != ToolState.Customize && !manager.BandDockManager.IsKeyboardNavigating)
 						{
 							return;
 						}
@@ -742,7 +742,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout)
 					{
-						if (button.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled)
+						if (button.State != ToolState.Customize && !manager.BandDockManager.IsKeyboardNavigating)
 						{
 							return;
 						}
@@ -786,7 +786,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			/// <summary>
 			/// In the disabled case, the disabled image is drawn whenever the state is not
 			/// Customize. Unlike the frame and background, this path does not consult
-			/// BandDockManager.IsDockingEnabled. Normal unchecked buttons draw the faded image, and only the
+			/// BandDockManager.IsKeyboardNavigating. Normal unchecked buttons draw the faded image, and only the
 			/// hover state draws HoverImage.
 			/// </summary>
 			internal static void DrawButtonImage(Graphics theGraphics, Rectangle rectangle, ButtonTool button, UiToolbarManager manager)
@@ -896,7 +896,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (!manager.CustomizeMode && !manager.DesignTimeMode || button.ParentBand.suppressLayout)
 					{
-						if (button.State != ToolState.Customize && !manager.BandDockManager.IsDockingEnabled)
+						if (button.State != ToolState.Customize && !manager.BandDockManager.IsKeyboardNavigating)
 						{
 							return;
 						}
