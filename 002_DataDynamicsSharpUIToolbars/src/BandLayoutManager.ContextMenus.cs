@@ -165,20 +165,20 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// Prefer the manager's active tool and fall back to the tool saved before activation.
 			// With neither there is nothing to customize and null is returned.
-			this.activeTool2 = this.toolbarManager.ActiveTool;
+			this.contextMenuTool = this.toolbarManager.ActiveTool;
 
 			// Usually the active tools will be null because the click doesn't actually activate them.
 			// Use the saved preactivated tool.
-			if (null == this.activeTool2)
-				this.activeTool2 = this.activeTool;
+			if (null == this.contextMenuTool)
+				this.contextMenuTool = this.activeTool;
 
-		    if (null == this.activeTool2)
+		    if (null == this.contextMenuTool)
 		    {
 		        return null;
 		    }
 
 			// Cleared so the next menu does not reuse this pre-activated tool; the tool for this
-			// menu is held in activeTool2.
+			// menu is held in contextMenuTool.
 			this.activeTool = null;
 			
 			if (null == this.popupMenu)
@@ -225,7 +225,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			edRename.Text = ResourceStrings.GetStringOrDefault("RenameTool", "&Name");
 			edRename.CaptionStyle = ToolCaptionStyles.IconAndText;
 			// The rename box starts with the tool's current caption.
-			edRename.TextBoxControl.Text = this.activeTool2.Text;
+			edRename.TextBoxControl.Text = this.contextMenuTool.Text;
 			edRename.BeginGroup = true;
 			this.popupMenu.Tools.Add(edRename);
 
@@ -234,7 +234,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			tlCopyButtonImage.Command = new Command();
 			tlCopyButtonImage.Command.Name = "DD_CmdCopyButtonImage";
 			// Copying is offered only when the tool has an image.
-			tlCopyButtonImage.Command.Enabled = (null != this.activeTool2.Image);
+			tlCopyButtonImage.Command.Enabled = (null != this.contextMenuTool.Image);
 			tlCopyButtonImage.Command.UiToolbarManager = this.ToolbarManager;
 		
 			tlCopyButtonImage.Text = ResourceStrings.GetStringOrDefault("CopyToolImage", "&Copy Button Image");
@@ -348,7 +348,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// matching the tool's current style starts checked.
 			tlDefaultStyle.Command.Group = "StyleGroup";
 
-			tlDefaultStyle.Command.Checked = (this.activeTool2.CaptionStyle == ToolCaptionStyles.Default);
+			tlDefaultStyle.Command.Checked = (this.contextMenuTool.CaptionStyle == ToolCaptionStyles.Default);
 			tlDefaultStyle.Text = ResourceStrings.GetStringOrDefault("DefaultToolStyle", "&Default Style");
 
 			tlDefaultStyle.BeginGroup = true;
@@ -363,7 +363,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			tlAlwaysTextStyle.Command.Name = "DD_CmdTextOnlyStyle";
 			tlAlwaysTextStyle.Command.Group = "StyleGroup";
 
-			tlAlwaysTextStyle.Command.Checked = (this.activeTool2.CaptionStyle == ToolCaptionStyles.TextOnly);
+			tlAlwaysTextStyle.Command.Checked = (this.contextMenuTool.CaptionStyle == ToolCaptionStyles.TextOnly);
 			tlAlwaysTextStyle.Text = ResourceStrings.GetStringOrDefault("TextOnlyAlwaysToolStyle", "&Text Only (Always)");
 			tlAlwaysTextStyle.Click += ehandler;
 			this.popupMenu.Tools.Add(tlAlwaysTextStyle);
@@ -376,7 +376,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			tlInMenuTextStyle.Command.Name = "DD_CmdTextInMenuStyle";
 			tlInMenuTextStyle.Command.Group = "StyleGroup";
 
-			tlInMenuTextStyle.Command.Checked = (this.activeTool2.CaptionStyle == ToolCaptionStyles.TextOnlyInMenus);
+			tlInMenuTextStyle.Command.Checked = (this.contextMenuTool.CaptionStyle == ToolCaptionStyles.TextOnlyInMenus);
 			tlInMenuTextStyle.Text = ResourceStrings.GetStringOrDefault("TextOnlyInMenuToolStyle", "&Text Only (In Menu)");
 			tlInMenuTextStyle.Click += ehandler;
 			this.popupMenu.Tools.Add(tlInMenuTextStyle);
@@ -389,7 +389,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			tlTextAndImageStyle.Command.Name = "DD_CmdImageAndTextStyle";
 			tlTextAndImageStyle.Command.Group = "StyleGroup";
 
-			tlTextAndImageStyle.Command.Checked = (this.activeTool2.CaptionStyle == ToolCaptionStyles.IconAndText);
+			tlTextAndImageStyle.Command.Checked = (this.contextMenuTool.CaptionStyle == ToolCaptionStyles.IconAndText);
 			tlTextAndImageStyle.Text = ResourceStrings.GetStringOrDefault("ImageAndTextToolStyle", "&Image And Text");
 			tlTextAndImageStyle.Click += ehandler;
 			this.popupMenu.Tools.Add(tlTextAndImageStyle);
@@ -401,7 +401,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		
 			tlBeginGroup.Command.Name = "DD_CmdBeginGroup";
 			// Mirrors the tool's current grouping; case 11 of HandleToolCommand toggles it.
-			tlBeginGroup.Command.Checked = this.activeTool2.BeginGroup;
+			tlBeginGroup.Command.Checked = this.contextMenuTool.BeginGroup;
 			tlBeginGroup.Text = ResourceStrings.GetStringOrDefault("BeginGroup", "&Begin Group");
 			tlBeginGroup.BeginGroup = true;
 			tlBeginGroup.Click += ehandler;

@@ -613,17 +613,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			toolbarManager.SuspendLayout();
 			//Let's move the text box string to the tool we started with
 			Tool menuEditTool = popupMenu.Tools["DD_TB_RenameToolTextBox"];
-			if (activeTool2 != null && menuEditTool != null
+			if (contextMenuTool != null && menuEditTool != null
 				&& menuEditTool is EditTool
 				&& ((EditTool)menuEditTool).
-				TextBoxControl.Text != activeTool2.Text)
+				TextBoxControl.Text != contextMenuTool.Text)
 			{
-				activeTool2.Text = ((EditTool)menuEditTool).TextBoxControl.Text;
+				contextMenuTool.Text = ((EditTool)menuEditTool).TextBoxControl.Text;
 			}
-			if (activeTool2 != null)
+			if (contextMenuTool != null)
 			{
-				activeTool = activeTool2;
-				activeTool2 = null;
+				activeTool = contextMenuTool;
+				contextMenuTool = null;
 			}
 
 			ToolCollection tlToolsColl = popupMenu.Tools;

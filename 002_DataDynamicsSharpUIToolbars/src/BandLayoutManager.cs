@@ -20,7 +20,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		private PopupToolbar floatingToolbar;
 		private PopupToolbar popupToolbar;
 
-		private Tool activeTool2;
+		private Tool contextMenuTool;
 
 		private MdiClientWindow dragState;
 
