@@ -103,13 +103,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					// On moving to another band, the previous band loses any transient hot or
 					// pressed state. Normal, Selected and the more-tools pressed or dropped states
 					// are kept so that an open dropdown survives.
-					if (activeBand2 != null && band != activeBand2)
+					if (hoverBand != null && band != hoverBand)
 					{
-						if (activeBand2.State != PaneContentKind.Normal &&
-							activeBand2.State != PaneContentKind.MoreToolsPressed &&
-							activeBand2.State != PaneContentKind.MoreToolsDropped &&
-							activeBand2.State != PaneContentKind.Selected)
-							activeBand2.State = PaneContentKind.Normal;
+						if (hoverBand.State != PaneContentKind.Normal &&
+							hoverBand.State != PaneContentKind.MoreToolsPressed &&
+							hoverBand.State != PaneContentKind.MoreToolsDropped &&
+							hoverBand.State != PaneContentKind.Selected)
+							hoverBand.State = PaneContentKind.Normal;
 					}
 
 					// See what the toolbar is reporting that it is over.

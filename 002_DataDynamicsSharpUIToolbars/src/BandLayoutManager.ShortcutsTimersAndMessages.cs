@@ -428,10 +428,10 @@ namespace DataDynamics.SharpUI.Toolbars
 
             // Each timer is set to null after disposal, so a second call, for example from
             // HandleDisposed, does nothing.
-            if (autoScrollTimer != null)
+            if (bandHoverTimer != null)
             {
-                autoScrollTimer.Dispose();
-                autoScrollTimer = null;
+                bandHoverTimer.Dispose();
+                bandHoverTimer = null;
             }
             if (dismissTimer != null)
             {
@@ -608,16 +608,16 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Driven by autoScrollTimer. The band returns to Normal once the cursor leaves
-		/// autoScrollRect.
+		/// Driven by bandHoverTimer. The band returns to Normal once the cursor leaves
+		/// bandHoverRect.
 		/// </summary>
 		private void HandleBandHoverTick( object obj, EventArgs e )
 		{
-			Band band = this.activeBand2;
+			Band band = this.hoverBand;
 
-			if( autoScrollRect.Contains( Control.MousePosition ) == false )
+			if( bandHoverRect.Contains( Control.MousePosition ) == false )
 			{
-				this.autoScrollTimer.Stop();
+				this.bandHoverTimer.Stop();
                 band.State = PaneContentKind.Normal;
 
 				if( band is DockableBand )
@@ -627,23 +627,23 @@ namespace DataDynamics.SharpUI.Toolbars
 						bandDock.RowLocation.Owner.DockHost.Invalidate( bandDock.BandArea );
                 }
 
-                activeBand2 = null;
-				autoScrollRect = Rectangle.Empty;
+                hoverBand = null;
+				bandHoverRect = Rectangle.Empty;
             }
         }
 		
 		internal void BeginBandHover( Band band, Rectangle rcToDesktop )
 		{
-            activeBand2 = band;
-			this.autoScrollTimer.Start();
-			autoScrollRect = rcToDesktop;
+            hoverBand = band;
+			this.bandHoverTimer.Start();
+			bandHoverRect = rcToDesktop;
 		}
 		
 		internal void EndBandHover()
 		{
-			activeBand2 = null;
-			this.autoScrollTimer.Stop();
-			autoScrollRect = Rectangle.Empty;
+			hoverBand = null;
+			this.bandHoverTimer.Stop();
+			bandHoverRect = Rectangle.Empty;
 		}
 
 		private void HandleToolOpenTick( object obj, EventArgs e )

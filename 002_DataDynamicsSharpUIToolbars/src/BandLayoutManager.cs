@@ -35,8 +35,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.toolbarManager = ab;
 			this.hoverTimer.Interval = 100;
 			this.hoverTimer.Tick += new EventHandler(this.HandleToolHoverTick);
-			this.autoScrollTimer.Interval = 100;
-			this.autoScrollTimer.Tick += new EventHandler(this.HandleBandHoverTick);
+			this.bandHoverTimer.Interval = 100;
+			this.bandHoverTimer.Tick += new EventHandler(this.HandleBandHoverTick);
 			this.hoverTimer2.Interval = SystemInformation.DoubleClickTime;
 			this.hoverTimer2.Tick += new EventHandler(this.HandleToolOpenTick);
 			// Slightly shorter than the double-click time. Example: 500 ms gives 475 ms.
@@ -1302,9 +1302,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		private Tool hoverTargetTool = null;
 		private Control hoverOwnerControl = null;
 		private Rectangle hoverBounds = Rectangle.Empty;
-		private System.Windows.Forms.Timer autoScrollTimer = new System.Windows.Forms.Timer();
-		private Band activeBand2 = null;
-		private Rectangle autoScrollRect = Rectangle.Empty;
+		private System.Windows.Forms.Timer bandHoverTimer = new System.Windows.Forms.Timer();
+		private Band hoverBand = null;
+		private Rectangle bandHoverRect = Rectangle.Empty;
 		private System.Windows.Forms.Timer hoverTimer2 = new System.Windows.Forms.Timer();
 		private Tool doubleClickTool = null;
 		private Rectangle doubleClickRect = Rectangle.Empty;
