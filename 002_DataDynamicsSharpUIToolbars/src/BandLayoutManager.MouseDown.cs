@@ -758,7 +758,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 {
                                     // A hover-timed open that is still pending is cancelled so the
                                     // dropdown is not opened twice.
-                                    if (this.hoverTimer2.Enabled)
+                                    if (this.openDelayTimer.Enabled)
                                         this.CancelToolOpen();
                                     this.activeTool.State = ToolState.SubBandDisplayed;
                                     if (this.ToolbarManager.AdaptiveMenus && this.activeTool.SubBand is PopupMenu)

@@ -584,13 +584,13 @@ namespace DataDynamics.SharpUI.Toolbars
 							if (activeTool.ToolHasSubBand)
 							{
 								// A pending open for a different tool is cancelled, except for
-								// doubleClickTool. A new open is started only when the timer is
+								// openDelayTool. A new open is started only when the timer is
 								// idle.
-								if (hoverTimer2.Enabled && activeTool != doubleClickTool)
+								if (openDelayTimer.Enabled && activeTool != openDelayTool)
 								{
 									CancelToolOpen();
 								}
-								if (!hoverTimer2.Enabled)
+								if (!openDelayTimer.Enabled)
 								{
 									Rectangle rc = Rectangle.Empty;
 									rc.Location = activeTool.Location;
@@ -933,11 +933,11 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								if (this.activeTool.ToolHasSubBand && activeTool.ToolSubBandDisplayed == false)
 								{
-									if (hoverTimer2.Enabled == true && activeTool != doubleClickTool)
+									if (openDelayTimer.Enabled == true && activeTool != openDelayTool)
 									{
 										CancelToolOpen();
 									}
-									if (hoverTimer2.Enabled == false)
+									if (openDelayTimer.Enabled == false)
 									{
 										Rectangle rc = Rectangle.Empty;
 										rc.Location = activeTool.Location;

@@ -203,8 +203,8 @@ namespace DataDynamics.SharpUI.Toolbars
 												// click, so the click runs with the menus already
 												// closed. Popup button tools skip this and keep
 												// their menus.
-												if ( hoverTimer2.Enabled )
-													hoverTimer2.Stop();
+												if ( openDelayTimer.Enabled )
+													openDelayTimer.Stop();
 												ResetNavigation();
 												if ( dismissTimer.Enabled )
 													dismissTimer.Stop();

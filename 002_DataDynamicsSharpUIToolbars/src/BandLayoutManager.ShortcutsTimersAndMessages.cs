@@ -443,10 +443,10 @@ namespace DataDynamics.SharpUI.Toolbars
                 dropdownTimer.Dispose();
                 dropdownTimer = null;
             }
-            if (hoverTimer2 != null)
+            if (openDelayTimer != null)
             {
-                hoverTimer2.Dispose();
-                hoverTimer2 = null;
+                openDelayTimer.Dispose();
+                openDelayTimer = null;
             }
             if (scrollTimer != null)
             {
@@ -648,9 +648,9 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private void HandleToolOpenTick( object obj, EventArgs e )
 		{
-			this.hoverTimer2.Stop();
+			this.openDelayTimer.Stop();
 
-			Tool t = doubleClickTool;
+			Tool t = openDelayTool;
 			Point ptToLocation = Control.MousePosition;
 		
 			// With no tool, the tick acts on the options button. It shows the options if the
@@ -663,7 +663,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					BandHitTestValues bhtv = DockedBand.HitTestInternal( GetDockableBandPoint( ptToLocation, DockedBand ), ref tempTool );
 					if( bhtv == BandHitTestValues.MoreTools )
 					{
-						this.ShowToolbarOptions( doubleClickRect, DockedBand );
+						this.ShowToolbarOptions( openDelayRect, DockedBand );
 					}
 					else
 					{
@@ -694,22 +694,22 @@ namespace DataDynamics.SharpUI.Toolbars
                     menuState = ToolbarDisplayMode.MenuActive;
 			}
 			
-			doubleClickTool = null;
-			doubleClickRect = Rectangle.Empty;
+			openDelayTool = null;
+			openDelayRect = Rectangle.Empty;
 		}
 
 		internal void BeginToolOpen( Tool tool, Rectangle rcToDesktop )
 		{
-            doubleClickTool = tool;
-			this.hoverTimer2.Start();
-			doubleClickRect = rcToDesktop;
+            openDelayTool = tool;
+			this.openDelayTimer.Start();
+			openDelayRect = rcToDesktop;
 		}
 
 		internal void CancelToolOpen()
 		{
-			this.doubleClickTool = null;
-			this.hoverTimer2.Stop();
-			doubleClickRect = Rectangle.Empty;
+			this.openDelayTool = null;
+			this.openDelayTimer.Stop();
+			openDelayRect = Rectangle.Empty;
 		}
 
 		/// <summary>
@@ -769,7 +769,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 					HideOptionsPopup();
 					// Navigation is kept while a tool-open delay is pending.
-					if( this.hoverTimer2.Enabled == false )
+					if( this.openDelayTimer.Enabled == false )
 					{
 						ResetNavigation();
 					}

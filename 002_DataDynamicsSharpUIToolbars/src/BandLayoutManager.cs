@@ -37,8 +37,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.hoverTimer.Tick += new EventHandler(this.HandleToolHoverTick);
 			this.bandHoverTimer.Interval = 100;
 			this.bandHoverTimer.Tick += new EventHandler(this.HandleBandHoverTick);
-			this.hoverTimer2.Interval = SystemInformation.DoubleClickTime;
-			this.hoverTimer2.Tick += new EventHandler(this.HandleToolOpenTick);
+			this.openDelayTimer.Interval = SystemInformation.DoubleClickTime;
+			this.openDelayTimer.Tick += new EventHandler(this.HandleToolOpenTick);
 			// Slightly shorter than the double-click time. Example: 500 ms gives 475 ms.
 			this.dropdownTimer.Interval = Convert.ToInt32((double)SystemInformation.DoubleClickTime * 0.95);
 			this.dropdownTimer.Tick += new EventHandler(this.HandleDropdownTick);
@@ -1305,9 +1305,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		private System.Windows.Forms.Timer bandHoverTimer = new System.Windows.Forms.Timer();
 		private Band hoverBand = null;
 		private Rectangle bandHoverRect = Rectangle.Empty;
-		private System.Windows.Forms.Timer hoverTimer2 = new System.Windows.Forms.Timer();
-		private Tool doubleClickTool = null;
-		private Rectangle doubleClickRect = Rectangle.Empty;
+		private System.Windows.Forms.Timer openDelayTimer = new System.Windows.Forms.Timer();
+		private Tool openDelayTool = null;
+		private Rectangle openDelayRect = Rectangle.Empty;
 		private System.Windows.Forms.Timer dropdownTimer = new System.Windows.Forms.Timer();
 		private Tool dropdownTool = null;
 		private DockableBand dropdownBand = null;
