@@ -580,7 +580,7 @@ namespace DataDynamics.SharpUI.Toolbars
         bool mouseMoved = true;
 
 
-        if (isDragging2)
+        if (isToolDragging)
         {
           HandleBandMouseDown (ptDesktop);
         }
@@ -704,7 +704,7 @@ namespace DataDynamics.SharpUI.Toolbars
         if (e != null && e != EventArgs.Empty)
           button = e.Button;
 
-        if (isDragging2)
+        if (isToolDragging)
         {
           HandlePopupMouseUp (ptDesktop);
         }

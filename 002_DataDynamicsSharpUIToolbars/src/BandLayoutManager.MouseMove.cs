@@ -27,7 +27,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// processed.
 			if (!IsTrackingEnabled)
 			{
-				if (!(band is PopupBand) && !isDragging2)
+				if (!(band is PopupBand) && !isToolDragging)
 					return false;
 			}
 			// A tool that holds input focus keeps the mouse, so no hot-tracking or enter and leave
@@ -338,19 +338,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (bAdd)
 				{
-					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (InMenuMode && isDragging2))
+					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (InMenuMode && isToolDragging))
 					{
 						// A drag starts only once the pointer has moved from dragStartPoint, and
 						// even one pixel is enough. For example, a start of (10,5) and a current
 						// point of (10,5) give offsets (0,0) and return false, while (11,5) gives
 						// (-1,0) and starts the drag.
-						if (!isDragging2)
+						if (!isToolDragging)
 						{
 							int num1 = (dragStartPoint.X - ptParentCoord.X);
 							int num2 = (dragStartPoint.Y - ptParentCoord.Y);
 							if ((num1 == 0) && (num2 == 0))
 								return false;
-							isDragging2 = true;
+							isToolDragging = true;
 							dragCommitted = true;
 						}
 						// The drag object is created once per drag and cleared when the drag ends.
@@ -368,7 +368,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						Cursor obj1;
 						// The cursor comes from the drag handler when the host provides one. A
 						// null cursor keeps the current one.
-						if (isDragging2)
+						if (isToolDragging)
 						{
 							if (i != null)
 								obj1 = i.GetDragCursor(fx);
@@ -385,7 +385,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							c = obj1;
 						}
 					}
-					else if (!isDragging2)
+					else if (!isToolDragging)
 					{
 						// Outside the customization form, the host control runs the tool drag
 						// itself, and the resulting effects decide whether the tool is removed.
@@ -393,7 +393,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int num2 = (dragStartPoint.Y - ptParentCoord.Y);
 						if ((num1 == 0) && (num2 == 0))
 							return false;
-						isDragging2 = true;
+						isToolDragging = true;
 
 						if (activeTool != null)
 						{
@@ -417,7 +417,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								return false;
 
 							if (Control.MouseButtons != MouseButtons.None)
-								isDragging2 = false;
+								isToolDragging = false;
 
 							// A tool dropped nowhere without the Ctrl key is removed.
 							if ((dragDropEffects1 == DragDropEffects.None) && ((Control.ModifierKeys & Keys.Control) == 0))
@@ -459,7 +459,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							c = savedCursor;
 							dragObject = null;
 							dropIndicatorVisible = false;
-							isDragging2 = false;
+							isToolDragging = false;
 
 							// At run time, customize mode ends after a single drag. At design time
 							// it stays active.

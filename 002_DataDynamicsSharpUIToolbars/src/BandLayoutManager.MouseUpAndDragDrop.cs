@@ -142,7 +142,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// the drag.
 				if ( ( ( toolbarManager.CustomizationForm != null && toolbarManager.CustomizationForm.Visible ) || InMenuMode ) )
 				{
-					if ( isDragging2 )
+					if ( isToolDragging )
 					{
 						if ( dragObject == null )
 						{
@@ -163,7 +163,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					Cursor.Current = Cursors.Default;
 					dragObject = null;
 					dropIndicatorVisible = false;
-					isDragging2 = false;
+					isToolDragging = false;
 				}
 				
 				// This ends the customize mode that a drag turned on.
@@ -342,9 +342,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal void CancelDrag()
 		{
 			// A committed drag is not cancelled.
-			if ( isDragging2 && !dragCommitted )
+			if ( isToolDragging && !dragCommitted )
 			{
-				isDragging2 = false;
+				isToolDragging = false;
 				dropIndicatorVisible = false;
 				dragObject = null;
 			}
@@ -353,9 +353,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal DragDropEffects HandleDragOver(Point ptScreen, TbmDragObject abd, IToolDragHandler ctlTarget)
 		{
 			// The first call of a drag sets up the drag state.
-			if ( !isDragging2 )
+			if ( !isToolDragging )
 			{
-				isDragging2 = true;
+				isToolDragging = true;
 				dropIndicatorVisible = true;
 				dragObject = abd;
 				dragCommitted = false;
@@ -473,7 +473,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 
-			if ( isDragging2 )
+			if ( isToolDragging )
 			{
 				ShowDropIndicator(ctlTarget, baTarget, tlHit, ctBefore);
 
@@ -588,11 +588,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// This only acts while a drag is in progress, so a second call for the same drop
 			// returns at once.
-			if ( !isDragging2 )
+			if ( !isToolDragging )
 				return;
 
 			toolbarManager.SuspendLayout();
-			isDragging2 = false;
+			isToolDragging = false;
 			dropIndicatorVisible = false;
 
 			if ( abdt != null )
@@ -1253,7 +1253,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			int iWidth, iHeight;
-			if ( ( Control.MouseButtons & MouseButtons.Left ) != 0 && !isDragging2 )
+			if ( ( Control.MouseButtons & MouseButtons.Left ) != 0 && !isToolDragging )
 			{
 				iWidth = dragStartPoint.X - ptClient.X;
 				iHeight = dragStartPoint.Y - ptClient.Y;
@@ -1261,7 +1261,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// drag.
 				if ( iWidth != 0 || iHeight != 0 )
 				{
-					isDragging2 = true;
+					isToolDragging = true;
 				}
 			}
 			bool bInvalidate = ProcessHitTest(baTarget, ptClient, fwTarget, ptBand);

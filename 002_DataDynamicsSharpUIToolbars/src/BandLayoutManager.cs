@@ -1208,11 +1208,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			return null;
 		}
 
-		internal bool IsCommandActive
+		internal bool IsToolDragging
 		{
 			get
 			{
-				return this.isDragging2;
+				return this.isToolDragging;
 			}
 		}
 
@@ -1226,7 +1226,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.activeTool = null;
 			this.dropIndicatorVisible = true;
 			this.dragObject = new TbmDragObject(cmd);
-			this.isDragging2 = true;
+			this.isToolDragging = true;
 		}
 
 		internal void BeginToolDrag(Tool tool, DockableBand band)
@@ -1283,7 +1283,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		internal bool RedrawPending = false;
 		private bool MergeChanged = false;
 		private bool canCustomizeTool = false;
-		private bool isDragging2 = false;
+		private bool isToolDragging = false;
 		private bool dragCommitted = false;
 		internal bool isRefreshing = false;
 		private long lastClickTicks = -1;

@@ -1441,7 +1441,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			if ((e.Button & MouseButtons.Left) != 0)
 			{
-				if (toolbarManager.BandDockManager.IsCommandActive)
+				if (toolbarManager.BandDockManager.IsToolDragging)
 				{
 					toolbarManager.BandDockManager.OnScreenMouseMove(Control.MousePosition);
 					return;
