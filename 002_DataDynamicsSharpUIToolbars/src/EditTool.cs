@@ -1281,7 +1281,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					break;
 				case ToolbarStyles.Office2000:
                 case ToolbarStyles.IE:
-					ToolbarPainting.ToolButtonRenderer.FillToolBackground2(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.ToolButtonRenderer.FillComboBackground(theGraphics, rcArrow, this, manager);
 					ToolbarPainting.ToolButtonRenderer.DrawToolBorder(theGraphics, rcArrow, this, manager);
 					ToolbarPainting.ToolButtonRenderer.DrawDropDownArrow( theGraphics, rcArrow, this, manager);
 					break;

@@ -323,9 +323,9 @@ namespace DataDynamics.SharpUI.Toolbars
             } // DrawDropDownArrow
 
             //
-            // FillToolBackground2
+            // FillComboBackground
             //
-            internal static void FillToolBackground2(
+            internal static void FillComboBackground(
                 Graphics theGraphics,
                 Rectangle rectangle,
                 Tool combo,
@@ -333,7 +333,7 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 theGraphics.FillRectangle(new SolidBrush(ab.BackColor), rectangle);
 
-            } // FillToolBackground2
+            } // FillComboBackground
 
             //
             // DrawToolBorder
