@@ -849,7 +849,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Load the editimage dialog box and allow the user to edit the userimage in the button.
 					toolSender = this.activeTool;
 					
-					this.ResetNavigation();
+					this.ExitMenuMode();
 
 					// Load the form to allow the users to edit the image.
 					ImageEditForm frmEditTB = new ImageEditForm();

@@ -1152,7 +1152,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 pb.Detach ();
                 DockableBand ndb = pb.ClonedBand;
 
-                ResetNavigation ();
+                ExitMenuMode ();
                 popupF.Capture = true;
                 // The dismiss timer is stopped so the popup is not dismissed while the detached
                 // copy is being dragged.
@@ -1224,7 +1224,7 @@ namespace DataDynamics.SharpUI.Toolbars
         // active tool all go back to Normal and are dropped.
         if (b == null)
         {
-          ResetNavigation ();
+          ExitMenuMode ();
           if (activeBand != null)
           {
             if (activeBand.State != PaneContentKind.Normal)
@@ -1253,16 +1253,16 @@ namespace DataDynamics.SharpUI.Toolbars
           if (DropdownTool != null)
           {
             if (DropdownTool != tool)
-              ResetNavigation ();
+              ExitMenuMode ();
           }
           else if (DockedBand != null &&
             DockedBand == b)
           {
             if (type != BandHitTestValues.MoreTools)
-              ResetNavigation ();
+              ExitMenuMode ();
           }
           else
-            ResetNavigation ();
+            ExitMenuMode ();
         }
       }
 

@@ -109,7 +109,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 }
                                 if (popupDisplayed)
                                 {
-                                    this.ResetNavigation();
+                                    this.ExitMenuMode();
                                     return true;
                                 }
                                 this.dropIndicatorVisible = false;
@@ -121,7 +121,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (this.activeBand.State == PaneContentKind.Sunken)
                                     {
                                         if (this.InMenuMode)
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                         this.activeBand.State = PaneContentKind.Raised;
                                         this.EnterNavigation(this.activeBand);
                                         useKey = true;
@@ -138,7 +138,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         this.activeTool.State = ToolState.Raised;
                                     }
                                     else if (this.activeTool != null && this.activeTool.State == ToolState.Customize)
-                                        this.ResetNavigation();
+                                        this.ExitMenuMode();
                                     else if (this.activeTool != null && this.activeTool.State == ToolState.Sunken)
                                         this.activeTool.State = ToolState.Raised;
                                     else if (this.activeTool != null && this.activeTool.State == ToolState.SunkenAway)
@@ -158,7 +158,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                             // A docked menu returns to DockedBand, reset and
                                             // raised.
                                             this.activeBand = this.DockedBand;
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             this.activeBand.State = PaneContentKind.Raised;
                                             this.EnterNavigation(this.activeBand);
                                             useKey = true;
@@ -169,13 +169,13 @@ namespace DataDynamics.SharpUI.Toolbars
                                             // In context-menu mode the active band is cleared. The
                                             // key counts as handled, but useKey stays false, so
                                             // nothing is repainted.
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             this.activeBand = null;
                                             keyHandled = true;
                                         }
                                         else
                                         {
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             this.EnterNavigation(this.activeBand);
                                         }
                                     }
@@ -328,7 +328,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // a navigation reset, only under InMenuMode.
                             if (this.InMenuMode)
                             {
-                                this.ResetNavigation();
+                                this.ExitMenuMode();
                                 this.customizeStarted = true;
                             }
                             else
@@ -419,7 +419,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         // Navigation resets only when the parent is a top-level
                                         // band and the menu is not docked.
                                         if (null == this.activeBand.OwnerTool && this.menuState != ToolbarDisplayMode.Docked)
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                         this.activeTool.State = ToolState.Raised;
                                     }
                                     else if (this.InMenuMode)
@@ -429,7 +429,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         if (this.menuState == ToolbarDisplayMode.Docked)
                                         {
                                             this.activeBand = this.DockedBand;
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             this.activeBand.State = PaneContentKind.Raised;
                                             this.activeTool = null;
                                             useKey = true;
@@ -437,7 +437,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         }
                                         else
                                         {
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             keyHandled = true;
                                             this.LeaveNavigation();
                                         }
@@ -467,7 +467,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // With nothing left to undo, Escape leaves navigation completely.
                             this.LeaveNavigation();
                             if (this.InMenuMode)
-                                this.ResetNavigation();
+                                this.ExitMenuMode();
                             useKey = true;
                             break;
                         }
@@ -479,7 +479,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // customizeStarted to true.
                             this.LeaveNavigation();
                             if (this.InMenuMode)
-                                this.ResetNavigation();
+                                this.ExitMenuMode();
                             useKey = true;
                             this.customizeStarted = true;
                             break;
@@ -500,7 +500,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (nextBand != null && nextBand != this.activeBand)
                                     {
                                         if (this.InMenuMode)
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                         // The old tool or band is lowered and the band fires lost
                                         // focus before activeBand is replaced. Otherwise the
                                         // events would go to the new band.
@@ -970,13 +970,13 @@ namespace DataDynamics.SharpUI.Toolbars
                                 if (this.activeBand.Tools.Count > 0)
                                 {
                                     // The opener is kept before activeTool moves to the sub band's
-                                    // first tool, because BeginToolDrag must receive the opener.
+                                    // first tool, because EnterMenuMode must receive the opener.
                                     Tool toolLastPopup = this.activeTool;
                                     this.activeTool = this.activeBand.Tools[0];
                                     this.activeTool.State = ToolState.Raised;
                                     this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
                                     if (!this.InMenuMode)
-                                        this.BeginToolDrag(toolLastPopup, null);
+                                        this.EnterMenuMode(toolLastPopup, null);
                                 }
                                 useKey = true;
                             }
@@ -1048,7 +1048,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     // Under InMenuMode, menuState becomes Menu, so a later
                                     // Escape no longer takes the Docked path.
                                     if (this.InMenuMode == false)
-                                        this.BeginToolDrag(toolLastPopup, null);
+                                        this.EnterMenuMode(toolLastPopup, null);
                                     else
                                         this.menuState = ToolbarDisplayMode.Menu;
                                 }
@@ -1088,9 +1088,9 @@ namespace DataDynamics.SharpUI.Toolbars
                                             this.activeTool.State = ToolState.Raised;
                                             this.activeTool.NotifyAccessibilityEvent(AccessibleEvents.Focus);
                                             // Unlike Down and Up, Enter passes the sub band's
-                                            // first tool to BeginToolDrag, not the opener.
+                                            // first tool to EnterMenuMode, not the opener.
                                             if (this.InMenuMode == false)
-                                                this.BeginToolDrag(this.activeTool, null);
+                                                this.EnterMenuMode(this.activeTool, null);
                                             else
                                                 this.menuState = ToolbarDisplayMode.Menu;
                                         }
@@ -1127,7 +1127,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                                     }
                                                 }
                                             }
-                                            this.ResetNavigation();
+                                            this.ExitMenuMode();
                                             this.LeaveNavigation();
                                         }
                                         // The click fires after the menus are closed, and only for

@@ -653,7 +653,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				form2.WindowState = FormWindowState.Normal;
 			}
 		}
-		internal void ResetNavigation()
+		internal void ExitMenuMode()
 		{
 			// This only acts while InMenuMode is set, and clears it first.
 			if (!this.InMenuMode)
@@ -713,7 +713,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// Returning here skips the reset of DropdownTool, DockedBand and menuState
 						// below.
-						this.BeginToolDragCore(this.GetRootTool(this.activeTool), null, false);
+						this.EnterMenuModeCore(this.GetRootTool(this.activeTool), null, false);
 						return;
 					}
 				}
@@ -901,7 +901,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.activeBand = null;
 			}
 			// While InMenuMode is set, the active tool, capture and popups are left for
-			// ResetNavigation.
+			// ExitMenuMode.
 			if (this.InMenuMode)
 			{
 				return;

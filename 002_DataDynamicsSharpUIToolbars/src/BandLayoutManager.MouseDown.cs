@@ -230,7 +230,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return false;
                 }
                 if (this.InMenuMode)
-                    this.ResetNavigation();
+                    this.ExitMenuMode();
                 if (this.isKeyboardNavigating)
                     this.LeaveNavigation();
                 if (this.activeTool != null)
@@ -261,7 +261,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     }
                     if (this.InMenuMode)
                     {
-                        this.ResetNavigation();
+                        this.ExitMenuMode();
                         if (this.dismissTimer.Enabled)
                             this.dismissTimer.Stop();
                     }
@@ -285,7 +285,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 {
                     this.dragStartPoint = ptParentCoord;
                     if (this.InMenuMode)
-                        this.ResetNavigation();
+                        this.ExitMenuMode();
                     if (this.activeBand != null && this.activeBand.State != PaneContentKind.Normal)
                     {
                         needsRepaint = true;
@@ -380,7 +380,7 @@ namespace DataDynamics.SharpUI.Toolbars
             if (hitTest == BandHitTestValues.MoreTools && !customizing)
             {
                 if (this.InMenuMode)
-                    this.ResetNavigation();
+                    this.ExitMenuMode();
                 this.ReleaseActiveTool();
                 this.activeBand = band;
                 band.RaiseMouseDown(Control.MouseButtons, 1, ptHitTest.X, ptHitTest.Y, 0);
@@ -442,7 +442,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             {
                                 this.activeTool.HideDropdown();
                                 if (this.activeTool == this.DropdownTool)
-                                    this.ResetNavigation();
+                                    this.ExitMenuMode();
                             }
                             else if (tool.ToolHasSubBand)
                             {
@@ -458,7 +458,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 this.ToolbarManager.SelectDesignComponent(tool);
                             if (tool.ParentBand is DockableBand)
                             {
-                                this.ResetNavigation();
+                                this.ExitMenuMode();
                             }
                             else if (this.HideOtherSubBands(tool))
                             {
@@ -539,7 +539,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     if (this.InMenuMode)
                                         this.menuState = ToolbarDisplayMode.MenuOpen;
                                     else
-                                        this.BeginToolDrag(this.activeTool, null);
+                                        this.EnterMenuMode(this.activeTool, null);
                                     needsRepaint = true;
                                 }
                             }
@@ -558,7 +558,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         // Press on a band's empty area while customizing selects the band, and at
                         // design time a right click offers the new-tool menu.
                         if (band is DockableBand)
-                            this.ResetNavigation();
+                            this.ExitMenuMode();
                         if (this.ReleaseActiveTool())
                             needsRepaint = true;
                         this.activeTool = null;
@@ -588,7 +588,7 @@ namespace DataDynamics.SharpUI.Toolbars
                         if (this.activeTool.ToolSubBandDisplayed)
                         {
                             this.activeTool.HideDropdown();
-                            this.ResetNavigation();
+                            this.ExitMenuMode();
                         }
                         this.ReleaseActiveTool();
                         this.activeTool = null;
@@ -622,7 +622,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 {
                                     this.activeTool.HideDropdown();
                                     if (this.activeTool == this.DropdownTool)
-                                        this.ResetNavigation();
+                                        this.ExitMenuMode();
                                 }
                                 else
                                 {
@@ -633,7 +633,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                             ctrl.Capture = false;
                                         // The dropdown is shown before the drag starts, so the
                                         // drag tracks an open menu.
-                                        this.BeginToolDragCore(this.activeTool, this.activeTool.ParentBand as DockableBand, false);
+                                        this.EnterMenuModeCore(this.activeTool, this.activeTool.ParentBand as DockableBand, false);
                                     }
                                     else
                                     {
@@ -718,7 +718,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             {
                                 if (!this.InMenuMode)
                                 {
-                                    this.BeginToolDrag(this.activeTool, null);
+                                    this.EnterMenuMode(this.activeTool, null);
                                 }
                                 else
                                 {
@@ -742,7 +742,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 }
                 else if (this.DropdownTool == null || this.DropdownTool != tool)
                 {
-                    this.ResetNavigation();
+                    this.ExitMenuMode();
                     if (this.dismissTimer.Enabled)
                         this.dismissTimer.Stop();
                     if (this.ReleaseActiveTool())
@@ -771,7 +771,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         ctrl.Capture = false;
                                     this.activeTool.ShowDropdownAnimated(true);
                                     if (!this.InMenuMode)
-                                        this.BeginToolDrag(this.activeTool, null);
+                                        this.EnterMenuMode(this.activeTool, null);
                                     else
                                         this.menuState = ToolbarDisplayMode.MenuOpen;
                                     if (this.activeTool != null)
@@ -826,7 +826,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                     ctrl.Capture = false;
                                 this.activeTool.ShowDropdownAnimated(true);
                                 if (!this.InMenuMode)
-                                    this.BeginToolDrag(this.activeTool, null);
+                                    this.EnterMenuMode(this.activeTool, null);
                                 else
                                     this.menuState = ToolbarDisplayMode.MenuOpen;
                                 if (this.activeTool != null)
@@ -884,7 +884,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         {
                                             if (!this.InMenuMode)
                                             {
-                                                this.BeginToolDrag(this.activeTool, null);
+                                                this.EnterMenuMode(this.activeTool, null);
                                             }
                                             else
                                             {
@@ -905,7 +905,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                             this.activeBand = band;
                                             if (this.DropdownTool != null && this.DropdownTool == this.activeTool)
                                             {
-                                                this.ResetNavigation();
+                                                this.ExitMenuMode();
                                                 if (this.dismissTimer.Enabled)
                                                     this.dismissTimer.Stop();
                                             }

@@ -507,7 +507,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// tool with one replaces the current dropdown and opens its own.
 						if (!curtl.ToolHasSubBand)
 						{
-							ResetNavigation();
+							ExitMenuMode();
 							if (dismissTimer.Enabled)
 							{
 								dismissTimer.Stop();
@@ -719,7 +719,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								else
 								{
-									ResetNavigation();
+									ExitMenuMode();
 									if (dismissTimer.Enabled == true)
 									{
 										dismissTimer.Stop();
@@ -830,7 +830,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						if (curtl.Enabled == false)
 						{
-							ResetNavigation();
+							ExitMenuMode();
 						}
 						else if (curtl.ToolHasSubBand == true)
 						{

@@ -69,7 +69,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							// events and the active-band reset below.
 							if ( band.State == PaneContentKind.MoreToolsPressed )
 							{
-								ResetNavigation();
+								ExitMenuMode();
 								band.State = PaneContentKind.MoreToolsHot;
 								if ( band is DockableBand && ((DockableBand) band).DockingArea != DockAreaTypes.Floating )
 								{
@@ -205,7 +205,7 @@ namespace DataDynamics.SharpUI.Toolbars
 												// their menus.
 												if ( openDelayTimer.Enabled )
 													openDelayTimer.Stop();
-												ResetNavigation();
+												ExitMenuMode();
 												if ( dismissTimer.Enabled )
 													dismissTimer.Stop();
 											}
@@ -216,7 +216,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									case ToolHitTestValues.None:
 										if ( !( tool is PopupButtonTool ) )
 										{
-											ResetNavigation();
+											ExitMenuMode();
 											if ( dismissTimer.Enabled )
 												dismissTimer.Stop();
 										}
@@ -228,7 +228,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							if ( tool == DropdownTool && subToolArmed )
 							{
-								ResetNavigation();
+								ExitMenuMode();
 								if ( dismissTimer.Enabled )
 									dismissTimer.Stop();
 								subToolArmed = false;
@@ -426,7 +426,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if ( InMenuMode )
 							{
-								ResetNavigation();
+								ExitMenuMode();
 							}
 						}
 					}
@@ -454,7 +454,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						tlHit.State = ToolState.Customize;
 						tlHit.ShowDropdownAnimated(false);
 						if ( !InMenuMode && !customizeDragActive )
-							BeginToolDragCore(tlHit, baTarget as DockableBand, true);
+							EnterMenuModeCore(tlHit, baTarget as DockableBand, true);
 						else
 							menuState = ToolbarDisplayMode.Expanded;
 					}
@@ -468,7 +468,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				if ( baTarget == null && InMenuMode )
 				{
-					ResetNavigation();
+					ExitMenuMode();
 				}
 			}
 
@@ -864,7 +864,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if ( isKeyboardNavigating )
 					LeaveNavigation();
 				if ( InMenuMode )
-					ResetNavigation();
+					ExitMenuMode();
 				// After a customize drag, every tool in the target band is returned to Normal and
 				// the popup band is closed through its owner tool when it has one.
 				if ( customizeDragActive && baTarget != null )
@@ -1025,7 +1025,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				}
 				if ( InMenuMode )
-					ResetNavigation();
+					ExitMenuMode();
 				if ( ed != null && propertyName != null)
 					esb.ShowCode(pcomp, ed);
 			}
@@ -1059,7 +1059,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						pm.Visible = false;
 						activeTool.ShowDropdownAnimated(true);
 						if ( !InMenuMode )
-							BeginToolDrag(activeTool, null);
+							EnterMenuMode(activeTool, null);
 					}
 					subToolArmed = false;
 				}
@@ -1302,7 +1302,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal void ResetSelection()
 		{
-			ResetNavigation();
+			ExitMenuMode();
 			if ( activeBand != null && activeBand.State != PaneContentKind.Normal )
 			{
 				activeBand.State = PaneContentKind.Normal;

@@ -290,7 +290,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				activeTool = floatingToolbar.Tools[0];
 				activeBand = activeTool.ParentBand;
 			}
-			BeginToolDragCore(null, bndCaller, !InMenuMode);
+			EnterMenuModeCore(null, bndCaller, !InMenuMode);
 		}
 
 		/// <summary>
@@ -467,7 +467,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private void OnCustomizeClick(object sender, System.EventArgs e)
 		{
-			ResetNavigation();
+			ExitMenuMode();
 			if (activeTool != null)
 			{
 				activeTool.State = ToolState.Normal;
@@ -856,7 +856,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (InMenuMode)
 			{
-				ResetNavigation();
+				ExitMenuMode();
 			}
 			toolbarManager.SuspendLayout();
 			Menubar baseMerMenu = FindMenubar();
@@ -1067,7 +1067,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (InMenuMode)
 			{
-				ResetNavigation();
+				ExitMenuMode();
 			}
 			toolbarManager.SuspendLayout();
 			Menubar baseMerMenu = FindMenubar();

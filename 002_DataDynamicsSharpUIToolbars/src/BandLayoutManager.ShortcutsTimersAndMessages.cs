@@ -207,7 +207,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if( activeTool.ToolHasSubBand == true )
 						{
 							if( InMenuMode == false )
-								BeginToolDragCore( activeTool, null, false );
+								EnterMenuModeCore( activeTool, null, false );
 							activeTool.State = ToolState.SubBandDisplayed;
 							// With adaptive menus the dropdown opens short, and the full-menu
 							// delay starts.
@@ -228,7 +228,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								activeTool.State = ToolState.Raised;
 								activeTool.NotifyAccessibilityEvent( AccessibleEvents.Focus );
 								if( InMenuMode == false )
-									BeginToolDrag( tempBase, null );
+									EnterMenuMode( tempBase, null );
 							}
 							if( isKeyboardNavigating == false )
 								EnterNavigation( activeBand );
@@ -264,7 +264,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								else
 								{
-									ResetNavigation();
+									ExitMenuMode();
 									LeaveNavigation();
 									if( true == outTool.Enabled )
 										outTool.InvokeGenerateClick();
@@ -302,7 +302,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						if( t.ToolHasSubBand == true )
 						{
 							if( InMenuMode == false )
-								BeginToolDragCore( t, null, false );
+								EnterMenuModeCore( t, null, false );
 							t.State = ToolState.SubBandDisplayed;
 							if( ToolbarManager.AdaptiveMenus == true && t.SubBand is PopupMenu )
 							{
@@ -317,7 +317,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								activeTool.State = ToolState.Raised;
 								activeTool.NotifyAccessibilityEvent( AccessibleEvents.Focus );
 								if( InMenuMode == false )
-									BeginToolDrag( t, null );
+									EnterMenuMode( t, null );
 							}
 							if( isKeyboardNavigating == false )
 								EnterNavigation( t.SubBand );
@@ -357,7 +357,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								else
 								{
-									ResetNavigation();
+									ExitMenuMode();
 									LeaveNavigation();
 									if( t.Enabled == true )
 										t.InvokeGenerateClick();
@@ -771,7 +771,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Navigation is kept while a tool-open delay is pending.
 					if( this.openDelayTimer.Enabled == false )
 					{
-						ResetNavigation();
+						ExitMenuMode();
 					}
 					if( this.dropdownBand != null )
 						this.dropdownBand.State = PaneContentKind.Normal;

@@ -1229,12 +1229,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.isToolDragging = true;
 		}
 
-		internal void BeginToolDrag(Tool tool, DockableBand band)
+		internal void EnterMenuMode(Tool tool, DockableBand band)
 		{
-			this.BeginToolDragCore(tool, band, true);
+			this.EnterMenuModeCore(tool, band, true);
 		}
 
-		internal void BeginToolDragCore(Tool tool, DockableBand band, bool bCapture)
+		internal void EnterMenuModeCore(Tool tool, DockableBand band, bool bCapture)
 		{
 			this.InMenuMode = true;
 			this.DropdownTool = tool;

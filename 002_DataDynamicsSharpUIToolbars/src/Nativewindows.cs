@@ -28,7 +28,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if(layoutManager != null)
 				{
-					layoutManager.ResetNavigation();
+					layoutManager.ExitMenuMode();
 					layoutManager.LeaveNavigation();
 				}
 				if(dockWinMgr != null)

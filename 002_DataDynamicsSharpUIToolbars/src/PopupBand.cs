@@ -913,7 +913,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			FloatLocation = point;
 			ShowWithAnimation(true);
 			UiToolbarManager.BandDockManager.CurrentBand=this;
-			UiToolbarManager.BandDockManager.BeginToolDragCore(null, null, !UiToolbarManager.BandDockManager.InMenuMode);
+			UiToolbarManager.BandDockManager.EnterMenuModeCore(null, null, !UiToolbarManager.BandDockManager.InMenuMode);
 		}
 		#region AutoRedraw
 		

@@ -1748,7 +1748,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// The dropdown is always animated when opened through the public method, and the dock
 			// manager is called afterwards.
 			ShowDropdownInternal(true);
-			ownerBand.UiToolbarManager.BandDockManager.BeginToolDrag(this, null);
+			ownerBand.UiToolbarManager.BandDockManager.EnterMenuMode(this, null);
 		}
 		/// <summary>
 		/// Entrypoint for sub classes to display the dropdown.
