@@ -59,40 +59,40 @@ namespace DataDynamics.SharpUI.Toolbars
                         // nothing is hidden and only the down arrow is drawn.
                         if (band.Compressed && band.ToolsOverflow != ToolOverflowTypes.WrapTools)
                         {
-                            Bitmap tempImage2 = null;
+                            Bitmap moreToolsImage = null;
                             if(ab.LargeIcons)
-                                tempImage2 =Dock.TopMoreToolsLargeImage;
+                                moreToolsImage =Dock.TopMoreToolsLargeImage;
                             else
-                                tempImage2 =Dock.TopMoreToolsImage;
+                                moreToolsImage =Dock.TopMoreToolsImage;
 
                             // The subtraction is integer, but dividing by 1.5 gives a double, and
                             // Convert.ToInt32 rounds it half to even. For example, an area 13 wide
                             // with a 7-wide image gives 6 / 1.5 = 4, so the glyph sits right of
                             // centre.
-                            moreToolRect.X = moreArea.X + Convert.ToInt32((moreArea.Width - tempImage2.Width)/1.5);
+                            moreToolRect.X = moreArea.X + Convert.ToInt32((moreArea.Width - moreToolsImage.Width)/1.5);
                             // Here the division by 4 is integer division and truncates. For
                             // example, a height of 20 with an image 9 high gives 11 / 4 = 2, which
                             // keeps the glyph near the top, above the arrow.
-                            moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - tempImage2.Height)/4);
-                            moreToolRect.Size = tempImage2.Size;
-                            theGraphics.DrawImageUnscaled(tempImage2,moreToolRect);
+                            moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - moreToolsImage.Height)/4);
+                            moreToolRect.Size = moreToolsImage.Size;
+                            theGraphics.DrawImageUnscaled(moreToolsImage,moreToolRect);
                         }
 
-                        Bitmap tempImage;
+                        Bitmap arrowImage;
 
                         if(ab.LargeIcons)
-                            tempImage = Dock.DownArrowLargeImage;
+                            arrowImage = Dock.DownArrowLargeImage;
                         else
-                            tempImage = Dock.DownArrowImage;
+                            arrowImage = Dock.DownArrowImage;
                         
                         // Integer division centres the arrow horizontally, and an odd remainder
                         // drops the extra pixel. For example, (13 - 6) / 2 = 3.
-                        moreToolRect.X = moreArea.X + Convert.ToInt32((moreArea.Width - tempImage.Width)/2);
+                        moreToolRect.X = moreArea.X + Convert.ToInt32((moreArea.Width - arrowImage.Width)/2);
                         // Dividing by 1.3 pushes the arrow below centre so it clears the glyph
                         // above it. For example, (20 - 5) / 1.3 = 11.54, which rounds to 12.
-                        moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - tempImage.Height)/1.3);
-                        moreToolRect.Size = tempImage.Size;
-                        theGraphics.DrawImageUnscaled(tempImage,moreToolRect);
+                        moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - arrowImage.Height)/1.3);
+                        moreToolRect.Size = arrowImage.Size;
+                        theGraphics.DrawImageUnscaled(arrowImage,moreToolRect);
                     }
                     else
                     {
@@ -100,34 +100,34 @@ namespace DataDynamics.SharpUI.Toolbars
                         Rectangle moreArea = band.MoreToolsArea;
                         if (band.Compressed && band.ToolsOverflow != ToolOverflowTypes.WrapTools)
                         {
-                            Bitmap tempImage2 = null;
+                            Bitmap moreToolsImage = null;
                             if(ab.LargeIcons)
-                                tempImage2 =Dock.LeftMoreToolsLargeImage;
+                                moreToolsImage =Dock.LeftMoreToolsLargeImage;
                             else
-                                tempImage2 =Dock.LeftMoreToolsImage;
+                                moreToolsImage =Dock.LeftMoreToolsImage;
 
                             // In a vertical band the glyph is right-aligned, 4 pixels in from the
                             // right edge of the area. The arrow below is left-aligned, 4 pixels in
                             // from the left edge.
-                            moreToolRect.X = moreArea.Right - (tempImage2.Width + 4);
+                            moreToolRect.X = moreArea.Right - (moreToolsImage.Width + 4);
                             // The division by 1.5 gives a double that is rounded, which places the
                             // glyph below centre.
-                            moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - tempImage2.Height)/1.5);
-                            moreToolRect.Size = tempImage2.Size;
-                            theGraphics.DrawImageUnscaled(tempImage2,moreToolRect);
+                            moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - moreToolsImage.Height)/1.5);
+                            moreToolRect.Size = moreToolsImage.Size;
+                            theGraphics.DrawImageUnscaled(moreToolsImage,moreToolRect);
                         }
 
-                        Bitmap tempImage;
+                        Bitmap arrowImage;
 
                         if(ab.LargeIcons)
-                            tempImage = Dock.LeftArrowLargeImage;
+                            arrowImage = Dock.LeftArrowLargeImage;
                         else
-                            tempImage = Dock.LeftArrowImage;
+                            arrowImage = Dock.LeftArrowImage;
 
                         moreToolRect.X = moreArea.X + 4;
-                        moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - tempImage.Height)/2);
-                        moreToolRect.Size = tempImage.Size;
-                        theGraphics.DrawImageUnscaled(tempImage,moreToolRect);
+                        moreToolRect.Y = moreArea.Y + Convert.ToInt32((moreArea.Height - arrowImage.Height)/2);
+                        moreToolRect.Size = arrowImage.Size;
+                        theGraphics.DrawImageUnscaled(arrowImage,moreToolRect);
                     }
                 }
 
