@@ -1156,8 +1156,8 @@ namespace DataDynamics.SharpUI.Toolbars
                 popupF.Capture = true;
                 // The dismiss timer is stopped so the popup is not dismissed while the detached
                 // copy is being dragged.
-                if (dismissTimer.Enabled)
-                  dismissTimer.Stop ();
+                if (fullMenuTimer.Enabled)
+                  fullMenuTimer.Stop ();
                 ndb.Visible = true;
                 ndb.Refresh ();
                 ndb.FloatGrabBandOffset = anchorPoint;

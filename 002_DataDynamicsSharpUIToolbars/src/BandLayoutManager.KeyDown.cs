@@ -661,7 +661,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                 // unless the dismiss timer is running. Down, Up and Enter instead
                                 // start with the short menu and schedule the full one.
                                 if (this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
-                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.dismissTimer.Enabled;
+                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
                                 this.activeTool.ShowDropdownAnimated(false);
                                 this.activeBand = this.activeTool.SubBand;
                                 if (this.activeBand.Tools.Count > 0)
@@ -680,7 +680,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             {
                                 this.activeTool.State = ToolState.SubBandDisplayed;
                                 if (this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
-                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.dismissTimer.Enabled;
+                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
                                 this.activeTool.ShowDropdownAnimated(false);
                                 this.activeBand = this.activeTool.SubBand;
                                 if (this.activeBand.Tools.Count > 0)
@@ -740,7 +740,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         if (null != this.DropdownTool.SubBand)
                                         {
                                             if (this.ToolbarManager.AdaptiveMenus && this.DropdownTool.SubBand is PopupMenu)
-                                                ((PopupMenu)this.DropdownTool.SubBand).FullMenu = !this.dismissTimer.Enabled;
+                                                ((PopupMenu)this.DropdownTool.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
                                             this.DropdownTool.ShowDropdownAnimated(false);
                                             this.DropdownTool.State = ToolState.SubBandDisplayed;
                                             this.activeBand = this.DropdownTool.SubBand;
@@ -827,7 +827,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             {
                                 this.activeTool.State = ToolState.SubBandDisplayed;
                                 if (this.ToolbarManager.AdaptiveMenus && null != this.activeTool.SubBand && this.activeTool.SubBand is PopupMenu)
-                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.dismissTimer.Enabled;
+                                    ((PopupMenu)this.activeTool.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
                                 this.activeTool.ShowDropdownAnimated(false);
                                 this.activeBand = this.activeTool.SubBand;
                                 if (this.activeBand.Tools.Count > 0)
@@ -879,7 +879,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                             if (null != this.DropdownTool.SubBand && 0 < this.DropdownTool.SubBand.Tools.Count)
                                             {
                                                 if (this.ToolbarManager.AdaptiveMenus && null != this.DropdownTool.SubBand && this.DropdownTool.SubBand is PopupMenu)
-                                                    ((PopupMenu)this.DropdownTool.SubBand).FullMenu = !this.dismissTimer.Enabled;
+                                                    ((PopupMenu)this.DropdownTool.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
                                                 // activeTool is taken from the sub band before the
                                                 // dropdown is shown, and it is raised below together
                                                 // with the other outcome.
@@ -1142,7 +1142,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             {
                                 // A pending scheduled full-menu switch is cancelled first so the
                                 // timer cannot act on the menu after it has been expanded here.
-                                if (this.dismissTimer.Enabled)
+                                if (this.fullMenuTimer.Enabled)
                                     this.CancelFullMenu();
                                 ((PopupMenu)this.activeBand).FullMenu = true;
                                 // Visible is set to false and then to true, so the menu is shown

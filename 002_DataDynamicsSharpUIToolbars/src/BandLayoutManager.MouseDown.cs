@@ -262,8 +262,8 @@ namespace DataDynamics.SharpUI.Toolbars
                     if (this.InMenuMode)
                     {
                         this.ExitMenuMode();
-                        if (this.dismissTimer.Enabled)
-                            this.dismissTimer.Stop();
+                        if (this.fullMenuTimer.Enabled)
+                            this.fullMenuTimer.Stop();
                     }
                     if (this.activeTool != null)
                     {
@@ -743,8 +743,8 @@ namespace DataDynamics.SharpUI.Toolbars
                 else if (this.DropdownTool == null || this.DropdownTool != tool)
                 {
                     this.ExitMenuMode();
-                    if (this.dismissTimer.Enabled)
-                        this.dismissTimer.Stop();
+                    if (this.fullMenuTimer.Enabled)
+                        this.fullMenuTimer.Stop();
                     if (this.ReleaseActiveTool())
                         needsRepaint = true;
                     this.activeTool = tool;
@@ -906,8 +906,8 @@ namespace DataDynamics.SharpUI.Toolbars
                                             if (this.DropdownTool != null && this.DropdownTool == this.activeTool)
                                             {
                                                 this.ExitMenuMode();
-                                                if (this.dismissTimer.Enabled)
-                                                    this.dismissTimer.Stop();
+                                                if (this.fullMenuTimer.Enabled)
+                                                    this.fullMenuTimer.Stop();
                                             }
                                         }
                                     }

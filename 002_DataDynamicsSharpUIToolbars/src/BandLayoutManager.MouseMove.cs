@@ -508,9 +508,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						if (!curtl.ToolHasSubBand)
 						{
 							ExitMenuMode();
-							if (dismissTimer.Enabled)
+							if (fullMenuTimer.Enabled)
 							{
-								dismissTimer.Stop();
+								fullMenuTimer.Stop();
 							}
 							if (curtl.Enabled)
 							{
@@ -538,7 +538,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							// dismiss timer is not running.
 							if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
 							{
-								((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+								((PopupMenu)activeTool.SubBand).FullMenu = !fullMenuTimer.Enabled;
 							}
 							activeTool.ShowDropdownAnimated(false);
 							menuState = ToolbarDisplayMode.Dropdown;
@@ -720,9 +720,9 @@ namespace DataDynamics.SharpUI.Toolbars
 								else
 								{
 									ExitMenuMode();
-									if (dismissTimer.Enabled == true)
+									if (fullMenuTimer.Enabled == true)
 									{
-										dismissTimer.Stop();
+										fullMenuTimer.Stop();
 									}
 								}
 								if (activeTool != curtl)
@@ -778,7 +778,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
 								{
-									((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+									((PopupMenu)activeTool.SubBand).FullMenu = !fullMenuTimer.Enabled;
 								}
 								// The open rectangle uses the tool's full size even for spring
 								// tools.
@@ -818,7 +818,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 								if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
 								{
-									((PopupMenu)activeTool.SubBand).FullMenu = !dismissTimer.Enabled;
+									((PopupMenu)activeTool.SubBand).FullMenu = !fullMenuTimer.Enabled;
 								}
 								activeTool.ShowDropdownAnimated(false);
 								activeBand = activeTool.SubBand;

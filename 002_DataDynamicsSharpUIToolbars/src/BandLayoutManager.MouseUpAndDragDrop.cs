@@ -206,8 +206,8 @@ namespace DataDynamics.SharpUI.Toolbars
 												if ( openDelayTimer.Enabled )
 													openDelayTimer.Stop();
 												ExitMenuMode();
-												if ( dismissTimer.Enabled )
-													dismissTimer.Stop();
+												if ( fullMenuTimer.Enabled )
+													fullMenuTimer.Stop();
 											}
 											tool.InvokeGenerateClick();
 										}
@@ -217,8 +217,8 @@ namespace DataDynamics.SharpUI.Toolbars
 										if ( !( tool is PopupButtonTool ) )
 										{
 											ExitMenuMode();
-											if ( dismissTimer.Enabled )
-												dismissTimer.Stop();
+											if ( fullMenuTimer.Enabled )
+												fullMenuTimer.Stop();
 										}
 										break;
 								}
@@ -229,8 +229,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							if ( tool == DropdownTool && subToolArmed )
 							{
 								ExitMenuMode();
-								if ( dismissTimer.Enabled )
-									dismissTimer.Stop();
+								if ( fullMenuTimer.Enabled )
+									fullMenuTimer.Stop();
 								subToolArmed = false;
 							}
 						}
@@ -369,14 +369,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			
 
 			//Drag Enter in new Form?
-			if ( dockState != ctlTarget )
+			if ( currentDragTarget != ctlTarget )
 			{
-				if ( dockState != null )
+				if ( currentDragTarget != null )
 				{
-					dockState.IsDragging = false;
-					dockState.DragBounds = Rectangle.Empty;
+					currentDragTarget.IsDragging = false;
+					currentDragTarget.DragBounds = Rectangle.Empty;
 				}
-				dockState = ctlTarget;
+				currentDragTarget = ctlTarget;
 			}
 
 			//Get the Hittest...
@@ -479,12 +479,12 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				if ( baTarget == null )
 				{
-					dockState.IsDragging = false;
+					currentDragTarget.IsDragging = false;
 					return DragDropEffects.None;
 				}
 				else
 				{
-					dockState.IsDragging = true;
+					currentDragTarget.IsDragging = true;
 					if ( ( Control.ModifierKeys & Keys.Control ) == 0 )
 						return DragDropEffects.Move;
 					else

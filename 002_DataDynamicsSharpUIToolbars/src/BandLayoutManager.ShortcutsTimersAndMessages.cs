@@ -389,10 +389,10 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// The filter goes first, so no more messages reach this manager while its docks and
 			// timers are torn down.
-			if( dragMode != null )
+			if( messageFilter != null )
 			{
-				Application.RemoveMessageFilter( dragMode );
-				dragMode = null;
+				Application.RemoveMessageFilter( messageFilter );
+				messageFilter = null;
 			}
 			if( dockHandle != null )
 			{
@@ -402,10 +402,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     dockHandle.ReleaseHandle();
 				dockHandle = null;
 			}
-            if (dragState != null)
+            if (mdiClientWindow != null)
             {
-                dragState.ReleaseHandle();
-                dragState = null;
+                mdiClientWindow.ReleaseHandle();
+                mdiClientWindow = null;
             }
 
             // only destroy controls if it is not design-time
@@ -433,10 +433,10 @@ namespace DataDynamics.SharpUI.Toolbars
                 bandHoverTimer.Dispose();
                 bandHoverTimer = null;
             }
-            if (dismissTimer != null)
+            if (fullMenuTimer != null)
             {
-                dismissTimer.Dispose();
-                dismissTimer = null;
+                fullMenuTimer.Dispose();
+                fullMenuTimer = null;
             }
             if (dropdownTimer != null)
             {
@@ -458,10 +458,10 @@ namespace DataDynamics.SharpUI.Toolbars
                 hoverTimer.Dispose();
                 hoverTimer = null;
             }
-            if (autoHideTimer != null)
+            if (autoRepeatTimer != null)
             {
-                autoHideTimer.Dispose();
-                autoHideTimer = null;
+                autoRepeatTimer.Dispose();
+                autoRepeatTimer = null;
             }
         }
 
@@ -476,10 +476,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// this should be done first, so that the hook cannot see the message pump
 				// until the filter is actually in place
-				if( dragMode == null )
+				if( messageFilter == null )
 				{
-					dragMode = new ToolbarMessageFilter( this );
-					Application.AddMessageFilter( dragMode );
+					messageFilter = new ToolbarMessageFilter( this );
+					Application.AddMessageFilter( messageFilter );
 				}
                 if (toolbarManager.PaneManager != null && toolbarManager.AutoRedraw == true)
                     toolbarManager.PaneManager.RefreshPaneLayout();
@@ -501,13 +501,13 @@ namespace DataDynamics.SharpUI.Toolbars
                 else
                     frmParent = hostControl.FindForm();
                 // Only one MdiClient wrapper is created. It stays until ReleaseResources.
-                if (frmParent != null && frmParent.IsMdiContainer == true && dragState == null)
+                if (frmParent != null && frmParent.IsMdiContainer == true && mdiClientWindow == null)
                 {
                     foreach (Control ctlMDIParentCtls in frmParent.Controls)
                         if (ctlMDIParentCtls is MdiClient)
                         {
-                            dragState = new MdiClientWindow(this);
-                            dragState.AssignHandle(ctlMDIParentCtls.Handle);
+                            mdiClientWindow = new MdiClientWindow(this);
+                            mdiClientWindow.AssignHandle(ctlMDIParentCtls.Handle);
                         }
                 }
             }
@@ -673,11 +673,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else if( this.activeTool == t )
 			{
-				// If the full-menu delay on dismissTimer is still running, the dropdown opens
+				// If the full-menu delay on fullMenuTimer is still running, the dropdown opens
 				// short; otherwise it opens full.
 				if( ToolbarManager.AdaptiveMenus == true && t.SubBand != null && t.SubBand is PopupMenu )
 				{
-					((PopupMenu)t.SubBand).FullMenu = !this.dismissTimer.Enabled;
+					((PopupMenu)t.SubBand).FullMenu = !this.fullMenuTimer.Enabled;
 				}
 				t.ShowDropdownAnimated( true );
 				t.State = ToolState.SubBandDisplayed;
@@ -718,7 +718,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		private void HandleFullMenuTick( object obj, EventArgs e )
 		{
-			dismissTimer.Stop();
+			fullMenuTimer.Stop();
             int iBandCount = toolbarManager.Bands.Count;
             for (int i = 0; i < iBandCount; i++)
             {
@@ -733,15 +733,15 @@ namespace DataDynamics.SharpUI.Toolbars
 			if( ToolbarManager.ShowFullMenusAfterDelay == true )
 			{
 				fullMenuPending = mb;
-				this.dismissTimer.Interval = ToolbarManager.FullMenusDelay;
-				this.dismissTimer.Start();
+				this.fullMenuTimer.Interval = ToolbarManager.FullMenusDelay;
+				this.fullMenuTimer.Start();
 			}
 		}
 		
 		internal void CancelFullMenu()
 		{
 			fullMenuPending = null;
-			dismissTimer.Stop();
+			fullMenuTimer.Stop();
 		}
 
 		private void HandleDropdownTick( object obj, EventArgs e )
@@ -844,7 +844,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Runs on scrollTimer; isAutoHideEnabled true means scrolling up. Scrolling continues
+		/// Runs on scrollTimer, upward while isScrollingUp is set. Scrolling continues
 		/// while the cursor stays on the arrow and the menu can still move, and ends otherwise.
 		/// </summary>
 		private void HandleScrollTick( object obj, EventArgs e )
@@ -858,7 +858,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			System.Drawing.Point pointLocal = GetPopupPoint( Control.MousePosition, this.scrollingMenu );
 
 			BandHitTestValues pmhtv = this.scrollingMenu.HitTestInternal( pointLocal, ref t );
-			if( isAutoHideEnabled == true )
+			if( isScrollingUp == true )
 			{
 				if( pmhtv != BandHitTestValues.ScrollUp || this.scrollingMenu.TryScrollBackward() == false )
 				{
@@ -883,7 +883,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			this.scrollTimer.Enabled = true;
 
-			isAutoHideEnabled = IsScrollingUp;
+			isScrollingUp = IsScrollingUp;
 
 			scrollingMenu = pm;
 		}
@@ -892,12 +892,12 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			scrollTimer.Enabled = false;
 			// Scrolling up is the default state.
-			isAutoHideEnabled = true;
+			isScrollingUp = true;
 			scrollingMenu = null;
 		}
 
 		/// <summary>
-		/// Runs on autoHideTimer. It repeats the click while the tool is active, enabled and still
+		/// Runs on autoRepeatTimer. It repeats the click while the tool is active, enabled and still
 		/// pressed (Sunken or SunkenAway). Any other state stops the timer.
 		/// </summary>
 		private void HandleAutoRepeatTick( object obj, EventArgs e )
@@ -911,7 +911,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					return;
 				}
 			}
-			this.autoHideTimer.Stop();
+			this.autoRepeatTimer.Stop();
 		}
 
 		private void BeginAutoRepeat( Tool tool )
@@ -919,16 +919,16 @@ namespace DataDynamics.SharpUI.Toolbars
 			if( tool != null )
 			{
 				this.autoRepeatTool = tool;
-				this.autoHideTimer.Start();
+				this.autoRepeatTimer.Start();
 				// Setting Interval on a running Windows Forms timer restarts it, so the first
 				// repeat waits AutoRepeatTime.
-				this.autoHideTimer.Interval = tool.Command.AutoRepeatTime;
+				this.autoRepeatTimer.Interval = tool.Command.AutoRepeatTime;
 			}
 		}
 
 		private void EndAutoRepeat()
 		{
-			this.autoHideTimer.Enabled = false;
+			this.autoRepeatTimer.Enabled = false;
 		}
 
 		private void RunMessageLoop()

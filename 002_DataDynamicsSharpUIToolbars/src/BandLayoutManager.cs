@@ -22,11 +22,11 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		private Tool contextMenuTool;
 
-		private MdiClientWindow dragState;
+		private MdiClientWindow mdiClientWindow;
 
 		private PopupMenu bandMenu;
 
-		private BandLayoutManager.ToolbarMessageFilter dragMode;
+		private BandLayoutManager.ToolbarMessageFilter messageFilter;
 
 		private PopupMenu shortcutMenu;
 
@@ -45,8 +45,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.scrollTimer.Interval = 100;
 			this.scrollTimer.Tick += new EventHandler(this.HandleScrollTick);
 			// These two timers keep the default Windows Forms interval of 100 ms.
-			this.dismissTimer.Tick += new EventHandler(this.HandleFullMenuTick);
-			this.autoHideTimer.Tick += new EventHandler(this.HandleAutoRepeatTick);
+			this.fullMenuTimer.Tick += new EventHandler(this.HandleFullMenuTick);
+			this.autoRepeatTimer.Tick += new EventHandler(this.HandleAutoRepeatTick);
 		}
 
 		internal Control Host
@@ -1312,14 +1312,14 @@ namespace DataDynamics.SharpUI.Toolbars
 		private Tool dropdownTool = null;
 		private DockableBand dropdownBand = null;
 		private Rectangle popupDelayRect = Rectangle.Empty;
-		private System.Windows.Forms.Timer dismissTimer = new System.Windows.Forms.Timer();
+		private System.Windows.Forms.Timer fullMenuTimer = new System.Windows.Forms.Timer();
 		private PopupMenu fullMenuPending = null;
 		private System.Windows.Forms.Timer scrollTimer = new System.Windows.Forms.Timer();
 		private PopupMenu scrollingMenu = null;
 		private ShortcutKey pendingShortcut;
-		private bool isAutoHideEnabled = true;
+		private bool isScrollingUp = true;
 		private Rectangle autoHideRect = Rectangle.Empty;
-		private System.Windows.Forms.Timer autoHideTimer = new System.Windows.Forms.Timer();
+		private System.Windows.Forms.Timer autoRepeatTimer = new System.Windows.Forms.Timer();
 		internal bool IsTrackingEnabled = true;
 		internal bool SkipNextHitTest = false;
 		private TbmDragObject dragObject;
@@ -1330,7 +1330,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		private bool HasVisibleToolWindow = false;
 		internal System.Type dockHostType = null;
 		internal System.Collections.ArrayList hiddenBandNames = new System.Collections.ArrayList();
-		private IToolDragHandler dockState;
+		private IToolDragHandler currentDragTarget;
 		private bool isBlocked = false;
 		internal bool downArrowPressed = false;
 		private Control lastHostControl;
