@@ -120,16 +120,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			return this.FindFloatingForm(band);
 		}
 
-		internal Dock pw(DockAreaTypes dockArea)
-		{
-			return this.GetDock(dockArea);
-		}
-
-		internal void ry(ToolWindowCollection toolWindows)
-		{
-			this.MergeToolWindowBands(toolWindows);
-		}
-
 		internal void CaptureMouse(bool capture)
 		{
 			this.SetCapture(capture);

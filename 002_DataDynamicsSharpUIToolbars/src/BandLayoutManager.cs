@@ -894,7 +894,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// the drag goes on through BeginBandDrag.
 				this.draggedBand = null;
 				floatingForm.Visible = true;
-				floatingForm.bmi();
+				floatingForm.AdjustFormSize();
 				this.BeginBandDrag(floatingForm.flj, false);
 				return;
 			}

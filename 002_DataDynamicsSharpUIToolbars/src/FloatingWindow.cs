@@ -123,11 +123,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			Invalidate();
 		}
 
-		internal void bmi()
-		{
-			AdjustFormSize();
-		}
-
 		internal Rectangle CaptionArea { get { return caption; } }
 		internal Rectangle CloseButtonArea { get { return closeButton; } }
 		internal Rectangle OptionsButtonArea { get { return optionsButton; } }

@@ -523,7 +523,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			if(toolbarManager != null && toolbarManager.BandDockManager != null)
 			{
-				toolbarManager.BandDockManager.ry(((TabbedPane)sender).ToolWindows);
+				toolbarManager.BandDockManager.MergeToolWindowBands(((TabbedPane)sender).ToolWindows);
 				toolbarManager.RaiseEzMdiChildActivate();
 			}
 
@@ -1350,24 +1350,24 @@ namespace DataDynamics.SharpUI.Toolbars
 			int height = hostControl.ClientRectangle.Height;
 			int left   = hostControl.ClientRectangle.Left; 
 
-			Dock objDock   = toolbarManager.BandDockManager.pw(DockAreaTypes.Top);
+			Dock objDock   = toolbarManager.BandDockManager.GetDock(DockAreaTypes.Top);
 			if(objDock != null)
 			{
 				top 	+= objDock.Height;
 				height 	-= objDock.Height;
 			}
-			objDock = toolbarManager.BandDockManager.pw(DockAreaTypes.Bottom);
+			objDock = toolbarManager.BandDockManager.GetDock(DockAreaTypes.Bottom);
 			if(objDock != null)
 			{
 				height 	-= objDock.Height;
 			}
-			objDock = toolbarManager.BandDockManager.pw(DockAreaTypes.Left);
+			objDock = toolbarManager.BandDockManager.GetDock(DockAreaTypes.Left);
 			if(objDock != null)
 			{
 				left += objDock.Width;
 				width -= objDock.Width;
 			}
-			objDock = toolbarManager.BandDockManager.pw(DockAreaTypes.Right);
+			objDock = toolbarManager.BandDockManager.GetDock(DockAreaTypes.Right);
 			if(objDock != null)
 			{
 				width 	-= objDock.Width;
