@@ -411,7 +411,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if (ctrl is FloatingWindow)
 							{
-								dragDropEffects1 = ((FloatingWindow)ctrl).bmn(activeTool);
+								dragDropEffects1 = ((FloatingWindow)ctrl).DoDragTool(activeTool);
 							}
 							else
 								return false;

@@ -226,7 +226,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>Starts dragging one of the band's tools (customize mode).</summary>
-		internal DragDropEffects bmn(Tool tool)
+		internal DragDropEffects DoDragTool(Tool tool)
 		{
 			TbmDragObject item = new TbmDragObject(tool);
 			return DoDragDrop(new DataObject(typeof(Tool).FullName, item), DragDropEffects.Copy | DragDropEffects.Move);
