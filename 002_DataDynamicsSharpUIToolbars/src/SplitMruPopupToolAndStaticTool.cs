@@ -27,13 +27,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				for (int i = 0; i < count; i++)
 				{
 					Tool tool = SubBand.Tools[i];
-					tool.Click += new EventHandler(this.cclick);
+					tool.Click += new EventHandler(this.HandleItemClick);
 				}
 			}
 		}
 
 		/// <summary>
-		/// Removing before adding keeps exactly one cclick subscription per tool, so calling this
+		/// Removing before adding keeps exactly one HandleItemClick subscription per tool, so calling this
 		/// repeatedly (on every size pass or collection change) never stacks duplicate handlers.
 		/// </summary>
 		private void hookupClickHandlers()
@@ -45,8 +45,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				for (int i = 0; i < count; i++)
 				{
 					Tool tool = SubBand.Tools[i];
-					tool.Click -= new EventHandler(this.cclick);
-					tool.Click += new EventHandler(this.cclick);
+					tool.Click -= new EventHandler(this.HandleItemClick);
+					tool.Click += new EventHandler(this.HandleItemClick);
 				}
 			}
 		}
@@ -63,7 +63,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// <summary>
 		/// Items without a command leave the button's current command unchanged.
 		/// </summary>
-		private new void cclick(object sender, EventArgs e)
+		private void HandleItemClick(object sender, EventArgs e)
 		{
 			if (sender is Tool)
 			{
