@@ -346,9 +346,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						// (-1,0) and starts the drag.
 						if (!isToolDragging)
 						{
-							int num1 = (dragStartPoint.X - ptParentCoord.X);
-							int num2 = (dragStartPoint.Y - ptParentCoord.Y);
-							if ((num1 == 0) && (num2 == 0))
+							int offsetX = (dragStartPoint.X - ptParentCoord.X);
+							int offsetY = (dragStartPoint.Y - ptParentCoord.Y);
+							if ((offsetX == 0) && (offsetY == 0))
 								return false;
 							isToolDragging = true;
 							dragCommitted = true;
@@ -365,53 +365,53 @@ namespace DataDynamics.SharpUI.Toolbars
 							i = ctrl as IToolDragHandler;
 						}
 						DragDropEffects fx = HandleDragOver(p, dragObject, i);
-						Cursor obj1;
+						Cursor dragCursor;
 						// The cursor comes from the drag handler when the host provides one. A
 						// null cursor keeps the current one.
 						if (isToolDragging)
 						{
 							if (i != null)
-								obj1 = i.GetDragCursor(fx);
+								dragCursor = i.GetDragCursor(fx);
 							else
-								obj1 = Dock.ToolDropCursor;
+								dragCursor = Dock.ToolDropCursor;
 						}
 						else
 						{
-							obj1 = savedCursor;
+							dragCursor = savedCursor;
 						}
 
-						if (obj1 != null)
+						if (dragCursor != null)
 						{
-							c = obj1;
+							c = dragCursor;
 						}
 					}
 					else if (!isToolDragging)
 					{
 						// Outside the customization form, the host control runs the tool drag
 						// itself, and the resulting effects decide whether the tool is removed.
-						int num1 = (dragStartPoint.X - ptParentCoord.X);
-						int num2 = (dragStartPoint.Y - ptParentCoord.Y);
-						if ((num1 == 0) && (num2 == 0))
+						int offsetX = (dragStartPoint.X - ptParentCoord.X);
+						int offsetY = (dragStartPoint.Y - ptParentCoord.Y);
+						if ((offsetX == 0) && (offsetY == 0))
 							return false;
 						isToolDragging = true;
 
 						if (activeTool != null)
 						{
-							Band band3 = activeTool.ParentBand;
-							DragDropEffects dragDropEffects1 = DragDropEffects.Move;
-							dragDropEffects1 |= DragDropEffects.Copy | DragDropEffects.Scroll;
+							Band bandBeforeDrag = activeTool.ParentBand;
+							DragDropEffects dropEffects = DragDropEffects.Move;
+							dropEffects |= DragDropEffects.Copy | DragDropEffects.Scroll;
 
 							if (ctrl is Dock)
 							{
-								dragDropEffects1 = ((Dock)ctrl).DoDragTool(activeTool);
+								dropEffects = ((Dock)ctrl).DoDragTool(activeTool);
 							}
 							else if (ctrl is PopupForm)
 							{
-								dragDropEffects1 = ((PopupForm)ctrl).DoDragTool(activeTool);
+								dropEffects = ((PopupForm)ctrl).DoDragTool(activeTool);
 							}
 							else if (ctrl is FloatingWindow)
 							{
-								dragDropEffects1 = ((FloatingWindow)ctrl).DoDragTool(activeTool);
+								dropEffects = ((FloatingWindow)ctrl).DoDragTool(activeTool);
 							}
 							else
 								return false;
@@ -420,34 +420,34 @@ namespace DataDynamics.SharpUI.Toolbars
 								isToolDragging = false;
 
 							// A tool dropped nowhere without the Ctrl key is removed.
-							if ((dragDropEffects1 == DragDropEffects.None) && ((Control.ModifierKeys & Keys.Control) == 0))
+							if ((dropEffects == DragDropEffects.None) && ((Control.ModifierKeys & Keys.Control) == 0))
 							{
-								Tool tool1 = activeTool;
-								if (tool1 != null)
+								Tool draggedTool = activeTool;
+								if (draggedTool != null)
 								{
-									Band band4 = tool1.ParentBand;
-									// The tool is removed only if it is still in band3, the band
+									Band bandAfterDrag = draggedTool.ParentBand;
+									// The tool is removed only if it is still in bandBeforeDrag, the band
 									// captured before the drag ran. A drop that moved it elsewhere
 									// leaves it alone. The removal is grouped in a designer
 									// transaction when one is returned, and still happens when
 									// none is.
-									if (band4 != null && band3.Tools.Contains(tool1))
+									if (bandAfterDrag != null && bandBeforeDrag.Tools.Contains(draggedTool))
 									{
-										DesignerTransaction dt1 = BeginDesignerTransaction();
-										NotifyBandChanging(band4);
-										band3.Tools.Remove(tool1);
-										band3.Invalidate();
-										toolbarManager.DestroyDesignComponent(tool1);
-										NotifyBandChanged(band4);
+										DesignerTransaction transaction = BeginDesignerTransaction();
+										NotifyBandChanging(bandAfterDrag);
+										bandBeforeDrag.Tools.Remove(draggedTool);
+										bandBeforeDrag.Invalidate();
+										toolbarManager.DestroyDesignComponent(draggedTool);
+										NotifyBandChanged(bandAfterDrag);
 
-										if (dt1 != null)
+										if (transaction != null)
 										{
-											dt1.Commit();
-											dt1 = null;
+											transaction.Commit();
+											transaction = null;
 										}
 										// An empty target and index -1 record the move as a
 										// removal.
-										toolbarManager.RecordToolMove(tool1.Name, "", -1, ToolbarFeature.SubBand);
+										toolbarManager.RecordToolMove(draggedTool.Name, "", -1, ToolbarFeature.SubBand);
 									}
 								}
 							}
