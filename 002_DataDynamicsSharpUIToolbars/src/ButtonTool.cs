@@ -469,19 +469,19 @@ namespace DataDynamics.SharpUI.Toolbars
         /// </summary>
         protected override void SetPopupWidth(Graphics graphics,int iWidth)
         {
-            Rectangle rect1=extraArea;
-            rect1.Width=iWidth;
-            extraArea=rect1;
-            rect1=borderAreaRect;
-            rect1.Width=iWidth;
-            borderAreaRect=rect1;
-            rect1=ShortcutRect;
+            Rectangle area=extraArea;
+            area.Width=iWidth;
+            extraArea=area;
+            area=borderAreaRect;
+            area.Width=iWidth;
+            borderAreaRect=area;
+            area=ShortcutRect;
             // Right-to-left: shortcut starts one inset from the item's left.
             if(ParentBand.UiToolbarManager.RightToLeftInternal)
-                rect1.X=Location.X+GetTextLeftInset(ParentBand.UiToolbarManager.ToolbarStyle);   
+                area.X=Location.X+GetTextLeftInset(ParentBand.UiToolbarManager.ToolbarStyle);   
             else
-                rect1.X=Location.X+iWidth-(rect1.Width+GetTextLeftInset( ParentBand.UiToolbarManager.ToolbarStyle));   
-            ShortcutRect=rect1;
+                area.X=Location.X+iWidth-(area.Width+GetTextLeftInset( ParentBand.UiToolbarManager.ToolbarStyle));   
+            ShortcutRect=area;
 
             this.ButtonSize.Width = iWidth;
         }
@@ -493,11 +493,11 @@ namespace DataDynamics.SharpUI.Toolbars
         protected override int GetTextWidth(Graphics graphics)
         {
             int iWidth=0;
-            Rectangle rect1=textAreaRect;
-            iWidth+=rect1.Width;
-            rect1=ShortcutRect;
-            if(rect1.Width>0)
-                iWidth+=GetTextRightInset(ParentBand.UiToolbarManager.ToolbarStyle)+rect1.Width;
+            Rectangle area=textAreaRect;
+            iWidth+=area.Width;
+            area=ShortcutRect;
+            if(area.Width>0)
+                iWidth+=GetTextRightInset(ParentBand.UiToolbarManager.ToolbarStyle)+area.Width;
             return iWidth;
             
         }
@@ -543,17 +543,17 @@ namespace DataDynamics.SharpUI.Toolbars
                     if(((PopupMenu)ParentBand).hasCheckTools)
                         pt.X -= GetShortcutSpacing(toolbarStyle);
 
-                Rectangle rect2=ImageBorderRect;
-                rect2.X=pt.X - rect2.Width - iMarginRight;
-                rect2.Y=pt.Y + iMarginY;
-                ImageBorderRect=rect2;
+                Rectangle imageBorder=ImageBorderRect;
+                imageBorder.X=pt.X - imageBorder.Width - iMarginRight;
+                imageBorder.Y=pt.Y + iMarginY;
+                ImageBorderRect=imageBorder;
                 // ImageAreaRect and ImageBorderRect refer to the same rectangle. The inner
                 // imageAreaRect is inset by iMargin on both axes.
                 ImageAreaRect=ImageBorderRect;
-                Rectangle rect3=imageAreaRect;
-                rect3.X=rect2.X + iMargin;
-                rect3.Y=rect2.Y + iMargin;
-                imageAreaRect=rect3;
+                Rectangle imageArea=imageAreaRect;
+                imageArea.X=imageBorder.X + iMargin;
+                imageArea.Y=imageBorder.Y + iMargin;
+                imageAreaRect=imageArea;
 
                 pt.X-=iAddForTextX;
                 rectPopupTextSize=textAreaRect;
@@ -564,11 +564,11 @@ namespace DataDynamics.SharpUI.Toolbars
                 // high gives an offset of (22 - 15) / 2 = 3.
                 rectPopupTextSize.Y=pt.Y + (ButtonSize.Height - rectPopupTextSize.Height)/2;
                 textAreaRect=rectPopupTextSize;
-                Rectangle rect4=ShortcutRect;
+                Rectangle shortcut=ShortcutRect;
                 // The shortcut shares the caption's baseline row. Its X position is set separately
                 // in SetPopupWidth.
-                rect4.Y=rectPopupTextSize.Y;
-                ShortcutRect=rect4;
+                shortcut.Y=rectPopupTextSize.Y;
+                ShortcutRect=shortcut;
             }
             else
             {
@@ -580,33 +580,33 @@ namespace DataDynamics.SharpUI.Toolbars
                 rectPopupTextSize.Y=pt.Y + (ButtonSize.Height - rectPopupTextSize.Height) / 2;
                 textAreaRect=rectPopupTextSize;
 
-                Rectangle rect2 =ShortcutRect;
-                rect2.Y=rectPopupTextSize.Y;
-                ShortcutRect=rect2;
+                Rectangle shortcut =ShortcutRect;
+                shortcut.Y=rectPopupTextSize.Y;
+                ShortcutRect=shortcut;
 
-                Rectangle rect3 =ImageBorderRect;
-                rect3.X=pt.X + iMarginX;
-                rect3.Y=pt.Y + iMarginY;
-                ImageBorderRect=rect3;
+                Rectangle imageBorder =ImageBorderRect;
+                imageBorder.X=pt.X + iMarginX;
+                imageBorder.Y=pt.Y + iMarginY;
+                ImageBorderRect=imageBorder;
                 ImageAreaRect=ImageBorderRect;
-                Rectangle rect5=imageAreaRect;
-                rect5.X=rect3.X + iMargin;
-                rect5.Y=rect3.Y + iMargin;
-                imageAreaRect=rect5;
+                Rectangle imageArea=imageAreaRect;
+                imageArea.X=imageBorder.X + iMargin;
+                imageArea.Y=imageBorder.Y + iMargin;
+                imageAreaRect=imageArea;
             }
 			
             // The accelerator underline runs under the accelerator character. It starts at the
             // width of the text before that character and sits on the caption's last pixel row.
             if(separatorWidth>0)
             {
-                Point pt1= Point.Empty;
-                Point pt2= Point.Empty;
-                pt1.X=extraSpacing + rectPopupTextSize.X;
-                pt2.X=pt1.X + separatorWidth;
-                pt1.Y=rectPopupTextSize.Bottom-1;
-                pt2.Y=pt1.Y;
-                separatorStart=pt1;
-                separatorEnd=pt2;
+                Point startPoint= Point.Empty;
+                Point endPoint= Point.Empty;
+                startPoint.X=extraSpacing + rectPopupTextSize.X;
+                endPoint.X=startPoint.X + separatorWidth;
+                startPoint.Y=rectPopupTextSize.Bottom-1;
+                endPoint.Y=startPoint.Y;
+                separatorStart=startPoint;
+                separatorEnd=endPoint;
             }
             else
             {
@@ -697,27 +697,27 @@ namespace DataDynamics.SharpUI.Toolbars
                         {
                             if(bHorizontal)
                             {
-                                Point pt1 = Point.Empty;
-                                Point pt2 = Point.Empty;
-                                pt1.X=extraSpacing+rectText.X;
-                                pt2.X=pt1.X+separatorWidth;
-                                pt1.Y=rectText.Bottom-1;
-                                pt2.Y = pt1.Y;
-                                separatorStart=pt1;
-                                separatorEnd=pt2;
+                                Point startPoint = Point.Empty;
+                                Point endPoint = Point.Empty;
+                                startPoint.X=extraSpacing+rectText.X;
+                                endPoint.X=startPoint.X+separatorWidth;
+                                startPoint.Y=rectText.Bottom-1;
+                                endPoint.Y = startPoint.Y;
+                                separatorStart=startPoint;
+                                separatorEnd=endPoint;
                             }
                             else
                             {
-                                Point pt1 = Point.Empty;
-                                Point pt2 = Point.Empty;
+                                Point startPoint = Point.Empty;
+                                Point endPoint = Point.Empty;
                                 // On vertical bars the text is drawn rotated, so the underline
                                 // becomes a vertical stroke and runs along Y.
-                                pt1.Y=extraSpacing+rectText.Y;
-                                pt2.Y=pt1.Y+separatorWidth;
-                                pt1.X=rectText.Left+1;
-                                pt2.X = pt1.X;
-                                separatorStart=pt1;
-                                separatorEnd=pt2;
+                                startPoint.Y=extraSpacing+rectText.Y;
+                                endPoint.Y=startPoint.Y+separatorWidth;
+                                startPoint.X=rectText.Left+1;
+                                endPoint.X = startPoint.X;
+                                separatorStart=startPoint;
+                                separatorEnd=endPoint;
                             }
                             
                         }
@@ -824,25 +824,25 @@ namespace DataDynamics.SharpUI.Toolbars
                     {
                         if(bHorizontal)
                         {
-                            Point pt1 = Point.Empty;
-                            Point pt2 = Point.Empty;
-                            pt1.X= extraSpacing + rectText.X;
-                            pt2.X=pt1.X+separatorWidth;
-                            pt1.Y=rectText.Bottom-1;
-                            pt2.Y = pt1.Y;
-                            separatorStart=pt1;
-                            separatorEnd=pt2;
+                            Point startPoint = Point.Empty;
+                            Point endPoint = Point.Empty;
+                            startPoint.X= extraSpacing + rectText.X;
+                            endPoint.X=startPoint.X+separatorWidth;
+                            startPoint.Y=rectText.Bottom-1;
+                            endPoint.Y = startPoint.Y;
+                            separatorStart=startPoint;
+                            separatorEnd=endPoint;
                         }
                         else
                         {
-                            Point pt1 =Point.Empty;
-                            Point pt2 = Point.Empty;
-                            pt1.Y=extraSpacing+rectText.Y;
-                            pt2.Y=pt1.Y+separatorWidth;
-                            pt1.X=rectText.Left+1;
-                            pt2.X = pt1.X;
-                            separatorStart=pt1;
-                            separatorEnd=pt2;
+                            Point startPoint =Point.Empty;
+                            Point endPoint = Point.Empty;
+                            startPoint.Y=extraSpacing+rectText.Y;
+                            endPoint.Y=startPoint.Y+separatorWidth;
+                            startPoint.X=rectText.Left+1;
+                            endPoint.X = startPoint.X;
+                            separatorStart=startPoint;
+                            separatorEnd=endPoint;
                         }
                     }
                     else
@@ -966,8 +966,8 @@ namespace DataDynamics.SharpUI.Toolbars
             }
             catch (ArithmeticException) { }
             ShortcutRect = rectMax;
-            Rectangle rect1 = imageAreaRect;
-            Rectangle rect2 = ImageBorderRect;
+            Rectangle imageArea = imageAreaRect;
+            Rectangle imageBorder = ImageBorderRect;
             int iImgBorerSz = 1;
             int iMarginY = GetCheckTopOffset(ParentBand.UiToolbarManager.ToolbarStyle);
             int iMarginX = GetCheckLeftOffset(ParentBand.UiToolbarManager.ToolbarStyle);
@@ -977,39 +977,39 @@ namespace DataDynamics.SharpUI.Toolbars
             int iMinHeight = GetArrowSize(ParentBand.UiToolbarManager.ToolbarStyle);
             if (img != null)
             {
-                rect1.Width = img.Width;
-                rect1.Height = img.Height;
+                imageArea.Width = img.Width;
+                imageArea.Height = img.Height;
                 // The border box is the image plus 1 pixel on every side. For example, a 16×16
                 // image gives an 18×18 box.
-                rect2.Height = rect1.Height + 2 * iImgBorerSz;
-                rect2.Width = rect1.Width + 2 * iImgBorerSz;
+                imageBorder.Height = imageArea.Height + 2 * iImgBorerSz;
+                imageBorder.Width = imageArea.Width + 2 * iImgBorerSz;
                 // The height only ever grows here. A taller image raises it, but a smaller one
                 // never shrinks it.
-                if (ButtonSize.Height < (rect2.Height + (iMarginY + iMarginX)))
-                    ButtonSize.Height = rect2.Height + (iMarginY + iMarginX);
+                if (ButtonSize.Height < (imageBorder.Height + (iMarginY + iMarginX)))
+                    ButtonSize.Height = imageBorder.Height + (iMarginY + iMarginX);
             }
             else
             {
-                rect1.Width = 0;
-                rect1.Height = 0;
+                imageArea.Width = 0;
+                imageArea.Height = 0;
                 if (ButtonSize.Height < iMinHeight)
                     ButtonSize.Height = iMinHeight;
-                rect2.Height= ButtonSize.Height - (iMarginY + iMarginX);
-                rect2.Width= ButtonSize.Height - (iMarginY + iMarginX);
-                rect1.Width= rect2.Height - (iImgBorerSz * 2);
-                rect1.Height= rect2.Height - (iImgBorerSz * 2);
+                imageBorder.Height= ButtonSize.Height - (iMarginY + iMarginX);
+                imageBorder.Width= ButtonSize.Height - (iMarginY + iMarginX);
+                imageArea.Width= imageBorder.Height - (iImgBorerSz * 2);
+                imageArea.Height= imageBorder.Height - (iImgBorerSz * 2);
             }
-            ImageAreaRect= rect2;
-            ImageBorderRect= rect2;
-            imageAreaRect= rect1;
-            Rectangle rect3 = extraArea;
-            rect3 = extraArea;
-            rect3.Size = ButtonSize;
-            extraArea = rect3;
+            ImageAreaRect= imageBorder;
+            ImageBorderRect= imageBorder;
+            imageAreaRect= imageArea;
+            Rectangle area = extraArea;
+            area = extraArea;
+            area.Size = ButtonSize;
+            extraArea = area;
 
-            rect3 = borderAreaRect;
-            rect3.Size = ButtonSize;
-            borderAreaRect = rect3;
+            area = borderAreaRect;
+            area.Size = ButtonSize;
+            borderAreaRect = area;
             // Size reads ButtonSize, so this compares against the size captured at entry and
             // repaints only when the size changed.
             if (!Size.Equals(size))
@@ -1088,9 +1088,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 newImgSz.Height = rect.Height + ParentBand.ToolsVPadding * 2 + (iImgBorerSz * 2) + iTextBorderSize + iMarginSize;
             }
 
-            SizeF size1=SizeF.Empty;
-            Rectangle rect1=textAreaRect;
-            rect1.Size = Size.Empty;
+            SizeF textSize=SizeF.Empty;
+            Rectangle textArea=textAreaRect;
+            textArea.Size = Size.Empty;
             if(textWithoutAccelerator != null && textWithoutAccelerator.Length>0)
             {
                 try
@@ -1101,29 +1101,29 @@ namespace DataDynamics.SharpUI.Toolbars
                     // Menubars use the menu font, and other bands use the toolbar font.
                     if(ParentBand is Menubar) font=ParentBand.UiToolbarManager.MenuFont;
 
-                    size1 = graphics.MeasureString(textWithoutAccelerator,font,2000,strFormat);
-                    size1.Height+=0.19f;
+                    textSize = graphics.MeasureString(textWithoutAccelerator,font,2000,strFormat);
+                    textSize.Height+=0.19f;
                     if(acceleratorIndex!=-1)
                     {
                         if(acceleratorIndex==0)
                         {
                             extraSpacing=0;
-                            float fSz1=graphics.MeasureString(Accelerator,font,2000,strFormat).Width;
-                            float fSz2=0;
-                            float fSz3=fSz1;
+                            float acceleratorWidth=graphics.MeasureString(Accelerator,font,2000,strFormat).Width;
+                            float nextCharWidth=0;
+                            float pairWidth=acceleratorWidth;
                             if(textWithoutAccelerator.Length > 1)
                             {
-                                fSz2=graphics.MeasureString(textWithoutAccelerator.Substring(1,1),font,2000,strFormat).Width;
-                                fSz3=graphics.MeasureString(textWithoutAccelerator.Substring(0,2),font,2000,strFormat).Width;
+                                nextCharWidth=graphics.MeasureString(textWithoutAccelerator.Substring(1,1),font,2000,strFormat).Width;
+                                pairWidth=graphics.MeasureString(textWithoutAccelerator.Substring(0,2),font,2000,strFormat).Width;
                             }
-                            separatorWidth = Convert.ToInt32(Math.Round((double)(fSz3-fSz2),0));
+                            separatorWidth = Convert.ToInt32(Math.Round((double)(pairWidth-nextCharWidth),0));
                         }
                         else
                         {
-                            float fSz1=graphics.MeasureString(textWithoutAccelerator.Substring(0,acceleratorIndex + 1),font,2000,strFormat).Width;
-                            float fSz2=graphics.MeasureString(textWithoutAccelerator.Substring(0,acceleratorIndex),font,2000,strFormat).Width;
-                            separatorWidth = Convert.ToInt32(Math.Round((double)(fSz1-fSz2-0.19),0));
-                            extraSpacing = Convert.ToInt32((double)(fSz2-0.19));
+                            float widthThroughAccelerator=graphics.MeasureString(textWithoutAccelerator.Substring(0,acceleratorIndex + 1),font,2000,strFormat).Width;
+                            float widthBeforeAccelerator=graphics.MeasureString(textWithoutAccelerator.Substring(0,acceleratorIndex),font,2000,strFormat).Width;
+                            separatorWidth = Convert.ToInt32(Math.Round((double)(widthThroughAccelerator-widthBeforeAccelerator-0.19),0));
+                            extraSpacing = Convert.ToInt32((double)(widthBeforeAccelerator-0.19));
                         }
                         separatorWidth--;
                     }
@@ -1139,19 +1139,19 @@ namespace DataDynamics.SharpUI.Toolbars
 
                 if(bHorizontal)
                 {
-                    rect1.Height=Convert.ToInt32(size1.Height);
-                    rect1.Width=Convert.ToInt32(size1.Width);
+                    textArea.Height=Convert.ToInt32(textSize.Height);
+                    textArea.Width=Convert.ToInt32(textSize.Width);
 
-                    rect1.Width += GetCaptionWidthPadding( ParentBand.UiToolbarManager.ToolbarStyle );
+                    textArea.Width += GetCaptionWidthPadding( ParentBand.UiToolbarManager.ToolbarStyle );
                 }
                 else
                 {
                     // On vertical bars the text is drawn rotated, so its measured width becomes
                     // the height and its measured height becomes the width.
-                    rect1.Height=Convert.ToInt32(size1.Width) + GetCaptionHeightPadding( ParentBand.UiToolbarManager.ToolbarStyle );
-                    rect1.Width=Convert.ToInt32(size1.Height);
+                    textArea.Height=Convert.ToInt32(textSize.Width) + GetCaptionHeightPadding( ParentBand.UiToolbarManager.ToolbarStyle );
+                    textArea.Width=Convert.ToInt32(textSize.Height);
                 }
-                textAreaRect=rect1;
+                textAreaRect=textArea;
             }
 
             // imgsize here is the text block's size: the text plus padding and 4 pixels of border
@@ -1161,12 +1161,12 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 if(bHorizontal)
                 {
-                    imgsize.Width=rect1.Width + ParentBand.ToolsHPadding * 2 + iImgBorerSz * 2 * 2;
+                    imgsize.Width=textArea.Width + ParentBand.ToolsHPadding * 2 + iImgBorerSz * 2 * 2;
                     imgsize.Height = ButtonTool.CaptionBarHeight + ParentBand.ToolsVPadding * 2;
                 }
                 else
                 {
-                    imgsize.Height=rect1.Height + ParentBand.ToolsVPadding * 2 + iImgBorerSz * 2 * 2;
+                    imgsize.Height=textArea.Height + ParentBand.ToolsVPadding * 2 + iImgBorerSz * 2 * 2;
                     imgsize.Width = ButtonTool.CaptionBarWidth + ParentBand.ToolsHPadding * 2;
                 }
             }
