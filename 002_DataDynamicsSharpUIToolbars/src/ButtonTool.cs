@@ -1003,7 +1003,6 @@ namespace DataDynamics.SharpUI.Toolbars
             ImageBorderRect= imageBorder;
             imageAreaRect= imageArea;
             Rectangle area = extraArea;
-            area = extraArea;
             area.Size = ButtonSize;
             extraArea = area;
 
