@@ -126,7 +126,7 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 				else
 				{
 					timer.Stop();
-					manager.BandDockManager.ResetNavigation();
+					manager.BandDockManager.ExitMenuMode();
 				}
 			};
 			timer.Start();
