@@ -42,10 +42,6 @@ namespace DataDynamics.Shared.Design
 
         public delegate void ItemSamplePainter(Graphics gr, Rectangle rcContent, int enumValue, UiStyle editedStyle);
 
-        /// <summary>
-        /// The timer code uses literal 500 and 60 rather than these constants, so changing these
-        /// values alone has no effect.
-        /// </summary>
         const Int32 InitialRepeatDelay = 500;
         const Int32 RepeatInterval = 60;
 
@@ -944,7 +940,7 @@ namespace DataDynamics.Shared.Design
             if (repeatTimer == null) {
                 repeatTimer = new System.Windows.Forms.Timer();
                 repeatTimer.Enabled = true;
-                repeatTimer.Interval = 500;
+                repeatTimer.Interval = InitialRepeatDelay;
                 repeatTimer.Tick += eh;
                 repeatTimer.Start();
             }
@@ -962,13 +958,13 @@ namespace DataDynamics.Shared.Design
 
         void RepeatTimer_DnTick(object sender, EventArgs e)
         {
-            repeatTimer.Interval = 60;
+            repeatTimer.Interval = RepeatInterval;
             OnDnButtonClick();
         }
 
         void RepeatTimer_UpTick(object sender, EventArgs e)
         {
-            repeatTimer.Interval = 60;
+            repeatTimer.Interval = RepeatInterval;
             OnUpButtonClick();
         }
 
