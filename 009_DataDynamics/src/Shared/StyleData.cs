@@ -1484,61 +1484,61 @@ namespace DataDynamics.Shared
 		{
 			// The shared name-to-code table is built on first use. The Hashtable capacity is 100
 			// with load factor 0.5 for the 49 names.
-			if (StyleXmlCodes.bav == null)
+			if (StyleXmlCodes.ElementCodes == null)
 			{
-				StyleXmlCodes.bav = new Hashtable(100, 0.5f);
-				StyleXmlCodes.bav.Add("FC", 0);
-				StyleXmlCodes.bav.Add("FIA", 1);
-				StyleXmlCodes.bav.Add("BC", 2);
-				StyleXmlCodes.bav.Add("BCBl", 3);
-				StyleXmlCodes.bav.Add("BAL", 4);
-				StyleXmlCodes.bav.Add("BFS", 5);
-				StyleXmlCodes.bav.Add("BHS", 6);
-				StyleXmlCodes.bav.Add("BGS", 7);
-				StyleXmlCodes.bav.Add("BGSC", 8);
-				StyleXmlCodes.bav.Add("BGMC", 9);
-				StyleXmlCodes.bav.Add("BGEC", 10);
-				StyleXmlCodes.bav.Add("BIA", 11);
-				StyleXmlCodes.bav.Add("FntN", 12);
-				StyleXmlCodes.bav.Add("FntS", 13);
-				StyleXmlCodes.bav.Add("FntB", 14);
-				StyleXmlCodes.bav.Add("FntI", 15);
-				StyleXmlCodes.bav.Add("FntU", 16);
-				StyleXmlCodes.bav.Add("FntSt", 17);
-				StyleXmlCodes.bav.Add("FntCS", 18);
-				StyleXmlCodes.bav.Add("MLW", 19);
-				StyleXmlCodes.bav.Add("MTW", 20);
-				StyleXmlCodes.bav.Add("MRW", 21);
-				StyleXmlCodes.bav.Add("MBW", 22);
-				StyleXmlCodes.bav.Add("BdLW", 23);
-				StyleXmlCodes.bav.Add("BdTW", 24);
-				StyleXmlCodes.bav.Add("BdRW", 25);
-				StyleXmlCodes.bav.Add("BdBW", 26);
-				StyleXmlCodes.bav.Add("BdLC", 27);
-				StyleXmlCodes.bav.Add("BdTC", 28);
-				StyleXmlCodes.bav.Add("BdRC", 29);
-				StyleXmlCodes.bav.Add("BdBC", 30);
-				StyleXmlCodes.bav.Add("BdLS", 31);
-				StyleXmlCodes.bav.Add("BdTS", 32);
-				StyleXmlCodes.bav.Add("BdRS", 33);
-				StyleXmlCodes.bav.Add("BdBS", 34);
-				StyleXmlCodes.bav.Add("RndC", 35);
-				StyleXmlCodes.bav.Add("RadX", 36);
-				StyleXmlCodes.bav.Add("RadY", 37);
-				StyleXmlCodes.bav.Add("FmtT", 38);
-				StyleXmlCodes.bav.Add("FmtC", 39);
-				StyleXmlCodes.bav.Add("FmtAC", 40);
-				StyleXmlCodes.bav.Add("FmtTT", 41);
-				StyleXmlCodes.bav.Add("FmtTA", 42);
-				StyleXmlCodes.bav.Add("FmtDN", 43);
-				StyleXmlCodes.bav.Add("FmtTrT", 44);
-				StyleXmlCodes.bav.Add("FmtFaT", 45);
-				StyleXmlCodes.bav.Add("FmtTS", 46);
-				StyleXmlCodes.bav.Add("FmtTE", 47);
-				StyleXmlCodes.bav.Add("FmtWW", 48);
+				StyleXmlCodes.ElementCodes = new Hashtable(100, 0.5f);
+				StyleXmlCodes.ElementCodes.Add("FC", 0);
+				StyleXmlCodes.ElementCodes.Add("FIA", 1);
+				StyleXmlCodes.ElementCodes.Add("BC", 2);
+				StyleXmlCodes.ElementCodes.Add("BCBl", 3);
+				StyleXmlCodes.ElementCodes.Add("BAL", 4);
+				StyleXmlCodes.ElementCodes.Add("BFS", 5);
+				StyleXmlCodes.ElementCodes.Add("BHS", 6);
+				StyleXmlCodes.ElementCodes.Add("BGS", 7);
+				StyleXmlCodes.ElementCodes.Add("BGSC", 8);
+				StyleXmlCodes.ElementCodes.Add("BGMC", 9);
+				StyleXmlCodes.ElementCodes.Add("BGEC", 10);
+				StyleXmlCodes.ElementCodes.Add("BIA", 11);
+				StyleXmlCodes.ElementCodes.Add("FntN", 12);
+				StyleXmlCodes.ElementCodes.Add("FntS", 13);
+				StyleXmlCodes.ElementCodes.Add("FntB", 14);
+				StyleXmlCodes.ElementCodes.Add("FntI", 15);
+				StyleXmlCodes.ElementCodes.Add("FntU", 16);
+				StyleXmlCodes.ElementCodes.Add("FntSt", 17);
+				StyleXmlCodes.ElementCodes.Add("FntCS", 18);
+				StyleXmlCodes.ElementCodes.Add("MLW", 19);
+				StyleXmlCodes.ElementCodes.Add("MTW", 20);
+				StyleXmlCodes.ElementCodes.Add("MRW", 21);
+				StyleXmlCodes.ElementCodes.Add("MBW", 22);
+				StyleXmlCodes.ElementCodes.Add("BdLW", 23);
+				StyleXmlCodes.ElementCodes.Add("BdTW", 24);
+				StyleXmlCodes.ElementCodes.Add("BdRW", 25);
+				StyleXmlCodes.ElementCodes.Add("BdBW", 26);
+				StyleXmlCodes.ElementCodes.Add("BdLC", 27);
+				StyleXmlCodes.ElementCodes.Add("BdTC", 28);
+				StyleXmlCodes.ElementCodes.Add("BdRC", 29);
+				StyleXmlCodes.ElementCodes.Add("BdBC", 30);
+				StyleXmlCodes.ElementCodes.Add("BdLS", 31);
+				StyleXmlCodes.ElementCodes.Add("BdTS", 32);
+				StyleXmlCodes.ElementCodes.Add("BdRS", 33);
+				StyleXmlCodes.ElementCodes.Add("BdBS", 34);
+				StyleXmlCodes.ElementCodes.Add("RndC", 35);
+				StyleXmlCodes.ElementCodes.Add("RadX", 36);
+				StyleXmlCodes.ElementCodes.Add("RadY", 37);
+				StyleXmlCodes.ElementCodes.Add("FmtT", 38);
+				StyleXmlCodes.ElementCodes.Add("FmtC", 39);
+				StyleXmlCodes.ElementCodes.Add("FmtAC", 40);
+				StyleXmlCodes.ElementCodes.Add("FmtTT", 41);
+				StyleXmlCodes.ElementCodes.Add("FmtTA", 42);
+				StyleXmlCodes.ElementCodes.Add("FmtDN", 43);
+				StyleXmlCodes.ElementCodes.Add("FmtTrT", 44);
+				StyleXmlCodes.ElementCodes.Add("FmtFaT", 45);
+				StyleXmlCodes.ElementCodes.Add("FmtTS", 46);
+				StyleXmlCodes.ElementCodes.Add("FmtTE", 47);
+				StyleXmlCodes.ElementCodes.Add("FmtWW", 48);
 			}
 			// A missing name, or one that is not in the table, yields null and is ignored.
-			object code = (reader.Name != null) ? StyleXmlCodes.bav[reader.Name] : null;
+			object code = (reader.Name != null) ? StyleXmlCodes.ElementCodes[reader.Name] : null;
 			if (code == null)
 				return;
 			switch ((int) code)

@@ -194,7 +194,7 @@ namespace DataDynamics.Shared
 		{
 		}
 
-		internal static Hashtable bav;
+		internal static Hashtable ElementCodes;
 	}
 
 	#endregion
