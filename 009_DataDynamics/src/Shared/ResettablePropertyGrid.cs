@@ -212,9 +212,9 @@ namespace DataDynamics.Shared
 					rec = aCtrl.RectangleToScreen(rec);
 					rec = this.RectangleToClient(rec);
 
-					int numCtrls1 = aCtrl.Controls.Count;
+					int numChildCtrls = aCtrl.Controls.Count;
 					Control sCtrl;
-					for(int j=0;j<numCtrls1;j++)
+					for(int j=0;j<numChildCtrls;j++)
 					{
 						sCtrl = aCtrl.Controls[j];
 						tmp = sCtrl.GetType().ToString();

@@ -50,12 +50,12 @@ namespace DataDynamics.Shared.Design
 			using (Brush br = new HatchBrush(HatchStyle.LargeCheckerBoard, Color.White, Color.DarkGray))
 				gr.FillRectangle(br, r);
 
-			using (Brush br2 = new SolidBrush(Color.FromArgb(alphaLevel, fillColor)))
+			using (Brush fillBrush = new SolidBrush(Color.FromArgb(alphaLevel, fillColor)))
 			{
 				// Shrinks by a sixth of each size on every side; a 108 by 108 panel leaves a 72 by
 				// 72 square at offset 18.
 				r.Inflate(-r.Width/6, -r.Height/6);
-				gr.FillRectangle(br2, r);
+				gr.FillRectangle(fillBrush, r);
 			}
 		}
 

@@ -607,38 +607,38 @@ namespace DataDynamics.Shared.Design
         void DrawArrows(Graphics gr, Drawing dr)
         {
             Rectangle arrowRect;
-            UiStyle strButtonState;
+            UiStyle arrowStyle;
             arrowRect = new Rectangle(0, 0, 0, 0);
-            strButtonState = null;
+            arrowStyle = null;
 
             if (ButtonStyle == ButtonMode.Spin) {
                 switch (State) {
                     case ButtonState2.HoverUpArrow:
                         arrowRect = prevArea;
-                        strButtonState = styleBkgHot;
+                        arrowStyle = styleBkgHot;
                         break;
 
                     case ButtonState2.HoverDownArrow:
                         arrowRect = nextArea;
-                        strButtonState = styleBkgHot;
+                        arrowStyle = styleBkgHot;
                         break;
 
                     case ButtonState2.PressedDownArrow:
                         arrowRect = prevArea;
-                        strButtonState = styleBkgPressed;
+                        arrowStyle = styleBkgPressed;
                         break;
 
                     case ButtonState2.PressedUpArrow:
                         arrowRect = nextArea;
-                        strButtonState = styleBkgPressed;
+                        arrowStyle = styleBkgPressed;
                         break;
 
                     default:
                         break;
                 }
 
-                if (strButtonState != null) {
-                    dr.DrawBackground(gr, strButtonState, arrowRect);
+                if (arrowStyle != null) {
+                    dr.DrawBackground(gr, arrowStyle, arrowRect);
                 }
             }
 
@@ -646,65 +646,65 @@ namespace DataDynamics.Shared.Design
             try {
                 // UP
                 if (ctrlStyle == ButtonMode.Normal) {
-                    int x1, y1, width1;
+                    int x, y, lineWidth;
                     // A centred downward triangle of five rows with widths 9, 7, 5, 3, 1. For a
-                    // prevArea with X 80 and Right 96, x1 is (80+96-8)/2 = 84.
-                    x1 = (
+                    // prevArea with X 80 and Right 96, x is (80+96-8)/2 = 84.
+                    x = (
 						                prevArea.X + 
 						 				prevArea.Right -
 										9 + 1) / 2;
-                    y1 = (
+                    y = (
 											    prevArea.Y + 
 												prevArea.Bottom - 
 												5) / 2;
-                    width1 = 9;
+                    lineWidth = 9;
                 
                     for (int i = 0; i < 5; i++) {
-						gr.DrawLine (blackPen, x1, y1, x1+width1, y1);
-						x1++;
-						y1++;
-						width1-=2;
+						gr.DrawLine (blackPen, x, y, x+lineWidth, y);
+						x++;
+						y++;
+						lineWidth-=2;
                     }
                 }
         
                 // Draw triangle(s)
                 else if (ctrlStyle == ButtonMode.Spin) {
-                    int x1, y1, width1;
+                    int x, y, lineWidth;
                     // The up triangle is built bottom-up: four rows of widths 7, 5, 3, 1, moving
                     // up one pixel per row.
-                    x1 = (
+                    x = (
                             nextArea.X + 
                             nextArea.Right - 7
                             )/2;
-                    y1 = (
+                    y = (
                             nextArea.Y + 
                             nextArea.Bottom +4
                         )/2;
-                    width1 = 7;
+                    lineWidth = 7;
 
                     for (int i = 0; i < 4; i++) {
-                        gr.DrawLine (blackPen, x1, y1, x1+width1, y1);
-                        x1++;
-						y1--;
-						width1-=2;
+                        gr.DrawLine (blackPen, x, y, x+lineWidth, y);
+                        x++;
+						y--;
+						lineWidth-=2;
                     }
 			
                     // The down triangle is built top-down in prevArea, mirroring the one above.
-                    x1 = (
+                    x = (
                         prevArea.X + 
                         prevArea.Right - 7
                         )/2;
-                    y1 = (
+                    y = (
                         prevArea.Y + 
                         prevArea.Bottom - 4
                         )/2;
-                    width1 = 7;
+                    lineWidth = 7;
 
                     for (int i = 0; i < 4; i++) {
-                        gr.DrawLine (blackPen, x1, y1, x1+width1, y1);
-						x1++;
-						y1++;
-						width1-=2;
+                        gr.DrawLine (blackPen, x, y, x+lineWidth, y);
+						x++;
+						y++;
+						lineWidth-=2;
                     }
                 }
             }

@@ -129,19 +129,19 @@ namespace DataDynamics.Shared.Design
 
                 IDictionaryEnumerator de = labelItems.GetEnumerator();
                 while (de.MoveNext()) {
-                    DictionaryEntry de1 = (DictionaryEntry)de.Current;
+                    DictionaryEntry entry = (DictionaryEntry)de.Current;
 
                     if (next) {
-                        nextEntry = de1;
+                        nextEntry = entry;
                         break;
                     }
 
                     if (firstEntry.Key == null) {
-                        firstEntry = de1;
+                        firstEntry = entry;
                     }
 
-                    Debug.Assert (de1.Key is int);
-                    if ((int)de1.Key == EnumValue) {
+                    Debug.Assert (entry.Key is int);
+                    if ((int)entry.Key == EnumValue) {
                         next = true;
                     }
                 }
