@@ -1014,7 +1014,7 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public bool IsAssigned(StyleProperties property)
 		{
-			ulong c = (ulong) (long) property;
+			ulong c = (ulong) property;
 			if (c <= 0x80000000UL)
 				return IsAssignedLow(property);
 			else
@@ -1126,7 +1126,7 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public bool IsInherited(StyleProperties prop)
 		{
-			ulong c = (ulong) (long) prop;
+			ulong c = (ulong) prop;
 			if (c <= 0x80000000UL)
 				return IsInheritedLow(prop);
 			else

@@ -79,7 +79,7 @@ namespace DataDynamics.Shared.Native
 						hDC,
 						ref rctBounds);
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -161,7 +161,7 @@ namespace DataDynamics.Shared.Native
 							hDC,
 							ref itemRect);
 
-						res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+						res = NativeMethods.DrawThemeBackground(hTheme, 
 							hDC,
 							part,
 							state,
@@ -170,7 +170,7 @@ namespace DataDynamics.Shared.Native
 
 						// Replaces itemRect with the content area inside the border, so the chunk
 						// is drawn inside the frame and not over it.
-						res = (int)NativeMethods.GetThemeBackgroundContentRect(hTheme, 
+						res = NativeMethods.GetThemeBackgroundContentRect(hTheme, 
 							hDC,
 							part,
 							state,
@@ -201,7 +201,7 @@ namespace DataDynamics.Shared.Native
 							itemRect.Top = itemRect.Bottom - calcRight;
 						}
 
-						res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+						res = NativeMethods.DrawThemeBackground(hTheme, 
 							hDC,
 							chunk,
 							state,
@@ -280,7 +280,7 @@ namespace DataDynamics.Shared.Native
 						}
 					}
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -322,7 +322,7 @@ namespace DataDynamics.Shared.Native
 					RECT rctBounds = new RECT(rect);
 					int iPartId = NativeMethods.SBP_ARROWBTN;
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -383,7 +383,7 @@ namespace DataDynamics.Shared.Native
 
 					// Here the clip and bounds arguments are both the thumb rectangle, so the
 					// Graphics clip is not applied.
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -391,7 +391,7 @@ namespace DataDynamics.Shared.Native
 						ref rctBounds);
 
 					if(showGrip)
-						res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+						res = NativeMethods.DrawThemeBackground(hTheme, 
 								hDC,
 								gripPartId,
 								iStateId,
@@ -433,7 +433,7 @@ namespace DataDynamics.Shared.Native
 					RECT itemClipRect = new RECT(graphicsClip);
 					RECT itemRect = new RECT(rect);
 					
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						(int) tabPart,
 						(int) tabState,
@@ -480,7 +480,7 @@ namespace DataDynamics.Shared.Native
 					int iPartId = NativeMethods.TVP_GLYPH;
 					int iStateId = open ? NativeMethods.GLPS_OPENED : NativeMethods.GLPS_CLOSED;
 					
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -521,7 +521,7 @@ namespace DataDynamics.Shared.Native
 					RECT rctBounds = new RECT(rect);
 					int iStateId = (int) trackBarState;
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						(int)part,
 						iStateId,
@@ -573,7 +573,7 @@ namespace DataDynamics.Shared.Native
 						iPartId = 2;
 					}
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						iPartId,
 						iStateId,
@@ -618,7 +618,7 @@ namespace DataDynamics.Shared.Native
 					RECT itemRect = new RECT(rect);
 					int iStateId = (int) headerState;
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						(int)part,
 						iStateId,
@@ -682,7 +682,7 @@ namespace DataDynamics.Shared.Native
 					RECT itemRect = new RECT(rect);
 					int iStateId = (int) explorerBarState;
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						(int)part,
 						iStateId,
@@ -725,7 +725,7 @@ namespace DataDynamics.Shared.Native
 					// The text is centred both ways within rect.
 					NativeMethods.WindowOptions flags = NativeMethods.WindowOptions.TextAlignCenter | NativeMethods.WindowOptions.TextVerticalCenter;
 
-					res = (int)NativeMethods.DrawThemeText(hTheme, 
+					res = NativeMethods.DrawThemeText(hTheme, 
 						hDC,
 						(int)part,
 						iStateId,
@@ -769,7 +769,7 @@ namespace DataDynamics.Shared.Native
 					RECT itemClipRect = new RECT(rect);
 					RECT itemRect = new RECT(rect);
 
-					res = (int)NativeMethods.DrawThemeIcon(hTheme, 
+					res = NativeMethods.DrawThemeIcon(hTheme, 
 						hDC,
 						(int)part,
 						(int)explorerBarState,
@@ -810,7 +810,7 @@ namespace DataDynamics.Shared.Native
 					RECT itemRect = new RECT(rect);
 					int iStateId = (int) themeState;
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						(int)part,
 						iStateId,
@@ -891,7 +891,7 @@ namespace DataDynamics.Shared.Native
 					RECT buttonClipRect = new RECT(graphicsClip);
 					RECT buttonRect = new RECT(rect);
 
-					res = (int)NativeMethods.DrawThemeBackground(hTheme, 
+					res = NativeMethods.DrawThemeBackground(hTheme, 
 						hDC,
 						partId,
 						stateId,
