@@ -31,7 +31,7 @@ namespace DataDynamics.Shared.Native
 			
 			// Part 1 of the BUTTON and COMBOBOX classes; the clip rectangle is the same as the
 			// bounds.
-			return DrawButtonTmp(hWnd, graphics, rect, "BUTTON", 1, res);
+			return DrawButtonPart(hWnd, graphics, rect, "BUTTON", 1, res);
 		}
 		//End Button
 
@@ -41,7 +41,7 @@ namespace DataDynamics.Shared.Native
 		{
 			int res = (int)buttonState;
 			
-			return DrawButtonTmp(hWnd, graphics, rect, "COMBOBOX", 1, res);
+			return DrawButtonPart(hWnd, graphics, rect, "COMBOBOX", 1, res);
 		}
 		//End ComboButton
 
@@ -106,7 +106,7 @@ namespace DataDynamics.Shared.Native
 			NativeMethods.CheckBoxState buttonState)
 		{
 			int res = (int)buttonState;
-			return DrawCheckBoxTmp(hWnd, graphics, rect, "BUTTON", 3, res, clipRect);
+			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 3, res, clipRect);
 		}
 		//End CheckBox
 
@@ -116,7 +116,7 @@ namespace DataDynamics.Shared.Native
 			NativeMethods.RadioButtonState buttonState)
 		{
 			int res = (int)buttonState;
-			return DrawCheckBoxTmp(hWnd, graphics, rect, "BUTTON", 2, res, clipRect);
+			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 2, res, clipRect);
 		}
 		//End RadioButton
 
@@ -861,15 +861,15 @@ namespace DataDynamics.Shared.Native
 			return result;
 		}
 
-		private int DrawButtonTmp(IntPtr hWnd, Graphics graphics,
+		private int DrawButtonPart(IntPtr hWnd, Graphics graphics,
 			Rectangle rect, string buttonClass, int partId, int stateId)
 		{
-			// Uses the bounds as the clip rectangle; DrawCheckBoxTmp reads the clip from the
+			// Uses the bounds as the clip rectangle; DrawButtonPartClipped reads the clip from the
 			// Graphics and not from its clipRect argument.
-			return DrawCheckBoxTmp(hWnd, graphics, rect, buttonClass, partId, stateId, rect);
+			return DrawButtonPartClipped(hWnd, graphics, rect, buttonClass, partId, stateId, rect);
 		}
 
-		private int DrawCheckBoxTmp(IntPtr hWnd, Graphics graphics,
+		private int DrawButtonPartClipped(IntPtr hWnd, Graphics graphics,
 			Rectangle rect, string buttonClass, int partId, int stateId,
 			Rectangle clipRect)
 		{
