@@ -27,11 +27,9 @@ namespace DataDynamics.Shared.Native
 		public int DrawButton(IntPtr hWnd, Graphics graphics,
 			Rectangle rect, NativeMethods.ButtonState buttonState)
 		{
-			int res = (int)buttonState;
-			
 			// Part 1 of the BUTTON and COMBOBOX classes; the clip rectangle is the same as the
 			// bounds.
-			return DrawButtonPart(hWnd, graphics, rect, "BUTTON", 1, res);
+			return DrawButtonPart(hWnd, graphics, rect, "BUTTON", 1, (int)buttonState);
 		}
 		//End Button
 
@@ -39,9 +37,7 @@ namespace DataDynamics.Shared.Native
 		public int DrawComboButton(IntPtr hWnd, Graphics graphics,
 			Rectangle rect, NativeMethods.ButtonState buttonState)
 		{
-			int res = (int)buttonState;
-			
-			return DrawButtonPart(hWnd, graphics, rect, "COMBOBOX", 1, res);
+			return DrawButtonPart(hWnd, graphics, rect, "COMBOBOX", 1, (int)buttonState);
 		}
 		//End ComboButton
 
@@ -105,8 +101,7 @@ namespace DataDynamics.Shared.Native
 			Rectangle rect, Rectangle clipRect, 
 			NativeMethods.CheckBoxState buttonState)
 		{
-			int res = (int)buttonState;
-			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 3, res, clipRect);
+			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 3, (int)buttonState, clipRect);
 		}
 		//End CheckBox
 
@@ -115,8 +110,7 @@ namespace DataDynamics.Shared.Native
 			Rectangle rect, Rectangle clipRect, 
 			NativeMethods.RadioButtonState buttonState)
 		{
-			int res = (int)buttonState;
-			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 2, res, clipRect);
+			return DrawButtonPartClipped(hWnd, graphics, rect, "BUTTON", 2, (int)buttonState, clipRect);
 		}
 		//End RadioButton
 
