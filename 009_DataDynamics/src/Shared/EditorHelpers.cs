@@ -10,17 +10,17 @@ namespace DataDynamics.Shared
     /// </summary>
     internal class SingleStyleHierarchy : IuiStyleHierarchy
 	{
-		UiStyles styles__;
+		UiStyles styles;
 
         public SingleStyleHierarchy(UiStyles styles)
 		{
-            styles__ = styles;
+            this.styles = styles;
 		}
 
 		public UiStyles Styles
 		{
-			get{ return styles__; }
-			set{ styles__ = value; }
+			get{ return styles; }
+			set{ styles = value; }
 		}
 
         #region IuiStyleHierarchy Members
@@ -35,15 +35,15 @@ namespace DataDynamics.Shared
             {
                 ArrayList rootnodes = new ArrayList(); 
 
-                if(styles__ != null)
+                if(styles != null)
                 {				
-                    int count = styles__.Count;					
+                    int count = styles.Count;					
 					
                     for (int i=0; i<count; i++)	
                     {
                         // Nodes get no text, only the style, so the display text comes from
                         // whoever reads the node.
-                        rootnodes.Add(new HierarchyNode(null, styles__[i]));
+                        rootnodes.Add(new HierarchyNode(null, styles[i]));
                     }
                 }
                 return rootnodes;
@@ -438,8 +438,8 @@ namespace DataDynamics.Shared
             if (parentNode != null)
             {
                 newNode.Parent = parentNode;
-                StyleTreeNode prevSynbling = GetLastChildNode(parentNode);
-                if (prevSynbling == null)
+                StyleTreeNode prevSibling = GetLastChildNode(parentNode);
+                if (prevSibling == null)
                 {
                     parentNode.FirstChild = newNode;
                     newNode.PreviousSibling = null;
@@ -447,8 +447,8 @@ namespace DataDynamics.Shared
                 }
                 else
                 {
-                    prevSynbling.NextSibling = newNode;
-                    newNode.PreviousSibling = prevSynbling;
+                    prevSibling.NextSibling = newNode;
+                    newNode.PreviousSibling = prevSibling;
                     newNode.NextSibling = null;
                 }
             }

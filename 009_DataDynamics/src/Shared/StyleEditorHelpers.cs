@@ -20,13 +20,13 @@ namespace DataDynamics.Shared
 		/// </summary>
 		private UiStyle _style;
 		private StyleData _data;
-		private GradientOptions _go;
+		private GradientOptions _gradientOptions;
 
         internal BackgroundOptions(UiStyle style)
 		{
 			_style = style;
 			_data = _style.Attributes;
-			_go = new GradientOptions(_data);
+			_gradientOptions = new GradientOptions(_data);
 		}
 
         [LocalizedDescription("DESC_BACKOPTIONS_ALPHALEVEL")]
@@ -162,7 +162,7 @@ namespace DataDynamics.Shared
         [LocalizedDescription("DESC_BACKOPTIONS_GRADIENTOPTIONS"),DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public GradientOptions GradientOptions
 		{
-			get{ return _go; }
+			get{ return _gradientOptions; }
 		}
         /// <summary>
         /// Resets each gradient part on its own, because the gradient object has no single reset of
@@ -170,10 +170,10 @@ namespace DataDynamics.Shared
         /// </summary>
         public void ResetGradientOptions()
 		{
-			_go.ResetEndColor();
-			_go.ResetMiddleColor();
-			_go.ResetStartColor();
-			_go.ResetStyle();
+			_gradientOptions.ResetEndColor();
+			_gradientOptions.ResetMiddleColor();
+			_gradientOptions.ResetStartColor();
+			_gradientOptions.ResetStyle();
 		}
 	}
 	#endregion BackgroundOptions

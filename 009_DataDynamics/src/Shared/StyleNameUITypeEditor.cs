@@ -17,7 +17,7 @@ namespace DataDynamics.Shared
 	/// </summary>
 	public class StyleNameUITypeEditor : UITypeEditor 
 	{
-		private IWindowsFormsEditorService _iwfe;
+		private IWindowsFormsEditorService _editorService;
 		private string _objectResult;
 		private string _objectString;
 
@@ -61,9 +61,9 @@ namespace DataDynamics.Shared
 
 			if (context != null && context.Instance != null && provider != null) 
 			{
-				_iwfe = (IWindowsFormsEditorService)provider.GetService(typeof(System.Windows.Forms.Design.IWindowsFormsEditorService));
+				_editorService = (IWindowsFormsEditorService)provider.GetService(typeof(System.Windows.Forms.Design.IWindowsFormsEditorService));
 
-				if (_iwfe != null) 
+				if (_editorService != null) 
 				{
 					UiStyle style = context.Instance as UiStyle;
 				
@@ -96,7 +96,7 @@ namespace DataDynamics.Shared
 
 							// Blocks until the drop-down closes; ListBoxClick or Enter sets
 							// _objectResult meanwhile.
-							_iwfe.DropDownControl(_lbox);
+							_editorService.DropDownControl(_lbox);
 
 
 							//Select result
@@ -119,7 +119,7 @@ namespace DataDynamics.Shared
 			{			
 				// A click on empty space gives null, which leaves value unchanged.
 				_objectResult = _lbox.SelectedItem as string;
-				_iwfe.CloseDropDown();
+				_editorService.CloseDropDown();
 				
 				//Reinit control
 				_lbox = new StyleNameListBox(this);

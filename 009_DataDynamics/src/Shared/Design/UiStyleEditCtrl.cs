@@ -1809,8 +1809,8 @@ namespace DataDynamics.Shared.Design
 			}
 			else if (d.DisplayName == "BaseStyle" && d.ComponentType == typeof(UiStyle) )
 			{
-				UiStyle style4Edit = e.ChangedItem.Value as UiStyle;
-				InitBaseStyle(m_style, style4Edit);
+				UiStyle newBaseStyle = e.ChangedItem.Value as UiStyle;
+				InitBaseStyle(m_style, newBaseStyle);
 				FireBaseStyleChanged();	
 			}
 			else
