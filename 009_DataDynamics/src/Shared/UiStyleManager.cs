@@ -116,18 +116,18 @@ namespace DataDynamics.Shared
 			// properties.
 			if (this.Styles.Count == 0)
 			{
-				CreateDefaults01();
-				CreateDefaults02();
-				CreateDefaults03();
-				CreateDefaults04();
-				CreateDefaults05();
-				CreateDefaults06();
-				CreateDefaults07();
-				CreateDefaults08();
-				CreateDefaults09();
-				CreateDefaults10();
-				CreateDefaults11();
-				CreateDefaults12();
+				CreateNormalStyle();
+				CreateHotStyle();
+				CreateDisabledStyle();
+				CreateFocusedStyle();
+				CreateNormalHeadingStyle();
+				CreateNormalButtonStyle();
+				CreateHotHeadingStyle();
+				CreateHotButtonStyle();
+				CreateDisabledHeadingStyle();
+				CreateDisabledButtonStyle();
+				CreateFocusedHeadingStyle();
+				CreateFocusedButtonStyle();
 			}
 		}
 
@@ -135,7 +135,7 @@ namespace DataDynamics.Shared
 		/// Builds the root style that every other default inherits from, directly or through
 		/// another style.
 		/// </summary>
-		private void CreateDefaults01()
+		private void CreateNormalStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -161,7 +161,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Normal");
 		}
 
-		private void CreateDefaults02()
+		private void CreateHotStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -173,7 +173,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Hot");
 		}
 
-		private void CreateDefaults03()
+		private void CreateDisabledStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -189,7 +189,7 @@ namespace DataDynamics.Shared
 		/// Uses the same colours as Hot, but as a separate style so that each can be changed on its
 		/// own.
 		/// </summary>
-		private void CreateDefaults04()
+		private void CreateFocusedStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -201,7 +201,7 @@ namespace DataDynamics.Shared
 		}
 
 
-		private void CreateDefaults05()
+		private void CreateNormalHeadingStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -216,7 +216,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Normal.Heading");
 		}
 
-		private void CreateDefaults06()
+		private void CreateNormalButtonStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -235,7 +235,7 @@ namespace DataDynamics.Shared
 		/// A ".Heading" or ".Button" style adds only a border and alignment to its state style, so
 		/// changing the state's colours flows through to it.
 		/// </summary>
-		private void CreateDefaults07()
+		private void CreateHotHeadingStyle()
 		{
 			UiStyle style = new UiStyle();
 
@@ -247,7 +247,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Hot.Heading");
 		}
 
-		private void CreateDefaults08()
+		private void CreateHotButtonStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -261,7 +261,7 @@ namespace DataDynamics.Shared
 		}
  
 
-		private void CreateDefaults09()
+		private void CreateDisabledHeadingStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -273,7 +273,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Disabled.Heading");
 		}
 
-		private void CreateDefaults10()
+		private void CreateDisabledButtonStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -286,7 +286,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Disabled.Button");
 		}
 
-		private void CreateDefaults11()
+		private void CreateFocusedHeadingStyle()
 		{
 			UiStyle style = new UiStyle();
 			
@@ -298,7 +298,7 @@ namespace DataDynamics.Shared
 			AddStyleInternal(style, "Focused.Heading");
 		}
 
-		private void CreateDefaults12()
+		private void CreateFocusedButtonStyle()
 		{
 			UiStyle style = new UiStyle();
 			
