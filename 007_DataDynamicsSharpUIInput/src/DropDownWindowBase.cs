@@ -338,7 +338,7 @@ namespace DataDynamics.SharpUI.Input
 				if (value == true)
 				{
 					// 8 is the show command that displays the window without activating it.
-					NativeMethods2.ShowWindow(this.Handle, 8);
+					WindowNativeMethods.ShowWindow(this.Handle, 8);
 					return;
 				}
 				this.Visible = false;

@@ -506,12 +506,12 @@ internal class ResizableDropDown : DropDownWindowBase
 
 #endregion
 
-#region internal sealed class NativeMethods2
+#region internal sealed class WindowNativeMethods
 
 /// <summary>
 /// Provides access to native window functions.
 /// </summary>
-internal sealed class NativeMethods2
+internal sealed class WindowNativeMethods
 {
 	/// <summary>
 	/// The message that enables or disables redrawing of a window.
@@ -626,7 +626,7 @@ internal sealed class NativeMethods2
 	/// scroll bar or the width of its thumb, as the system reports them to Windows Forms (user32
 	/// itself is not there on every platform the controls run on); other metrics give 0.
 	/// </summary>
-	internal static int GetSystemMetrics(NativeMethods2.SystemMetric code)
+	internal static int GetSystemMetrics(WindowNativeMethods.SystemMetric code)
 	{
 		switch (code)
 		{
@@ -656,7 +656,7 @@ internal sealed class NativeMethods2
 		return wasVisible;
 	}
 
-	private NativeMethods2(){}
+	private WindowNativeMethods(){}
 
 	public static void SetRedraw(Forms.Form form, bool enable)
 	{

@@ -53,7 +53,7 @@ namespace DataDynamics.SharpUI.Input
             // compares against the owner's style rather than the field default.
             this.flatStyle = owner.GetEffectiveFlatStyle();
             this.CreateRenderer(this.flatStyle);
-            this.systemHScrollBarHeight = NativeMethods2.GetSystemMetrics(NativeMethods2.SystemMetric.HSCROLL);
+            this.systemHScrollBarHeight = WindowNativeMethods.GetSystemMetrics(WindowNativeMethods.SystemMetric.HSCROLL);
             // Sets a default width of 80 and locks the height to the system scroll bar height read
             // just above.
             owner.Size = new Size(80, this.systemHScrollBarHeight);

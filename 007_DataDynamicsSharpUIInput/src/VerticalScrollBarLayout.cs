@@ -41,7 +41,7 @@ namespace DataDynamics.SharpUI.Input
 		
 			// The button size comes from the system metric SM_CXHTHUMB, and the control is resized
 			// to that width with a height of 80.
-			buttonSize = NativeMethods2.GetSystemMetrics(NativeMethods2.SystemMetric.SM_CXHTHUMB);
+			buttonSize = WindowNativeMethods.GetSystemMetrics(WindowNativeMethods.SystemMetric.SM_CXHTHUMB);
 
 			this.scrollBar.Size = new Size(buttonSize, 80);
 		}
