@@ -73,8 +73,8 @@ namespace DataDynamics.SharpUI.Input
             // FirstButtonStyle/SecondButtonStyle.
             //
             bool isScrollButtonHot =
-                this.FlatStyle3 == UiFlatStyle.Popup ||
-                this.FlatStyle3 == UiFlatStyle.Office2003;
+                this.FlatStyle == UiFlatStyle.Popup ||
+                this.FlatStyle == UiFlatStyle.Office2003;
 
             // The track background follows only the enabled flag; hot or pressed states never
             // change it.
@@ -196,7 +196,7 @@ namespace DataDynamics.SharpUI.Input
 
         #region Public Properties
 
-        public UiFlatStyle FlatStyle3
+        public UiFlatStyle FlatStyle
         {
             get { return this.flatStyle; }
             
@@ -292,7 +292,7 @@ namespace DataDynamics.SharpUI.Input
         /// LargeChange 10 gives 16. A zero Range fills the whole track, and the result is never
         /// below MIN_THUMB_WIDTH.
         /// </summary>
-        public int ThumbLength2
+        public int ThumbLength
         {
             get
             {
@@ -320,7 +320,7 @@ namespace DataDynamics.SharpUI.Input
                 return new Rectangle(
                     this.ThumbPosition,
                     rcCtrl.Top,
-                    this.ThumbLength2,
+                    this.ThumbLength,
                     rcCtrl.Height);
             }
         }
@@ -432,7 +432,7 @@ namespace DataDynamics.SharpUI.Input
         /// </summary>
         private int ThumbLogicalLastPos
         {
-            get { return owner.ClientRectangle.Width - systemHScrollBarHeight - ThumbLength2; }
+            get { return owner.ClientRectangle.Width - systemHScrollBarHeight - ThumbLength; }
         }
 
         /// <summary>
@@ -475,9 +475,9 @@ namespace DataDynamics.SharpUI.Input
         Rectangle IScrollBarLayout.ThumbBounds { get { return TrackBeforeThumbRectangle; } }
         Rectangle IScrollBarLayout.TrackBounds { get { return TrackAfterThumbRectangle; } }
         Rectangle IScrollBarLayout.PageBounds { get { return ThumbRectangle; } }
-        int IScrollBarLayout.ThumbLength { get { return ThumbLength2; } }
+        int IScrollBarLayout.ThumbLength { get { return ThumbLength; } }
         int IScrollBarLayout.PageLength { get { return ThumbPosition; } }
-        UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle3; } set { FlatStyle3 = value; } }
+        UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle; } set { FlatStyle = value; } }
         ScrollBarMode IScrollBarLayout.Mode { get { return HotPart; } set { HotPart = value; } }
 
         #endregion

@@ -54,7 +54,7 @@ namespace DataDynamics.SharpUI.Input
 
 		public void DrawScrollBar(Graphics g, DrawState firstArrowDrawState, DrawState secondArrowDrawState, DrawState thumbDrawState)
 		{
-			bool isFlatStyle = (FlatStyle4 == UiFlatStyle.Flat || FlatStyle4 == UiFlatStyle.Office2003);
+			bool isFlatStyle = (FlatStyle == UiFlatStyle.Flat || FlatStyle == UiFlatStyle.Office2003);
 
 			var isEnabled = scrollBar.Enabled;
 			
@@ -150,7 +150,7 @@ namespace DataDynamics.SharpUI.Input
 
 		#region Locations...
 
-	    public UiFlatStyle FlatStyle4
+	    public UiFlatStyle FlatStyle
 	    {
 		    get
 		    {
@@ -251,7 +251,7 @@ namespace DataDynamics.SharpUI.Input
 			}
         }
 
-		public int ThumbLength3
+		public int ThumbLength
 		{
 			get
 			{
@@ -279,7 +279,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				return new Rectangle(0, ThumbTop, scrollBar.ClientRectangle.Width, ThumbLength3);
+				return new Rectangle(0, ThumbTop, scrollBar.ClientRectangle.Width, ThumbLength);
 			}
         }
 
@@ -324,7 +324,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				return scrollBar.ClientRectangle.Height - buttonSize - ThumbLength3;
+				return scrollBar.ClientRectangle.Height - buttonSize - ThumbLength;
 			}
 		}
 
@@ -360,7 +360,7 @@ namespace DataDynamics.SharpUI.Input
 		private void CreateRenderer(UiFlatStyle flatStyle)
 		{
 		    // The renderer is rebuilt only when the style changes or no renderer exists yet.
-		    // FlatStyle4 assigns flatStyle only after this call, so the comparison uses the old
+		    // FlatStyle assigns flatStyle only after this call, so the comparison uses the old
 		    // style.
 		    if (this.flatStyle == flatStyle &&
 			    renderer != null)
@@ -401,9 +401,9 @@ namespace DataDynamics.SharpUI.Input
 		Rectangle IScrollBarLayout.ThumbBounds { get { return FirstTrackRect; } }
 		Rectangle IScrollBarLayout.TrackBounds { get { return SecondTrackRect; } }
 		Rectangle IScrollBarLayout.PageBounds { get { return ThumbRect; } }
-		int IScrollBarLayout.ThumbLength { get { return ThumbLength3; } }
+		int IScrollBarLayout.ThumbLength { get { return ThumbLength; } }
 		int IScrollBarLayout.PageLength { get { return ThumbTop; } }
-		UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle4; } set { FlatStyle4 = value; } }
+		UiFlatStyle IScrollBarLayout.FlatStyle { get { return FlatStyle; } set { FlatStyle = value; } }
 		ScrollBarMode IScrollBarLayout.Mode { get { return ActivePart; } set { ActivePart = value; } }
 
 		#endregion
