@@ -259,7 +259,7 @@ namespace DataDynamics.SharpUI.Input
 			bool Contains(UiListItem value);
 			int IndexOf(UiListItem value);
 			void Insert(int index, UiListItem value);
-			int Count2 {get;}
+			int Count {get;}
 
 			void Clear();
 			void Remove(UiListItem value);
@@ -269,12 +269,12 @@ namespace DataDynamics.SharpUI.Input
 			bool GetChecked(int index);
 			void SetChecked(int index,bool value);
 
-			object DataSource2 { get; set; }
-			BindingMemberInfo DisplayMember2 { get; set; }
-			BindingMemberInfo ValueMember2 { get; set; }
-			BindingMemberInfo ImageMember2 { get; set; }
-			BindingManagerBase BindingManager2 { get; set; }
-			CurrencyManager CurrencyManager2 { get; set; }
+			object DataSource { get; set; }
+			BindingMemberInfo DisplayMember { get; set; }
+			BindingMemberInfo ValueMember { get; set; }
+			BindingMemberInfo ImageMember { get; set; }
+			BindingManagerBase BindingManager { get; set; }
+			CurrencyManager CurrencyManager { get; set; }
 
 			event UiListItemCollectionChangedEventHandler CollectionChanged;
 		}
@@ -406,7 +406,7 @@ namespace DataDynamics.SharpUI.Input
 				throw new Exception(strings.GetLocalizedString("ERROR_DATABINDING_CANNOTADDITEM"));
 			}
 
-			public int Count2
+			public int Count
 			{
 				get
 				{
@@ -458,7 +458,7 @@ namespace DataDynamics.SharpUI.Input
 			/// Keeps a Disposed handler only on the current source: it is removed from the old
 			/// source before the new one is stored.
 			/// </summary>
-			public object DataSource2 
+			public object DataSource 
 			{
 				get
 				{
@@ -485,7 +485,7 @@ namespace DataDynamics.SharpUI.Input
 			/// </summary>
 			private void DataSource_Disposed(object sender, EventArgs e)
 			{
-				DataSource2 = null;
+				DataSource = null;
 				bindingManagerBase = null;
 				currencyManager = null;
 				if (bindingList != null)
@@ -495,7 +495,7 @@ namespace DataDynamics.SharpUI.Input
 				OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Reset, -1));
 			}
 
-			public BindingMemberInfo DisplayMember2
+			public BindingMemberInfo DisplayMember
 			{
 				get{return displayMember;}
 				set
@@ -505,12 +505,12 @@ namespace DataDynamics.SharpUI.Input
 					displayMember=value;
 				}
 			}
-			public BindingMemberInfo ValueMember2
+			public BindingMemberInfo ValueMember
 			{
 				get{return valueMember;}
 				set{valueMember=value;}
 			}
-			public BindingMemberInfo ImageMember2
+			public BindingMemberInfo ImageMember
 			{
 				get{return imageMember;}
 				set{imageMember=value;}
@@ -519,7 +519,7 @@ namespace DataDynamics.SharpUI.Input
 			/// Subscribes to ListChanged only when the manager's list is an IBindingList, so other
 			/// lists never shift the check indices.
 			/// </summary>
-			public BindingManagerBase BindingManager2
+			public BindingManagerBase BindingManager
 			{
 				get{return bindingManagerBase;}
 				set
@@ -552,7 +552,7 @@ namespace DataDynamics.SharpUI.Input
 					}
 				}
 			}
-			public CurrencyManager CurrencyManager2
+			public CurrencyManager CurrencyManager
 			{
 				get
 				{
@@ -666,7 +666,7 @@ namespace DataDynamics.SharpUI.Input
 				items.Insert(index, value);
 			}
 
-			public int Count2
+			public int Count
 			{
 				get
 				{
@@ -709,12 +709,12 @@ namespace DataDynamics.SharpUI.Input
 				item.Checked=value;
 			}
             
-			public object DataSource2 {get{return null;}set{}}
-			public BindingMemberInfo DisplayMember2 {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
-			public BindingMemberInfo ValueMember2 {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
-			public BindingMemberInfo ImageMember2 {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
-			public BindingManagerBase BindingManager2 {get{return null;}set{}}
-			public CurrencyManager CurrencyManager2 {get{return null;}set{}}
+			public object DataSource {get{return null;}set{}}
+			public BindingMemberInfo DisplayMember {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
+			public BindingMemberInfo ValueMember {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
+			public BindingMemberInfo ImageMember {get{return new System.Windows.Forms.BindingMemberInfo(string.Empty);}set{}}
+			public BindingManagerBase BindingManager {get{return null;}set{}}
+			public CurrencyManager CurrencyManager {get{return null;}set{}}
 			
 			/// <summary>
 			/// Case-insensitive comparison in the current culture; equal texts may come out in any
@@ -944,7 +944,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get 
 			{
-				return itemProvider.Count2;
+				return itemProvider.Count;
 			}
 		}
 		#endregion
@@ -981,7 +981,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		public void RemoveAt(int index) 
 		{
-			if (index < 0 || index >= itemProvider.Count2) 
+			if (index < 0 || index >= itemProvider.Count) 
 			{
 				return;
 			}
@@ -1019,14 +1019,14 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get 
 			{
-				return itemProvider.DataSource2;
+				return itemProvider.DataSource;
 			}
 			set 
 			{
-				if(value==null && itemProvider.DataSource2==null)
+				if(value==null && itemProvider.DataSource==null)
 					return;
 
-				if(itemProvider.DataSource2!=null && itemProvider.DataSource2.Equals(value))
+				if(itemProvider.DataSource!=null && itemProvider.DataSource.Equals(value))
 					return;
 
 				if(value==null)
@@ -1042,7 +1042,7 @@ namespace DataDynamics.SharpUI.Input
 					itemProvider=new DataBoundItemStore();
 				}
 
-				itemProvider.DataSource2=value;
+				itemProvider.DataSource=value;
 
 				OnPositionChanged(this, EventArgs.Empty);
 			}
@@ -1051,10 +1051,10 @@ namespace DataDynamics.SharpUI.Input
 		Category("Data")]
 		internal BindingMemberInfo DisplayMember
 		{
-			get { return itemProvider.DisplayMember2; }
+			get { return itemProvider.DisplayMember; }
 			set
 			{
-				itemProvider.DisplayMember2=value;
+				itemProvider.DisplayMember=value;
 				OnPositionChanged(this, EventArgs.Empty);
 			}
 		}
@@ -1062,20 +1062,20 @@ namespace DataDynamics.SharpUI.Input
 		Category("Data")]
 		internal BindingMemberInfo ValueMember
 		{
-			get { return itemProvider.ValueMember2; }
-			set { itemProvider.ValueMember2=value; }
+			get { return itemProvider.ValueMember; }
+			set { itemProvider.ValueMember=value; }
 		}
 		[Description("Gets or sets a string that specifies the property of the data source from which to draw the image."),
 		Category("Data")]
 		internal BindingMemberInfo ImageMember
 		{
-			get { return itemProvider.ImageMember2; }
-			set { itemProvider.ImageMember2=value; }
+			get { return itemProvider.ImageMember; }
+			set { itemProvider.ImageMember=value; }
 		}
 		internal CurrencyManager CurrencyManager
 		{
-			get	{ return itemProvider.CurrencyManager2;	}
-			set { itemProvider.CurrencyManager2=value; }
+			get	{ return itemProvider.CurrencyManager;	}
+			set { itemProvider.CurrencyManager=value; }
 		}
 
 		/// <summary>
@@ -1084,17 +1084,17 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		internal BindingManagerBase BindingManager
 		{
-			get { return itemProvider.BindingManager2; }
+			get { return itemProvider.BindingManager; }
 			set 
 			{ 
-				if(itemProvider.BindingManager2==value)
+				if(itemProvider.BindingManager==value)
 					return;
 
 				try
 				{
 					//backup the memberinfo.
-					BindingMemberInfo tempDisplayMemberBackup=itemProvider.DisplayMember2;
-					BindingMemberInfo tempValueMemberBackup=itemProvider.ValueMember2;
+					BindingMemberInfo tempDisplayMemberBackup=itemProvider.DisplayMember;
+					BindingMemberInfo tempValueMemberBackup=itemProvider.ValueMember;
 
 					if (!(itemProvider is DataBoundItemStore))
 						itemProvider=new DataBoundItemStore();
@@ -1102,16 +1102,16 @@ namespace DataDynamics.SharpUI.Input
 					// is kept.
 					itemProvider.CollectionChanged+=new UiListItemCollectionChangedEventHandler(ItemProvider_CollectionChanged);
 					//restore the memberinfo
-					itemProvider.DisplayMember2=tempDisplayMemberBackup;
-					itemProvider.ValueMember2=tempValueMemberBackup;
+					itemProvider.DisplayMember=tempDisplayMemberBackup;
+					itemProvider.ValueMember=tempValueMemberBackup;
 
-					// The list is subscribed inside BindingManager2, so the members have to be in
+					// The list is subscribed inside the store's BindingManager, so the members have to be in
 					// place before this call, because GetItem can run as soon as list events fire.
-					itemProvider.BindingManager2=value;
-					if(itemProvider.BindingManager2!=null)
+					itemProvider.BindingManager=value;
+					if(itemProvider.BindingManager!=null)
 					{
-						itemProvider.BindingManager2.CurrentChanged+=new EventHandler(CurrentChanged_EventHandler);
-						itemProvider.BindingManager2.PositionChanged+=new EventHandler(OnPositionChanged);
+						itemProvider.BindingManager.CurrentChanged+=new EventHandler(CurrentChanged_EventHandler);
+						itemProvider.BindingManager.PositionChanged+=new EventHandler(OnPositionChanged);
 					}
 				}
 				catch (Exception ex)
@@ -1393,7 +1393,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				// Count is read on every step, so rows added to a bound source during enumeration
 				// are reached.
-				if (currentIndex < itemProvider.Count2 - 1) 
+				if (currentIndex < itemProvider.Count - 1) 
 				{
 					currentIndex++;
 					return true;
