@@ -71,7 +71,7 @@ namespace DataDynamics.SharpUI.Input
 		#endregion
 
 		#region CopyTo
-		public void CopyTo2(IColorDropDown[] array, int index) 
+		public void CopyTo(IColorDropDown[] array, int index) 
 		{
 			List.CopyTo(array, index);
 		}

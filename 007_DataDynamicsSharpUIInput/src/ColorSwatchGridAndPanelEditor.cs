@@ -692,7 +692,7 @@ namespace DataDynamics.SharpUI.Input
 			return false;
 		}
 
-		public IColorPickerHost Host2
+		public IColorPickerHost Host
 		{
 			set
 			{
@@ -732,7 +732,7 @@ namespace DataDynamics.SharpUI.Input
 
 		IColorPickerHost IColorDropDown.Host
 		{
-			set { this.Host2 = value; }
+			set { this.Host = value; }
 		}
 		#endregion
 	}
@@ -878,7 +878,7 @@ namespace DataDynamics.SharpUI.Input
 			return false;
 		}
 
-		public IColorPickerHost Host3
+		public IColorPickerHost Host
 		{
 			set
 			{
@@ -918,7 +918,7 @@ namespace DataDynamics.SharpUI.Input
 
 		IColorPickerHost IColorDropDown.Host
 		{
-			set { this.Host3 = value; }
+			set { this.Host = value; }
 		}
 	}
 }

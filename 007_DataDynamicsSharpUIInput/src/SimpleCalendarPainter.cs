@@ -65,7 +65,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		void ICalendarRenderer.DrawCalendarCell(Graphics g, CalendarDay cc, string text)
 		{
-			DrawCalendarCell2(g, cc, text);
+			DrawCalendarCell(g, cc, text);
 		}
 		
 		/// <summary>
@@ -73,7 +73,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		void ICalendarRenderer.DrawCalendarCell(Graphics g, CalendarDay cc)
 		{
-			DrawCalendarCell2(g, cc, cc.ToString());
+			DrawCalendarCell(g, cc, cc.ToString());
 		}
 
 		#endregion
@@ -81,7 +81,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// Draws a calendar cell.
 		/// </summary>
-		private void DrawCalendarCell2(Graphics g, CalendarDay cc, string text)
+		private void DrawCalendarCell(Graphics g, CalendarDay cc, string text)
 		{
 			// Every cell has the same size, the layout's day size, placed at the cell's own
 			// position.
