@@ -491,15 +491,15 @@ namespace DataDynamics.SharpUI.Input
             int prev = offsetLeft;
             foreach (UiControlButton button in this.Buttons)
             {
-                int width1 = button.Bounds.Width;
+                int buttonWidth = button.Bounds.Width;
                 if (ButtonPainter.ResolveButtonAlignment(this, button.ButtonAlignment) == ButtonAlignment.Left)
                 {
 
                     prev = next;
-                    next += width1;
+                    next += buttonWidth;
                     // Each button keeps its current width and fills the client height minus the
                     // top and bottom offsets.
-                    Rectangle rect = new Rectangle(prev, offsetTop, width1, ClientRectangle.Height - (offsetTop + offsetBottom));
+                    Rectangle rect = new Rectangle(prev, offsetTop, buttonWidth, ClientRectangle.Height - (offsetTop + offsetBottom));
                     button.SetBounds(rect);
 
                 }
@@ -511,12 +511,12 @@ namespace DataDynamics.SharpUI.Input
             for (int i = Buttons.Count - 1; i >= 0; --i)
             {
                 UiControlButton button = Buttons[i];
-                int width1 = button.Bounds.Width;
+                int buttonWidth = button.Bounds.Width;
                 if (ButtonPainter.ResolveButtonAlignment(this, button.ButtonAlignment) == ButtonAlignment.Right)
                 {
-                    prev = width - width1 - offsetRight;
-                    width -= width1;
-                    Rectangle rect = new Rectangle(prev, offsetTop, width1, ClientRectangle.Height - (offsetTop + offsetBottom));
+                    prev = width - buttonWidth - offsetRight;
+                    width -= buttonWidth;
+                    Rectangle rect = new Rectangle(prev, offsetTop, buttonWidth, ClientRectangle.Height - (offsetTop + offsetBottom));
                     button.SetBounds(rect);
                 }
             }			

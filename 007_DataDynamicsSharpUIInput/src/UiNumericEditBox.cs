@@ -410,29 +410,29 @@ namespace DataDynamics.SharpUI.Input
 			//Get the DrawStyle
 			DrawState drawState = BackgroundDrawState;
 
-			UiStyle style1 = ButtonPainter.GetControlStyle(Styles.BackgroundStyle, drawState, this, false);
+			UiStyle style = ButtonPainter.GetControlStyle(Styles.BackgroundStyle, drawState, this, false);
 
 			// In display mode the control paints the formatted value itself; in edit mode the
 			// inner TextBox shows the raw text.
 			if (DesignMode || !Focused)
 			{
-				string format = style1.TextFormat.CustomFormat == null ? string.Empty : style1.TextFormat.CustomFormat;
+				string format = style.TextFormat.CustomFormat == null ? string.Empty : style.TextFormat.CustomFormat;
 				// A custom format on a Normal style is switched to the custom format type so
 				// TextFormat.Format applies it.
-				if (format.Length>0 &&style1.TextFormat.Type == FormatType.Normal) 
+				if (format.Length>0 &&style.TextFormat.Type == FormatType.Normal) 
 				{
-					style1.TextFormat.CustomFormat = format;
-					style1.TextFormat.Type = FormatType.CustomWithMultiColumnCompatibility;
+					style.TextFormat.CustomFormat = format;
+					style.TextFormat.Type = FormatType.CustomWithMultiColumnCompatibility;
 				}
 
-				string visibleText = style1.TextFormat.Format(_numericTextBox.Value);
-				ButtonPainter.DrawCaptionText(e.Graphics, EditorRectangle, this, style1, visibleText);
+				string visibleText = style.TextFormat.Format(_numericTextBox.Value);
+				ButtonPainter.DrawCaptionText(e.Graphics, EditorRectangle, this, style, visibleText);
 			}
 			else
 			{
-				ButtonPainter.DrawEditorBackground(e.Graphics, this, EditorRectangle, ButtonRectangle, style1);
+				ButtonPainter.DrawEditorBackground(e.Graphics, this, EditorRectangle, ButtonRectangle, style);
 
-				ButtonPainter.ApplyTextBoxStyle(_numericTextBox, style1);
+				ButtonPainter.ApplyTextBoxStyle(_numericTextBox, style);
 
 				//Make the numeric area look as nice as possible.
 				Pen pn = GDICache.GetPen(_numericTextBox.BackColor, 1.0f);
@@ -448,7 +448,7 @@ namespace DataDynamics.SharpUI.Input
 				}
 				try 
 				{
-					this.currentFont = GDICache.GetFont(style1.FontData);
+					this.currentFont = GDICache.GetFont(style.FontData);
 					if (this.currentFont!=null)
 						_numericTextBox.Font = this.currentFont.Font;
 					else 
@@ -463,13 +463,13 @@ namespace DataDynamics.SharpUI.Input
 			// Popup flat style keeps square corners; every other style clips the control to a
 			// rounded region.
 			if (GetEffectiveFlatStyle() != UiFlatStyle.Popup)
-				Region = Drawing.CreateRoundedRegion(this.ClientRectangle, style1);
+				Region = Drawing.CreateRoundedRegion(this.ClientRectangle, style);
 			else
 				Region = new Region(this.ClientRectangle);
 
 			// The resolved style is disposed at the end of every paint, so it must not be kept
 			// beyond this method.
-			ButtonPainter.DisposeStyle(style1); 
+			ButtonPainter.DisposeStyle(style); 
 		}
 
 

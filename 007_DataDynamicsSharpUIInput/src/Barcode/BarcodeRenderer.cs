@@ -380,11 +380,11 @@ namespace Barcode
 		/// <param name="pos">ポジション</param>
 		protected void DrawCharacter(int x,int y,int spc,char ch,Font font,Placement pos)
 		{
-			Graphics g0 = Graphics.FromHwnd((IntPtr)0);
+			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
 			// Measures "X"+ch minus "X" to leave out the padding that MeasureString adds on each
 			// side.
-			SizeF sz = g0.MeasureString("X" + ch.ToString(CultureInfo.CurrentCulture), font);
-			sz.Width -= g0.MeasureString("X",font).Width;
+			SizeF sz = screenGraphics.MeasureString("X" + ch.ToString(CultureInfo.CurrentCulture), font);
+			sz.Width -= screenGraphics.MeasureString("X",font).Width;
 
 			// In metafile mode, the pixel width is turned into 1/1000 mm so it matches x.
 			if(DpiX == -1) sz.Width = (int)(sz.Width * 25400 / Canvas.DpiX);
@@ -416,7 +416,7 @@ namespace Barcode
 			if(mpos == Placement.Right ) x += (width - sz.Width);
 			if(mpos == Placement.Equal ) 
 			{
-				Graphics g0 = Graphics.FromHwnd((IntPtr)0);
+				Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
 				int slen = msg.Length;
 				// The spare width is shared out per char; an empty string uses 1 to avoid dividing
 				// by zero.
@@ -424,8 +424,8 @@ namespace Barcode
 				x += cw / 2;
 				for(int i = 0; i < slen; i++)
 				{
-					SizeF sz0 = g0.MeasureString("X" + msg[i].ToString(CultureInfo.CurrentCulture), this.TextFont);
-					sz0.Width -= g0.MeasureString("X",TextFont).Width;
+					SizeF sz0 = screenGraphics.MeasureString("X" + msg[i].ToString(CultureInfo.CurrentCulture), this.TextFont);
+					sz0.Width -= screenGraphics.MeasureString("X",TextFont).Width;
 					if(DpiX != -1)
 						Canvas.DrawString(msg[i].ToString(CultureInfo.CurrentCulture), TextFont, FillBrush,x,ypos);
 					else
@@ -548,14 +548,14 @@ namespace Barcode
 		/// <returns>グラフィック領域</returns>
 		protected Size MeasureString(string val)
 		{
-			Graphics g0 = Graphics.FromHwnd((IntPtr)0);
-			SizeF sz = g0.MeasureString("X" + val, TextFont);
-			sz.Width -= g0.MeasureString("X",TextFont).Width;
+			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+			SizeF sz = screenGraphics.MeasureString("X" + val, TextFont);
+			sz.Width -= screenGraphics.MeasureString("X",TextFont).Width;
 			Size retSize = new Size((int)sz.Width,(int)sz.Height);
 			if(DpiX == -1)
 			{
-				retSize.Width  = (int)(retSize.Width  * 25400 / g0.DpiX);
-				retSize.Height = (int)(retSize.Height * 25400 / g0.DpiY);
+				retSize.Width  = (int)(retSize.Width  * 25400 / screenGraphics.DpiX);
+				retSize.Height = (int)(retSize.Height * 25400 / screenGraphics.DpiY);
 			}
 
 			return retSize;
@@ -574,11 +574,11 @@ namespace Barcode
 		/// <returns>寸法</returns>
 		protected int GetCharSpacing()
 		{
-			Graphics g0 = Graphics.FromHwnd((IntPtr)0);
-			SizeF sz = g0.MeasureString("X", TextFont);
+			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+			SizeF sz = screenGraphics.MeasureString("X", TextFont);
 			// Half the gap between two measured "X" and one measured "XX" gives the padding on
 			// each side.
-			int o = (int)(sz.Width * 2 - g0.MeasureString("XX", TextFont).Width) / 2;
+			int o = (int)(sz.Width * 2 - screenGraphics.MeasureString("XX", TextFont).Width) / 2;
 			if(DpiX == -1) o = (int)(o * 25400 / Canvas.DpiX);
 			return o;
 		}
