@@ -10,7 +10,6 @@ using DataDynamics.Shared;
 using DataDynamics.Shared.Native;
 using DataDynamics.InternalClasses;
 using DataDynamics.Shared.SharpGrid;
-using BlockProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -779,7 +778,7 @@ namespace DataDynamics.SharpUI.Input
 				this.ForeColor = c;
 			}
 
-			if ((e.ChangedProperties & BlockProperties.BackOptions) != 0)
+			if ((e.ChangedProperties & StyleProperties.BackOptions) != 0)
 			{
 				// Any alpha level other than 255 switches the control to transparent painting.
 				this.UseTransparency = style.BackOptions.AlphaLevel != 255;
@@ -788,7 +787,7 @@ namespace DataDynamics.SharpUI.Input
 			// The same flag also covers the reverse direction. While this handler sets Font, the
 			// Font setter skips writing back into FontData, so one change never bounces between
 			// the style and the control.
-			if (!m_changeFont && (e.ChangedProperties & BlockProperties.FontData) != 0)
+			if (!m_changeFont && (e.ChangedProperties & StyleProperties.FontData) != 0)
 			{
 				this.m_changeFont = true;
 				Font font = ButtonPainter.CreateFontFromData(style.FontData, this.Font);

@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using DataDynamics.Shared;
 
 using DataDynamics.SharpUI.Input.Design;
-using UiStyleProperty = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -426,7 +425,7 @@ namespace DataDynamics.SharpUI.Input
                 ForeColor=foreColor;
 			}
 
-			if ((e.ChangedProperties & UiStyleProperty.BackgroundOptions)!=0)
+			if ((e.ChangedProperties & StyleProperties.BackgroundOptions)!=0)
 			{
                 // An alpha level below 255 turns transparency on; exactly 255 turns it off.
                 UseTransparency = s.BackOptions.AlphaLevel != 255;
@@ -440,8 +439,8 @@ namespace DataDynamics.SharpUI.Input
             // This step is skipped while the Font setter is updating the style, which prevents a
             // loop between the two.
             if (!fontUpdating &&
-                (e.ChangedProperties &(UiStyleProperty.Font | UiStyleProperty.FontColor | UiStyleProperty.FontFamily | UiStyleProperty.FontHeight |
-                                      UiStyleProperty.FontOptions | UiStyleProperty.FontSize | UiStyleProperty.FontStyle)) !=0 )
+                (e.ChangedProperties &(StyleProperties.Font | StyleProperties.FontColor | StyleProperties.FontFamily | StyleProperties.FontHeight |
+                                      StyleProperties.FontOptions | StyleProperties.FontSize | StyleProperties.FontStyle)) !=0 )
             {
                 fontUpdating=true;
                 Font font = ButtonPainter.CreateFontFromData(s.FontData,this.Font);

@@ -8,7 +8,6 @@ using DataDynamics.Shared;
 using DataDynamics.Shared.SharpGrid;
 using DataDynamics.InternalClasses;
 using DataDynamics.SharpUI.Input.Design;
-using UiStylePropertyMask = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -890,7 +889,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				this.ForeColor = normalStyle.ForeColor;
 			}
-			if ((e.ChangedProperties & UiStylePropertyMask.Alpha) != 0)
+			if ((e.ChangedProperties & StyleProperties.Alpha) != 0)
 			{
 				this.UseTransparency = normalStyle.BackOptions.AlphaLevel!=255;
 			}
@@ -898,7 +897,7 @@ namespace DataDynamics.SharpUI.Input
 			// each other.
 			if (
 				(!m_updatingEditorFont)
-				&&((e.ChangedProperties & (UiStylePropertyMask.Font|UiStylePropertyMask.FontAngles|UiStylePropertyMask.FontScale)) != 0)
+				&&((e.ChangedProperties & (StyleProperties.Font|StyleProperties.FontAngles|StyleProperties.FontScale)) != 0)
 				)
 			{
 				m_updatingEditorFont=true;
@@ -909,8 +908,8 @@ namespace DataDynamics.SharpUI.Input
 				}
 				m_updatingEditorFont=false;
 			}
-			if ((e.ChangedProperties | UiStylePropertyMask.Space) != 0
-				||(e.ChangedProperties | (UiStylePropertyMask.Padding|UiStylePropertyMask.Margins|UiStylePropertyMask.Edges)) != 0)
+			if ((e.ChangedProperties | StyleProperties.Space) != 0
+				||(e.ChangedProperties | (StyleProperties.Padding|StyleProperties.Margins|StyleProperties.Edges)) != 0)
 			{
 				this.OnLayout(new LayoutEventArgs(this, "Styles"));
 			}

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using DataDynamics.InternalClasses;
-using UiStyleChanges = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -1167,7 +1166,7 @@ namespace DataDynamics.SharpUI.Input
 
 			// Transparency is recomputed only when the transparency part of the style changed, so
 			// other style edits keep the current UseTransparency value.
-			if ((e.ChangedProperties & UiStyleChanges.TransparencyModifier) != 0)
+			if ((e.ChangedProperties & StyleProperties.TransparencyModifier) != 0)
 				this.UseTransparency = (backgroundDrawStyle.BackOptions.AlphaLevel != 255);
 
 			// m_updatingFont is set both here and in the Font setter, so a font change from the
@@ -1176,13 +1175,13 @@ namespace DataDynamics.SharpUI.Input
 			if ( 
 				m_updatingFont == false && 
 				(e.ChangedProperties & (					// update the font have to do it carfully
-						UiStyleChanges.FontItalic | 		// because it having color get and set update
-						UiStyleChanges.FontStrike |			// the control style
-						UiStyleChanges.FontUnderline |
-						UiStyleChanges.FontWeight |
-						UiStyleChanges.FontName |
-						UiStyleChanges.FontSize |
-						UiStyleChanges.FontUnit )) != 0)
+						StyleProperties.FontItalic | 		// because it having color get and set update
+						StyleProperties.FontStrike |			// the control style
+						StyleProperties.FontUnderline |
+						StyleProperties.FontWeight |
+						StyleProperties.FontName |
+						StyleProperties.FontSize |
+						StyleProperties.FontUnit )) != 0)
 			{
 				// The flag must be raised before this.Font is assigned, because the Font setter
 				// writes back into the same FontData this handler is reacting to.
@@ -1199,13 +1198,13 @@ namespace DataDynamics.SharpUI.Input
 
 			// this condition is just hack that if the layout is not called then it
 			// recalculates the textbody and button size
-			if (((e.ChangedProperties | (UiStyleChanges.Padding | UiStyleChanges.Margin)) != 0) ||
-			  ((e.ChangedProperties | (UiStyleChanges.ContentAlignment | UiStyleChanges.HorizontalAlignment |
-			  UiStyleChanges.TextAlignment | UiStyleChanges.VerticalAlignment)) != 0) ||
-			  ((e.ChangedProperties | (UiStyleChanges.WordWrap | UiStyleChanges.LineAlignment |
-			  UiStyleChanges.Trimming | UiStyleChanges.FormatFlags)) != 0) ||
-			  ((e.ChangedProperties | (UiStyleChanges.ImageAlign | UiStyleChanges.ImageAlpha |
-			  UiStyleChanges.ImagePadding | UiStyleChanges.ImageSpacing)) != 0))
+			if (((e.ChangedProperties | (StyleProperties.Padding | StyleProperties.Margin)) != 0) ||
+			  ((e.ChangedProperties | (StyleProperties.ContentAlignment | StyleProperties.HorizontalAlignment |
+			  StyleProperties.TextAlignment | StyleProperties.VerticalAlignment)) != 0) ||
+			  ((e.ChangedProperties | (StyleProperties.WordWrap | StyleProperties.LineAlignment |
+			  StyleProperties.Trimming | StyleProperties.FormatFlags)) != 0) ||
+			  ((e.ChangedProperties | (StyleProperties.ImageAlign | StyleProperties.ImageAlpha |
+			  StyleProperties.ImagePadding | StyleProperties.ImageSpacing)) != 0))
 				OnLayout(new LayoutEventArgs(this, "Styles"));
 
 			Invalidate();

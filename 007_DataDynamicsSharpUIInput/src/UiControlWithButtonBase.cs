@@ -8,7 +8,6 @@ namespace DataDynamics.SharpUI.Input {
 	using System.Windows.Forms;
 
 	using DataDynamics.Shared;
-	using RoundedCornersMode = DataDynamics.Shared.RoundedCornerFlags;
 
 
 	#endregion
@@ -279,7 +278,7 @@ namespace DataDynamics.SharpUI.Input {
 					ImageAlignment backImageAlign = (commonStyle == null ? ImageAlignment.TopLeft : commonStyle.ImageAlignment);
 					// The style is dereferenced without a null check on both branches, so a null
 					// DesignTimeStyle throws here.
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;
@@ -302,7 +301,7 @@ namespace DataDynamics.SharpUI.Input {
 				else
 				{
 					UiStyle commonStyle = this.DesignTimeStyle;
-					if((commonStyle.Corners.RoundedCorners & RoundedCornersMode.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornersMode.BottomLeft)>0)
+					if((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0)
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;

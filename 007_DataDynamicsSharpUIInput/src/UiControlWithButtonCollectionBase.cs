@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using System.Reflection;
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input.Design;
-using RoundRectCorners = DataDynamics.Shared.RoundedCornerFlags;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -233,8 +232,8 @@ namespace DataDynamics.SharpUI.Input
 					UiStyle style = GetStyle();
 					ImageAlignment ialign = style==null?ImageAlignment.MiddleLeft:style.ImageAlignment;
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
-                       (style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || 
+                       (style.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0 ))
 						{
 							rect.Width -= style.Corners.RadiusX;
 							rect.X +=style.Corners.RadiusX;
@@ -256,8 +255,8 @@ namespace DataDynamics.SharpUI.Input
 				{
 					UiStyle style = GetStyle();
 
-					if(style!=null && ((style.Corners.RoundedCorners & RoundRectCorners.TopLeft)>0 || 
-						(style.Corners.RoundedCorners & RoundRectCorners.BottomLeft)>0 ))
+					if(style!=null && ((style.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || 
+						(style.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0 ))
 					{
 						rect.Width -= style.Corners.RadiusX;
 						rect.X +=style.Corners.RadiusX;

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using DataDynamics.SharpUI.Input.Design;
 using DataDynamics.Shared;
 using DataDynamics.Shared.SharpGrid;
-using UiStyleChangedProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -19,7 +18,7 @@ namespace DataDynamics.SharpUI.Input
 	{
 		#region private members
 		/// <summary>
-		/// Bit mask over UiStyleChangedProperties; a style change with any of these bits set is
+		/// Bit mask over StyleProperties; a style change with any of these bits set is
 		/// treated as a font change and copied back into the control's Font.
 		/// </summary>
 		private const long FontChangedPropertiesMask = 0x047E0000L;
@@ -504,7 +503,7 @@ namespace DataDynamics.SharpUI.Input
 			}
 
 			// take care of transparency
-			if ( (e.ChangedProperties & UiStyleChangedProperties.AlphaLevel) != 0)
+			if ( (e.ChangedProperties & StyleProperties.AlphaLevel) != 0)
 			{
 				// Any alpha below full opacity (255) turns on transparency, and BackColor then
 				// reports Transparent.

@@ -11,7 +11,6 @@ using System.Drawing.Drawing2D;
 
 using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input.Design;
-using UiStylePropertyFlags = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -1006,7 +1005,7 @@ namespace DataDynamics.SharpUI.Input
 
             var style = styles.TrackStyle.Normal;
 
-		    if ((e.ChangedProperties & UiStylePropertyFlags.BackImageOptions) != 0)
+		    if ((e.ChangedProperties & StyleProperties.BackImageOptions) != 0)
 		    {
 			    // An alpha level below 255 turns on transparency.
 			    UseTransparency = (style.BackOptions.AlphaLevel != 255);

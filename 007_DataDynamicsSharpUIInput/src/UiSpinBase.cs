@@ -10,7 +10,6 @@ using DataDynamics.Shared;
 using System.Timers;
 using System.Security;
 using System.Security.Permissions;
-using UiStyleProperties = DataDynamics.Shared.StyleProperties;
 
 namespace DataDynamics.SharpUI.Input
 {
@@ -777,17 +776,17 @@ namespace DataDynamics.SharpUI.Input
 			{
 				ForeColor = style.ForeColor;
 			}
-			if( 0 != ( e.ChangedProperties & UiStyleProperties.AlphaLevel ) )
+			if( 0 != ( e.ChangedProperties & StyleProperties.AlphaLevel ) )
 			{
 				// Any alpha level below 255 turns transparency on.
 				UseTransparency = (255 != style.BackOptions.AlphaLevel);
 			}
 			if( !m_IsChangingIndirectly && 
-				0 != ( e.ChangedProperties & ( UiStyleProperties.FontData
-				| UiStyleProperties.FontFamily
-				| UiStyleProperties.FontSize
-				| UiStyleProperties.FontWeight
-				| UiStyleProperties.FontWidth ) ) )
+				0 != ( e.ChangedProperties & ( StyleProperties.FontData
+				| StyleProperties.FontFamily
+				| StyleProperties.FontSize
+				| StyleProperties.FontWeight
+				| StyleProperties.FontWidth ) ) )
 			{
 				m_IsChangingIndirectly = true;
 				Font newfont = ButtonPainter.CreateFontFromData(style.FontData, Font);
