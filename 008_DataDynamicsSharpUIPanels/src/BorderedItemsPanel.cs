@@ -35,11 +35,11 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the background of the tool strip.
 		/// </summary>
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -63,15 +63,15 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws all of the items in the tool strip.
 		/// </summary>
-		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Some convenience bools.
 			bool sunken = _itemsView.SunkenImageText &&
-				(drawState == DrawState2.Pushed || item.Selected);
+				(drawState == DrawState.Pushed || item.Selected);
 
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled || !item.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -115,7 +115,7 @@ namespace DataDynamics.SharpUI.Panels
 					tStyle.BorderRight.Color = backColor;
 					drawing.DrawBorders(g, tStyle, item.HighlightBounds);
 				}
-				else if (drawState == DrawState2.Hot)
+				else if (drawState == DrawState.Hot)
 				{
 					tStyle.Border.Width = 1;
 					tStyle.Border.Style = DataDynamics.Shared.BorderStyle.Solid;
@@ -173,7 +173,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the down scroll button.
 		/// </summary>
-		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -188,19 +188,19 @@ namespace DataDynamics.SharpUI.Panels
 			// Disabled keeps the raised edges but greys the arrow to a darkened back colour.
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					borderColor = ControlPaint.LightLight (backColor);
 					bottomBorderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					foreColor = ControlPaint.Dark (backColor);
 					break;
 
-				case DrawState2.Normal:
-				case DrawState2.Hot:
+				case DrawState.Normal:
+				case DrawState.Hot:
 					borderColor = ControlPaint.LightLight (backColor);
 					bottomBorderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					break;
 
-				case DrawState2.Pushed:
+				case DrawState.Pushed:
 					borderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					bottomBorderColor = ControlPaint.LightLight (backColor);
 					break;
@@ -228,7 +228,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the up scroll button.
 		/// </summary>
-		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -240,19 +240,19 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					borderColor = ControlPaint.LightLight (backColor);
 					bottomBorderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					foreColor = ControlPaint.Dark (backColor);
 					break;
 
-				case DrawState2.Normal:
-				case DrawState2.Hot:
+				case DrawState.Normal:
+				case DrawState.Hot:
 					borderColor = ControlPaint.LightLight (backColor);
 					bottomBorderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					break;
 
-				case DrawState2.Pushed:
+				case DrawState.Pushed:
 					borderColor = ControlPaint.Light (ControlPaint.Dark (backColor));
 					bottomBorderColor = ControlPaint.LightLight (backColor);
 					break;

@@ -25,10 +25,10 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region IPanelPainter Members
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
             // A disabled view always takes the Disable style, whatever state the caller passed in.
-            if (!iv.Enabled) drawState = DrawState2.Disable;
+            if (!iv.Enabled) drawState = DrawState.Disable;
 			CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);		
 			// An empty style colour falls back to the view's own BackColor, so the panel is never
 			// left unfilled.
@@ -39,16 +39,16 @@ namespace DataDynamics.SharpUI.Panels
 			dr.DrawBorders(g,sts,rc);
 		}
 
-        public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState)
         {
             bool selected = item.Selected;
 
             // Sunken is worked out from the incoming state, before a disabled view or item turns
             // that state into Disable, so a pressed or selected item keeps its 1-pixel offset even
             // when it is painted disabled.
-            bool sunken = iv.SunkenImageText && ((drawState == DrawState2.Down) ? true : (selected ? true : false));
+            bool sunken = iv.SunkenImageText && ((drawState == DrawState.Down) ? true : (selected ? true : false));
 
-            if (!iv.Enabled || !item.Enabled) drawState = DrawState2.Disable; 
+            if (!iv.Enabled || !item.Enabled) drawState = DrawState.Disable; 
 
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
 
@@ -72,7 +72,7 @@ namespace DataDynamics.SharpUI.Panels
             Color c3 = clrBack;
             switch(drawState)
             {
-                case DrawState2.Normal:
+                case DrawState.Normal:
                     if(selected)
                     {
                         bs = CDS.BorderStyle.Outset;
@@ -84,7 +84,7 @@ namespace DataDynamics.SharpUI.Panels
                         clrBack = ControlPaint.Light(clrBack);
                     }
                     break;
-                case DrawState2.Hover:
+                case DrawState.Hover:
                     if(selected)
                     {
                         bs = CDS.BorderStyle.Outset;
@@ -103,7 +103,7 @@ namespace DataDynamics.SharpUI.Panels
                     }
                     break;
 
-                case DrawState2.Down:
+                case DrawState.Down:
                     bs = CDS.BorderStyle.Outset;
                     borderWidth = 1;
                     c1 = ControlPaint.Dark(clrBack);
@@ -111,7 +111,7 @@ namespace DataDynamics.SharpUI.Panels
                     clrBack = ControlPaint.Light(clrBack);    
                     break;
 
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     if(selected)
                     {
                         bs = CDS.BorderStyle.Outset;
@@ -174,7 +174,7 @@ namespace DataDynamics.SharpUI.Panels
                 // Disabled text is drawn twice, first light and 1 pixel down-right, then dark at
                 // the normal bounds, which gives an etched look; this path always uses the view
                 // font.
-                if(drawState == DrawState2.Disable )
+                if(drawState == DrawState.Disable )
                 {
                     Rectangle rc3 = item.TextBounds;
                     if(sunken)
@@ -219,7 +219,7 @@ namespace DataDynamics.SharpUI.Panels
         /// Down and up buttons are drawn the same way and differ only in the arrow glyph, so any
         /// change here also belongs in DrawUpScrollButton.
         /// </summary>
-        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
                    
@@ -232,25 +232,25 @@ namespace DataDynamics.SharpUI.Panels
 
             switch(drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     c3 = ControlPaint.Dark(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = ControlPaint.Dark(bc);
                     break;
                     
-                case DrawState2.Normal:
+                case DrawState.Normal:
                     c3 = ControlPaint.Dark(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;
                     break;
 
-                case DrawState2.Hover:
+                case DrawState.Hover:
                     c3 = ControlPaint.LightLight(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;
                     break;
 
-                case DrawState2.Down:     
+                case DrawState.Down:     
                     c3 = ControlPaint.LightLight(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;
@@ -277,7 +277,7 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawDownArrow(g,rc,c1,sts);
         }
 
-        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
                    
@@ -290,25 +290,25 @@ namespace DataDynamics.SharpUI.Panels
 
             switch(drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     c3 = ControlPaint.Dark(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = ControlPaint.Dark(bc);
                     break;
                     
-                case DrawState2.Normal:
+                case DrawState.Normal:
                     c3 = ControlPaint.Dark(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;
                     break;
 
-                case DrawState2.Hover:
+                case DrawState.Hover:
                     c3 = ControlPaint.LightLight(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;
                     break;
 
-                case DrawState2.Down:     
+                case DrawState.Down:     
                     c3 = ControlPaint.LightLight(bc);
                     c2 = ControlPaint.Dark(bc);
                     c1 = iv.ForeColor;

@@ -33,13 +33,13 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 		public void DrawBackground(Graphics g, Rectangle rc,
-			string s, UiPanelStyle styleSheet, DrawState2 drawState)
+			string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// A disabled task bar forces the disabled style no matter which state the caller
 			// passed in.
 			if (!_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -69,11 +69,11 @@ namespace DataDynamics.SharpUI.Panels
 		/// where they overlap.
 		/// </summary>
 		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, 
-			UiPanelStyle buttonStyleSheet, DrawState2 drawState, Rectangle rcClip)
+			UiPanelStyle buttonStyleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if (!_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
 			UiStyle gs = TabPainter.SelectStyle(styleSheet, drawState);
@@ -142,8 +142,8 @@ namespace DataDynamics.SharpUI.Panels
 
 							// The border appears only while the button is hovered or pressed, so
 							// at rest the button blends into the header.
-							if (drawState == DrawState2.Hovered ||
-								drawState == DrawState2.Pressed)
+							if (drawState == DrawState.Hovered ||
+								drawState == DrawState.Pressed)
 							{
 								dr.DrawBorders(g, bs2, group.ButtonBounds);
 							}
@@ -174,8 +174,8 @@ namespace DataDynamics.SharpUI.Panels
 
 							dr.DrawBackground(g, bs, group.ButtonBounds);
 
-							if (drawState == DrawState2.Hovered ||
-								drawState == DrawState2.Pressed)
+							if (drawState == DrawState.Hovered ||
+								drawState == DrawState.Pressed)
 							{
 								dr.DrawBorders(g, bs2, group.ButtonBounds);
 							}
@@ -202,8 +202,8 @@ namespace DataDynamics.SharpUI.Panels
 					
 					dr.DrawBackground(g, cs, group.CloseButtonBounds);
 
-					if (group.CloseButtonDrawState == DrawState2.Hovered ||
-						group.CloseButtonDrawState == DrawState2.Pressed)
+					if (group.CloseButtonDrawState == DrawState.Hovered ||
+						group.CloseButtonDrawState == DrawState.Pressed)
 					{
 						dr.DrawBorders(g, bs2, group.CloseButtonBounds);
 					}

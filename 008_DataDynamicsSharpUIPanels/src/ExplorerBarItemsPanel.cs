@@ -29,7 +29,7 @@ namespace DataDynamics.SharpUI.Panels
 
         #region IPanelPainter Members
 
-        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             // backColor stays Color.Empty, and so draws nothing visible, when the theme lookup in
             // Init does not succeed.
@@ -37,11 +37,11 @@ namespace DataDynamics.SharpUI.Panels
                 g.FillRectangle(brush, rc);
         }
 
-        public void DrawItems(Graphics g, Rectangle rc, UiItem item,UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawItems(Graphics g, Rectangle rc, UiItem item,UiPanelStyle styleSheet, DrawState drawState)
         {
-            bool sunken = (iv.SunkenImageText && (drawState == DrawState2.Down || item.Selected)) ? true : false;
+            bool sunken = (iv.SunkenImageText && (drawState == DrawState.Down || item.Selected)) ? true : false;
 
-            if (!iv.Enabled || !item.Enabled) drawState = DrawState2.Disable;
+            if (!iv.Enabled || !item.Enabled) drawState = DrawState.Disable;
 
             bool bDrawImages = iv.ItemDisplay != DisplayStyle.TextOnly;
             bool bDrawText = iv.ItemDisplay != DisplayStyle.ImageOnly;
@@ -56,7 +56,7 @@ namespace DataDynamics.SharpUI.Panels
                 // Selected, pressed and hovered text uses the highlight colour and an underlined
                 // copy of the view font; fc marks that copy so that only it is disposed, never
                 // iv.Font.
-                if (sunken || drawState == DrawState2.Hover)
+                if (sunken || drawState == DrawState.Hover)
                 {
                     clrFore = selectedTextColor;
                     fnt = new Font(iv.Font, iv.Font.Style | FontStyle.Underline);
@@ -119,7 +119,7 @@ namespace DataDynamics.SharpUI.Panels
 
         }
 
-        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
             UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
@@ -130,13 +130,13 @@ namespace DataDynamics.SharpUI.Panels
             tSt.GetContentRectangle(Rectangle.Inflate(rc, -2, -2));
             switch (drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     state = NativeMethods.ButtonState.Disable;
                     break;
-                case DrawState2.Hover:
+                case DrawState.Hover:
                     state = NativeMethods.ButtonState.Hover;
                     break;
-                case DrawState2.Down:
+                case DrawState.Down:
                     // The pressed state maps to the native Graded button state; Normal is the
                     // default.
                     state = NativeMethods.ButtonState.Graded;
@@ -152,7 +152,7 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawDownArrow(g,rc,clrFore,sts);
         }
 
-        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
             UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
@@ -162,13 +162,13 @@ namespace DataDynamics.SharpUI.Panels
 
             switch(drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     state = NativeMethods.ButtonState.Disable;
                     break;
-                case DrawState2.Hover:
+                case DrawState.Hover:
                     state = NativeMethods.ButtonState.Hover;
                     break;
-                case DrawState2.Down:
+                case DrawState.Down:
                     state = NativeMethods.ButtonState.Graded;
                     break;
 

@@ -68,11 +68,11 @@ namespace DataDynamics.SharpUI.Panels
 		#region ITaskBarPainter Members
 
 		public void DrawBackground(Graphics g, Rectangle rc,
-			string s, UiPanelStyle styleSheet, DrawState2 drawState)
+			string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
             // The pane background is always drawn in the normal state, whatever state the caller
@@ -82,11 +82,11 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, 
-			UiPanelStyle buttonStyleSheet, DrawState2 drawState, Rectangle rcClip)
+			UiPanelStyle buttonStyleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if (!_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 			
             // state1 drives the header and the expand or collapse button. state2 follows the close
@@ -95,10 +95,10 @@ namespace DataDynamics.SharpUI.Panels
             NativeMethods.ExplorerBarState state2 = NativeMethods.ExplorerBarState.Normal;
 			switch(drawState)
 			{
-				case DrawState2.Hovered:
+				case DrawState.Hovered:
 					state1 = NativeMethods.ExplorerBarState.Hot;
 					break;
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					state1 = NativeMethods.ExplorerBarState.Pressed;
 					break;
 				default:
@@ -107,10 +107,10 @@ namespace DataDynamics.SharpUI.Panels
 			}
             switch (group.CloseButtonDrawState)
             {
-                case DrawState2.Hovered:
+                case DrawState.Hovered:
                     state2 = NativeMethods.ExplorerBarState.Hot;
                     break;
-                case DrawState2.Pressed:
+                case DrawState.Pressed:
                     state2 = NativeMethods.ExplorerBarState.Pressed;
                     break;
                 default:
@@ -148,7 +148,7 @@ namespace DataDynamics.SharpUI.Panels
                                 // clicking it collapses the group.
                                 _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupCollapse, state1);
 							}
-							else if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
 								g.DrawImageUnscaled(_xpSpecialHotExpandedButton, group.ButtonBounds);
 							}
@@ -165,7 +165,7 @@ namespace DataDynamics.SharpUI.Panels
                                 // The collapsed state shows the theme's expand part.
                                 _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupExpand, state1);
 							}
-							else if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
 								g.DrawImageUnscaled(_xpSpecialHotCollapsedButton, group.ButtonBounds);
 							}
@@ -186,7 +186,7 @@ namespace DataDynamics.SharpUI.Panels
 					if (group.Text != null && group.Text.Length > 0)
 					{
 						Brush ForeBrush;
-						if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+						if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 						{
 							// Special group text is white at rest and a half blend of white and
 							// the highlight color while hovered or pressed.
@@ -238,7 +238,7 @@ namespace DataDynamics.SharpUI.Panels
 							{
                                 _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupCollapse, state1);
 							}
-							else if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
 								g.DrawImageUnscaled(_xpHotExpandedButton, group.ButtonBounds);
 							}
@@ -253,7 +253,7 @@ namespace DataDynamics.SharpUI.Panels
 							{
                                 _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupExpand, state1);
 							}
-							else if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
 								g.DrawImageUnscaled(_xpHotCollapsedButton, group.ButtonBounds);
 							}
@@ -270,7 +270,7 @@ namespace DataDynamics.SharpUI.Panels
 					if (group.Text != null && group.Text.Length > 0)
 					{
 						Brush ForeBrush;
-						if (drawState == DrawState2.Hovered || drawState == DrawState2.Pressed)
+						if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 						{
 							// Hover and rest use the same text color for normal groups. Only
 							// special groups change color on hover.

@@ -39,11 +39,11 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the background of the tool strip.
 		/// </summary>
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -65,15 +65,15 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws all of the items in the tool strip.
 		/// </summary>
-		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Some convenience bools.
 			bool sunken = _itemsView.SunkenImageText &&
-				(drawState == DrawState2.Pushed || item.Selected);
+				(drawState == DrawState.Pushed || item.Selected);
 
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled || !item.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -92,8 +92,8 @@ namespace DataDynamics.SharpUI.Panels
 			bool drawImage = !(_itemsView.ItemDisplay == DisplayStyle.TextOnly);
 
 			// Determine if the highlight fill should be used.
-			bool useFill = (drawState == DrawState2.Pushed
-				|| drawState == DrawState2.Hot
+			bool useFill = (drawState == DrawState.Pushed
+				|| drawState == DrawState.Hot
 				|| item.Selected);
 
 			// Draw the item highlight rectangle if it exists.
@@ -109,7 +109,7 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					// Hot takes the lighter blend; pushed and selected-but-not-hot items take the
 					// stronger one.
-					if (drawState == DrawState2.Hot)
+					if (drawState == DrawState.Hot)
 						tStyle.BackColor = _hot;
 					else
 						tStyle.BackColor = _pushed;
@@ -176,7 +176,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the down scroll button.
 		/// </summary>
-		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -188,23 +188,23 @@ namespace DataDynamics.SharpUI.Panels
 			// hot, lighter when pushed, unchanged otherwise.
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					foreColor = _itemsView.ForeColor;
 					backColor = _itemsView.BackColor;
 					break;
 
 				default:
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					foreColor = _itemsView.ForeColor;
 					backColor = _itemsView.BackColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					foreColor = _itemsView.ForeColor;
 					backColor = ControlPaint.Dark(_itemsView.BackColor);
 					break;
 
-				case DrawState2.Pushed:
+				case DrawState.Pushed:
 					foreColor = _itemsView.ForeColor;
 					backColor = ControlPaint.Light(_itemsView.BackColor);
 					break;
@@ -238,7 +238,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the up scroll button.
 		/// </summary>
-		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -247,23 +247,23 @@ namespace DataDynamics.SharpUI.Panels
 			Color backColor = _itemsView.BackColor;
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					foreColor = _itemsView.ForeColor;
 					backColor = _itemsView.BackColor;
 					break;
 
 				default:
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					foreColor = _itemsView.ForeColor;
 					backColor = _itemsView.BackColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					foreColor = _itemsView.ForeColor;
 					backColor = ControlPaint.Dark(_itemsView.BackColor);
 					break;
 
-				case DrawState2.Pushed:
+				case DrawState.Pushed:
 					foreColor = _itemsView.ForeColor;
 					backColor = ControlPaint.Light(_itemsView.BackColor);
 					break;

@@ -25,12 +25,12 @@ namespace DataDynamics.SharpUI.Panels
 
         public void DrawBackground(
             Graphics g, Rectangle rc, 
-            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+            string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             // A disabled list bar always paints with the Disable style, whatever state the caller
             // passes in.
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -44,10 +44,10 @@ namespace DataDynamics.SharpUI.Panels
         public void DrawGroup(
             Graphics g, UiListBarGroup group,
             Rectangle rc, UiPanelStyle styleSheet,
-            DrawState2 drawState, Rectangle rcClip)
+            DrawState drawState, Rectangle rcClip)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
             Drawing render = new Drawing (m_cache);
@@ -93,10 +93,10 @@ namespace DataDynamics.SharpUI.Panels
 
         public void DrawBackground(
             Graphics g, Rectangle rc, 
-            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+            string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -124,10 +124,10 @@ namespace DataDynamics.SharpUI.Panels
         public void DrawGroup(
             Graphics g, UiListBarGroup group,
             Rectangle rc, UiPanelStyle styleSheet,
-            DrawState2 drawState, Rectangle rcClip)
+            DrawState drawState, Rectangle rcClip)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
             Drawing render = new Drawing (m_cache);
@@ -195,10 +195,10 @@ namespace DataDynamics.SharpUI.Panels
 
         public void DrawBackground(
             Graphics g, Rectangle rc, 
-            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+            string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -214,7 +214,7 @@ namespace DataDynamics.SharpUI.Panels
             // while bottom and right take the lighter one.
             Color light = ControlPaint.Dark(backColor);
             Color lightlight = ControlPaint.LightLight(backColor);
-            if (drawState == DrawState2.Disable)
+            if (drawState == DrawState.Disable)
             {
                 lightlight = ControlPaint.LightLight(backColor);
                 // When disabled, both shades become pale so the edges look flat.
@@ -237,10 +237,10 @@ namespace DataDynamics.SharpUI.Panels
         public void DrawGroup(
             Graphics g, UiListBarGroup group,
             Rectangle rc, UiPanelStyle styleSheet,
-            DrawState2 drawState, Rectangle rcClip)
+            DrawState drawState, Rectangle rcClip)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
             Drawing render = new Drawing (m_cache);
@@ -261,21 +261,21 @@ namespace DataDynamics.SharpUI.Panels
 
             switch(drawState)
             {
-                case DrawState2.Normal:
+                case DrawState.Normal:
                 {
                     light = ControlPaint.Dark(backColor);
                     lightlight = ControlPaint.LightLight(backColor);
                     bottomLeftWidth = 0;
                 }
                     break;
-                case DrawState2.Disable:
+                case DrawState.Disable:
                 {
                     light = ControlPaint.LightLight(backColor);
                     lightlight = ControlPaint.LightLight(backColor);
                     bottomLeftWidth = 0;
                 }
                     break;
-                case DrawState2.Popup:
+                case DrawState.Popup:
                 {
                     light = ControlPaint.DarkDark(backColor);
                     dark2 = ControlPaint.Dark(backColor);
@@ -283,7 +283,7 @@ namespace DataDynamics.SharpUI.Panels
                     light2 = ControlPaint.Light(backColor);
                 }
                     break;
-                case DrawState2.Selected:
+                case DrawState.Selected:
                 {
                     // Selected swaps the shades relative to Popup so that the header looks
                     // pressed.
@@ -372,10 +372,10 @@ namespace DataDynamics.SharpUI.Panels
 
         public void DrawBackground(
             Graphics g, Rectangle rc, 
-            string s, UiPanelStyle styleSheet, DrawState2 drawState)
+            string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -397,10 +397,10 @@ namespace DataDynamics.SharpUI.Panels
         public void DrawGroup(
             Graphics g, UiListBarGroup group,
             Rectangle rc, UiPanelStyle styleSheet,
-            DrawState2 drawState, Rectangle rcClip)
+            DrawState drawState, Rectangle rcClip)
         {
             if (!m_listbar.Enabled)
-                drawState = DrawState2.Disable;
+                drawState = DrawState.Disable;
 
             UiStyle ps = TabPainter.SelectStyle(styleSheet, drawState);
             Drawing render = new Drawing (m_cache);
@@ -425,7 +425,7 @@ namespace DataDynamics.SharpUI.Panels
                 ps1.Border.Color = darkdark;
                 // Only the Popup state gets a double inset border; every other state gets a single
                 // solid line.
-                if (drawState==DrawState2.Popup)
+                if (drawState==DrawState.Popup)
                     ps1.Border.Style = BorderStyle.InsetDouble;
                 else
                     ps1.Border.Style = BorderStyle.Solid;

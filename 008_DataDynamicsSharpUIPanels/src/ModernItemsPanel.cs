@@ -26,9 +26,9 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region IPanelPainter Members
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
-            if (!iv.Enabled) drawState = DrawState2.Disable;
+            if (!iv.Enabled) drawState = DrawState.Disable;
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
 			Color clrBack = sts.BackColor==Color.Empty? iv.BackColor:sts.BackColor;
             // The stock control grey is swapped for the window colour so the flat look shows a
@@ -46,13 +46,13 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 
-        public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState)
         {
             // This is taken from the incoming state before the disabled check, as in the classic
             // painter.
-            bool sunken = (iv.SunkenImageText && (drawState == DrawState2.Down || item.Selected)) ?true:false;
+            bool sunken = (iv.SunkenImageText && (drawState == DrawState.Down || item.Selected)) ?true:false;
 
-            if (!iv.Enabled || !item.Enabled) drawState = DrawState2.Disable;
+            if (!iv.Enabled || !item.Enabled) drawState = DrawState.Disable;
 
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
 
@@ -87,7 +87,7 @@ namespace DataDynamics.SharpUI.Panels
                     styleBack.Border.Style = CDS.BorderStyle.Outset;
                     dr.DrawBorders(g,styleBack,item.HighlightBounds);
                 }
-                else if (drawState == DrawState2.Hover)
+                else if (drawState == DrawState.Hover)
                 {
                     styleBack.Border.Color = this.iv.BackColor;
                     styleBack.Border.Width = 1;
@@ -104,7 +104,7 @@ namespace DataDynamics.SharpUI.Panels
 				Font fnt = (sts.FontData==null)? iv.Font:TabPainter.ToFont(sts.FontData);
                 if (fnt == null)
                     fnt = iv.Font;
-                if (item.Selected || drawState == DrawState2.Hover || drawState == DrawState2.Down)
+                if (item.Selected || drawState == DrawState.Hover || drawState == DrawState.Down)
                 {
                     // This makes a new Font for each draw of a selected, hovered or pressed item.
                     fnt = new Font(fnt, fnt.Style | FontStyle.Underline);
@@ -152,7 +152,7 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 
-        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -168,21 +168,21 @@ namespace DataDynamics.SharpUI.Panels
             Color bc = sts.BackColor.IsEmpty ? iv.BackColor : sts.BackColor;
             switch (drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     c2 = ControlPaint.LightLight(bc);
                     c3 = ControlPaint.Light(ControlPaint.Dark(bc));
                     c1 = ControlPaint.Dark(bc);
                     break;
 
-                case DrawState2.Normal:
-                case DrawState2.Hover:
+                case DrawState.Normal:
+                case DrawState.Hover:
                     c2 = ControlPaint.LightLight(bc);
                     c3 = ControlPaint.DarkDark(bc);
                     c4 = ControlPaint.Light(bc);
                     c5 = ControlPaint.Dark(bc);
                     break;
 
-                case DrawState2.Down:
+                case DrawState.Down:
                     // The pressed state is based on the view's BackColor, not the style colour, so
                     // every ring edge has the same flat dark shade.
                     c2 = ControlPaint.Dark(iv.BackColor);
@@ -220,7 +220,7 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawDownArrow(g, rc, c1, sts);           
         }
 
-        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -235,21 +235,21 @@ namespace DataDynamics.SharpUI.Panels
 
             switch (drawState)
             {
-                case DrawState2.Disable:
+                case DrawState.Disable:
                     c2 = ControlPaint.LightLight(bc);
                     c3 = ControlPaint.Light(ControlPaint.Dark(bc));
                     c1 = ControlPaint.Dark(bc);
                     break;
 
-                case DrawState2.Normal:
-                case DrawState2.Hover:
+                case DrawState.Normal:
+                case DrawState.Hover:
                     c2 = ControlPaint.LightLight(bc);
                     c3 = ControlPaint.DarkDark(bc);
                     c4 = ControlPaint.Light(bc);
                     c5 = ControlPaint.Dark(bc);
                     break;
 
-                case DrawState2.Down:
+                case DrawState.Down:
                     c2 = ControlPaint.Dark(iv.BackColor);
                     c4 = ControlPaint.Dark(iv.BackColor);
                     c5 = ControlPaint.Dark(iv.BackColor);

@@ -116,17 +116,17 @@ namespace DataDynamics.SharpUI.Panels
         /// <summary>
         /// Any state other than Hot, Disabled or Focused, Active included, uses the normal style.
         /// </summary>
-        internal static UiStyle SelectStyle(UiPanelStyle sheet, DrawState2 drawState)
+        internal static UiStyle SelectStyle(UiPanelStyle sheet, DrawState drawState)
         {
             switch (drawState)
             {
-                case DrawState2.Hot:
+                case DrawState.Hot:
                     return sheet.ResolvedHot;
                     
-                case DrawState2.Disabled:
+                case DrawState.Disabled:
                     return sheet.ResolvedDisabled;
 
-                case DrawState2.Focused:
+                case DrawState.Focused:
                     return sheet.ResolvedFocused;
 
                 default:
@@ -195,21 +195,21 @@ namespace DataDynamics.SharpUI.Panels
 
         internal static void DrawRaised(Graphics g, Rectangle rc, Color backColor)
         {
-            DrawBevel(g, rc, backColor, DrawState2.Active);
+            DrawBevel(g, rc, backColor, DrawState.Active);
         }
 
         /// <summary>
         /// Two nested one-pixel rings. Focused draws a sunken look with dark top-left lines inside;
         /// every other state draws a raised look with light top-left lines on the inside ring.
         /// </summary>
-        internal static void DrawBevel(Graphics g, Rectangle rc, Color backColor, DrawState2 drawState)
+        internal static void DrawBevel(Graphics g, Rectangle rc, Color backColor, DrawState drawState)
         {
             Color controlLightLight = ControlPaint.LightLight(backColor);
             Color controlLight = ControlPaint.Light(ControlPaint.Dark(backColor));
             Color controlDarkDark = ControlPaint.DarkDark(backColor);
             switch (drawState)
             {
-                case DrawState2.Focused:
+                case DrawState.Focused:
                     DrawBevelLines(g, rc, backColor, controlLight, controlLightLight);
                     rc.Inflate(-1, -1);
                     DrawBevelLines(g, rc, backColor, controlDarkDark, backColor);
@@ -222,17 +222,17 @@ namespace DataDynamics.SharpUI.Panels
 
         internal static void DrawFlatBevel(Graphics g, Rectangle rc, Color backColor)
         {
-            DrawSimpleBevel(g, rc, backColor, DrawState2.Active);
+            DrawSimpleBevel(g, rc, backColor, DrawState.Active);
         }
 
-        internal static void DrawSimpleBevel(Graphics g, Rectangle rc, Color backColor, DrawState2 drawState)
+        internal static void DrawSimpleBevel(Graphics g, Rectangle rc, Color backColor, DrawState drawState)
         {
             Color controlLightLight = ControlPaint.LightLight(backColor);
             Color controlLight = ControlPaint.Light(ControlPaint.Dark(backColor));
             ControlPaint.DarkDark(backColor);
             switch (drawState)
             {
-                case DrawState2.Focused:
+                case DrawState.Focused:
                     DrawBevelLines(g, rc, backColor, controlLight, controlLightLight);
                     return;
             }

@@ -39,11 +39,11 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the background of the tool strip.
 		/// </summary>
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -59,15 +59,15 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws all of the items in the tool strip.
 		/// </summary>
-		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Some convenience bools.
 			bool sunken = _itemsView.SunkenImageText &&
-				(drawState == DrawState2.Pushed || item.Selected);
+				(drawState == DrawState.Pushed || item.Selected);
 
 			// Check the basics of the drawing state to ensure correct drawing.
 			if (!_itemsView.Enabled || !item.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -142,7 +142,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the down scroll button.
 		/// </summary>
-		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -166,7 +166,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Draws the up scroll button.
 		/// </summary>
-		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// Get the base style from the style sheet and state.
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);

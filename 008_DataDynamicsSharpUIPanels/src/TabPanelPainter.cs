@@ -35,11 +35,11 @@ namespace DataDynamics.SharpUI.Panels
 		/// The strip is painted first, then a filled pages area, but the pages area is drawn only
 		/// when at least one page exists.
 		/// </summary>
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// A disabled control always forces the disabled style, whatever state the caller
 			// passed in.
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			// Color.Empty in the style means it inherits the control's BackColor.
@@ -60,14 +60,14 @@ namespace DataDynamics.SharpUI.Panels
 			}
 		}
 
-		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip, Bitmap bmpBack)
+		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip, Bitmap bmpBack)
 		{
 			bool selected = _reg.SelectedTab == tabPage;
 			
 			// A disabled control or disabled page always wins, and a selected tab is then drawn as
 			// pressed, so the Hot case below only applies to tabs that are not selected.
-			if (!_reg.Enabled || !tabPage.Enabled) drawState = DrawState2.Disabled;
-			else if (_reg.SelectedTab == tabPage) drawState = DrawState2.Pressed;
+			if (!_reg.Enabled || !tabPage.Enabled) drawState = DrawState.Disabled;
+			else if (_reg.SelectedTab == tabPage) drawState = DrawState.Pressed;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Drawing drawing = new Drawing(_cache);
@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Panels
 			// them makes it look raised.
 			switch (drawState)
 			{
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					if (_reg.TabStyle == TabStyle.Button)
 					{
 						ra = new Pen(ControlPaint.LightLight(_reg.BackColor), 1.0F);
@@ -111,7 +111,7 @@ namespace DataDynamics.SharpUI.Panels
 					}
 					break;
 				
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					if (selected && _reg.TabStyle == TabStyle.Button)
 					{
 						ra = new Pen(ControlPaint.LightLight(_reg.BackColor), 1.0F);
@@ -457,9 +457,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// light top-left and a dark bottom-right edge. The glyph follows the control's ForeColor,
 		/// or a dark colour when disabled.
 		/// </summary>
-		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
@@ -470,25 +470,25 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
@@ -523,9 +523,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Works like the close button but draws a left arrow with a bar.
 		/// </summary>
-		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
@@ -536,25 +536,25 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
@@ -586,9 +586,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Works like the close button but draws a left arrow.
 		/// </summary>
-		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
@@ -599,25 +599,25 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
@@ -649,9 +649,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Works like the close button but draws a right arrow.
 		/// </summary>
-		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
@@ -662,25 +662,25 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
@@ -712,9 +712,9 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Works like the close button but draws a right arrow with a bar.
 		/// </summary>
-		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
-			if (!_reg.Enabled) drawState = DrawState2.Disabled;
+			if (!_reg.Enabled) drawState = DrawState.Disabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
@@ -725,25 +725,25 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch (drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					color1 = ControlPaint.Dark(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
-				case DrawState2.Pressed:
+				case DrawState.Pressed:
 					color1 = ControlPaint.LightLight(bkColor);
 					color2 = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
@@ -772,10 +772,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawRightArrowWithBar(g, rc, color, style);
 		}
 
-		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{}
 
-		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			// The buffer is sized to the page's client size, so rc and rcClip are expected to lie
 			// in client coordinates; anything beyond that size is not drawn.
@@ -783,7 +783,7 @@ namespace DataDynamics.SharpUI.Panels
 			{
 				using (Graphics bg = Graphics.FromImage(buffer))
 				{
-					if (!_reg.Enabled || !tabPage.Enabled) drawState = DrawState2.Disabled;
+					if (!_reg.Enabled || !tabPage.Enabled) drawState = DrawState.Disabled;
 					UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 					Drawing d = new Drawing(_cache);
 

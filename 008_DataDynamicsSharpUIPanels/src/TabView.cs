@@ -475,7 +475,7 @@ namespace DataDynamics.SharpUI.Panels
 									&& m_largeDisableImageIndex < m_tabView.LargeImageList.Images.Count )
 									image = m_tabView.LargeImageList.Images[m_largeDisableImageIndex];
 							}
-							else if  ( m_drawState == DrawState2.Hot  )
+							else if  ( m_drawState == DrawState.Hot  )
 							{
 								if  ( m_largeHoverImageIndex >= 0 
 									&& m_largeHoverImageIndex < m_tabView.LargeImageList.Images.Count )
@@ -503,7 +503,7 @@ namespace DataDynamics.SharpUI.Panels
 									&& m_smallDisableImageIndex < m_tabView.SmallImageList.Images.Count )
 									image = m_tabView.SmallImageList.Images[m_smallDisableImageIndex];
 							}
-							else if  ( m_drawState == DrawState2.Hot  )
+							else if  ( m_drawState == DrawState.Hot  )
 							{
 								if  ( m_smallHoverImageIndex >= 0 
 									&& m_smallHoverImageIndex < m_tabView.SmallImageList.Images.Count )
@@ -535,7 +535,7 @@ namespace DataDynamics.SharpUI.Panels
 			m_quadrilateral = new TabOutline(points[0], points[1], points[2], points[3], m_tabView.TabPosition, m_tabView);
 		}
 
-		internal DrawState2 DrawState 
+		internal DrawState DrawState 
 		{
 			get 
 			{ 
@@ -610,7 +610,7 @@ namespace DataDynamics.SharpUI.Panels
 		#endregion Private Fields
 
 		#region "Fields"
-		DrawState2 m_drawState = DrawState2.Normal ;
+		DrawState m_drawState = DrawState.Normal ;
 
 		#endregion "Fields"
 	}

@@ -30,11 +30,11 @@ namespace DataDynamics.SharpUI.Panels
         //
         // Draw Tab Panel
         //
-        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             // A disabled view always uses the DISABLED style, whatever state the caller passed.
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
             UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
             // If the style leaves the back colour unset, fill with the view's own BackColor.
@@ -71,16 +71,16 @@ namespace DataDynamics.SharpUI.Panels
         // Draw tab page area(including ALL states)
         //
         public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet,
-            DrawState2 drawState, Rectangle rcClip, Bitmap bmpBack)
+            DrawState drawState, Rectangle rcClip, Bitmap bmpBack)
         {
             UiTabPage page = _tabView.SelectedTab;
 
             // A disabled view or page always wins over selection; only an enabled selected page is
             // forced to HOT, so the caller's state is kept for every other enabled page.
             if (!_tabView.Enabled || !tabPage.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
             else if (_tabView.SelectedTab == tabPage)
-                drawState = DrawState2.HOT;
+                drawState = DrawState.HOT;
 
             #region get draw info
 
@@ -124,11 +124,11 @@ namespace DataDynamics.SharpUI.Panels
 
             switch (drawState)
             {
-                case DrawState2.HOT:
+                case DrawState.HOT:
                     sb = new SolidBrush(ControlPaint.LightLight(cr));
                     pn = new Pen(ControlPaint.Light(_tabView.ForeColor), 1);
                     break;
-                case DrawState2.PRESSED:
+                case DrawState.PRESSED:
                     sb = new SolidBrush(cr);
                     pn = new Pen(ControlPaint.LightLight(_tabView.ForeColor), 1);
                     break;
@@ -148,7 +148,7 @@ namespace DataDynamics.SharpUI.Panels
             // fill background
             //
 
-            if (tabPage.DrawState == DrawState2.HOT && _tabView.TabStyle == TabStyle.Standard)
+            if (tabPage.DrawState == DrawState.HOT && _tabView.TabStyle == TabStyle.Standard)
                 drawing.DrawBackground(g, style, tabPage.TabArea, q.BasePoints);
             else
                 drawing.DrawBackground(g, style, tabPage.TabArea, q.BasePoints);
@@ -448,7 +448,7 @@ namespace DataDynamics.SharpUI.Panels
         //
         // Close Button
         //
-        public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             #region calc draw colors
 
@@ -456,7 +456,7 @@ namespace DataDynamics.SharpUI.Panels
             // DISABLED, the state picks a back colour (darker when pressed, lighter when hot), and
             // the style's own colours win when they are set.
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
             UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
             Color fr = _tabView.ForeColor;
@@ -465,22 +465,22 @@ namespace DataDynamics.SharpUI.Panels
 
             switch (drawState)
             {
-                case DrawState2.DISABLED:
+                case DrawState.DISABLED:
                     fr = _tabView.ForeColor;
                     darkColor = ControlPaint.Dark(_tabView.BackColor);
                     cr = _tabView.BackColor;
                     break;
-                case DrawState2.NORMAL:
+                case DrawState.NORMAL:
                     fr = _tabView.ForeColor;
                     darkColor = _tabView.ForeColor;
                     cr = _tabView.BackColor;
                     break;
-                case DrawState2.PRESSED:
+                case DrawState.PRESSED:
                     fr = _tabView.ForeColor;
                     darkColor = _tabView.ForeColor;
                     cr = ControlPaint.Dark(_tabView.BackColor);
                     break;
-                case DrawState2.HOT:
+                case DrawState.HOT:
                     fr = _tabView.ForeColor;
                     darkColor = _tabView.ForeColor;
                     cr = ControlPaint.Light(_tabView.BackColor);
@@ -525,12 +525,12 @@ namespace DataDynamics.SharpUI.Panels
         //
         // First Button
         //
-        public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             #region calc draw colors
 
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
             UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color fr = _tabView.ForeColor;
@@ -539,22 +539,22 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch (drawState)
 			{
-				case DrawState2.DISABLED:
+				case DrawState.DISABLED:
 					fr = _tabView.ForeColor;
 					darkColor = ControlPaint.Dark(_tabView.BackColor);
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.NORMAL:
+				case DrawState.NORMAL:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.PRESSED:
+				case DrawState.PRESSED:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Dark(_tabView.BackColor);
 					break;
-				case DrawState2.HOT:
+				case DrawState.HOT:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Light(_tabView.BackColor);
@@ -589,12 +589,12 @@ namespace DataDynamics.SharpUI.Panels
         //
         // Previous Button
         //
-        public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             #region calc draw colors
 
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color fr = _tabView.ForeColor;
@@ -603,22 +603,22 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch (drawState)
 			{
-				case DrawState2.DISABLED:
+				case DrawState.DISABLED:
 					fr = _tabView.ForeColor;
 					darkColor = ControlPaint.Dark(_tabView.BackColor);
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.NORMAL:
+				case DrawState.NORMAL:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.PRESSED:
+				case DrawState.PRESSED:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Dark(_tabView.BackColor);
 					break;
-				case DrawState2.HOT:
+				case DrawState.HOT:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Light(_tabView.BackColor);
@@ -653,12 +653,12 @@ namespace DataDynamics.SharpUI.Panels
         //
         // Next Button
         //
-        public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             #region calc draw colors
 
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color fr = _tabView.ForeColor;
@@ -667,22 +667,22 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch (drawState)
 			{
-				case DrawState2.DISABLED:
+				case DrawState.DISABLED:
 					fr = _tabView.ForeColor;
 					darkColor = ControlPaint.Dark(_tabView.BackColor);
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.NORMAL:
+				case DrawState.NORMAL:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.PRESSED:
+				case DrawState.PRESSED:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Dark(_tabView.BackColor);
 					break;
-				case DrawState2.HOT:
+				case DrawState.HOT:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Light(_tabView.BackColor);
@@ -717,12 +717,12 @@ namespace DataDynamics.SharpUI.Panels
         //
         // Last Button
         //
-        public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             #region calc draw colors
 
             if (!_tabView.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
             UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color fr = _tabView.ForeColor;
@@ -731,22 +731,22 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch (drawState)
 			{
-				case DrawState2.DISABLED:
+				case DrawState.DISABLED:
 					fr = _tabView.ForeColor;
 					darkColor = ControlPaint.Dark(_tabView.BackColor);
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.NORMAL:
+				case DrawState.NORMAL:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = _tabView.BackColor;
 					break;
-				case DrawState2.PRESSED:
+				case DrawState.PRESSED:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Dark(_tabView.BackColor);
 					break;
-				case DrawState2.HOT:
+				case DrawState.HOT:
 					fr = _tabView.ForeColor;
 					darkColor = _tabView.ForeColor;
 					cr = ControlPaint.Light(_tabView.BackColor);
@@ -781,13 +781,13 @@ namespace DataDynamics.SharpUI.Panels
         //
         // More Button
         //
-        public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
         }
 
 
         public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc,
-            UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+            UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
         {
             // Paint off-screen into a bitmap of the page's client size, then copy only the clip
             // rectangle onto the target.
@@ -795,7 +795,7 @@ namespace DataDynamics.SharpUI.Panels
             Graphics tabDc = Graphics.FromImage(tab);
 
             if (!_tabView.Enabled || !tabPage.Enabled)
-                drawState = DrawState2.DISABLED;
+                drawState = DrawState.DISABLED;
 
             //
             // prepare style

@@ -59,12 +59,12 @@ namespace DataDynamics.SharpUI.Panels
 		/// darkened from the background. When the view has at least one page, the pages area is
 		/// painted over with the selected-tab color.
 		/// </summary>
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// A disabled view always paints with the disabled style, whatever state the caller
 			// passed in.
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 			UiStyle style = TabPainter.SelectStyle(styleSheet,drawState);
 
 			Color clrBack = (style.BackColor == Color.Empty) ? _tabView.BackColor : style.BackColor;
@@ -95,12 +95,12 @@ namespace DataDynamics.SharpUI.Panels
 		/// from bmpBack, which must hold the strip background in the same coordinates as g.
 		/// </summary>
 		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, 
-			UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip, Bitmap bmpBack)
+			UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip, Bitmap bmpBack)
 		{
 			bool bSelected = (_tabView.SelectedTab == tabPage);
 
 			if (!_tabView.Enabled || !tabPage.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			DataDynamics.Shared.Drawing drawing = new Drawing(_gdi);
@@ -514,10 +514,10 @@ namespace DataDynamics.SharpUI.Panels
 		/// added: light on top and left, dark on bottom and right, swapped when selected, and none
 		/// when disabled or in StateNone. The glyph is drawn last.
 		/// </summary>
-		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -528,14 +528,14 @@ namespace DataDynamics.SharpUI.Panels
 		
 			switch (drawState)
 			{
-				case DrawState2.StateNone:
-				case DrawState2.StateDisabled:
+				case DrawState.StateNone:
+				case DrawState.StateDisabled:
 					clrLight = Color.Empty;
 					clrDark = Color.Empty;
 					break;
-				case DrawState2.StateNormal:
+				case DrawState.StateNormal:
 					break;
-				case DrawState2.StateSelected:
+				case DrawState.StateSelected:
 					clrLight = Color.Black;
 					clrDark = Color.White;
 					break;
@@ -565,10 +565,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawCloseX(g, rc, clrFore, style);
 		}
 
-		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -579,14 +579,14 @@ namespace DataDynamics.SharpUI.Panels
 		
 			switch (drawState)
 			{
-				case DrawState2.StateNone:
-				case DrawState2.StateDisabled:
+				case DrawState.StateNone:
+				case DrawState.StateDisabled:
 					clrLight = Color.Empty;
 					clrDark = Color.Empty;
 					break;
-				case DrawState2.StateNormal:
+				case DrawState.StateNormal:
 					break;
-				case DrawState2.StateSelected:
+				case DrawState.StateSelected:
 					clrLight = Color.Black;
 					clrDark = Color.White;
 					break;
@@ -615,10 +615,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawLeftArrowWithBar(g, rc, clrFore, style);
 		}
 
-		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -629,14 +629,14 @@ namespace DataDynamics.SharpUI.Panels
 		
 			switch (drawState)
 			{
-				case DrawState2.StateNone:
-				case DrawState2.StateDisabled:
+				case DrawState.StateNone:
+				case DrawState.StateDisabled:
 					clrLight = Color.Empty;
 					clrDark = Color.Empty;
 					break;
-				case DrawState2.StateNormal:
+				case DrawState.StateNormal:
 					break;
-				case DrawState2.StateSelected:
+				case DrawState.StateSelected:
 					clrLight = Color.Black;
 					clrDark = Color.White;
 					break;
@@ -665,10 +665,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawLeftArrow(g, rc, clrFore, style);
 		}
 
-		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -679,14 +679,14 @@ namespace DataDynamics.SharpUI.Panels
 		
 			switch (drawState)
 			{
-				case DrawState2.StateNone:
-				case DrawState2.StateDisabled:
+				case DrawState.StateNone:
+				case DrawState.StateDisabled:
 					clrLight = Color.Empty;
 					clrDark = Color.Empty;
 					break;
-				case DrawState2.StateNormal:
+				case DrawState.StateNormal:
 					break;
-				case DrawState2.StateSelected:
+				case DrawState.StateSelected:
 					clrLight = Color.Black;
 					clrDark = Color.White;
 					break;
@@ -714,10 +714,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawRightArrow(g, rc, clrFore, style);
 		}
 
-		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!_tabView.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -728,14 +728,14 @@ namespace DataDynamics.SharpUI.Panels
 		
 			switch (drawState)
 			{
-				case DrawState2.StateNone:
-				case DrawState2.StateDisabled:
+				case DrawState.StateNone:
+				case DrawState.StateDisabled:
 					clrLight = Color.Empty;
 					clrDark = Color.Empty;
 					break;
-				case DrawState2.StateNormal:
+				case DrawState.StateNormal:
 					break;
-				case DrawState2.StateSelected:
+				case DrawState.StateSelected:
 					clrLight = Color.Black;
 					clrDark = Color.White;
 					break;
@@ -765,7 +765,7 @@ namespace DataDynamics.SharpUI.Panels
 		#endregion
 
 		#region ITabPagePainter Members
-		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 		}
 
@@ -775,7 +775,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// coordinates.
 		/// </summary>
 		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, 
-			UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+			UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			// create temp memory bitmap
 			Bitmap bmpBuf = new Bitmap(tabPage.ClientSize.Width, tabPage.ClientSize.Height);
@@ -783,7 +783,7 @@ namespace DataDynamics.SharpUI.Panels
 			System.Drawing.Graphics paintGraphics = Graphics.FromImage(bmpBuf);
 
 			if (!_tabView.Enabled || !tabPage.Enabled)
-				drawState = DrawState2.StateDisabled;
+				drawState = DrawState.StateDisabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			DataDynamics.Shared.Drawing drawing = new Drawing(_gdi);

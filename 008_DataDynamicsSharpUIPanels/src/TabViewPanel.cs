@@ -25,10 +25,10 @@ namespace DataDynamics.SharpUI.Panels
 			_cache = new GDIObjectCache();
 		}
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
@@ -49,12 +49,12 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 
-		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip, Bitmap bmpBack)
+		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip, Bitmap bmpBack)
 		{
 			bool IsSelected = _tabView.SelectedTab==tabPage;
 
 			if(!_tabView.Enabled || !tabPage.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Drawing drawing = new Drawing(_cache);
@@ -80,7 +80,7 @@ namespace DataDynamics.SharpUI.Panels
 			
 			switch(drawState)
 			{
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					if(_tabView.TabStyle==TabStyle.Button)
 					{
 						LPen  = new Pen(ControlPaint.Light(backCol), 1.0f);
@@ -414,10 +414,10 @@ namespace DataDynamics.SharpUI.Panels
 		/// and dark colors are swapped, so the button looks pressed. Any state not listed keeps the
 		/// black defaults.
 		/// </summary>
-		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color FORE	= (style.ForeColor.IsEmpty) ? _tabView.ForeColor : style.ForeColor;
@@ -430,15 +430,15 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch(drawState)
 			{
-				case DrawState2.Normal:
-				case DrawState2.HotTrack:
-				case DrawState2.Disabled:
+				case DrawState.Normal:
+				case DrawState.HotTrack:
+				case DrawState.Disabled:
 					B = ControlPaint.LightLight(BKG);
 					S = ControlPaint.DarkDark(BKG);
 					L  = ControlPaint.Light(BKG);
 					D  = ControlPaint.Dark(BKG);
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					// The pressed colors come from the control's BackColor rather than BKG, so a
 					// style back color does not affect the pressed bevel.
 					B = ControlPaint.DarkDark(_tabView.BackColor);
@@ -481,10 +481,10 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 
-		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style			= TabPainter.SelectStyle(styleSheet, drawState);
 			Color FORE	= (style.ForeColor.IsEmpty) ? _tabView.ForeColor : style.ForeColor;
@@ -497,15 +497,15 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch(drawState)
 			{
-				case DrawState2.Normal:
-				case DrawState2.HotTrack:
-				case DrawState2.Disabled:
+				case DrawState.Normal:
+				case DrawState.HotTrack:
+				case DrawState.Disabled:
 					B = ControlPaint.LightLight(BKG);
 					S = ControlPaint.DarkDark(BKG);
 					L  = ControlPaint.Light(BKG);
 					D  = ControlPaint.Dark(BKG);
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					B = ControlPaint.DarkDark(_tabView.BackColor);
 					L = ControlPaint.Dark(_tabView.BackColor);
 					D  = ControlPaint.Light(_tabView.BackColor);
@@ -543,10 +543,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawLeftArrowWithBar(g, rc, FORE, style);
 		}
 
-		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style			= TabPainter.SelectStyle(styleSheet, drawState);
 			Color FORE	= (style.ForeColor.IsEmpty) ? _tabView.ForeColor : style.ForeColor;
@@ -559,15 +559,15 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch(drawState)
 			{
-				case DrawState2.Normal:
-				case DrawState2.HotTrack:
-				case DrawState2.Disabled:
+				case DrawState.Normal:
+				case DrawState.HotTrack:
+				case DrawState.Disabled:
 					B = ControlPaint.LightLight(BKG);
 					S = ControlPaint.DarkDark(BKG);
 					L  = ControlPaint.Light(BKG);
 					D  = ControlPaint.Dark(BKG);
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					B = ControlPaint.DarkDark(_tabView.BackColor);
 					L = ControlPaint.Dark(_tabView.BackColor);
 					D  = ControlPaint.Light(_tabView.BackColor);
@@ -605,10 +605,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawLeftArrow(g, rc, FORE, style);
 		}
 
-		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color FORE	= (style.ForeColor.IsEmpty) ? _tabView.ForeColor : style.ForeColor;
@@ -621,15 +621,15 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch(drawState)
 			{
-				case DrawState2.Normal:
-				case DrawState2.HotTrack:
-				case DrawState2.Disabled:
+				case DrawState.Normal:
+				case DrawState.HotTrack:
+				case DrawState.Disabled:
 					B = ControlPaint.LightLight(BKG);
 					S = ControlPaint.DarkDark(BKG);
 					L  = ControlPaint.Light(BKG);
 					D  = ControlPaint.Dark(BKG);
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					B = ControlPaint.DarkDark(_tabView.BackColor);
 					L = ControlPaint.Dark(_tabView.BackColor);
 					D  = ControlPaint.Light(_tabView.BackColor);
@@ -667,10 +667,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawRightArrow(g, rc, FORE, style);
 		}
 
-		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if(!_tabView.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Color FORE	= (style.ForeColor.IsEmpty) ? _tabView.ForeColor : style.ForeColor;
@@ -683,15 +683,15 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch(drawState)
 			{
-				case DrawState2.Normal:
-				case DrawState2.HotTrack:
-				case DrawState2.Disabled:
+				case DrawState.Normal:
+				case DrawState.HotTrack:
+				case DrawState.Disabled:
 					B = ControlPaint.LightLight(BKG);
 					S = ControlPaint.DarkDark(BKG);
 					L  = ControlPaint.Light(BKG);
 					D  = ControlPaint.Dark(BKG);
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					B = ControlPaint.DarkDark(_tabView.BackColor);
 					L = ControlPaint.Dark(_tabView.BackColor);
 					D  = ControlPaint.Light(_tabView.BackColor);
@@ -732,14 +732,14 @@ namespace DataDynamics.SharpUI.Panels
 		/// <summary>
 		/// Empty on purpose: this painter draws no more-tabs button.
 		/// </summary>
-		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
 		}
 
-		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if(!_tabView.Enabled || !tabPage.Enabled)
-				drawState  = DrawState2.Disabled;
+				drawState  = DrawState.Disabled;
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			Drawing drawing = new Drawing(_cache);

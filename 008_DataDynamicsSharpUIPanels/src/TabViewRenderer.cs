@@ -24,11 +24,11 @@ namespace DataDynamics.SharpUI.Panels
 		#endregion
 
         #region Implement interface member functions
-        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
         {
             // A disabled control forces the disabled style whatever state the caller passed in.
             // Every draw method here applies the same override.
-            if (!tabView.Enabled) drawState = DrawState2.Disabled;
+            if (!tabView.Enabled) drawState = DrawState.Disabled;
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
             DataDynamics.Shared.UiStyleInfo styleInfo = new DataDynamics.Shared.UiStyleInfo(ds);
@@ -51,13 +51,13 @@ namespace DataDynamics.SharpUI.Panels
         }        
 
         public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc,
-			UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip, Bitmap bmpBack)
+			UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip, Bitmap bmpBack)
 		{
             bool Selected = (tabView.SelectedTab == tabPage);
             // A page can be disabled on its own, separately from the control, and it then takes
             // the disabled style.
             if (!tabView.Enabled || !tabPage.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
 			DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -322,10 +322,10 @@ namespace DataDynamics.SharpUI.Panels
             }
         }
 
-		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
 		{
             if (!tabView.Enabled)
-                drawState = DrawState2.Disabled;
+                drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -340,10 +340,10 @@ namespace DataDynamics.SharpUI.Panels
 			ArrowGlyphs.DrawCloseX(g, rc, clrForeColor, ds);
 		}
 
-        public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!tabView.Enabled)
-                drawState = DrawState2.Disabled;
+                drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -356,10 +356,10 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawLeftArrowWithBar(g, rc, clrForeColor, ds);
         }
 
-        public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!tabView.Enabled)
-                drawState = DrawState2.Disabled;
+                drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -372,10 +372,10 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawLeftArrow(g, rc, clrForeColor, ds);
         }
 
-        public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!tabView.Enabled)
-                drawState = DrawState2.Disabled;
+                drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -388,10 +388,10 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawRightArrow(g, rc, clrForeColor, ds);
         }
 
-        public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             if (!tabView.Enabled)
-                drawState = DrawState2.Disabled;
+                drawState = DrawState.Disabled;
 
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);
             DataDynamics.Shared.Drawing drawing = new DataDynamics.Shared.Drawing(cache);
@@ -404,13 +404,13 @@ namespace DataDynamics.SharpUI.Panels
             ArrowGlyphs.DrawRightArrowWithBar(g, rc, clrForeColor, ds);
         }
 
-        public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState)
+        public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
         }
 
       
         public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc,
-			UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+			UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
         {
             // The body is first drawn off-screen at the page's client size and then copied out, so
             // the clipped border pass never paints straight onto the screen.
@@ -418,7 +418,7 @@ namespace DataDynamics.SharpUI.Panels
             Graphics gBack = Graphics.FromImage(bmpBack);
             
             if (!tabView.Enabled || !tabPage.Enabled)
-                    drawState = DrawState2.Disabled;
+                    drawState = DrawState.Disabled;
 
             // Get our ui style from the styles sheet and then perform drawing
             DataDynamics.Shared.UiStyle ds = TabPainter.SelectStyle(styleSheet, drawState);

@@ -21,7 +21,7 @@ namespace DataDynamics.SharpUI.Panels
 			m_tabView = tabView;
 		}
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState) 
 		{
 			// The theme state always stays Normal here. The resolved style chosen below is kept
 			// only in the local parameter and does not affect the output.
@@ -29,13 +29,13 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle resolved = null;
 			switch( drawState ) 
 			{
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					resolved = styleSheet.ResolvedHot;
 					break;
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					resolved = styleSheet.ResolvedDisabled;
 					break;
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					resolved = styleSheet.ResolvedFocused;
 					break;
 				default:
@@ -48,7 +48,7 @@ namespace DataDynamics.SharpUI.Panels
 			xpThemes.DrawTab ( m_tabView.Handle, g, m_tabView.PagesArea, NativeMethods.TabPart.Pane, state ); 
 		}
 
-		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip, System.Drawing.Bitmap bmpBack) 
+		public void DrawTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip, System.Drawing.Bitmap bmpBack) 
 		{
 			// Special case for selected page:
 			bool selected = ( m_tabView.SelectedTab == tabPage ) ;
@@ -57,7 +57,7 @@ namespace DataDynamics.SharpUI.Panels
 			// so disabled drawing wins over mouse and focus.
 			if ( !m_tabView.Enabled || !tabPage.Enabled )
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
 			if ( m_tabView.TabStyle == TabStyle.VsNetTabStyle ) 
@@ -67,17 +67,17 @@ namespace DataDynamics.SharpUI.Panels
 
 				switch( drawState ) 
 				{
-					case DrawState2.Hot:
+					case DrawState.Hot:
 						// A selected tab keeps the Selected theme state even while hovered or
 						// focused, so it never drops back to the plain hot or focused look.
 						state = selected ? NativeMethods.TabState.Selected : NativeMethods.TabState.Hot;
 						resolved = styleSheet.ResolvedHot;
 						break;
-					case DrawState2.Disabled:
+					case DrawState.Disabled:
 						state = NativeMethods.TabState.Disabled;
 						resolved = styleSheet.ResolvedDisabled;
 						break;
-					case DrawState2.Focused:
+					case DrawState.Focused:
 						state = selected ? NativeMethods.TabState.Selected : NativeMethods.TabState.Focused;
 						resolved = styleSheet.ResolvedFocused;
 						break;
@@ -238,17 +238,17 @@ namespace DataDynamics.SharpUI.Panels
 
 				switch ( drawState ) 
 				{
-					case DrawState2.Disabled:
+					case DrawState.Disabled:
 						state = NativeMethods.ButtonState.Inactive;
 						break;
-					case DrawState2.Normal:
+					case DrawState.Normal:
 						if (selected ) state = NativeMethods.ButtonState.Pushed;
 						break;
-					case DrawState2.Hot:
+					case DrawState.Hot:
 						if (selected ) state = NativeMethods.ButtonState.Pushed;
 						else state = NativeMethods.ButtonState.Hot;
 						break;
-					case DrawState2.Focused:
+					case DrawState.Focused:
 						state = NativeMethods.ButtonState.Pushed;
 						break;
 				}
@@ -324,7 +324,7 @@ namespace DataDynamics.SharpUI.Panels
 			}
 		}
 
-		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{	
 			NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
 			UiStyle apperance = TabPainter.SelectStyle ( styleSheet, drawState ) ;
@@ -333,13 +333,13 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch( drawState ) 
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					state = NativeMethods.ButtonState.Inactive;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					state = NativeMethods.ButtonState.Hot;
 					break;	
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					state = NativeMethods.ButtonState.Pushed;
 					break;
 			}
@@ -359,7 +359,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// Navigation buttons share the close button's state mapping. Disabled maps to Inactive,
 		/// Hot to Hot, Focused to Pushed, and anything else to Normal. Only the glyph differs.
 		/// </summary>
-		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
 			NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
 			UiStyle apperance = TabPainter.SelectStyle ( styleSheet, drawState ) ;
@@ -368,13 +368,13 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch( drawState ) 
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					state = NativeMethods.ButtonState.Inactive;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					state = NativeMethods.ButtonState.Hot;
 					break;
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					state = NativeMethods.ButtonState.Pushed;
 					break;
 			}
@@ -386,7 +386,7 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
         
-		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
 			NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
 			UiStyle apperance = TabPainter.SelectStyle ( styleSheet, drawState ) ;
@@ -395,13 +395,13 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch( drawState ) 
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					state = NativeMethods.ButtonState.Inactive;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					state = NativeMethods.ButtonState.Hot;
 					break;
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					state = NativeMethods.ButtonState.Pushed;
 					break;
 			}
@@ -413,7 +413,7 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
         
-		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
 			NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
 			UiStyle apperance = TabPainter.SelectStyle ( styleSheet, drawState ) ;
@@ -422,13 +422,13 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch( drawState ) 
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					state = NativeMethods.ButtonState.Inactive;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					state = NativeMethods.ButtonState.Hot;
 					break;
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					state = NativeMethods.ButtonState.Pushed;
 					break;
 			}
@@ -440,7 +440,7 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
         
-		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
 			NativeMethods.ButtonState state = NativeMethods.ButtonState.Normal;
 			UiStyle apperance = TabPainter.SelectStyle ( styleSheet, drawState ) ;
@@ -449,13 +449,13 @@ namespace DataDynamics.SharpUI.Panels
 
 			switch( drawState ) 
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					state = NativeMethods.ButtonState.Inactive;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					state = NativeMethods.ButtonState.Hot;
 					break;
-				case DrawState2.Focused:
+				case DrawState.Focused:
 					state = NativeMethods.ButtonState.Pushed;
 					break;
 			}
@@ -467,14 +467,14 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
         
-		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState) 
+		public void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState) 
 		{
    
 		}
 		
 		#endregion NavigationButton
 
-		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip ) 
+		public void DrawClientTabPage(Graphics g, UiTabPage tabPage, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip ) 
 		{
 			NativeMethods.TabState state = NativeMethods.TabState.Normal;
 

@@ -23,11 +23,11 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region ITaskBarPainter Members
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!m_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -39,11 +39,11 @@ namespace DataDynamics.SharpUI.Panels
             d.DrawBorders(g, style, rc);
         }
 
-		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if (!m_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			UiStyle buttonStyle = TabPainter.SelectStyle(buttonStyleSheet, drawState);

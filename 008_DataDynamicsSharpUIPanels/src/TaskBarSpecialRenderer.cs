@@ -24,11 +24,11 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region ITaskBarPainter Members
 
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			if (!m_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
@@ -47,11 +47,11 @@ namespace DataDynamics.SharpUI.Panels
             d.DrawBorders(g, style2, rc);
         }
 
-		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if (!m_taskBar.Enabled)
 			{
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 			}
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 			UiStyle buttonStyle = TabPainter.SelectStyle(buttonStyleSheet, drawState);
@@ -67,7 +67,7 @@ namespace DataDynamics.SharpUI.Panels
             // Special groups get a border darker than the header color.
             switch (drawState)
             {
-                case DrawState2.Hot:
+                case DrawState.Hot:
                     if (group.Special)
                     {
                         borderColKnown = ControlPaint.Dark(headerColor);
@@ -124,7 +124,7 @@ namespace DataDynamics.SharpUI.Panels
 
                 // A hot header gets an etched border, other states a solid 1 px border in the
                 // button color.
-                if (drawState == DrawState2.Hot)
+                if (drawState == DrawState.Hot)
                 {
                     s.Border.Style = BorderStyle.Etched;
                 }

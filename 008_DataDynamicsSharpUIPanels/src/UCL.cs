@@ -23,12 +23,12 @@ namespace DataDynamics.SharpUI.Panels
 			_cache = new GDIObjectCache();
 		}
 		#region IListBarPainter Members
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			// A disabled control always paints in the disabled style, whatever state the caller
 			// passed.
 			if(!_owner.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			UiStyle ss = TabPainter.SelectStyle(styleSheet, drawState);
 			Color backColor = (ss.BackColor == Color.Empty ? _owner.BackColor : ss.BackColor);
@@ -51,10 +51,10 @@ namespace DataDynamics.SharpUI.Panels
 			return;
 		}
 
-		public void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if(!_owner.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			UiStyle ss = TabPainter.SelectStyle(styleSheet, drawState);
 			Drawing d = new Drawing(_cache);
@@ -73,19 +73,19 @@ namespace DataDynamics.SharpUI.Panels
 			{
 				// Unknown states fall back to the raised bevel used for Normal and Hot.
 				default:
-				case DrawState2.Hot:
-				case DrawState2.Normal:
+				case DrawState.Hot:
+				case DrawState.Normal:
 					clr2 = ControlPaint.LightLight(backColor);
 					clr3 = ControlPaint.Light(backColor);
 					clr4 = ControlPaint.Dark(backColor);
 					break;
 				// Selected swaps dark and light so the header looks pushed in.
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					clr2 = ControlPaint.DarkDark(backColor);
 					clr3 = ControlPaint.Dark(backColor);
 					clr4 = ControlPaint.Light(backColor);
 					break;
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					clr2 = ControlPaint.Light(backColor);
 					clr3 = ControlPaint.Light(backColor);
 					clr4 = ControlPaint.Light(backColor);
@@ -107,7 +107,7 @@ namespace DataDynamics.SharpUI.Panels
 				d.DrawBackground(g, ss, group.HeaderBounds);
 
 				Rectangle rcb = group.HeaderBounds;
-				if(drawState == DrawState2.Disabled)
+				if(drawState == DrawState.Disabled)
 				{
 					sh.Border.Width = 1;
 					sh.Border.Color = clr2;
@@ -182,16 +182,16 @@ namespace DataDynamics.SharpUI.Panels
 		# endregion
 
 		#region IListBarPainter Members
-		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState)
+		public void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState)
 		{
 			xp.DrawExplorerBar(_owner.Handle, g, rc, NativeMethods.ExplorerBarPart.BackgroundPane,
 				NativeMethods.ExplorerBarState.Normal);
 		}
 
-		public void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState, Rectangle rcClip)
+		public void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState, Rectangle rcClip)
 		{
 			if(!_owner.Enabled)
-				drawState = DrawState2.Disabled;
+				drawState = DrawState.Disabled;
 
 			NativeMethods.ButtonState st = NativeMethods.ButtonState.Normal;
 			UiStyle ss = TabPainter.SelectStyle(styleSheet, drawState);
@@ -204,16 +204,16 @@ namespace DataDynamics.SharpUI.Panels
 			// States not listed stay Normal.
 			switch(drawState)
 			{
-				case DrawState2.Disabled:
+				case DrawState.Disabled:
 					st = NativeMethods.ButtonState.Disabled;
 					break;
-				case DrawState2.Normal:
+				case DrawState.Normal:
 					st = NativeMethods.ButtonState.Normal;
 					break;
-				case DrawState2.Hot:
+				case DrawState.Hot:
 					st = NativeMethods.ButtonState.Hot;
 					break;
-				case DrawState2.Selected:
+				case DrawState.Selected:
 					st = NativeMethods.ButtonState.Pushed;
 					break;
 			}

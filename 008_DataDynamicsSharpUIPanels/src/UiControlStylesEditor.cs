@@ -598,7 +598,7 @@ namespace DataDynamics.SharpUI.Panels
 		private DataDynamics.Shared.UiStyle GetForcedStyle (ButtonPart styleState, int index)
 		{
 			// Falls back to Normal when the requested state is not defined.
-			DataDynamics.Shared.UiStyle style = TabPainter.SelectStyle (ControlStyles [index], (DrawState2)styleState);
+			DataDynamics.Shared.UiStyle style = TabPainter.SelectStyle (ControlStyles [index], (DrawState)styleState);
 			if (style == null)
 				return ControlStyles[index].Normal;
 			else

@@ -167,7 +167,7 @@ namespace DataDynamics.SharpUI.Panels
 		{
 		}
 
-		internal DrawState2 DrawState
+		internal DrawState DrawState
 		{
 			get { return drawState; }
 			set { drawState = value; }
@@ -187,6 +187,6 @@ namespace DataDynamics.SharpUI.Panels
 		}
 		Control parent = null, hostedControl = null;
 		private string text = "UiGroup";
-		private DrawState2 drawState;
+		private DrawState drawState;
 	}
 }

@@ -34,7 +34,7 @@ namespace DataDynamics.SharpUI.Panels
 
 		private UiItemCollection m_collection;
 
-		private DrawState2 m_drawState;
+		private DrawState m_drawState;
 		private AccessibleObject m_accObj;
 		private Rectangle m_bounds = Rectangle.Empty;
 		private Rectangle m_textBounds = Rectangle.Empty;
@@ -309,9 +309,9 @@ namespace DataDynamics.SharpUI.Panels
 				// The draw state is recomputed from the current selection, so disabling an item
 				// and enabling it again restores Selected or Default, never Hot.
 				if (this.m_enabled)
-					this.m_drawState = this.Selected ? DrawState2.Selected : DrawState2.Default;
+					this.m_drawState = this.Selected ? DrawState.Selected : DrawState.Default;
 				else
-					this.m_drawState = DrawState2.Disabled;
+					this.m_drawState = DrawState.Disabled;
 				if (this.ItemsView != null)
 					this.ItemsView.Invalidate();
 			}
@@ -439,7 +439,7 @@ namespace DataDynamics.SharpUI.Panels
 
 		#region Internal Properties
 
-		internal DrawState2 DrawState
+		internal DrawState DrawState
 		{
 			get
 			{
@@ -564,11 +564,11 @@ namespace DataDynamics.SharpUI.Panels
 								image = owner.LargeImageList.Images[this.m_largeIndex];
 							switch (this.m_drawState)
 							{
-								case DrawState2.Selected:
+								case DrawState.Selected:
 									if (this.m_selectedLargeIndex >= 0 && this.m_selectedLargeIndex < owner.LargeImageList.Images.Count)
 										image = owner.LargeImageList.Images[this.m_selectedLargeIndex];
 									break;
-								case DrawState2.Hot:
+								case DrawState.Hot:
 									// A hot item that is also selected prefers the selected-hover
 									// index and falls back to the plain hover index.
 									if (this.Selected && this.m_hotSelectedLargeIndex >= 0 && this.m_hotSelectedLargeIndex < owner.LargeImageList.Images.Count)
@@ -576,7 +576,7 @@ namespace DataDynamics.SharpUI.Panels
 									else if (this.m_hotLargeIndex >= 0 && this.m_hotLargeIndex < owner.LargeImageList.Images.Count)
 										image = owner.LargeImageList.Images[this.m_hotLargeIndex];
 									break;
-								case DrawState2.Default:
+								case DrawState.Default:
 									// A selected item in the Default state still shows its
 									// selected image, because selection is read from the view
 									// rather than from the draw state.
@@ -596,17 +596,17 @@ namespace DataDynamics.SharpUI.Panels
 								image = owner.SmallImageList.Images[this.m_smallIndex];
 							switch (this.m_drawState)
 							{
-								case DrawState2.Selected:
+								case DrawState.Selected:
 									if (this.m_selectedSmallIndex >= 0 && this.m_selectedSmallIndex < owner.SmallImageList.Images.Count)
 										image = owner.SmallImageList.Images[this.m_selectedSmallIndex];
 									break;
-								case DrawState2.Hot:
+								case DrawState.Hot:
 									if (this.Selected && this.m_hotSelectedSmallIndex >= 0 && this.m_hotSelectedSmallIndex < owner.SmallImageList.Images.Count)
 										image = owner.SmallImageList.Images[this.m_hotSelectedSmallIndex];
 									else if (this.m_hotSmallIndex >= 0 && this.m_hotSmallIndex < owner.SmallImageList.Images.Count)
 										image = owner.SmallImageList.Images[this.m_hotSmallIndex];
 									break;
-								case DrawState2.Default:
+								case DrawState.Default:
 									if (this.Selected && this.m_selectedSmallIndex >= 0 && this.m_selectedSmallIndex < owner.SmallImageList.Images.Count)
 										image = owner.SmallImageList.Images[this.m_selectedSmallIndex];
 									break;

@@ -104,13 +104,13 @@ namespace DataDynamics.SharpUI.Panels
 
 		private UiItemCollection	fSelectedItems	= null;
 
-		DrawState2			fLeftArrowState = DrawState2.Disabled;
-		DrawState2			fRightArrowState = DrawState2.Disabled;
+		DrawState			fLeftArrowState = DrawState.Disabled;
+		DrawState			fRightArrowState = DrawState.Disabled;
 		
 		Rectangle			fLeftArrow		= Rectangle.Empty;
 		Rectangle			fRightArrow		= Rectangle.Empty;
 
-		DrawState2			fDrawState		= DrawState2.Normal;
+		DrawState			fDrawState		= DrawState.Normal;
 
 		UiItem				fEditItem		= null;
 
@@ -1197,13 +1197,13 @@ namespace DataDynamics.SharpUI.Panels
 					// The old item is reset to Normal before switching. Assignments are ignored
 					// while selection is None.
 					if(fKeyCurrent != null)
-						fKeyCurrent.DrawState = DrawState2.Normal;
+						fKeyCurrent.DrawState = DrawState.Normal;
 
 					fKeyCurrent = value;
 
 					if(fKeyCurrent != null)
 					{
-						fKeyCurrent.DrawState = DrawState2.Normal;
+						fKeyCurrent.DrawState = DrawState.Normal;
 						AccessibilityNotifyClients(AccessibleEvents.Focus,Items.IndexOf(fKeyCurrent));
 					}
 
@@ -1629,17 +1629,17 @@ namespace DataDynamics.SharpUI.Panels
 				if( this.LayoutFlow == LayoutType.List && iTotalHeight > iHeight )
 				{
 					if( fCurrentOffset > 0 )
-						fLeftArrowState = DrawState2.Normal;
+						fLeftArrowState = DrawState.Normal;
 					else
-						fLeftArrowState = DrawState2.Disabled;
+						fLeftArrowState = DrawState.Disabled;
 
 					// The down direction stays enabled while content remains below the visible
 					// part. For example, with a total of 300, offset 100 and height 180, 300 - 100
 					// > 180 holds.
 					if( ( iTotalHeight - fCurrentOffset ) > iHeight )
-						fRightArrowState = DrawState2.Normal;
+						fRightArrowState = DrawState.Normal;
 					else
-						fRightArrowState = DrawState2.Disabled;
+						fRightArrowState = DrawState.Disabled;
 
 					// based on style, setup the scrolling arrows / bars...  etc..
 					switch( ScrollbarAppearance )
@@ -1697,7 +1697,7 @@ namespace DataDynamics.SharpUI.Panels
 								rect.Y = this.DockPadding.Top+bkgInfo.ContentOffsetTop+5;
 								rect.X = iX;
 								TopScrollArea = rect;
-								fLeftArrowState = DrawState2.Normal;
+								fLeftArrowState = DrawState.Normal;
 							}
 							else
 							{
@@ -1710,7 +1710,7 @@ namespace DataDynamics.SharpUI.Panels
 								rect.Y = this.ClientRectangle.Bottom - ( this.DockPadding.Bottom + bkgInfo.ContentOffsetBottom + 16 + 5 );
 								rect.X = iX;
 								BottomScrollArea = rect;
-								fRightArrowState = DrawState2.Normal;
+								fRightArrowState = DrawState.Normal;
 							}
 							else
 							{
@@ -1744,15 +1744,15 @@ namespace DataDynamics.SharpUI.Panels
 
 					this.BottomScrollArea=emptyRect;
 
-					fLeftArrowState = DrawState2.Disabled;
-					fRightArrowState = DrawState2.Disabled;
+					fLeftArrowState = DrawState.Disabled;
+					fRightArrowState = DrawState.Disabled;
 				}
 			}
 
 			// now that the scrollbars are set and the controls are initiailzed we can repaint the form if desired...
 			if( invalidate )
 			{
-				UiStyle bkgStyle = TabPainter.SelectStyle(fStyle.BackgroundStyle,DrawState2.Normal);
+				UiStyle bkgStyle = TabPainter.SelectStyle(fStyle.BackgroundStyle,DrawState.Normal);
 
 				UiFlatStyle style=LicenseChecker.ResolveFlatStyle(fStyleManager,fFlatStyle,bXPThemeSupported);
 
@@ -2279,9 +2279,9 @@ namespace DataDynamics.SharpUI.Panels
 
 			if( uiHit != null )
 			{
-				if( uiHit.DrawState != DrawState2.Hot )
+				if( uiHit.DrawState != DrawState.Hot )
 				{
-					uiHit.DrawState = DrawState2.Hot;
+					uiHit.DrawState = DrawState.Hot;
 					Invalidate(uiHit.Bounds, false);
 				}
 
@@ -2320,9 +2320,9 @@ namespace DataDynamics.SharpUI.Panels
 				if (fMouseTimer.Enabled)
 					StopTimer();
 
-				if (fCurrentItem.DrawState != DrawState2.Normal)
+				if (fCurrentItem.DrawState != DrawState.Normal)
 				{
-					fCurrentItem.DrawState = DrawState2.Normal;
+					fCurrentItem.DrawState = DrawState.Normal;
 					Invalidate(fCurrentItem.Bounds, false);
 				}
 			}
@@ -2361,13 +2361,13 @@ namespace DataDynamics.SharpUI.Panels
 			// fCurrentItem comes from the last MouseMove, so the click goes to the item under the
 			// pointer. Releasing over no item, or over a disabled one, stops any arrow
 			// auto-scroll.
-			fDrawState = DrawState2.Hot;
+			fDrawState = DrawState.Hot;
 
 			if( fCurrentItem != null && fCurrentItem.Enabled)
 			{
-				if (fCurrentItem.DrawState != DrawState2.Hot)
+				if (fCurrentItem.DrawState != DrawState.Hot)
 				{
-					fCurrentItem.DrawState = DrawState2.Hot;
+					fCurrentItem.DrawState = DrawState.Hot;
 					Invalidate(fCurrentItem.Bounds, false);
 				}
 
@@ -2397,14 +2397,14 @@ namespace DataDynamics.SharpUI.Panels
 			// only while the matching arrow is enabled.
 			if( e.Delta < 0 )
 			{
-				if( fRightArrowState != DrawState2.Disabled )
+				if( fRightArrowState != DrawState.Disabled )
 				{
 					LayoutItems( fCurrentOffset + 10, true );
 				}
 			}
 			else
 			{
-				if( fLeftArrowState != DrawState2.Disabled ) 
+				if( fLeftArrowState != DrawState.Disabled ) 
 				{
 					// The offset is clamped at 0, so scrolling up cannot move content below its
 					// resting position.
@@ -2430,12 +2430,12 @@ namespace DataDynamics.SharpUI.Panels
 			// Taking focus here lets the arrow, Enter and F2 keys work after a click.
 			this.Focus();
 
-			fDrawState = DrawState2.Pressed;
+			fDrawState = DrawState.Pressed;
 
-			if( fCurrentItem != null && fCurrentItem.DrawState != DrawState2.Pressed && fCurrentItem.Enabled)
+			if( fCurrentItem != null && fCurrentItem.DrawState != DrawState.Pressed && fCurrentItem.Enabled)
 			{
 				// set the item states
-				fCurrentItem.DrawState = DrawState2.Pressed;
+				fCurrentItem.DrawState = DrawState.Pressed;
 
 				switch(SelectionType)
 				{
@@ -2535,15 +2535,15 @@ namespace DataDynamics.SharpUI.Panels
 
 				if( hitArea == ItemState.DownButtonSpace )
 				{
-					if( fRightArrowState != DrawState2.Hot )
-						fRightArrowState = DrawState2.Hot;
+					if( fRightArrowState != DrawState.Hot )
+						fRightArrowState = DrawState.Hot;
 
 					StartAutoScroll( true );
 				}
 				else if( hitArea == ItemState.UpButtonSpace )
 				{
-					if( fLeftArrowState != DrawState2.Hot )
-						fLeftArrowState = DrawState2.Hot;
+					if( fLeftArrowState != DrawState.Hot )
+						fLeftArrowState = DrawState.Hot;
 
 					StartAutoScroll( false );
 				}
@@ -2669,9 +2669,9 @@ namespace DataDynamics.SharpUI.Panels
 				fMouseTimer.Stop();
 				if (fCurrentItem!=null)
 				{
-					if (fCurrentItem.DrawState != DrawState2.Normal)
+					if (fCurrentItem.DrawState != DrawState.Normal)
 					{
-						fCurrentItem.DrawState = DrawState2.Normal;
+						fCurrentItem.DrawState = DrawState.Normal;
 						Invalidate(fCurrentItem.Bounds,false);
 					}
 

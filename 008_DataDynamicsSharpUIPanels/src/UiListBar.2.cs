@@ -744,13 +744,13 @@ namespace DataDynamics.SharpUI.Panels
 
                             switch (base.DrawState)
                             {
-                            case DrawState2.Selected:
+                            case DrawState.Selected:
                                 if (_selectedLargeImageIndex >= 0 && _selectedLargeImageIndex < _parent.LargeImageList.Images.Count)
                                 {
                                     img = _parent.LargeImageList.Images[_selectedLargeImageIndex];
                                 }
                                 break;
-                            case DrawState2.Hover:
+                            case DrawState.Hover:
                                 if (_hoverLargeImageIndex >= 0 && _hoverLargeImageIndex < _parent.LargeImageList.Images.Count)
                                 {
                                     img = _parent.LargeImageList.Images[_hoverLargeImageIndex];
@@ -774,13 +774,13 @@ namespace DataDynamics.SharpUI.Panels
 
                             switch (base.DrawState)
                             {
-                            case DrawState2.Selected:
+                            case DrawState.Selected:
                                 if (_selectedSmallImageIndex >= 0 && _selectedSmallImageIndex < _parent.SmallImageList.Images.Count)
                                 {
                                     img = _parent.SmallImageList.Images[_selectedSmallImageIndex];
                                 }
                                 break;
-                            case DrawState2.Hover:
+                            case DrawState.Hover:
                                 if (_hoverSmallImageIndex >= 0 && _hoverSmallImageIndex < _parent.SmallImageList.Images.Count)
                                 {
                                     img = _parent.SmallImageList.Images[_hoverSmallImageIndex];

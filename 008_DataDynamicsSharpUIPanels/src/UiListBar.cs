@@ -40,7 +40,7 @@ namespace DataDynamics.SharpUI.Panels
 		private bool m_largeIconBoolean = false;
 		private bool m_wrapText = false;
 		private bool m_showTooltips = false;
-		private DrawState2 m_drawState = DrawState2.Normal;
+		private DrawState m_drawState = DrawState.Normal;
 		private UiListBarGroup m_focusedGroup = null;
 		private Point m_spacing = Point.Empty;
 		private AlignType m_textAlignment = AlignType.Near;
@@ -489,7 +489,7 @@ namespace DataDynamics.SharpUI.Panels
             if (m_animGroup != null)
             {
                 if (m_groupAtPoint != null)
-                    m_groupAtPoint.DrawState = DrawState2.Normal;
+                    m_groupAtPoint.DrawState = DrawState.Normal;
                 if (m_buttonBarOrientation == ButtonBarOrientation.Vertical)
                 {
                     // The body size to collapse excludes the header, so only the content area
@@ -904,14 +904,14 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseEnter(EventArgs e)
 		{
 			base.OnMouseEnter(e);
-			m_drawState = DrawState2.Highlight;
+			m_drawState = DrawState.Highlight;
 		}
 
 		[Description("Raises the MouseLeave event.")]
 		protected override void OnMouseLeave(EventArgs e)
 		{
 			base.OnMouseLeave(e);
-			m_drawState = DrawState2.Normal;
+			m_drawState = DrawState.Normal;
 		}
 
 		[Description("Raises the MouseMove event.")]
@@ -930,9 +930,9 @@ namespace DataDynamics.SharpUI.Panels
 				// inside the header area rather than the body.
 				if (e.Button == MouseButtons.None && groupAtPoint.GetHitArea(point) == GroupKind.Header)
 				{
-					if (groupAtPoint.DrawState != DrawState2.Highlight)
+					if (groupAtPoint.DrawState != DrawState.Highlight)
 					{
-						groupAtPoint.DrawState = DrawState2.Highlight;
+						groupAtPoint.DrawState = DrawState.Highlight;
 						Invalidate(groupAtPoint.HeaderBounds, false);
 					}
 				}
@@ -965,9 +965,9 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			// The previously hovered group returns to Normal as soon as the pointer moves to
 			// another group or off all groups.
-			if (m_groupAtPoint != null && groupAtPoint != m_groupAtPoint && m_groupAtPoint.DrawState != DrawState2.Normal)
+			if (m_groupAtPoint != null && groupAtPoint != m_groupAtPoint && m_groupAtPoint.DrawState != DrawState.Normal)
 			{
-				m_groupAtPoint.DrawState = DrawState2.Normal;
+				m_groupAtPoint.DrawState = DrawState.Normal;
 				Invalidate(m_groupAtPoint.HeaderBounds, false);
 			}
 			// Entering a new group starts the 100 ms polling timer over its on-screen header
@@ -1000,11 +1000,11 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
 			base.OnMouseUp(e);
-			m_drawState = DrawState2.Highlight;
+			m_drawState = DrawState.Highlight;
 
 			// A press sets DrawState to Pressed, so the group expands only when a press on it is
 			// released. A highlight left from hovering does not trigger it.
-			if ((m_groupAtPoint != null) && (m_groupAtPoint.DrawState != DrawState2.Highlight))
+			if ((m_groupAtPoint != null) && (m_groupAtPoint.DrawState != DrawState.Highlight))
 			{
 				ExpandGroup(m_groupAtPoint);
 			}	
@@ -1025,8 +1025,8 @@ namespace DataDynamics.SharpUI.Panels
 			HitTest(point, ref groupAtPoint);
 
 			m_groupAtPoint = groupAtPoint;
-			m_drawState = DrawState2.Pressed;
-			if (m_groupAtPoint != null && m_groupAtPoint.DrawState != DrawState2.Pressed)
+			m_drawState = DrawState.Pressed;
+			if (m_groupAtPoint != null && m_groupAtPoint.DrawState != DrawState.Pressed)
 			{
 				// In design mode the pressed visual is skipped, so clicking through in the
 				// designer does not change group state.
@@ -1036,7 +1036,7 @@ namespace DataDynamics.SharpUI.Panels
 					{
 						m_focusedGroup = m_groupAtPoint;
 					}
-					m_groupAtPoint.DrawState = DrawState2.Pressed;
+					m_groupAtPoint.DrawState = DrawState.Pressed;
 					Invalidate(m_groupAtPoint.Bounds, false);
 				}
 			}
@@ -1496,9 +1496,9 @@ namespace DataDynamics.SharpUI.Panels
 				m_groupTimer.Stop();
 				if (m_groupAtPoint != null)
 				{
-					if (m_groupAtPoint.DrawState != DrawState2.Normal)
+					if (m_groupAtPoint.DrawState != DrawState.Normal)
 					{
-						m_groupAtPoint.DrawState = DrawState2.Normal;
+						m_groupAtPoint.DrawState = DrawState.Normal;
 						Invalidate(m_groupAtPoint.Bounds, false);
 					}
 					m_groupAtPoint = null;
@@ -1765,7 +1765,7 @@ namespace DataDynamics.SharpUI.Panels
 				// The control's Region is rebuilt on every invalidating layout. It is rectangular
 				// for the XP renderer and rounded from the background style otherwise. The
 				// selected style object is disposed once the region exists.
-				UiStyle backStyle = TabPainter.SelectStyle(m_styles.BackgroundStyle, DrawState2.Normal);
+				UiStyle backStyle = TabPainter.SelectStyle(m_styles.BackgroundStyle, DrawState.Normal);
 				if (LicenseChecker.ResolveFlatStyle(StyleManager, FlatStyle, m_xp) == UiFlatStyle.WindowsXP)
 				{
 					Region = new Region(ClientRectangle);

@@ -20,7 +20,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="s">style</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState</param>
-		void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawBackground(Graphics g, Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws an item
@@ -30,7 +30,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="item">the item</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the item</param>
-		void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawItems(Graphics g, Rectangle rc, UiItem item, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the down scroll button
@@ -39,7 +39,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the button</param>
-		void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawDownScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the up scroll button
@@ -48,7 +48,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the button</param>
-		void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 	}
 
 	#endregion
@@ -68,7 +68,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="s">style</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the tabPagesDock</param>
-		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draw a tab page of the tabview
@@ -80,7 +80,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="drawState">the drawState of the tabpage</param>
 		/// <param name="rcClip">existing clip rectangle</param>
 		/// <param name="bmpBack">Bitmap to draw over</param>
-		void DrawTabPage(Graphics g,UiTabPage tabPage,Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState ,Rectangle rcClip, Bitmap bmpBack);
+		void DrawTabPage(Graphics g,UiTabPage tabPage,Rectangle rc, UiPanelStyle styleSheet, DrawState drawState ,Rectangle rcClip, Bitmap bmpBack);
 
 		/// <summary>
 		/// draw the client area of a tab page
@@ -91,7 +91,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="styleSheet">the styleSheet that the drawing shoudl be based on</param>
 		/// <param name="drawState">the drawState of the tabpage</param>
 		/// <param name="rcClip">existing clip rectangle</param>
-		void DrawClientTabPage(Graphics g,UiTabPage tabPage,Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState,Rectangle rcClip);
+		void DrawClientTabPage(Graphics g,UiTabPage tabPage,Rectangle rc, UiPanelStyle styleSheet, DrawState drawState,Rectangle rcClip);
 
 		/// <summary>
 		/// draws the close Button of the tabview
@@ -100,7 +100,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the close button</param>
-		void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawCloseButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the first tab button of the tabview
@@ -109,7 +109,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the first tab button</param>
-		void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawFirstButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the previous tab button of the tabview
@@ -118,7 +118,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the previous tab button</param>
-		void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawPreviousButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 		
 		/// <summary>
 		/// draws the next tab button of the tabview
@@ -127,7 +127,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the next tab button</param>
-		void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawNextButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the last tab button of the tabview
@@ -136,7 +136,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the last tab button</param>
-		void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawLastButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws the more tabs tab button of the tabview
@@ -145,7 +145,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="rc">rectangle for draw</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the more tabs button</param>
-		void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawMoreTabsButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState);
 	}
 
 	#endregion
@@ -165,7 +165,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="s">style</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState</param>
-		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState);
 	}
 
 	#endregion
@@ -185,7 +185,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="s">style</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the Border</param>
-		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws a group
@@ -196,7 +196,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState of the Group</param>
 		/// <param name="rcClip">existing clip rectangle</param>
-		void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState2 drawState ,Rectangle rcClip);
+		void DrawGroup(Graphics g, UiListBarGroup group, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState ,Rectangle rcClip);
 	}
 
 	#endregion
@@ -216,7 +216,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="s">style</param>
 		/// <param name="styleSheet">the styleSheet that the drawing should be based on</param>
 		/// <param name="drawState">the drawState</param>
-		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState2 drawState);
+		void DrawBackground(Graphics g,Rectangle rc, string s, UiPanelStyle styleSheet, DrawState drawState);
 
 		/// <summary>
 		/// draws a group
@@ -228,7 +228,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// <param name="buttonStyleSheet">styleSheet for groupbuttons of the taskbar</param>
 		/// <param name="drawState">the drawState of the group</param>
 		/// <param name="rcClip">existing clip rectangle</param>
-		void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState2 drawState ,Rectangle rcClip);
+		void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState drawState ,Rectangle rcClip);
 	}
 
 	#endregion

@@ -60,12 +60,12 @@ namespace DataDynamics.SharpUI.Panels
 		private bool _bLayoutEnabled = true;
 		private bool m_tabIsHotTracked = false;
 		private UiTabPage m_EventTab = null;
-		private DrawState2 m_BarDrawState = DrawState2.Normal;
-		private DrawState2 m_CloseDrawState = DrawState2.Normal;
-		private DrawState2 m_FirstDrawState = DrawState2.Normal;
-		private DrawState2 m_PreviousDrawState = DrawState2.Normal;
-		private DrawState2 m_NextDrawState = DrawState2.Normal;
-		private DrawState2 m_LastDrawState = DrawState2.Normal;
+		private DrawState m_BarDrawState = DrawState.Normal;
+		private DrawState m_CloseDrawState = DrawState.Normal;
+		private DrawState m_FirstDrawState = DrawState.Normal;
+		private DrawState m_PreviousDrawState = DrawState.Normal;
+		private DrawState m_NextDrawState = DrawState.Normal;
+		private DrawState m_LastDrawState = DrawState.Normal;
 		private Rectangle _rcTab = Rectangle.Empty;
 		private Rectangle _rcTabPage = Rectangle.Empty;
 		private Rectangle m_rcScrollPages = Rectangle.Empty;
@@ -1216,7 +1216,7 @@ namespace DataDynamics.SharpUI.Panels
 				if (this.m_iSelectedIndex == value)
 					return;
 				if (this.SelectedTab!=null)
-					this.SelectedTab.DrawState = DrawState2.Normal;
+					this.SelectedTab.DrawState = DrawState.Normal;
 				this.m_iSelectedIndex = value;
 				this.EnsureVisible(m_iSelectedIndex);
 				this.OnSelectedIndexChanged(EventArgs.Empty);
@@ -1245,7 +1245,7 @@ namespace DataDynamics.SharpUI.Panels
 				if (_tabPages != null && value != null)
 				{
 					if (this.SelectedTab != null)
-						this.SelectedTab.DrawState = DrawState2.Normal;
+						this.SelectedTab.DrawState = DrawState.Normal;
 					// Pages from another view are ignored. SelectedIndexChanged fires only on a
 					// real change, while layout and the accessibility focus notice always run.
 					if (_tabPages.Contains(value))
@@ -1471,7 +1471,7 @@ namespace DataDynamics.SharpUI.Panels
 		internal void ApplyTabRegion(UiTabPage tabPage)
 		{
 			UiStyle styleInfo;
-			styleInfo = TabPainter.SelectStyle(m_Style.TabPageStyle, DrawState2.Normal);
+			styleInfo = TabPainter.SelectStyle(m_Style.TabPageStyle, DrawState.Normal);
 			// The page gets the same rounded region as the page style, except in the VisualStudio
 			// look, which uses a square region. The temporary style is disposed after use.
 			if (LicenseChecker.ResolveFlatStyle(_styleManager,m_FlatStyle,mbSystemIsXp) == UiFlatStyle.VisualStudio)
@@ -1494,7 +1494,7 @@ namespace DataDynamics.SharpUI.Panels
 			if (_renderer != null)
 				_renderer.DrawClientTabPage(e.Graphics, tabPage,
 					tabPage.ClientRectangle, m_Style.TabPageStyle,
-					DrawState2.Normal, e.ClipRectangle);
+					DrawState.Normal, e.ClipRectangle);
 		}
 
 		#endregion
@@ -1810,9 +1810,9 @@ namespace DataDynamics.SharpUI.Panels
 					tabPage.Visible = true;
 					Rectangle bounds = _rcTabPage;
 					tabPage.SetBounds(bounds.Left, bounds.Top, bounds.Width, bounds.Height);
-					if (tabPage.DrawState != DrawState2.Normal)
+					if (tabPage.DrawState != DrawState.Normal)
 					{
-						tabPage.DrawState = DrawState2.Normal;
+						tabPage.DrawState = DrawState.Normal;
 					}
 					
 					// For the default tab style, the page learns which part of itself lies under
@@ -1965,7 +1965,7 @@ namespace DataDynamics.SharpUI.Panels
 				UpdateTabPages();
 				UiFlatStyle flat_style = LicenseChecker.ResolveFlatStyle(_styleManager,m_FlatStyle,mbSystemIsXp);
 				UiStyle styleInfo;
-				styleInfo = TabPainter.SelectStyle(m_Style.BackgroundStyle, DrawState2.Normal);
+				styleInfo = TabPainter.SelectStyle(m_Style.BackgroundStyle, DrawState.Normal);
 				if (flat_style == UiFlatStyle.VisualStudio)
 				{
 					this.Region = new Region(this.ClientRectangle);
@@ -2114,24 +2114,24 @@ namespace DataDynamics.SharpUI.Panels
 			// state set earlier is overwritten.
 			if (m_bNextButtonTruncated)
 			{
-				m_NextDrawState = DrawState2.Normal;
-				m_LastDrawState = DrawState2.Normal;
+				m_NextDrawState = DrawState.Normal;
+				m_LastDrawState = DrawState.Normal;
 			}
 			else
 			{
-				m_NextDrawState = DrawState2.Disabled;
-				m_LastDrawState = DrawState2.Disabled;
+				m_NextDrawState = DrawState.Disabled;
+				m_LastDrawState = DrawState.Disabled;
 			}
 
 			if (m_bPreviousButtonTruncated)
 			{
-				m_PreviousDrawState = DrawState2.Normal;
-				m_FirstDrawState = DrawState2.Normal;
+				m_PreviousDrawState = DrawState.Normal;
+				m_FirstDrawState = DrawState.Normal;
 			}
 			else
 			{
-				m_PreviousDrawState = DrawState2.Disabled;
-				m_FirstDrawState = DrawState2.Disabled;
+				m_PreviousDrawState = DrawState.Disabled;
+				m_FirstDrawState = DrawState.Disabled;
 			}
 
 			if (invalidate)
@@ -2141,7 +2141,7 @@ namespace DataDynamics.SharpUI.Panels
 				// rectangle.
 				UiFlatStyle flat_style = LicenseChecker.ResolveFlatStyle(_styleManager,m_FlatStyle,mbSystemIsXp);
 				UiStyle styleInfo;
-				styleInfo = TabPainter.SelectStyle(m_Style.BackgroundStyle, DrawState2.Normal);
+				styleInfo = TabPainter.SelectStyle(m_Style.BackgroundStyle, DrawState.Normal);
 				if (flat_style == UiFlatStyle.VisualStudio)
 				{
 					this.Region = new Region(this.ClientRectangle);
@@ -4474,9 +4474,9 @@ namespace DataDynamics.SharpUI.Panels
 				if (tabPage.Enabled && this.m_TabTmpHover!=tabPage)
 				{
 					if (m_TabTmpHover!=null)
-						m_TabTmpHover.DrawState = DrawState2.Normal;
+						m_TabTmpHover.DrawState = DrawState.Normal;
 					m_TabTmpHover = tabPage;
-					m_TabTmpHover.DrawState = DrawState2.Hover;
+					m_TabTmpHover.DrawState = DrawState.Hover;
 					Invalidate(_rcTab);
 				}
 				if (this.m_bShowToolTips)
@@ -4507,29 +4507,29 @@ namespace DataDynamics.SharpUI.Panels
 			{
 				if (this.m_TabTmpHover!=null)
 				{
-					m_TabTmpHover.DrawState = DrawState2.Normal;
+					m_TabTmpHover.DrawState = DrawState.Normal;
 					m_TabTmpHover = null;
 					Invalidate(_rcTab);
 				}
 				// Leaving the tabs puts every enabled button back to Normal before the hit one is
 				// set to Hover again. Disabled buttons keep their Disabled look.
-				if (this.m_CloseDrawState != DrawState2.Disabled)
-					this.m_CloseDrawState = DrawState2.Normal;
-				if (this.m_FirstDrawState != DrawState2.Disabled)
-					this.m_FirstDrawState = DrawState2.Normal;
-				if (this.m_PreviousDrawState != DrawState2.Disabled)
-					this.m_PreviousDrawState = DrawState2.Normal;
-				if (this.m_NextDrawState != DrawState2.Disabled)
-					this.m_NextDrawState = DrawState2.Normal;
-				if (this.m_LastDrawState != DrawState2.Disabled)
-					this.m_LastDrawState = DrawState2.Normal;
+				if (this.m_CloseDrawState != DrawState.Disabled)
+					this.m_CloseDrawState = DrawState.Normal;
+				if (this.m_FirstDrawState != DrawState.Disabled)
+					this.m_FirstDrawState = DrawState.Normal;
+				if (this.m_PreviousDrawState != DrawState.Disabled)
+					this.m_PreviousDrawState = DrawState.Normal;
+				if (this.m_NextDrawState != DrawState.Disabled)
+					this.m_NextDrawState = DrawState.Normal;
+				if (this.m_LastDrawState != DrawState.Disabled)
+					this.m_LastDrawState = DrawState.Normal;
 
 				string sToolTip = string.Empty;
 				if (hit==SeparatorStyle.CloseButton)
 				{
-					if (this.m_CloseDrawState!=DrawState2.Disabled)
+					if (this.m_CloseDrawState!=DrawState.Disabled)
 					{
-						this.m_CloseDrawState = DrawState2.Hover;
+						this.m_CloseDrawState = DrawState.Hover;
 						Rectangle rc = this.m_rcClose;
 						rc.Intersect(this.ClientRectangle);
 						this._startMouseTimer(this.RectangleToScreen(rc),null,TabButtons.CloseTab);
@@ -4538,9 +4538,9 @@ namespace DataDynamics.SharpUI.Panels
 				}
 				else if (hit == SeparatorStyle.FirstButton)
 				{
-					if (this.m_FirstDrawState != DrawState2.Disabled)
+					if (this.m_FirstDrawState != DrawState.Disabled)
 					{
-						this.m_FirstDrawState = DrawState2.Hover;
+						this.m_FirstDrawState = DrawState.Hover;
 						Rectangle rc = this.m_rcScrollFirst;
 						rc.Intersect(this.ClientRectangle);
 						this._startMouseTimer(this.RectangleToScreen(rc),null,TabButtons.FirstTab);
@@ -4549,9 +4549,9 @@ namespace DataDynamics.SharpUI.Panels
 				}
 				else if (hit == SeparatorStyle.PreviousButton)
 				{
-					if (this.m_PreviousDrawState != DrawState2.Disabled)
+					if (this.m_PreviousDrawState != DrawState.Disabled)
 					{
-						this.m_PreviousDrawState = DrawState2.Hover;
+						this.m_PreviousDrawState = DrawState.Hover;
 						Rectangle rc = this.m_rcScrollPrevious;
 						rc.Intersect(this.ClientRectangle);
 						this._startMouseTimer(this.RectangleToScreen(rc),null,TabButtons.PreviousTab);
@@ -4560,9 +4560,9 @@ namespace DataDynamics.SharpUI.Panels
 				}
 				else if (hit == SeparatorStyle.NextButton)
 				{
-					if (this.m_NextDrawState!=DrawState2.Disabled)
+					if (this.m_NextDrawState!=DrawState.Disabled)
 					{
-						this.m_NextDrawState = DrawState2.Hover;
+						this.m_NextDrawState = DrawState.Hover;
 						Rectangle rc = this.m_rcScrollNext;
 						rc.Intersect(this.ClientRectangle);
 						this._startMouseTimer(this.RectangleToScreen(rc),null,TabButtons.NextTab);
@@ -4571,9 +4571,9 @@ namespace DataDynamics.SharpUI.Panels
 				}
 				else if (hit == SeparatorStyle.LastButton)
 				{
-					if (this.m_LastDrawState!=DrawState2.Disabled)
+					if (this.m_LastDrawState!=DrawState.Disabled)
 					{
-						this.m_LastDrawState = DrawState2.Hover;
+						this.m_LastDrawState = DrawState.Hover;
 						Rectangle rc = this.m_rcScrollLast;
 						rc.Intersect(this.ClientRectangle);
 						this._startMouseTimer(this.RectangleToScreen(rc),null,TabButtons.LastTab);
@@ -4617,7 +4617,7 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseUp(System.Windows.Forms.MouseEventArgs e)
 		{
 			base.OnMouseUp(e);
-			m_BarDrawState = DrawState2.Hover;
+			m_BarDrawState = DrawState.Hover;
 			UiTabPage tabPage=null;
 			System.Drawing.Point pt = System.Drawing.Point.Empty;
 			pt.X = e.X;
@@ -4637,7 +4637,7 @@ namespace DataDynamics.SharpUI.Panels
 
 				if (tab!=null && tab!=tabPage)
 				{
-					tab.DrawState = DrawState2.Normal;
+					tab.DrawState = DrawState.Normal;
 					Invalidate(this._rcTab);
 				}
 
@@ -4655,9 +4655,9 @@ namespace DataDynamics.SharpUI.Panels
 						changeService.OnComponentChanged(this, member, null, null);
 					}
 				}
-				if (m_TabTmpHover != null && m_TabTmpHover.DrawState != DrawState2.Hover)
+				if (m_TabTmpHover != null && m_TabTmpHover.DrawState != DrawState.Hover)
 				{
-					m_TabTmpHover.DrawState = DrawState2.Hover;
+					m_TabTmpHover.DrawState = DrawState.Hover;
 				}
 			}
 			else if (hit == SeparatorStyle.CloseButton)
@@ -4691,9 +4691,9 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			else if (hit == SeparatorStyle.LastButton)
 			{
-				if (m_LastDrawState!=DrawState2.Disabled)
+				if (m_LastDrawState!=DrawState.Disabled)
 				{
-					this.m_LastDrawState = DrawState2.Hover;
+					this.m_LastDrawState = DrawState.Hover;
 					this.ScrollToLastTab();
 				}
 			}
@@ -4739,7 +4739,7 @@ namespace DataDynamics.SharpUI.Panels
 			m_tabIsHotTracked = false;
 			m_EventTab=null;
 			
-			m_BarDrawState=DrawState2.Pressed;
+			m_BarDrawState=DrawState.Pressed;
 			UiTabPage tabPage=null;
 			System.Drawing.Point pt = System.Drawing.Point.Empty;
 			pt.X = e.X;
@@ -4748,9 +4748,9 @@ namespace DataDynamics.SharpUI.Panels
 
 			// Only a hovered, enabled tab can be pressed. That tab is remembered as the tab the
 			// gesture started on.
-			if (hit == SeparatorStyle.TabPage && m_TabTmpHover != null && tabPage.Enabled && m_TabTmpHover.DrawState != DrawState2.Pressed)
+			if (hit == SeparatorStyle.TabPage && m_TabTmpHover != null && tabPage.Enabled && m_TabTmpHover.DrawState != DrawState.Pressed)
 			{
-				m_TabTmpHover.DrawState = DrawState2.Pressed;
+				m_TabTmpHover.DrawState = DrawState.Pressed;
 				// Takes focus when not already inside, so arrow keys go to this control.
 				if (!this.ContainsFocus)
 					this.Focus();
@@ -4759,43 +4759,43 @@ namespace DataDynamics.SharpUI.Panels
 			}
 			else if (hit == SeparatorStyle.CloseButton)
 			{
-				if (m_CloseDrawState!=DrawState2.Disabled)
+				if (m_CloseDrawState!=DrawState.Disabled)
 				{
-					this.m_CloseDrawState = DrawState2.Pressed;
+					this.m_CloseDrawState = DrawState.Pressed;
 					Invalidate(this._rcTab);
 				}
 			}
 			else if (hit == SeparatorStyle.FirstButton)
 			{
-				if (m_FirstDrawState != DrawState2.Disabled)
+				if (m_FirstDrawState != DrawState.Disabled)
 				{
-					this.m_FirstDrawState = DrawState2.Pressed;
+					this.m_FirstDrawState = DrawState.Pressed;
 					Invalidate(this._rcTab);
 				}
 			}
 			else if (hit == SeparatorStyle.NextButton)
 			{
-				if (m_NextDrawState != DrawState2.Disabled)
+				if (m_NextDrawState != DrawState.Disabled)
 				{
-					this.m_NextDrawState = DrawState2.Pressed;
+					this.m_NextDrawState = DrawState.Pressed;
 					Invalidate(this._rcTab);
 					this.StartAutoScroll(false);
 				}
 			}
 			else if (hit == SeparatorStyle.PreviousButton)
 			{
-				if (m_PreviousDrawState != DrawState2.Disabled)
+				if (m_PreviousDrawState != DrawState.Disabled)
 				{
-					this.m_PreviousDrawState = DrawState2.Pressed;
+					this.m_PreviousDrawState = DrawState.Pressed;
 					Invalidate(this._rcTab);
 					this.StartAutoScroll(true);
 				}
 			}
 			else if (hit== SeparatorStyle.LastButton)
 			{
-				if (m_LastDrawState != DrawState2.Disabled)
+				if (m_LastDrawState != DrawState.Disabled)
 				{
-					this.m_LastDrawState = DrawState2.Pressed;
+					this.m_LastDrawState = DrawState.Pressed;
 					Invalidate(this._rcTab);
 				}
 			}
@@ -4910,9 +4910,9 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					// Only a hover is cleared here. A tab that became Pressed in the meantime
 					// keeps that state.
-					if (m_mouseTab!=null && m_mouseTab.DrawState==DrawState2.Hover)
+					if (m_mouseTab!=null && m_mouseTab.DrawState==DrawState.Hover)
 					{
-						m_mouseTab.DrawState = DrawState2.Normal;
+						m_mouseTab.DrawState = DrawState.Normal;
 						if (m_mouseTab == m_TabTmpHover)
 							m_TabTmpHover = null;
 					}
@@ -4922,24 +4922,24 @@ namespace DataDynamics.SharpUI.Panels
 					switch (m_mouseButton)
 					{
 						case TabButtons.CloseTab:
-							if (m_CloseDrawState!=DrawState2.Disabled)
-								m_CloseDrawState = DrawState2.Normal;
+							if (m_CloseDrawState!=DrawState.Disabled)
+								m_CloseDrawState = DrawState.Normal;
 							break;
 						case TabButtons.FirstTab:
-							if (m_FirstDrawState!=DrawState2.Disabled)
-								m_FirstDrawState = DrawState2.Normal;
+							if (m_FirstDrawState!=DrawState.Disabled)
+								m_FirstDrawState = DrawState.Normal;
 							break;
 						case TabButtons.PreviousTab:
-							if (m_PreviousDrawState!=DrawState2.Disabled)
-								m_PreviousDrawState = DrawState2.Normal;
+							if (m_PreviousDrawState!=DrawState.Disabled)
+								m_PreviousDrawState = DrawState.Normal;
 							break;
 						case TabButtons.NextTab:
-							if (m_NextDrawState!=DrawState2.Disabled)
-								m_NextDrawState = DrawState2.Normal;
+							if (m_NextDrawState!=DrawState.Disabled)
+								m_NextDrawState = DrawState.Normal;
 							break;
 						case TabButtons.LastTab:
-							if (m_LastDrawState!=DrawState2.Disabled)
-								m_LastDrawState = DrawState2.Normal;
+							if (m_LastDrawState!=DrawState.Disabled)
+								m_LastDrawState = DrawState.Normal;
 							break;
 					}
 				}

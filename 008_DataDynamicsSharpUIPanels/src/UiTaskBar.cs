@@ -30,7 +30,7 @@ namespace DataDynamics.SharpUI.Panels
 		private GroupLayoutType m_GroupLayout = GroupLayoutType.Vertical;
 		private int m_nColumns = 1;
 		private Point m_Spacing = Point.Empty;
-		private DrawState2 m_DrawState = DrawState2.Normal;
+		private DrawState m_DrawState = DrawState.Normal;
 		internal bool fontSyncing = false;
 		private bool m_bNeedToolTips = false;
 		private ITaskBarPainter m_painter;
@@ -709,18 +709,18 @@ namespace DataDynamics.SharpUI.Panels
 		/// The hover image is used only when one is set. Otherwise the normal expand image, which
 		/// can be null, is returned.
 		/// </summary>
-		internal Image GetExpandImage(DrawState2 drawState)
+		internal Image GetExpandImage(DrawState drawState)
 		{
-			if(drawState == DrawState2.Pressed || drawState == DrawState2.Hovered)
+			if(drawState == DrawState.Pressed || drawState == DrawState.Hovered)
 			{
 				if(m_imgExpandHover != null)
 					return m_imgExpandHover;
 			}
 			return m_imgExpand;
 		}
-		internal Image GetCollapseImage(DrawState2 drawState)
+		internal Image GetCollapseImage(DrawState drawState)
 		{
-			if(drawState == DrawState2.Pressed || drawState == DrawState2.Hovered)
+			if(drawState == DrawState.Pressed || drawState == DrawState.Hovered)
 			{
 				if(m_imgCollapseHover != null)
 					return m_imgCollapseHover;
@@ -903,13 +903,13 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseEnter(EventArgs e)
 		{
 			base.OnMouseEnter (e);
-			m_DrawState = DrawState2.Hovered;
+			m_DrawState = DrawState.Hovered;
 		}
 
 		protected override void OnMouseLeave(EventArgs e)
 		{
 			base.OnMouseLeave (e);
-			m_DrawState = DrawState2.Normal;
+			m_DrawState = DrawState.Normal;
 		}
 
 		protected override void OnMouseMove(MouseEventArgs e)
@@ -931,21 +931,21 @@ namespace DataDynamics.SharpUI.Panels
 			//
 			if(hittype == GroupKind.Header || hittype == GroupKind.GroupImage)
 			{
-				if(group.CloseButtonDrawState != DrawState2.Normal)
-					group.CloseButtonDrawState = DrawState2.Normal;
-				if(group.DrawState != DrawState2.Hovered)
+				if(group.CloseButtonDrawState != DrawState.Normal)
+					group.CloseButtonDrawState = DrawState.Normal;
+				if(group.DrawState != DrawState.Hovered)
 				{
-					group.DrawState = DrawState2.Hovered;
+					group.DrawState = DrawState.Hovered;
 					Invalidate();
 				}
 			}
 			else if(hittype == GroupKind.CloseButton)
 			{
-				if(group.CloseButtonDrawState != DrawState2.Hovered)
-					group.CloseButtonDrawState = DrawState2.Hovered;
-				if(group.DrawState != DrawState2.Normal)
+				if(group.CloseButtonDrawState != DrawState.Hovered)
+					group.CloseButtonDrawState = DrawState.Hovered;
+				if(group.DrawState != DrawState.Normal)
 				{
-					group.DrawState = DrawState2.Normal;
+					group.DrawState = DrawState.Normal;
 					Invalidate();
 				}
 			}
@@ -990,11 +990,11 @@ namespace DataDynamics.SharpUI.Panels
 			// groups.
 			if (m_pHotGroup != null && group != m_pHotGroup)
 			{
-				if(m_pHotGroup.CloseButtonDrawState != DrawState2.Normal)
-					m_pHotGroup.CloseButtonDrawState = DrawState2.Normal;
-				if(m_pHotGroup.DrawState != DrawState2.Normal)
+				if(m_pHotGroup.CloseButtonDrawState != DrawState.Normal)
+					m_pHotGroup.CloseButtonDrawState = DrawState.Normal;
+				if(m_pHotGroup.DrawState != DrawState.Normal)
 				{
-					m_pHotGroup.DrawState = DrawState2.Normal;
+					m_pHotGroup.DrawState = DrawState.Normal;
 					Invalidate();
 				}
 			}
@@ -1021,7 +1021,7 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseUp(MouseEventArgs e)
 		{
 			base.OnMouseUp (e);
-			m_DrawState = DrawState2.Hovered;
+			m_DrawState = DrawState.Hovered;
 
 			if (m_pHotGroup!= null)
 			{
@@ -1039,9 +1039,9 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					// The toggle runs only when the header was not already showing Hovered, which
 					// is the case after a press set it to Pressed.
-					if(m_pHotGroup.DrawState != DrawState2.Hovered)
+					if(m_pHotGroup.DrawState != DrawState.Hovered)
 					{
-						m_pHotGroup.DrawState = DrawState2.Hovered;
+						m_pHotGroup.DrawState = DrawState.Hovered;
 						if(m_pHotGroup.AllowExpandCollapse)
 						{
 							Expand(m_pHotGroup,(!m_pHotGroup.Expanded));
@@ -1052,9 +1052,9 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					// Closing requires the press to start on the close button as well. Closing
 					// hides the group; it stays in the collection.
-					if(m_pHotGroup.CloseButtonDrawState == DrawState2.Pressed)
+					if(m_pHotGroup.CloseButtonDrawState == DrawState.Pressed)
 					{
-						m_pHotGroup.CloseButtonDrawState = DrawState2.Hovered;
+						m_pHotGroup.CloseButtonDrawState = DrawState.Hovered;
 						m_pHotGroup.Visible = false;
 					}
 				}
@@ -1064,7 +1064,7 @@ namespace DataDynamics.SharpUI.Panels
 		protected override void OnMouseDown(MouseEventArgs e)
 		{
 			base.OnMouseDown (e);
-			m_DrawState = DrawState2.Pressed;
+			m_DrawState = DrawState.Pressed;
 
 			Focus();
 
@@ -1083,7 +1083,7 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					if(m_pHotGroup.AllowExpandCollapse)
 					{
-						if(m_pHotGroup.DrawState != DrawState2.Pressed)
+						if(m_pHotGroup.DrawState != DrawState.Pressed)
 						{
 							// This only changes the focused group when one is already set. The
 							// first focus comes from keyboard selection.
@@ -1091,15 +1091,15 @@ namespace DataDynamics.SharpUI.Panels
 							{
 								m_pPrevFocusedGroup = m_pHotGroup;
 							}
-							m_pHotGroup.DrawState = DrawState2.Pressed;
+							m_pHotGroup.DrawState = DrawState.Pressed;
 						}
 					}
 				}
 				else if(hittype == GroupKind.CloseButton)
 				{
-					if(m_pHotGroup.CloseButtonDrawState != DrawState2.Pressed)
+					if(m_pHotGroup.CloseButtonDrawState != DrawState.Pressed)
 					{
-						m_pHotGroup.CloseButtonDrawState = DrawState2.Pressed;
+						m_pHotGroup.CloseButtonDrawState = DrawState.Pressed;
 					}
 				}
 				Invalidate();
@@ -1658,7 +1658,7 @@ namespace DataDynamics.SharpUI.Panels
 			{		
 				// The region is rebuilt after layout: it is rectangular for WindowsXP and rounded
 				// according to the background style otherwise.
-				UiStyle rgStyle = TabPainter.SelectStyle(m_tkStyle.BackgroundStyle, DrawState2.Normal);
+				UiStyle rgStyle = TabPainter.SelectStyle(m_tkStyle.BackgroundStyle, DrawState.Normal);
 				if (LicenseChecker.ResolveFlatStyle(StyleManager, FlatStyle, m_bThemesSupported) == UiFlatStyle.WindowsXP)
 					this.Region = new System.Drawing.Region(this.ClientRectangle);
 				else
@@ -1820,7 +1820,7 @@ namespace DataDynamics.SharpUI.Panels
 			if (invalidate)
 			{	
 				Invalidate();
-				UiStyle rgStyle = TabPainter.SelectStyle(m_tkStyle.BackgroundStyle, DrawState2.Normal);
+				UiStyle rgStyle = TabPainter.SelectStyle(m_tkStyle.BackgroundStyle, DrawState.Normal);
 				Rectangle rc = this.Bounds;
 				rc.Location = this.ClientRectangle.Location;
 				// A rectangular region is used for the WindowsXP style or when the vertical
@@ -1922,9 +1922,9 @@ namespace DataDynamics.SharpUI.Panels
 				//
 				if(m_pHotGroup != null)
 				{
-					if(m_pHotGroup.DrawState != DrawState2.Normal)
+					if(m_pHotGroup.DrawState != DrawState.Normal)
 					{
-						m_pHotGroup.DrawState = DrawState2.Normal;
+						m_pHotGroup.DrawState = DrawState.Normal;
 						Invalidate(); 
 					}
 					m_pHotGroup = null;

@@ -297,8 +297,8 @@ namespace DataDynamics.SharpUI.Panels
           set { m_buttonBounds = value; }
         }
 
-        DrawState2 m_closeButtonDrawState = DrawState2.Normal;
-        internal DrawState2 CloseButtonDrawState
+        DrawState m_closeButtonDrawState = DrawState.Normal;
+        internal DrawState CloseButtonDrawState
         {
             get { return m_closeButtonDrawState; }
             set { m_closeButtonDrawState = value; }
@@ -349,7 +349,7 @@ namespace DataDynamics.SharpUI.Panels
 			{
                 int imageIndex = m_imageIndex;
                 // The hover image is used only while hot and only when set; -1 means unset.
-                if (DrawState == DrawState2.Hover && m_hoverImageIndex != -1)
+                if (DrawState == DrawState.Hover && m_hoverImageIndex != -1)
                     imageIndex = m_hoverImageIndex;
                 // An index outside the image list, or no image list, yields no image instead of
                 // throwing.

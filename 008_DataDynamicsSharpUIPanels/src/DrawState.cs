@@ -7,7 +7,7 @@ namespace DataDynamics.SharpUI.Panels
 	/// <summary>
 	/// describes the state of the panel that is drawed
 	/// </summary>
-	internal enum DrawState2
+	internal enum DrawState
 	{
 		/// <summary>
 		/// normal
