@@ -640,7 +640,7 @@ namespace DataDynamics.SharpUI.Panels
 					_renderer = new TabViewRenderer(this);
 					return;
 				case UiFlatStyle.VisualStudio:
-					_renderer = new TabViewRenderer2(this);
+					_renderer = new ThemedTabViewRenderer(this);
 					return;
 				case UiFlatStyle.Flat:
 					_renderer = new TabViewPainter(this);
@@ -649,13 +649,13 @@ namespace DataDynamics.SharpUI.Panels
 					_renderer = new TabPanelPainter(this);
 					return;
 				case UiFlatStyle.Office2003:
-					_renderer = new TabViewPainter2(this);
+					_renderer = new Office2003TabViewPainter(this);
 					return;
 				case UiFlatStyle.Standard:
 					_renderer = new TabViewPanel(this);
 					return;
 				default:
-					_renderer = new TabViewRenderer2(this);
+					_renderer = new ThemedTabViewRenderer(this);
 					return;
 			}
 		}

@@ -18,10 +18,10 @@ namespace DataDynamics.SharpUI.Panels
 	/// area for a UiTabView. Colors fall back to the tab view's own BackColor and ForeColor
 	/// whenever the selected style leaves them empty.
 	/// </summary>
-	internal class TabViewPainter2 : ITabPagePainter
+	internal class Office2003TabViewPainter : ITabPagePainter
 	{
 	#region Constructors
-		internal TabViewPainter2(UiTabView tabView)
+		internal Office2003TabViewPainter(UiTabView tabView)
 		{
 			_tabView = tabView;
 			_gdi = new GDIObjectCache();

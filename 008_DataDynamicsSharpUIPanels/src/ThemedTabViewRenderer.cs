@@ -10,13 +10,13 @@ namespace DataDynamics.SharpUI.Panels
 	/// Themed painter for a UiTabView. Tab items, the pane and buttons are drawn through XPThemes
 	/// against the tab view's window handle, so the handle must exist before any Draw method runs.
 	/// </summary>
-	internal class TabViewRenderer2 : ITabPagePainter
+	internal class ThemedTabViewRenderer : ITabPagePainter
 	{
 		private UiTabView m_tabView;
 
 		XPThemes xpThemes = new XPThemes();
 		
-		internal TabViewRenderer2(UiTabView tabView) 
+		internal ThemedTabViewRenderer(UiTabView tabView) 
 		{
 			m_tabView = tabView;
 		}
