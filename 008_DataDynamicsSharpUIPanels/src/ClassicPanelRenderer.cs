@@ -11,12 +11,12 @@ internal partial class ClassicPanelRenderer
 {
 	protected virtual void drawButton(Graphics g, Rectangle rect, PanelButton button, Color faceColor)
 	{
-		ButtonState2 state = button.buttonState;
-		if (state == ButtonState2.Hover)
+		PanelButtonState state = button.buttonState;
+		if (state == PanelButtonState.Hover)
 		{
 			ControlPaint.DrawBorder3D(g, rect, Border3DStyle.RaisedInner);
 		}
-		else if (state == ButtonState2.Pressed || state == ButtonState2.Checked)
+		else if (state == PanelButtonState.Pressed || state == PanelButtonState.Checked)
 		{
 			ControlPaint.DrawBorder3D(g, rect, Border3DStyle.SunkenOuter);
 		}
@@ -24,7 +24,7 @@ internal partial class ClassicPanelRenderer
 		int left, top, right, bottom;
 		getButtonBorderExtents(state, out left, out top, out right, out bottom);
 		Rectangle inner = new Rectangle(rect.Left + left, rect.Top + top, rect.Width - left - right, rect.Height - top - bottom);
-		if (state == ButtonState2.Pressed)
+		if (state == PanelButtonState.Pressed)
 		{
 			inner.Offset(1, 1);
 		}
@@ -32,7 +32,7 @@ internal partial class ClassicPanelRenderer
 		if (button.Image != null)
 		{
 			Point location = new Point(inner.Left + (inner.Width - button.Image.Width) / 2, inner.Top + (inner.Height - button.Image.Height) / 2);
-			if (state == ButtonState2.Disabled)
+			if (state == PanelButtonState.Disabled)
 			{
 				ControlPaint.DrawImageDisabled(g, button.Image, location.X, location.Y, faceColor);
 			}
@@ -46,7 +46,7 @@ internal partial class ClassicPanelRenderer
 			StringFormat format = new StringFormat();
 			format.Alignment = StringAlignment.Center;
 			format.LineAlignment = StringAlignment.Center;
-			if (state == ButtonState2.Disabled)
+			if (state == PanelButtonState.Disabled)
 			{
 				ControlPaint.DrawStringDisabled(g, button.Caption, button.Font, faceColor, inner, format);
 			}

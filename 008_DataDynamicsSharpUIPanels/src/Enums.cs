@@ -95,7 +95,7 @@ namespace DataDynamics.SharpUI.Panels
 	/// Disabled is never stored by UiPanel's mouse handling. It comes only from the buttonState
 	/// getter when the button is disabled.
 	/// </summary>
-	internal enum ButtonState2
+	internal enum PanelButtonState
 	{
 		Normal = 0,
 		Disabled = 1,

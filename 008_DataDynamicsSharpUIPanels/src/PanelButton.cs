@@ -251,7 +251,7 @@ namespace DataDynamics.SharpUI.Panels
 		/// reports Disabled through buttonState, whatever value is stored here.
 		/// </summary>
 		[NonSerialized]
-		internal ButtonState2 currentState = 0;
+		internal PanelButtonState currentState = 0;
 
 		[NonSerialized]
 		private UiPanel		ownerPanel = null;		// the caption where this item is located
@@ -289,13 +289,13 @@ namespace DataDynamics.SharpUI.Panels
 		}
 
 		// get the button state
-		internal ButtonState2 buttonState
+		internal PanelButtonState buttonState
 		{
 			get
 			{
 				// if not enabled, then cant be 'hover/pressed'
 				if (!Enabled)
-					return ButtonState2.Disabled;
+					return PanelButtonState.Disabled;
 				//
 				return currentState;
 			}

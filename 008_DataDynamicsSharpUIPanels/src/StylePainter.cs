@@ -258,7 +258,7 @@ internal partial class ClassicPanelRenderer : PanelRenderer
 		}
 	}
 
-	protected virtual void getButtonBorderExtents(ButtonState2 buttonState, out int left, out int top, out int right, out int bottom)
+	protected virtual void getButtonBorderExtents(PanelButtonState buttonState, out int left, out int top, out int right, out int bottom)
 	{
 		right = left = top = bottom = 1;
 	}
@@ -396,7 +396,7 @@ internal class SkinPanelRenderer : ClassicPanelRenderer
 
 	protected override void drawButton(Graphics g, Rectangle rect, PanelButton button, Color faceColor)
 	{
-		if (button.buttonState != ButtonState2.Disabled)
+		if (button.buttonState != PanelButtonState.Disabled)
 		{
 			//first draw background gradient
 			var r = rect;

@@ -321,9 +321,9 @@ namespace DataDynamics.SharpUI.Panels
 				bool rc = false;
 				foreach(PanelButton button in Buttons)
 				{
-					if (button.buttonState != ButtonState2.Normal)
+					if (button.buttonState != PanelButtonState.Normal)
 					{
-						button.buttonState = ButtonState2.Normal;
+						button.buttonState = PanelButtonState.Normal;
 						rc = true;
 					}
 				}
@@ -350,7 +350,7 @@ namespace DataDynamics.SharpUI.Panels
 			// different button or no button, and only its own area is repainted.
 			if (lastbutton != hotitem &&  null != lastbutton)
 			{
-				lastbutton.buttonState = ButtonState2.Normal;
+				lastbutton.buttonState = PanelButtonState.Normal;
 				Invalidate(lastbutton.hitBounds);
 			}
 
@@ -374,7 +374,7 @@ namespace DataDynamics.SharpUI.Panels
 				return;
 
 
-			ButtonState2 ChangeState = hotitem.buttonState;
+			PanelButtonState ChangeState = hotitem.buttonState;
 
 			// While the mouse is captured after a press, releasing over a button fires the click
 			// only if that button is enabled. Moving over an enabled button shows it pressed.
@@ -383,7 +383,7 @@ namespace DataDynamics.SharpUI.Panels
 				// button up ?
 				if (action == MouseAction.Release)
 				{
-					ChangeState = ButtonState2.Normal;
+					ChangeState = PanelButtonState.Normal;
 
 					// fire ButtonClicked event
 					if (hotitem.Enabled)
@@ -393,7 +393,7 @@ namespace DataDynamics.SharpUI.Panels
 				}
 				// if inside button then make it pressed
 				else if (hotitem.Enabled)
-					ChangeState = ButtonState2.Pressed;
+					ChangeState = PanelButtonState.Pressed;
 			}
 			// pushed down ?
 			else if (action == MouseAction.Press)
@@ -401,15 +401,15 @@ namespace DataDynamics.SharpUI.Panels
 				// enabled button ?
 				if (hotitem.Enabled)
 				{
-					ChangeState = ButtonState2.Pressed;
+					ChangeState = PanelButtonState.Pressed;
 					Capture = true;
 				}
 			}
 			// otherwise, unless pressed
-			else if (hotitem.buttonState != ButtonState2.Pressed)
+			else if (hotitem.buttonState != PanelButtonState.Pressed)
 			{
 				// make it as normal
-				ChangeState = ButtonState2.Normal;
+				ChangeState = PanelButtonState.Normal;
 			}
 
 			// redraw button if state has changed
