@@ -188,7 +188,7 @@ namespace DataDynamics.SharpUI.Panels
             // Alpha 240 gives the highlight colour a slight transparency.
             selectedTextColor = ColorHelper.ApplyAlpha(SystemColors.Highlight, 240);
           
-			IntPtr lres = NativeMethods2.OpenThemeData(iv.Handle,"ExplorerBar");
+			IntPtr lres = ThemeNativeMethods.OpenThemeData(iv.Handle,"ExplorerBar");
 
 			#region Back color
 			StringBuilder pszColorBuff = new StringBuilder(" ",1000);
@@ -196,7 +196,7 @@ namespace DataDynamics.SharpUI.Panels
 			StringBuilder pszThemeName = new StringBuilder(" ",1000);
 
 			// GetCurrentThemeName returns 0 (S_OK) on success, and only then is the path built.
-			int res = NativeMethods2.GetCurrentThemeName(pszColorBuff,1000,pszSizeBuff,1000,pszThemeName,1000);
+			int res = ThemeNativeMethods.GetCurrentThemeName(pszColorBuff,1000,pszSizeBuff,1000,pszThemeName,1000);
 			
 			if(res==0)
 			{
@@ -208,16 +208,16 @@ namespace DataDynamics.SharpUI.Panels
 
                 if (sStrColor.Length > 0 && File.Exists(sStrColor))
                 {
-                    IntPtr h = NativeMethods2.LoadLibrary(sStrColor);
+                    IntPtr h = ThemeNativeMethods.LoadLibrary(sStrColor);
 
                     // Resource 14 in that module is loaded as a bitmap, and its top-left pixel
                     // gives the panel background colour.
-                    IntPtr colour = NativeMethods2.LoadImage(h,14,0,0,0,0);
+                    IntPtr colour = ThemeNativeMethods.LoadImage(h,14,0,0,0,0);
 
                     Bitmap bmap = Bitmap.FromHbitmap(colour);
                     backColor = bmap.GetPixel(0, 0);
                     bmap.Dispose();
-                    NativeMethods2.FreeLibrary(h);        
+                    ThemeNativeMethods.FreeLibrary(h);        
                 }
             }
 			#endregion

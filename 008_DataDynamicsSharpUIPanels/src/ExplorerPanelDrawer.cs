@@ -326,8 +326,8 @@ namespace DataDynamics.SharpUI.Panels
 
 				CodeAccessPermission.RevertAssert();
 	
-				NativeMethods2.OpenThemeData(_taskBar.Handle, "ExplorerBar");
-				i = NativeMethods2.GetCurrentThemeName(path, 1000, skinName, 1000, color, 1000);
+				ThemeNativeMethods.OpenThemeData(_taskBar.Handle, "ExplorerBar");
+				i = ThemeNativeMethods.GetCurrentThemeName(path, 1000, skinName, 1000, color, 1000);
 			}
 			catch (SecurityException)
 			{
@@ -347,34 +347,34 @@ namespace DataDynamics.SharpUI.Panels
 					themePath = themePath + @"\Shell\" + skinName.ToString() + @"\shellstyle.dll";
 					if (themePath.Length > 0 && File.Exists(themePath))
 					{
-						IntPtr dll = NativeMethods2.LoadLibrary(themePath);
+						IntPtr dll = ThemeNativeMethods.LoadLibrary(themePath);
 
-						IntPtr res = NativeMethods2.LoadImage(dll, 110, 0, 0, 0, 0);
+						IntPtr res = ThemeNativeMethods.LoadImage(dll, 110, 0, 0, 0, 0);
 						_xpSpecialHeader = Image.FromHbitmap(res);
 						// The top left pixel marks the header's transparent color. The bottom
 						// right pixel is kept as the background that the buttons are blended
 						// against.
 						_xpSpecialHeader.MakeTransparent(_xpSpecialHeader.GetPixel(0, 0));
 						Color colorBack = _xpSpecialHeader.GetPixel(_xpSpecialHeader.Width - 1, _xpSpecialHeader.Height - 1);
-						res = NativeMethods2.LoadImage(dll, 112, 0, 0, 0, 0);
+						res = ThemeNativeMethods.LoadImage(dll, 112, 0, 0, 0, 0);
 						_xpNormalHeader = Image.FromHbitmap(res);
 						_xpNormalHeader.MakeTransparent(_xpNormalHeader.GetPixel(0, 0));
 						Color colorBack2 = _xpNormalHeader.GetPixel(_xpNormalHeader.Width - 1, _xpNormalHeader.Height - 1);
 						
 						// Only this load passes a nonzero flags value. The other loads pass 0.
-						res = NativeMethods2.LoadImage(dll, 100, 0, 0, 0, 8192 | 32);
+						res = ThemeNativeMethods.LoadImage(dll, 100, 0, 0, 0, 8192 | 32);
 						_xpNormalExpandedButton = Image.FromHbitmap(res);
 						PremultiplyAlpha(ref _xpNormalExpandedButton, colorBack2);						 
 						
-						res = NativeMethods2.LoadImage(dll, 101, 0, 0, 0, 0);						
+						res = ThemeNativeMethods.LoadImage(dll, 101, 0, 0, 0, 0);						
 						_xpHotExpandedButton = Image.FromHbitmap(res);
 						PremultiplyAlpha(ref _xpHotExpandedButton, colorBack2);
 						
-						res = NativeMethods2.LoadImage(dll, 102, 0, 0, 0, 0);						
+						res = ThemeNativeMethods.LoadImage(dll, 102, 0, 0, 0, 0);						
 						_xpNormalCollapsedButton = Image.FromHbitmap(res);
 						PremultiplyAlpha(ref _xpNormalCollapsedButton, colorBack2);
 						
-						res = NativeMethods2.LoadImage(dll, 103, 0, 0, 0, 0);						
+						res = ThemeNativeMethods.LoadImage(dll, 103, 0, 0, 0, 0);						
 						_xpHotCollapsedButton = Image.FromHbitmap(res);
 						PremultiplyAlpha(ref _xpHotCollapsedButton, colorBack2);
 						
@@ -382,30 +382,30 @@ namespace DataDynamics.SharpUI.Panels
 						// they stay null and the themed parts are drawn instead.
 						if (skinName.ToString().ToLower() == metallic)
 						{
-							res = NativeMethods2.LoadImage(dll, 104, 0, 0, 0, 0);						
+							res = ThemeNativeMethods.LoadImage(dll, 104, 0, 0, 0, 0);						
 							_xpSpecialExpandedButton = Image.FromHbitmap(res);
 							PremultiplyAlpha(ref _xpSpecialExpandedButton, colorBack);
 							
-							res = NativeMethods2.LoadImage(dll, 105, 0, 0, 0, 0);						
+							res = ThemeNativeMethods.LoadImage(dll, 105, 0, 0, 0, 0);						
 							_xpSpecialHotExpandedButton = Image.FromHbitmap(res);
 							PremultiplyAlpha(ref _xpSpecialHotExpandedButton, colorBack);
 							
-							res = NativeMethods2.LoadImage(dll, 106, 0, 0, 0, 0);						
+							res = ThemeNativeMethods.LoadImage(dll, 106, 0, 0, 0, 0);						
 							_xpSpecialCollapsedButton = Image.FromHbitmap(res);
 							PremultiplyAlpha(ref _xpSpecialCollapsedButton, colorBack);
 							
-							res = NativeMethods2.LoadImage(dll, 107, 0, 0, 0, 0);						
+							res = ThemeNativeMethods.LoadImage(dll, 107, 0, 0, 0, 0);						
 							_xpSpecialHotCollapsedButton = Image.FromHbitmap(res);
 							PremultiplyAlpha(ref _xpSpecialHotCollapsedButton, colorBack);
 						}
 
 						//Change body color
-						res = NativeMethods2.LoadImage(dll, 14, 0, 0, 0, 0);
+						res = ThemeNativeMethods.LoadImage(dll, 14, 0, 0, 0, 0);
 						Bitmap tempbmp = Image.FromHbitmap(res);
 						
 						_fillColor = tempbmp.GetPixel(0, 0);
 						tempbmp.Dispose();					
-						NativeMethods2.FreeLibrary(dll);
+						ThemeNativeMethods.FreeLibrary(dll);
 					} 
 				}
 			}

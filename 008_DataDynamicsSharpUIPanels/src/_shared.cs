@@ -979,8 +979,8 @@ namespace DataDynamics.SharpUI.Panels
         #endregion
     }
 
-	#region NativeMethods2
-	internal class NativeMethods2
+	#region ThemeNativeMethods
+	internal class ThemeNativeMethods
 	{
         #region internal static IntPtr GetCurrentObject(IntPtr hdc, ushort objectType)
 
