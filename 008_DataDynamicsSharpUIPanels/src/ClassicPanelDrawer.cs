@@ -56,12 +56,12 @@ namespace DataDynamics.SharpUI.Panels
 			dr.DrawBackground(g, style, rc);
 
 			//Override Style for drawing solid border
-			UiStyle style2 = (UiStyle) style.Clone();
-			style2.Border.Width = 1;
-			style2.Border.Style = BorderStyle.Solid;
-			style2.Border.Color = clrFore;
+			UiStyle styleCopy = (UiStyle) style.Clone();
+			styleCopy.Border.Width = 1;
+			styleCopy.Border.Style = BorderStyle.Solid;
+			styleCopy.Border.Color = clrFore;
 
-			dr.DrawBorders(g, style2, rc);
+			dr.DrawBorders(g, styleCopy, rc);
 		} //func DrawBackground()
 
 		/// <summary>
@@ -105,13 +105,13 @@ namespace DataDynamics.SharpUI.Panels
 				fore = (group.Special) ? SystemColors.ActiveCaptionText : SystemColors.ControlText;
 
 				//style for header
-				UiStyle style2 = (UiStyle)gs.Clone();
-				style2.BackColor = back;
-				style2.BackOptions.Style = FillStyle.Solid;
-				style2.ForeColor = fore;
+				UiStyle styleCopy = (UiStyle)gs.Clone();
+				styleCopy.BackColor = back;
+				styleCopy.BackOptions.Style = FillStyle.Solid;
+				styleCopy.ForeColor = fore;
 
-				dr.DrawBackground(g, style2, group.HeaderBounds);
-				style2.Dispose();
+				dr.DrawBackground(g, styleCopy, group.HeaderBounds);
+				styleCopy.Dispose();
 
 				dr.DrawBackground(g, gs, group.HeaderBounds);
 				dr.DrawBorders(g, gs, group.HeaderBounds);
@@ -129,14 +129,14 @@ namespace DataDynamics.SharpUI.Panels
 						{
 							// With no theme image, the button is drawn from the button style, with
 							// a solid fill in the header color underneath.
-							UiStyle bs2 = (UiStyle)bs.Clone();
-							bs2.Border.Style = BorderStyle.Custom;
-							bs2.Border.Width = 1;
-							bs2.Border.Color = back;
-							bs2.BackColor= back;
-							bs2.BackOptions.Style = FillStyle.Solid;
+							UiStyle bsCopy = (UiStyle)bs.Clone();
+							bsCopy.Border.Style = BorderStyle.Custom;
+							bsCopy.Border.Width = 1;
+							bsCopy.Border.Color = back;
+							bsCopy.BackColor= back;
+							bsCopy.BackOptions.Style = FillStyle.Solid;
 
-							dr.DrawBackground(g, bs2, group.ButtonBounds);
+							dr.DrawBackground(g, bsCopy, group.ButtonBounds);
 
 							dr.DrawBackground(g, bs, group.ButtonBounds);
 
@@ -145,13 +145,13 @@ namespace DataDynamics.SharpUI.Panels
 							if (drawState == DrawState.Hovered ||
 								drawState == DrawState.Pressed)
 							{
-								dr.DrawBorders(g, bs2, group.ButtonBounds);
+								dr.DrawBorders(g, bsCopy, group.ButtonBounds);
 							}
 
 							// An expanded group shows an up chevron that offers collapse, and a
 							// collapsed group shows a down chevron.
 							ArrowGlyphs.DrawUpChevron(g, group.ButtonBounds, fore);
-							bs2.Dispose();
+							bsCopy.Dispose();
 						}
 					}
 					else
@@ -163,25 +163,25 @@ namespace DataDynamics.SharpUI.Panels
 						}
 						else
 						{
-							UiStyle bs2 = (UiStyle)bs.Clone();
-							bs2.Border.Style = BorderStyle.Custom;
-							bs2.Border.Width = 1;
-							bs2.Border.Color = back;
-							bs2.BackColor= back;
-							bs2.BackOptions.Style = FillStyle.Solid;
+							UiStyle bsCopy = (UiStyle)bs.Clone();
+							bsCopy.Border.Style = BorderStyle.Custom;
+							bsCopy.Border.Width = 1;
+							bsCopy.Border.Color = back;
+							bsCopy.BackColor= back;
+							bsCopy.BackOptions.Style = FillStyle.Solid;
 
-							dr.DrawBackground(g, bs2, group.ButtonBounds);
+							dr.DrawBackground(g, bsCopy, group.ButtonBounds);
 
 							dr.DrawBackground(g, bs, group.ButtonBounds);
 
 							if (drawState == DrawState.Hovered ||
 								drawState == DrawState.Pressed)
 							{
-								dr.DrawBorders(g, bs2, group.ButtonBounds);
+								dr.DrawBorders(g, bsCopy, group.ButtonBounds);
 							}
 
 							ArrowGlyphs.DrawDownChevron(g, group.ButtonBounds, fore);
-							bs2.Dispose();
+							bsCopy.Dispose();
 						}
 					}
 				}
@@ -191,25 +191,25 @@ namespace DataDynamics.SharpUI.Panels
 					// The close button uses its own draw state, so it can light up apart from the
 					// rest of the header.
 					UiStyle cs = TabPainter.SelectStyle(buttonStyleSheet, group.CloseButtonDrawState);
-					UiStyle bs2 = (UiStyle)cs.Clone();
-					bs2.Border.Style = BorderStyle.Custom;
-					bs2.Border.Width = 1;
-					bs2.Border.Color = back;
-					bs2.BackColor= back;
-					bs2.BackOptions.Style = FillStyle.Solid;
+					UiStyle bsCopy = (UiStyle)cs.Clone();
+					bsCopy.Border.Style = BorderStyle.Custom;
+					bsCopy.Border.Width = 1;
+					bsCopy.Border.Color = back;
+					bsCopy.BackColor= back;
+					bsCopy.BackOptions.Style = FillStyle.Solid;
 
-					dr.DrawBackground(g, bs2, group.CloseButtonBounds);
+					dr.DrawBackground(g, bsCopy, group.CloseButtonBounds);
 					
 					dr.DrawBackground(g, cs, group.CloseButtonBounds);
 
 					if (group.CloseButtonDrawState == DrawState.Hovered ||
 						group.CloseButtonDrawState == DrawState.Pressed)
 					{
-						dr.DrawBorders(g, bs2, group.CloseButtonBounds);
+						dr.DrawBorders(g, bsCopy, group.CloseButtonBounds);
 					}
 
 					ArrowGlyphs.DrawCloseXRaised(g, group.CloseButtonBounds, fore, cs);
-					bs2.Dispose();
+					bsCopy.Dispose();
 					cs.Dispose();
 				}
 

@@ -221,17 +221,17 @@ namespace DataDynamics.SharpUI.Panels
                 light = ControlPaint.LightLight(ControlPaint.Dark(backColor));
             }
 
-            UiStyle ps1 = (UiStyle) ps.Clone();
-            ps1.Border.Width = 1;
-            ps1.Border.Color = light;
-            ps1.Border.Style = BorderStyle.Solid;
+            UiStyle styleCopy = (UiStyle) ps.Clone();
+            styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = light;
+            styleCopy.Border.Style = BorderStyle.Solid;
 
-            ps1.BorderBottom.Color = lightlight;
-            ps1.BorderRight.Color = lightlight;
+            styleCopy.BorderBottom.Color = lightlight;
+            styleCopy.BorderRight.Color = lightlight;
 
-            render.DrawBorders(g, ps1, rc);
+            render.DrawBorders(g, styleCopy, rc);
 
-            ps1.Dispose();
+            styleCopy.Dispose();
         }
 
         public void DrawGroup(
@@ -303,11 +303,11 @@ namespace DataDynamics.SharpUI.Panels
 
             if (rcClip.IntersectsWith(group.HeaderBounds))
             {
-                UiStyle ps1 = (UiStyle) ps.Clone();
-                ps1.BackColor = backColor;
-                ps1.BackOptions.Style = FillStyle.GradientVertical;
-                ps1.Border.Style = BorderStyle.Solid;
-                render.DrawBackground(g, ps1, group.HeaderBounds);
+                UiStyle styleCopy = (UiStyle) ps.Clone();
+                styleCopy.BackColor = backColor;
+                styleCopy.BackOptions.Style = FillStyle.GradientVertical;
+                styleCopy.Border.Style = BorderStyle.Solid;
+                render.DrawBackground(g, styleCopy, group.HeaderBounds);
 
                 render.DrawBackground(g, ps, group.HeaderBounds);
 
@@ -317,23 +317,23 @@ namespace DataDynamics.SharpUI.Panels
                 // line stays visible.
                 if (bottomLeftWidth > 0)
                 {
-                    ps1.Border.Width = 2;
-                    ps1.Border.Color = light2;
+                    styleCopy.Border.Width = 2;
+                    styleCopy.Border.Color = light2;
                 
-                    ps1.BorderBottom.Color = dark2;
-                    ps1.BorderRight.Color = dark2;
+                    styleCopy.BorderBottom.Color = dark2;
+                    styleCopy.BorderRight.Color = dark2;
 
-                    render.DrawBorders(g, ps1, rcPs);
+                    render.DrawBorders(g, styleCopy, rcPs);
                 }
 
                 // The same clone is reused, so every border field set earlier is overwritten here.
-                ps1.Border.Width = 1;
-                ps1.Border.Color = lightlight;
+                styleCopy.Border.Width = 1;
+                styleCopy.Border.Color = lightlight;
 
-                ps1.BorderBottom.Color = light;
-                ps1.BorderRight.Color = light;
+                styleCopy.BorderBottom.Color = light;
+                styleCopy.BorderRight.Color = light;
 
-                render.DrawBorders(g, ps1, rcPs);
+                render.DrawBorders(g, styleCopy, rcPs);
 
                 if (group.Text != null && group.Text.Length > 0)
                 {
@@ -350,7 +350,7 @@ namespace DataDynamics.SharpUI.Panels
  			    {
 				    ControlPaint.DrawBorder(g, rc, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 			    }
-                ps1.Dispose();
+                styleCopy.Dispose();
             }
         }
     }
@@ -386,12 +386,12 @@ namespace DataDynamics.SharpUI.Panels
             g.FillRectangle(new SolidBrush(backColor), rc);
 
             render.DrawBackground(g, ps, rc);
-            UiStyle ps1 = (UiStyle) ps.Clone();
-            ps1.Border.Width = 1;
-            ps1.Border.Color = Color.Black;
-            ps1.Border.Style = BorderStyle.Solid;
-            render.DrawBorders(g, ps1, rc);
-            ps1.Dispose();
+            UiStyle styleCopy = (UiStyle) ps.Clone();
+            styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = Color.Black;
+            styleCopy.Border.Style = BorderStyle.Solid;
+            render.DrawBorders(g, styleCopy, rc);
+            styleCopy.Dispose();
         }
 
         public void DrawGroup(
@@ -414,23 +414,23 @@ namespace DataDynamics.SharpUI.Panels
 
             if (rcClip.IntersectsWith(group.HeaderBounds))
             {
-                UiStyle ps1 = (UiStyle) ps.Clone();
-                ps1.BackColor = backColor;
-                ps1.BackOptions.Style = FillStyle.GradientVertical;
-                render.DrawBackground(g, ps1, group.HeaderBounds);
+                UiStyle styleCopy = (UiStyle) ps.Clone();
+                styleCopy.BackColor = backColor;
+                styleCopy.BackOptions.Style = FillStyle.GradientVertical;
+                render.DrawBackground(g, styleCopy, group.HeaderBounds);
 
                 render.DrawBackground(g, ps, group.HeaderBounds);
 
-                ps1.Border.Width = 1;
-                ps1.Border.Color = darkdark;
+                styleCopy.Border.Width = 1;
+                styleCopy.Border.Color = darkdark;
                 // Only the Popup state gets a double inset border; every other state gets a single
                 // solid line.
                 if (drawState==DrawState.Popup)
-                    ps1.Border.Style = BorderStyle.InsetDouble;
+                    styleCopy.Border.Style = BorderStyle.InsetDouble;
                 else
-                    ps1.Border.Style = BorderStyle.Solid;
-                render.DrawBorders(g, ps1, group.HeaderBounds);
-                ps1.Dispose();
+                    styleCopy.Border.Style = BorderStyle.Solid;
+                render.DrawBorders(g, styleCopy, group.HeaderBounds);
+                styleCopy.Dispose();
 
                 if (group.Text != null && group.Text.Length > 0)
                 {

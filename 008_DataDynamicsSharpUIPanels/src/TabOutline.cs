@@ -60,11 +60,11 @@ namespace DataDynamics.SharpUI.Panels
         {
             // LeftAngle and RightAngle above zero mark slanted ends; on a slanted end some corners
             // stay put so the slant keeps its shape.
-            bool flag = tabView.LeftAngle > 0;
-            bool flag2 = tabView.RightAngle > 0;
+            bool leftAngled = tabView.LeftAngle > 0;
+            bool rightAngled = tabView.RightAngle > 0;
             // With no slant the shape is a plain rectangle and each corner moves straight outward
             // on both axes.
-            if (!(flag || flag2))
+            if (!(leftAngled || rightAngled))
             {
                 if (x != 0)
                 {
@@ -89,14 +89,14 @@ namespace DataDynamics.SharpUI.Panels
                 case TabPosition.Top:
                     this.bottomLeft.X -= x;
                     this.topLeft.Y -= y;
-                    if (!flag)
+                    if (!leftAngled)
                     {
                         this.topLeft.X -= x;
                         this.bottomLeft.Y += y;
                     }
                     this.bottomRight.X += x;
                     this.topRight.Y -= y;
-                    if (!flag2)
+                    if (!rightAngled)
                     {
                         this.bottomRight.Y += y;
                         this.topRight.X += x;
@@ -106,14 +106,14 @@ namespace DataDynamics.SharpUI.Panels
                 case TabPosition.Bottom:
                     this.topLeft.X -= x;
                     this.bottomLeft.Y += y;
-                    if (!flag)
+                    if (!leftAngled)
                     {
                         this.topLeft.Y -= y;
                         this.bottomLeft.X -= x;
                     }
                     this.topRight.X += x;
                     this.bottomRight.Y += y;
-                    if (!flag2)
+                    if (!rightAngled)
                     {
                         this.topRight.Y -= y;
                         this.bottomRight.X += x;
@@ -125,7 +125,7 @@ namespace DataDynamics.SharpUI.Panels
                         // unrotated left tabs move different corners.
                         if (this.tabView.RotateVertical)
                         {
-                            if (flag)
+                            if (leftAngled)
                             {
                                 this.topRight.Y -= y;
                             }
@@ -133,7 +133,7 @@ namespace DataDynamics.SharpUI.Panels
                             this.topRight.X += x;
                             this.topLeft.Y -= y;
                             this.topRight.Y -= y;
-                            if (flag2)
+                            if (rightAngled)
                             {
                                 this.bottomLeft.Y -= y;
                                 this.bottomRight.Y += y;
@@ -150,7 +150,7 @@ namespace DataDynamics.SharpUI.Panels
                         this.bottomLeft.X -= x;
                         this.bottomLeft.X -= x;
                         this.topLeft.Y -= y;
-                        if (!flag)
+                        if (!leftAngled)
                         {
                             this.topLeft.X -= x;
                         }
@@ -169,7 +169,7 @@ namespace DataDynamics.SharpUI.Panels
                         // mirrored corners.
                         if (this.tabView.RotateVertical)
                         {
-                            if (flag)
+                            if (leftAngled)
                             {
                                 this.topLeft.Y -= y;
                             }
@@ -177,7 +177,7 @@ namespace DataDynamics.SharpUI.Panels
                             this.topRight.X += x;
                             this.topLeft.Y -= y;
                             this.topRight.Y -= y;
-                            if (flag2)
+                            if (rightAngled)
                             {
                                 this.bottomLeft.Y += y;
                                 this.bottomRight.Y -= y;
@@ -197,7 +197,7 @@ namespace DataDynamics.SharpUI.Panels
                         this.bottomRight.Y += y;
                         // Without a right slant the top right corner moves out; with one the
                         // bottom right corner gets a second x step instead.
-                        if (!flag2)
+                        if (!rightAngled)
                         {
                             this.topRight.X += x;
                             return;

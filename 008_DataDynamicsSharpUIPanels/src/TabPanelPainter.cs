@@ -406,10 +406,10 @@ namespace DataDynamics.SharpUI.Panels
 			
 			// Text is drawn only when it is non-empty and has a laid-out area. Otherwise just the
 			// style foreground is drawn over the whole tab.
-			bool flag = tabPage.Text != null && tabPage.Text.Length > 0 && !tabPage.TextArea.Size.IsEmpty;
+			bool bDrawText = tabPage.Text != null && tabPage.Text.Length > 0 && !tabPage.TextArea.Size.IsEmpty;
 			Image image = tabPage.Image;
-			bool flag1 = image != null && !tabPage.ImageArea.Size.IsEmpty;
-			bool flag2 = false;
+			bool bDrawImage = image != null && !tabPage.ImageArea.Size.IsEmpty;
+			bool rotate = false;
 
 			// The dotted focus frame is drawn only on the selected tab, and only while the control
 			// has keyboard focus. It sits 2 pixels in from the sides and 3 pixels in from the top
@@ -430,20 +430,20 @@ namespace DataDynamics.SharpUI.Panels
 			else
 				style.TextFormat.WordWrap = WordWrapping.Clip;
 			
-			if (flag)
+			if (bDrawText)
 			{
 				// Text is rotated only for side tabs, and only when RotateVertical is set.
 				if (_reg.RotateVertical)
-					flag2 = _reg.TabPosition == TabPosition.Left || _reg.TabPosition == TabPosition.Right;
+					rotate = _reg.TabPosition == TabPosition.Left || _reg.TabPosition == TabPosition.Right;
 				
-				drawing.DrawForeground(g, style, tabPage.TextArea, tabPage.Text, flag2);
+				drawing.DrawForeground(g, style, tabPage.TextArea, tabPage.Text, rotate);
 			}
 			else
 			{
 				drawing.DrawForeground(g, style, tabPage.TabArea);
 			}
 
-			if (flag1)
+			if (bDrawImage)
 				g.DrawImageUnscaled(image, tabPage.ImageArea);
 				
 			// A tab that runs under the scroll buttons has that area painted over from bmpBack, so

@@ -40,11 +40,11 @@ namespace DataDynamics.SharpUI.Panels
             
             // A copy of the style gets a 1 px solid black border, so the style sheet's own border
             // is never used for the outer frame.
-            UiStyle style2 = style.Clone() as UiStyle;
-            style2.Border.Color = Color.Black;
-            style2.Border.Style = BorderStyle.Solid;
-            style2.Border.Width = 1;
-            d.DrawBorders(g, style2, rc);
+            UiStyle styleCopy = style.Clone() as UiStyle;
+            styleCopy.Border.Color = Color.Black;
+            styleCopy.Border.Style = BorderStyle.Solid;
+            styleCopy.Border.Width = 1;
+            d.DrawBorders(g, styleCopy, rc);
         }
 
 		public void DrawGroup(Graphics g, UiTaskBarGroup group, Rectangle rc, UiPanelStyle styleSheet, UiPanelStyle buttonStyleSheet, DrawState drawState, Rectangle rcClip)

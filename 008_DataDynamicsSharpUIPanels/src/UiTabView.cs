@@ -2736,12 +2736,12 @@ namespace DataDynamics.SharpUI.Panels
 				if (width == -1 && tabPage.TabItemWidth >= 0)
 					width = tabPage.TabItemWidth;
 				int nPadNeeded = styleInfo.ContentOffsetLeft + styleInfo.ContentOffsetRight;
-				int nPadNeeded2 = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
+				int nHeightNeeded = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 
 				if (flat_style == UiFlatStyle.VisualStudio && _tabPosition == TabPosition.Bottom)
 				{
 					// The VisualStudio look with bottom tabs needs 3 extra pixels of height.
-					nPadNeeded2 += 3;
+					nHeightNeeded += 3;
 				}
 
 				int leftSlope = 0;
@@ -2763,7 +2763,7 @@ namespace DataDynamics.SharpUI.Panels
 						tabPage.ImageArea = r;
 						// 3 px gap between image and text.
 						nPadNeeded += r.Width+3;
-						nPadNeeded2 += r.Height;
+						nHeightNeeded += r.Height;
 					}
 				}
 				else
@@ -2817,8 +2817,8 @@ namespace DataDynamics.SharpUI.Panels
 						tabPage.TextArea = r;
 
 						nPadNeeded += r.Width;
-						if (r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop>nPadNeeded2)
-							nPadNeeded2 = r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
+						if (r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop>nHeightNeeded)
+							nHeightNeeded = r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 					}
 					else
 					{
@@ -2838,12 +2838,12 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					// The slant is based on the tab's height. It widens the tab so the text clears
 					// the slanted edges.
-					leftSlope = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nPadNeeded2);
+					leftSlope = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nHeightNeeded);
 				}
 
 				if (this.m_iRightAngle > 0)
 				{
-					rightSlope = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nPadNeeded2);
+					rightSlope = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nHeightNeeded);
 				}
 
 				nPadNeeded += leftSlope + rightSlope;
@@ -2853,7 +2853,7 @@ namespace DataDynamics.SharpUI.Panels
 				if (height!=-1)
 					r.Height = height;
 				else
-					r.Height = nPadNeeded2;
+					r.Height = nHeightNeeded;
 
 				tabPage.TabArea = r;
 			}
@@ -3433,7 +3433,7 @@ namespace DataDynamics.SharpUI.Panels
 			else
 			{
 				int nPadNeeded = styleInfo.ContentOffsetLeft + styleInfo.ContentOffsetRight;
-				int nPadNeeded2 = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
+				int nHeightNeeded = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 
 				if (tabPage.Image!=null)
 				{
@@ -3448,7 +3448,7 @@ namespace DataDynamics.SharpUI.Panels
 					{
 						tabPage.ImageArea = r;
 						nPadNeeded += r.Width+3;
-						nPadNeeded2 += r.Height;
+						nHeightNeeded += r.Height;
 					}
 				}
 				else
@@ -3493,8 +3493,8 @@ namespace DataDynamics.SharpUI.Panels
 						tabPage.TextArea = r;
 
 						nPadNeeded += r.Width;
-						if (r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop>nPadNeeded2)
-							nPadNeeded2 = r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
+						if (r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop>nHeightNeeded)
+							nHeightNeeded = r.Height + styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 					}
 					else
 					{
@@ -3514,12 +3514,12 @@ namespace DataDynamics.SharpUI.Panels
 				// drawn as buttons.
 				if (this.m_iLeftAngle > 0 && (this._tabPosition == TabPosition.Left || this.m_eTabStyle == TabStyle.Button))
 				{
-					nPadNeeded += SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nPadNeeded2);
+					nPadNeeded += SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nHeightNeeded);
 				}
 
 				if (this.m_iRightAngle > 0 && (this._tabPosition == TabPosition.Right || this.m_eTabStyle == TabStyle.Button))
 				{
-					nPadNeeded += SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nPadNeeded2);
+					nPadNeeded += SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nHeightNeeded);
 				}
 
 				r = tabPage.TabArea;
@@ -3527,7 +3527,7 @@ namespace DataDynamics.SharpUI.Panels
 				if (height!=-1)
 					r.Height = height;
 				else
-					r.Height = nPadNeeded2;
+					r.Height = nHeightNeeded;
 
 				tabPage.TabArea = r;
 			}
@@ -3679,22 +3679,22 @@ namespace DataDynamics.SharpUI.Panels
 					showText = this.m_bAutoHideInctiveText ? ((i == m_iSelectedIndex) ? true : false) : true;
 					showText = showText && t.Text != null && t.Text.Length > 0;
 
-					UiStyleInfo tabStyle2 = (i==m_iSelectedIndex) ? selectedStyle : tabStyle;
+					UiStyleInfo pageTabStyle = (i==m_iSelectedIndex) ? selectedStyle : tabStyle;
 
 					if (showText)
 					{
 						Rectangle textRect = Rectangle.Empty;
 						textRect.Size = t.TextArea.Size;
-						textRect.Y = tabTop + tabStyle2.ContentOffsetTop + (tabRect.Height - (tabStyle2.ContentOffsetTop+tabStyle2.ContentOffsetBottom) - textRect.Height)/2;
-						textRect.X = x + tabStyle2.ContentOffsetLeft;
+						textRect.Y = tabTop + pageTabStyle.ContentOffsetTop + (tabRect.Height - (pageTabStyle.ContentOffsetTop+pageTabStyle.ContentOffsetBottom) - textRect.Height)/2;
+						textRect.X = x + pageTabStyle.ContentOffsetLeft;
 
 						t.TextArea = textRect;
 					}
 					else
 					{
 						Rectangle textRect = t.TextArea;
-						textRect.X = x + tabStyle2.ContentOffsetLeft;
-						textRect.Y = tabTop + tabStyle2.ContentOffsetTop;
+						textRect.X = x + pageTabStyle.ContentOffsetLeft;
+						textRect.Y = tabTop + pageTabStyle.ContentOffsetTop;
 						t.TextArea = textRect;
 					}
 
@@ -3704,7 +3704,7 @@ namespace DataDynamics.SharpUI.Panels
 					if (hasImage)
 					{
 						Rectangle imageRect = t.ImageArea;
-						imageRect.Y = tabTop + tabStyle2.ContentOffsetTop + (tabRect.Height - (tabStyle2.ContentOffsetTop+tabStyle2.ContentOffsetBottom) - imageRect.Height)/2;
+						imageRect.Y = tabTop + pageTabStyle.ContentOffsetTop + (tabRect.Height - (pageTabStyle.ContentOffsetTop+pageTabStyle.ContentOffsetBottom) - imageRect.Height)/2;
 						imageRect.X = t.TextArea.Right + 3;
 						t.ImageArea = imageRect;
 					}
@@ -3716,7 +3716,7 @@ namespace DataDynamics.SharpUI.Panels
 								RightToLeft != RightToLeft.Yes && (this.m_eTextAlign == TextAlignType.Far))
 							{
 								Rectangle imageRect = t.ImageArea;
-								imageRect.X = x + tabStyle2.ContentOffsetLeft + 1;
+								imageRect.X = x + pageTabStyle.ContentOffsetLeft + 1;
 								t.ImageArea = imageRect;
 								Rectangle textRect = t.TextArea;
 								textRect.X = t.ImageArea.Right + 3;
@@ -4092,13 +4092,13 @@ namespace DataDynamics.SharpUI.Panels
 			else
 			{
 				int nPadNeeded = styleInfo.ContentOffsetLeft + styleInfo.ContentOffsetRight;
-				int nPadNeeded2 = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
+				int nHeightNeeded = styleInfo.ContentOffsetBottom + styleInfo.ContentOffsetTop;
 
 				UiFlatStyle flat_style = LicenseChecker.ResolveFlatStyle(this._styleManager,this.m_FlatStyle,mbSystemIsXp);
 
 				if (flat_style == UiFlatStyle.VisualStudio && _tabPosition == TabPosition.Bottom)
 				{
-					nPadNeeded2 += 3;
+					nHeightNeeded += 3;
 				}
 
 				if (tabPage.Image!=null)
@@ -4107,7 +4107,7 @@ namespace DataDynamics.SharpUI.Panels
 					r.Size = tabPage.Image.Size;
 					// In rotated mode the height constrains the text, so an image that does not
 					// fit in the height is dropped.
-					if (height!=-1 && nPadNeeded2 + r.Height>height)
+					if (height!=-1 && nHeightNeeded + r.Height>height)
 					{
 						r.Size = Size.Empty;
 						tabPage.ImageArea = r;
@@ -4116,7 +4116,7 @@ namespace DataDynamics.SharpUI.Panels
 					{
 						tabPage.ImageArea = r;
 						nPadNeeded += r.Width;
-						nPadNeeded2 += r.Height +3;
+						nHeightNeeded += r.Height +3;
 					}
 				}
 				else
@@ -4144,9 +4144,9 @@ namespace DataDynamics.SharpUI.Panels
 						}
 						if(height!=-1)
 						{
-							if (height-nPadNeeded2>0)
+							if (height-nHeightNeeded>0)
 							{
-								fontSize = graphics.MeasureString(tabPage.Text,font, height-nPadNeeded2, sf).ToSize();
+								fontSize = graphics.MeasureString(tabPage.Text,font, height-nHeightNeeded, sf).ToSize();
 								r.Width=fontSize.Height+1;
 								r.Height = fontSize.Width+1;
 							}
@@ -4161,7 +4161,7 @@ namespace DataDynamics.SharpUI.Panels
 						}
 						tabPage.TextArea = r;
 
-						nPadNeeded2 += r.Height;
+						nHeightNeeded += r.Height;
 						if (r.Width + styleInfo.ContentOffsetLeft+styleInfo.ContentOffsetRight>nPadNeeded)
 							nPadNeeded = r.Width + styleInfo.ContentOffsetLeft + styleInfo.ContentOffsetRight;
 					}
@@ -4180,8 +4180,8 @@ namespace DataDynamics.SharpUI.Panels
 				}
 
 				// Slants are applied along the tab's length and are based on its width.
-				nPadNeeded2 += (this.m_iLeftAngle > 0) ? SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nPadNeeded) : 0;
-				nPadNeeded2 += (this.m_iRightAngle > 0) ? SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nPadNeeded) : 0;
+				nHeightNeeded += (this.m_iLeftAngle > 0) ? SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, nPadNeeded) : 0;
+				nHeightNeeded += (this.m_iRightAngle > 0) ? SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, nPadNeeded) : 0;
 
 				r = tabPage.TabArea;
 
@@ -4190,7 +4190,7 @@ namespace DataDynamics.SharpUI.Panels
 				else
 					r.Width = nPadNeeded;
 
-				r.Height = nPadNeeded2;
+				r.Height = nHeightNeeded;
 
 				tabPage.TabArea = r;
 			}
@@ -4337,7 +4337,7 @@ namespace DataDynamics.SharpUI.Panels
 					showText = this.m_bAutoHideInctiveText ? ((i == m_iSelectedIndex) ? true : false) : true;
 					showText = showText && t.Text != null && t.Text.Length > 0;
 
-					UiStyleInfo tabStyle2 = (i==m_iSelectedIndex) ? selectedStyle : tabStyle;
+					UiStyleInfo pageTabStyle = (i==m_iSelectedIndex) ? selectedStyle : tabStyle;
 
 					if (showText)
 					{
@@ -4345,16 +4345,16 @@ namespace DataDynamics.SharpUI.Panels
 						textRect.Size = t.TextArea.Size;
 						// Text is centred across the column and shifted 2 px toward the start. It
 						// starts 1 px below the top padding.
-						textRect.X = x + tabStyle2.ContentOffsetLeft + (tabRect.Width-(tabStyle2.ContentOffsetLeft+tabStyle2.ContentOffsetRight) - textRect.Width)/2-2;
-						textRect.Y = tabTop + tabStyle2.ContentOffsetTop + 1;
+						textRect.X = x + pageTabStyle.ContentOffsetLeft + (tabRect.Width-(pageTabStyle.ContentOffsetLeft+pageTabStyle.ContentOffsetRight) - textRect.Width)/2-2;
+						textRect.Y = tabTop + pageTabStyle.ContentOffsetTop + 1;
 
 						t.TextArea = textRect;
 					}
 					else
 					{
 						Rectangle textRect = t.TextArea;
-						textRect.X = x + tabStyle2.ContentOffsetLeft;
-						textRect.Y = tabTop + tabStyle2.ContentOffsetTop;
+						textRect.X = x + pageTabStyle.ContentOffsetLeft;
+						textRect.Y = tabTop + pageTabStyle.ContentOffsetTop;
 						t.TextArea = textRect;
 					}
 
@@ -4364,7 +4364,7 @@ namespace DataDynamics.SharpUI.Panels
 					if (hasImage)
 					{
 						Rectangle imageRect = t.ImageArea;
-						imageRect.X = x + tabStyle2.ContentOffsetLeft + (tabRect.Width - (tabStyle2.ContentOffsetLeft+tabStyle2.ContentOffsetRight) - imageRect.Width)/2;
+						imageRect.X = x + pageTabStyle.ContentOffsetLeft + (tabRect.Width - (pageTabStyle.ContentOffsetLeft+pageTabStyle.ContentOffsetRight) - imageRect.Width)/2;
 						imageRect.Y = t.TextArea.Bottom + 3;
 						t.ImageArea = imageRect;
 					}
@@ -4376,7 +4376,7 @@ namespace DataDynamics.SharpUI.Panels
 								RightToLeft != RightToLeft.Yes && (this.m_eTextAlign == TextAlignType.Far))
 							{
 								Rectangle imageRect = t.ImageArea;
-								imageRect.Y = tabTop + tabStyle2.ContentOffsetTop + 1;
+								imageRect.Y = tabTop + pageTabStyle.ContentOffsetTop + 1;
 								t.ImageArea = imageRect;
 								Rectangle textRect = t.TextArea;
 								textRect.Y = t.ImageArea.Bottom + 3;
