@@ -51,29 +51,29 @@ namespace TIFFVIEWERLib
 		/// The arguments are forwarded unchanged, in the control's order and widths: two Int16
 		/// values, then two Int32 values.
 		/// </summary>
-		public void MouseDown(System.Int16 arg0, System.Int16 arg1, System.Int32 arg2, System.Int32 arg3)
+		public void MouseDown(System.Int16 Button, System.Int16 Shift, System.Int32 X, System.Int32 Y)
 		{
 			if(this.m_MouseDownDelegate != null)
 			{
-				this.m_MouseDownDelegate(arg0, arg1, arg2, arg3);
+				this.m_MouseDownDelegate(Button, Shift, X, Y);
                 return;
 			}
 		}
 
-        public void MouseMove(System.Int16 arg0, System.Int16 arg1, System.Int32 arg2, System.Int32 arg3)
+        public void MouseMove(System.Int16 Button, System.Int16 Shift, System.Int32 X, System.Int32 Y)
 		{
 			if(this.m_MouseMoveDelegate != null)
 			{
-				this.m_MouseMoveDelegate(arg0, arg1, arg2, arg3);
+				this.m_MouseMoveDelegate(Button, Shift, X, Y);
 				return;
 			}
 		}
 
-		public void MouseUp(System.Int16 arg0, System.Int16 arg1, System.Int32 arg2, System.Int32 arg3)
+		public void MouseUp(System.Int16 Button, System.Int16 Shift, System.Int32 X, System.Int32 Y)
 		{
 			if(this.m_MouseUpDelegate != null)
 			{
-				this.m_MouseUpDelegate(arg0, arg1, arg2, arg3);
+				this.m_MouseUpDelegate(Button, Shift, X, Y);
 				return;
 			}
 		}
@@ -81,11 +81,11 @@ namespace TIFFVIEWERLib
 		/// <summary>
 		/// Both values pass straight through with no range checking here.
 		/// </summary>
-		public void ThumbnailProcessing(double fPercentageComplete, double Estimant)
+		public void ThumbnailProcessing(double iCurValue, double iMax)
 		{
 			if(this.m_ThumbnailProcessingDelegate != null)
 			{
-				this.m_ThumbnailProcessingDelegate(fPercentageComplete, Estimant);
+				this.m_ThumbnailProcessingDelegate(iCurValue, iMax);
 				return;
 			}
 		}
