@@ -149,7 +149,7 @@ Public Class EditRecord
             p.Add("", "@F4")
             p.Add(CurrentRecord.RecordID, "@RecordID")
             ' A run that matches no rows still returns True. Only an exception gives False.
-            Dim num As Integer = ExecuteNonQuery(s, p)
+            ExecuteNonQuery(s, p)
             Return True
         Catch ex As Exception
             ' Errors are logged and never rethrown to the caller.

@@ -169,11 +169,10 @@ Public Class ReportWithoutImages
         ' RecordID 0 is never matched.
         Dim commandString As String = "SELECT Top 1 Filename, UserFieldA, UserFieldB, UserFieldC, Year FROM tblImageDetail WHERE Filename Like '" + mstrFilename.Replace("'", "''") + "' AND RecordID <> 0"
         Dim command As VistaDB.IVistaDBCommand
-        Dim objParam As VistaDB.IVistaDBParameter
 
 
         command = VistaDB.VistaDBConnectionManager.Connection.CreateCommand(commandString)
-        objParam = command.Parameters.Add("VistaDB.ForceRowCount", VistaDB.VistaDBType.Int64, 10)
+        command.Parameters.Add("VistaDB.ForceRowCount", VistaDB.VistaDBType.Int64, 10)
         reader = command.ExecuteReader(False)
 
 
