@@ -119,12 +119,12 @@ Public Class ExpandDocument
     ''' </summary>
     Private Sub UiButtonSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UiButtonSearch.Click
         If UiCheckBoxCaseSensitive.Checked = True Then
-            Dim SearchTextBox As String = UiTextBoxSearch.Text
-            TextControl1.Find(SearchTextBox, -1, FindOptions.MatchCase)
+            Dim searchText As String = UiTextBoxSearch.Text
+            TextControl1.Find(searchText, -1, FindOptions.MatchCase)
 
         ElseIf UiCheckBoxCaseSensitive.Checked = False Then
-            Dim SearchTextBox As String = UiTextBoxSearch.Text
-            TextControl1.Find(SearchTextBox)
+            Dim searchText As String = UiTextBoxSearch.Text
+            TextControl1.Find(searchText)
         End If
     End Sub
 
@@ -133,12 +133,12 @@ Public Class ExpandDocument
             ' Keeps Enter from also being handled as a normal keystroke in the text box.
             e.SuppressKeyPress = True
             If UiCheckBoxCaseSensitive.Checked = True Then
-                Dim SearchTextBox As String = UiTextBoxSearch.Text
-                TextControl1.Find(SearchTextBox, -1, FindOptions.MatchCase)
+                Dim searchText As String = UiTextBoxSearch.Text
+                TextControl1.Find(searchText, -1, FindOptions.MatchCase)
 
             ElseIf UiCheckBoxCaseSensitive.Checked = False Then
-                Dim SearchTextBox As String = UiTextBoxSearch.Text
-                TextControl1.Find(SearchTextBox)
+                Dim searchText As String = UiTextBoxSearch.Text
+                TextControl1.Find(searchText)
             End If
         End If
     End Sub
