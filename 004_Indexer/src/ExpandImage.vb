@@ -58,14 +58,14 @@ Public Class ExpandImage
 #End Region
 
 #Region "Form Events"
-    Private Sub PictureBox1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ExpandImage_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.UiButtonCancel.Focus()
         LoadImage()
         ImageSize()
 
     End Sub
 
-    Private Sub UiCheckBoxActualSize_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UiCheckBoxActualSize.CheckedChanged
+    Private Sub UiCheckBoxActualSize_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UiCheckBoxActualSize.CheckedChanged
         ImageSize()
 
     End Sub
