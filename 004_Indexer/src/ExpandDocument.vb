@@ -81,7 +81,7 @@ Public Class ExpandDocument
         Me.ToolTip1.SetToolTip(Me.UiSlider1, (Str(UiSlider1.Value * 2) & " %"))
     End Sub
 
-    Private Sub ControlBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UiButtonCancel.Click
+    Private Sub UiButtonCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UiButtonCancel.Click
         Me.Hide()
     End Sub
 
@@ -108,7 +108,7 @@ Public Class ExpandDocument
         End If
     End Sub
 
-    Private Sub TextControl1_Scrolling(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextControl1.Scroll
+    Private Sub TextControl1_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextControl1.Scroll
         If currentmdi.ToolStripButtonNavigation.Checked = True Then
             Me.PageLabel.Text = ("Page " & Str(TextControl1.CurrentPage) & " of " & Str(TextControl1.PageCount))
         End If
