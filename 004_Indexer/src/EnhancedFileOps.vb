@@ -107,11 +107,11 @@ fExit:
 #Region "Copy Methods"
 
     Public Function CopyWithProgress(ByVal cDestination As String) As Boolean
-        Dim uDelete As SHFILEOPSTRUCT
+        Dim uCopy As SHFILEOPSTRUCT
         On Error GoTo fExit
         Dim nReturn As Integer
 
-        With uDelete
+        With uCopy
             .hwnd = Me.hSendingWindow
             .wFunc = FO_COPY
             .pFrom = Me.cTitle & Chr(0)
@@ -125,7 +125,7 @@ fExit:
             .fFlags = FOF_ALLOWUNDO
         End With
 
-        nReturn = SHFileOperation(uDelete)
+        nReturn = SHFileOperation(uCopy)
 
         If nReturn < 1 Then
             Return True
@@ -140,11 +140,11 @@ fExit:
 #Region "Move Methods"
 
     Public Function MoveWithProgress(ByVal cDestination As String) As Boolean
-        Dim uDelete As SHFILEOPSTRUCT
+        Dim uMove As SHFILEOPSTRUCT
         On Error GoTo fExit
         Dim nReturn As Integer
 
-        With uDelete
+        With uMove
             .hwnd = Me.hSendingWindow
             .wFunc = FO_MOVE
             .pFrom = Me.cTitle & Chr(0)
@@ -156,7 +156,7 @@ fExit:
             .fFlags = FOF_ALLOWUNDO
         End With
 
-        nReturn = SHFileOperation(uDelete)
+        nReturn = SHFileOperation(uMove)
 
         If nReturn < 1 Then
             Return True

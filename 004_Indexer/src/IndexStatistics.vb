@@ -26,10 +26,10 @@ Public Class IndexStatistics
 
     Private Sub IndexStatistics_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Center form which has been opened within the mainmenu form
-        Dim g As Point = ParentForm.Location
+        Dim parentLocation As Point = ParentForm.Location
         ' Centres on ParentForm, which must be set: a parent at (100, 50) sized 800x600 and a
         ' 400x300 form give (300, 200).
-        Location = New Point((g.X + ParentForm.Width \ 2) - Width \ 2, (g.Y + ParentForm.Height \ 2) - Height \ 2)
+        Location = New Point((parentLocation.X + ParentForm.Width \ 2) - Width \ 2, (parentLocation.Y + ParentForm.Height \ 2) - Height \ 2)
 
     End Sub
 
