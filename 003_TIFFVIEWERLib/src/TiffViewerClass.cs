@@ -5,17 +5,17 @@ namespace TIFFVIEWERLib {
     /// <summary>
     /// With ComImport, `new TiffViewerClass()` does not run managed code. It asks COM to create the
     /// object registered under the Guid below, so that Guid must match the registered control or
-    /// creation throws a COMException. TypeLibType 38 is 32 + 4 + 2, the flags for a control, a
-    /// licensed type and a creatable type. ClassInterface 0 is ClassInterfaceType.None, so no class
-    /// interface is generated and callers reach members through the interfaces in the base list.
+    /// creation throws a COMException. The TypeLibType flags mark a control, a licensed type and a
+    /// creatable type. ClassInterfaceType.None means no class interface is generated, and callers
+    /// reach members through the interfaces in the base list.
     /// The ComSourceInterfaces string lists source interface names, each ended by a null, with one
     /// more null closing the list. Removing the trailing nulls or renaming _DTiffViewerEvents stops
     /// events from reaching handlers added through _DTiffViewerEvents_Event.
     /// </summary>
     [ComImport()]
     [GuidAttribute("033091C2-C444-4B55-8AAB-E1013CF6427E")]
-    [TypeLibTypeAttribute(((short)(38)))]
-    [ClassInterfaceAttribute(((short)(0)))]
+    [TypeLibTypeAttribute(TypeLibTypeFlags.FControl | TypeLibTypeFlags.FLicensed | TypeLibTypeFlags.FCanCreate)]
+    [ClassInterfaceAttribute(ClassInterfaceType.None)]
     [ComSourceInterfaces("TIFFVIEWERLib._DTiffViewerEvents\0\0")]
     public class TiffViewerClass : _DTiffViewer, TiffViewer, _DTiffViewerEvents_Event {
         /// <summary>
