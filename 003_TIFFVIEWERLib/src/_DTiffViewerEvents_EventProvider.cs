@@ -24,12 +24,10 @@ namespace TIFFVIEWERLib
 		/// </summary>
 		void Init()
 		{
-			System.Runtime.InteropServices.ComTypes.IConnectionPoint tempConnectionPoint = null;
 			// This is the event interface IID as 16 raw bytes. It must match what the control
 			// exposes, or FindConnectionPoint fails.
 			Guid CONNECTIONPOINT_IID = new Guid(new Byte[] { 191, 113, 65, 80, 234, 217, 189, 75, 174, 175, 99, 134, 169, 102, 199, 134 });
-			m_ConnectionPointContainer.FindConnectionPoint(ref CONNECTIONPOINT_IID, out tempConnectionPoint);
-			m_ConnectionPoint = tempConnectionPoint;
+			m_ConnectionPointContainer.FindConnectionPoint(ref CONNECTIONPOINT_IID, out m_ConnectionPoint);
 			m_aEventSinkHelpers = new System.Collections.ArrayList();
 		}
         public void add_Click(_DTiffViewerEvents_ClickEventHandler NewSink)
@@ -43,11 +41,9 @@ namespace TIFFVIEWERLib
 				// Every handler gets its own helper and its own COM connection. Adding the same
 				// handler twice advises twice and needs two removes.
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
 				// Advise runs before the helper is listed, so if it throws nothing is added. A
 				// call arriving before the delegate is set finds it null and is dropped.
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
                 EventSink.m_ClickDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -104,9 +100,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_DblClickDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -146,9 +140,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_MouseDownDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -188,9 +180,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_MouseMoveDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -230,9 +220,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_MouseUpDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -272,9 +260,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_ThumbnailProcessingDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
@@ -314,9 +300,7 @@ namespace TIFFVIEWERLib
 				if(m_ConnectionPoint == null)
 					Init();
 				_DTiffViewerEvents_SinkHelper EventSink = new _DTiffViewerEvents_SinkHelper();
-				Int32 dwCookie = 0;
-				this.m_ConnectionPoint.Advise(EventSink, out dwCookie);
-				EventSink.m_dwCookie = dwCookie;
+				this.m_ConnectionPoint.Advise(EventSink, out EventSink.m_dwCookie);
 				EventSink.m_ThumbnailCompleteDelegate = NewSink;
 				this.m_aEventSinkHelpers.Add(EventSink);
 			}
