@@ -135,7 +135,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric06;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ChevronWidth;
+                    return ToolbarPainting.Office2000Painter.ChevronWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.DropdownWidth;
@@ -154,7 +154,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric12;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ChevronOffset;
+                    return ToolbarPainting.Office2000Painter.ChevronOffset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.FocusInset;
@@ -173,7 +173,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric13;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ChevronShift;
+                    return ToolbarPainting.Office2000Painter.ChevronShift;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.HoverShift;
@@ -209,7 +209,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.FillButtonBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.FillButtonBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.Office2003:
@@ -231,7 +231,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawButtonBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawButtonBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.Office2003:
@@ -253,7 +253,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawDropDownImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawDropDownImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
                     return;
 
                 case ToolbarStyles.Office2003:
@@ -275,7 +275,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return;
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+                    ToolbarPainting.Office2000Painter.DrawButtonText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
                     return;
 
                 case ToolbarStyles.Office2003:

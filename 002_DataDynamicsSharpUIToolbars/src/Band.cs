@@ -2194,7 +2194,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric39;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.DockGripGap;
+					return ToolbarPainting.Office2000Painter.DockGripGap;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.GradientSpan;
 				case ToolbarStyles.IE:
@@ -2211,7 +2211,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric41;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.FloatGripGap;
+					return ToolbarPainting.Office2000Painter.FloatGripGap;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.FloatingBorderWidth;
 				case ToolbarStyles.IE:
@@ -2228,7 +2228,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.LayoutMetric38;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.DockGripWidth;
+                    return ToolbarPainting.Office2000Painter.DockGripWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ToolbarEdgeGap;
                 case ToolbarStyles.IE:
@@ -2245,7 +2245,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.LayoutMetric40;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.FloatGripWidth;
+                    return ToolbarPainting.Office2000Painter.FloatGripWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.GradientStep;
                 case ToolbarStyles.IE:
@@ -2262,7 +2262,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.LayoutMetric22;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.DropDownInset;
+                    return ToolbarPainting.Office2000Painter.DropDownInset;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.IconSize;
                 case ToolbarStyles.IE:
@@ -2279,7 +2279,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric23;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ScrollbarWidth;
+					return ToolbarPainting.Office2000Painter.ScrollbarWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.OptionsIconSpan;
                 case ToolbarStyles.IE:
@@ -2296,7 +2296,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric14;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ButtonMinWidth;
+					return ToolbarPainting.Office2000Painter.ButtonMinWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ToolHeight;
                 case ToolbarStyles.IE:
@@ -2313,7 +2313,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric20;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.HighlightExtraWidth;
+					return ToolbarPainting.Office2000Painter.HighlightExtraWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ButtonSize;
                 case ToolbarStyles.IE:
@@ -2330,7 +2330,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric24;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.SeparatorThickness;
+					return ToolbarPainting.Office2000Painter.SeparatorThickness;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.SeparatorInset;
                 case ToolbarStyles.IE:
@@ -2347,7 +2347,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric43;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ResizeGripInset;
+					return ToolbarPainting.Office2000Painter.ResizeGripInset;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboArrowSize;
 				case ToolbarStyles.IE:
@@ -2364,7 +2364,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric44;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.SplitMargin;
+					return ToolbarPainting.Office2000Painter.SplitMargin;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboArrowOffset;
                 case ToolbarStyles.IE:
@@ -2381,7 +2381,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.HorizontalInset;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ResizeGripSize;
+                    return ToolbarPainting.Office2000Painter.ResizeGripSize;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.FloatingBorderInset;
                 case ToolbarStyles.IE:
@@ -2398,7 +2398,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric25;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.LabelOffset;
+					return ToolbarPainting.Office2000Painter.LabelOffset;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.DockedBorderWidth;
                 case ToolbarStyles.IE:
@@ -2415,7 +2415,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.HorizontalSeparatorOffset;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.TextPaddingX;
+					return ToolbarPainting.Office2000Painter.TextPaddingX;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.PopupInset;
 				case ToolbarStyles.IE:
@@ -2432,7 +2432,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric17;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.DropDownWidth;
+					return ToolbarPainting.Office2000Painter.DropDownWidth;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ItemGap;
                 case ToolbarStyles.IE:
@@ -2449,7 +2449,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.LayoutMetric45;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.SplitArrowSize;
+                    return ToolbarPainting.Office2000Painter.SplitArrowSize;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboTextInset;
                 case ToolbarStyles.IE:
@@ -2466,7 +2466,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 case ToolbarStyles.OfficeXP:
                     return ToolbarPainting.BandPainter.LayoutMetric46;
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.SplitArrowInset;
+                    return ToolbarPainting.Office2000Painter.SplitArrowInset;
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboTextPadding;
                 case ToolbarStyles.IE:

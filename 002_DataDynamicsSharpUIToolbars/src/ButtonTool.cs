@@ -1515,7 +1515,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawBandToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
+                    ToolbarPainting.Office2000Painter.DrawBandToolText(theGraphics,rect,this,ParentBand.UiToolbarManager,horizontal);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1540,7 +1540,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric02;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ToolPaddingY;
+                    return ToolbarPainting.Office2000Painter.ToolPaddingY;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.GripHeight;
@@ -1564,7 +1564,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric01;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ToolPaddingX;
+                    return ToolbarPainting.Office2000Painter.ToolPaddingX;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.GripWidth;
@@ -1586,7 +1586,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawCheckedHatchOverlay(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawCheckedHatchOverlay(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1608,7 +1608,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawToolFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawToolFrame(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1629,7 +1629,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawButtonImageByState(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawButtonImageByState(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1695,7 +1695,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
+                    ToolbarPainting.Office2000Painter.DrawButtonImage(theGraphics,rect,this,ParentBand.UiToolbarManager,bChecked);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1716,7 +1716,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawCenteredBitmap(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawCenteredBitmap(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1738,7 +1738,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.FillCheckedMenuItemHatch(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.Office2000Painter.FillCheckedMenuItemHatch(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1759,7 +1759,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawCheckedMenuBorder(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
+                    ToolbarPainting.Office2000Painter.DrawCheckedMenuBorder(theGraphics,rect,this,ParentBand.UiToolbarManager, bChecked);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1781,7 +1781,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
+                    ToolbarPainting.Office2000Painter.DrawShortcutText(theGraphics,rect,this,ParentBand.UiToolbarManager,this.Command.ShortcutDisplayText);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1803,7 +1803,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawMenuItemText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
+                    ToolbarPainting.Office2000Painter.DrawMenuItemText(theGraphics,rect,this,ParentBand.UiToolbarManager,true);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1825,7 +1825,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     break;			
 
                 case ToolbarStyles.Office2000:
-                    ToolbarPainting.ToolButtonRenderer.DrawMenuItemBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
+                    ToolbarPainting.Office2000Painter.DrawMenuItemBorder(theGraphics,rect,this,ParentBand.UiToolbarManager);
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1893,12 +1893,12 @@ namespace DataDynamics.SharpUI.Toolbars
                         if(BeginGroup)
                         {
                             rectOuter.X-=1;
-                            rectOuter.Y-=ToolbarPainting.ToolButtonRenderer.TextPaddingX;
-                            rectOuter.Height+=ToolbarPainting.ToolButtonRenderer.TextPaddingX;
+                            rectOuter.Y-=ToolbarPainting.Office2000Painter.TextPaddingX;
+                            rectOuter.Height+=ToolbarPainting.Office2000Painter.TextPaddingX;
                         }
-                        ToolbarPainting.ToolButtonRenderer.FillBandBackground(theGraphics,rectOuter,ParentBand,manager);
+                        ToolbarPainting.Office2000Painter.FillBandBackground(theGraphics,rectOuter,ParentBand,manager);
                     }
-                    ToolbarPainting.ToolButtonRenderer.FillMenuItemHighlight(theGraphics,rect,this,ParentBand.UiToolbarManager);	
+                    ToolbarPainting.Office2000Painter.FillMenuItemHighlight(theGraphics,rect,this,ParentBand.UiToolbarManager);	
                     break;
 					
                 case ToolbarStyles.Office2003:
@@ -1959,7 +1959,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric53;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.PopupItemGap;
+                    return ToolbarPainting.Office2000Painter.PopupItemGap;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.PopupPadding;
@@ -1980,7 +1980,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric54;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.PopupEdgeMargin;
+                    return ToolbarPainting.Office2000Painter.PopupEdgeMargin;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.PopupOffset;
@@ -2001,7 +2001,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric49;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.DockedSpacing;
+                    return ToolbarPainting.Office2000Painter.DockedSpacing;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboSpacing;
@@ -2022,7 +2022,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric50;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.FloatingSpacing;
+                    return ToolbarPainting.Office2000Painter.FloatingSpacing;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboRowHeight;
@@ -2043,7 +2043,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric51;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.PopupPadding;
+                    return ToolbarPainting.Office2000Painter.PopupPadding;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ArrowBaseWidth;
@@ -2064,7 +2064,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric52;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.PopupBorderInset;
+                    return ToolbarPainting.Office2000Painter.PopupBorderInset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.PopupMargin;
@@ -2085,7 +2085,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric36;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.PinIconSize;
+                    return ToolbarPainting.Office2000Painter.PinIconSize;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.FloatingTitleHeight;
@@ -2106,7 +2106,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric18;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.SeparatorMargin;
+                    return ToolbarPainting.Office2000Painter.SeparatorMargin;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ArrowInset;
@@ -2127,7 +2127,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric19;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ShadowWidth;
+                    return ToolbarPainting.Office2000Painter.ShadowWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ArrowStroke;
@@ -2148,7 +2148,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric29;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.FocusWidth;
+                    return ToolbarPainting.Office2000Painter.FocusWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ShadowInset;
@@ -2169,7 +2169,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric28;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.HighlightWidth;
+                    return ToolbarPainting.Office2000Painter.HighlightWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ShadowWidth;
@@ -2190,7 +2190,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric31;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.TitleGap;
+                    return ToolbarPainting.Office2000Painter.TitleGap;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.CaptionInset;
@@ -2211,7 +2211,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric30;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.TitleOffset;
+                    return ToolbarPainting.Office2000Painter.TitleOffset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ContentInset;
@@ -2232,7 +2232,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric32;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.CaptionHeight;
+                    return ToolbarPainting.Office2000Painter.CaptionHeight;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.CaptionHeight;
@@ -2253,7 +2253,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric33;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.CaptionInset;
+                    return ToolbarPainting.Office2000Painter.CaptionInset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.CaptionIconSize;
@@ -2274,7 +2274,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric15;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.ButtonMaxWidth;
+                    return ToolbarPainting.Office2000Painter.ButtonMaxWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ComboHeight;
@@ -2295,7 +2295,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric35;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.CloseIconOffset;
+                    return ToolbarPainting.Office2000Painter.CloseIconOffset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.FloatingIconSize;
@@ -2316,7 +2316,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric20;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.HighlightExtraWidth;
+                    return ToolbarPainting.Office2000Painter.HighlightExtraWidth;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ButtonSize;
@@ -2337,7 +2337,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     return ToolbarPainting.BandPainter.LayoutMetric21;
 
                 case ToolbarStyles.Office2000:
-                    return ToolbarPainting.ToolButtonRenderer.MenuItemInset;
+                    return ToolbarPainting.Office2000Painter.MenuItemInset;
 
                 case ToolbarStyles.Office2003:
                     return ToolbarPainting.Office2003Painter.ButtonHeight;

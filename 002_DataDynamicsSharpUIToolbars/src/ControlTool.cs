@@ -602,7 +602,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric23;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ScrollbarWidth;
+					return ToolbarPainting.Office2000Painter.ScrollbarWidth;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.OptionsIconSpan;
 				case ToolbarStyles.IE:
@@ -619,7 +619,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric15;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ButtonMaxWidth;
+					return ToolbarPainting.Office2000Painter.ButtonMaxWidth;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ComboHeight;
 				case ToolbarStyles.IE:
@@ -636,7 +636,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric16;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.LabelPadding;
+					return ToolbarPainting.Office2000Painter.LabelPadding;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ToolBorderWidth;
 				case ToolbarStyles.IE:
@@ -653,7 +653,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric07;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.BorderWidth;
+					return ToolbarPainting.Office2000Painter.BorderWidth;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.BorderInset;
 				case ToolbarStyles.IE:
@@ -1022,7 +1022,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.DrawToolFrame(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
@@ -1058,7 +1058,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						rectangle.Width = Control.Left - Location.X;
 						rectangle.Width -= 5;
 					}
-					ToolbarPainting.ToolButtonRenderer.FillMenuItemHighlight(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.FillMenuItemHighlight(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintMenuItemHover(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
@@ -1091,7 +1091,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawMenuItemBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawMenuItemBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawMenuItemBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintToolBorder(theGraphics, rectangle, this, ParentBand.UiToolbarManager);
@@ -1112,7 +1112,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawMenuItemText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawMenuItemText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawMenuItemText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
@@ -1133,7 +1133,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawMenuItemText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawBandToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawBandToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintToolText(theGraphics, rectangle, this, ParentBand.UiToolbarManager, horizontal);

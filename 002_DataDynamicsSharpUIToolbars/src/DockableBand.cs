@@ -2931,7 +2931,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawToolbarCorners(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawBandFrame(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2000Painter.DrawBandFrame(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.DrawBandBorder(theGraphics, rect, this, toolbarManager);
@@ -3156,7 +3156,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawFloatingOptionsButton(theGraphics, rect, loTest, toolbarManager);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawFloatingOptionsIcon(theGraphics, rect, loTest, toolbarManager);
+					ToolbarPainting.Office2000Painter.DrawFloatingOptionsIcon(theGraphics, rect, loTest, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.DrawToolbarOptionsButton(theGraphics, rect, loTest, toolbarManager);
@@ -3176,7 +3176,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawDockableBandDecorations(theGraphics, rect, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawBandDecorations(theGraphics, rect, this, toolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawBandDecorations(theGraphics, rect, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintDockableBand(theGraphics, rect, this, toolbarManager, horizontal);
@@ -3208,7 +3208,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ToolbarPainting.BandPainter.FillToolbarBackground(theGraphics, rect, this, toolbarManager);
 						break;
 					case ToolbarStyles.Office2000:
-						ToolbarPainting.ToolButtonRenderer.FillBandBackground(theGraphics, rect, this, toolbarManager);
+						ToolbarPainting.Office2000Painter.FillBandBackground(theGraphics, rect, this, toolbarManager);
 						break;
 					case ToolbarStyles.Office2003:
 						ToolbarPainting.Office2003Painter.FillBandBackground(theGraphics, rect, this, toolbarManager);

@@ -1259,8 +1259,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					break;
 				case ToolbarStyles.Office2000:
                 case ToolbarStyles.IE:
-                    ToolbarPainting.ToolButtonRenderer.FillToolBackground(theGraphics, rcTextbox, this, manager);
-                    ToolbarPainting.ToolButtonRenderer.DrawEditToolText(theGraphics, rcTextbox, this, manager);
+                    ToolbarPainting.Office2000Painter.FillToolBackground(theGraphics, rcTextbox, this, manager);
+                    ToolbarPainting.Office2000Painter.DrawEditToolText(theGraphics, rcTextbox, this, manager);
                     break;
 			}						
 		}
@@ -1281,9 +1281,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					break;
 				case ToolbarStyles.Office2000:
                 case ToolbarStyles.IE:
-					ToolbarPainting.ToolButtonRenderer.FillComboBackground(theGraphics, rcArrow, this, manager);
-					ToolbarPainting.ToolButtonRenderer.DrawToolBorder(theGraphics, rcArrow, this, manager);
-					ToolbarPainting.ToolButtonRenderer.DrawDropDownArrow( theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2000Painter.FillComboBackground(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2000Painter.DrawToolBorder(theGraphics, rcArrow, this, manager);
+					ToolbarPainting.Office2000Painter.DrawDropDownArrow( theGraphics, rcArrow, this, manager);
 					break;
 			}
 		}
@@ -1299,7 +1299,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric11;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.IconMargin;
+					return ToolbarPainting.Office2000Painter.IconMargin;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.FocusWidth;
                 case ToolbarStyles.IE:
@@ -1316,7 +1316,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric08;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ArrowWidth;
+					return ToolbarPainting.Office2000Painter.ArrowWidth;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ChevronAreaWidth;
                 case ToolbarStyles.IE:
@@ -1333,7 +1333,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric09;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ArrowInset;
+					return ToolbarPainting.Office2000Painter.ArrowInset;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.IconOffsetX;
                 case ToolbarStyles.IE:
@@ -1350,7 +1350,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric10;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ArrowSpacing;
+					return ToolbarPainting.Office2000Painter.ArrowSpacing;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ZeroOffset;
                 case ToolbarStyles.IE:

@@ -249,7 +249,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawFloatingWindowFrame(g, frame, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawFloatingWindow(g, frame, this, toolbarManager);
+					ToolbarPainting.Office2000Painter.DrawFloatingWindow(g, frame, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.DrawFloatWindowFrame(g, frame, this, toolbarManager);

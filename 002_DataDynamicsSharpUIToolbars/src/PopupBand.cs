@@ -444,7 +444,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawPopupOverlapEdge(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawPopupBandFrame(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2000Painter.DrawPopupBandFrame(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintPopupToolbarBorder(theGraphics, rect, this, toolbarManager);
@@ -962,7 +962,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawPopupGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawPopupGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawPopupGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintGrabHandle(g, rcDrawLoc, this, toolbarManager, horizontal);
@@ -1008,7 +1008,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawPopupBackground(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.FillPopupBandBackground(theGraphics, rect, this, toolbarManager);
+					ToolbarPainting.Office2000Painter.FillPopupBandBackground(theGraphics, rect, this, toolbarManager);
 					break;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintPopupBandBackground(theGraphics, rect, this, toolbarManager);

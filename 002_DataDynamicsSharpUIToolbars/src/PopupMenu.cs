@@ -107,7 +107,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawPopupFrame(g,rectangle,this,this.toolbarManager);  
 					break;				
 				case ToolbarStyles.Office2000:   
-					ToolbarPainting.ToolButtonRenderer.DrawPopupBandBorder(g,rectangle,this,this.toolbarManager);                
+					ToolbarPainting.Office2000Painter.DrawPopupBandBorder(g,rectangle,this,this.toolbarManager);                
 					break;				
 				case ToolbarStyles.Office2003:   
 					ToolbarPainting.Office2003Painter.PaintPopupMenuBorder(g,rectangle,this,this.toolbarManager);  
@@ -132,7 +132,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawPopupScrollArea(g,rectangle,this,this.toolbarManager);  
 					break;				
 				case ToolbarStyles.Office2000:   
-					ToolbarPainting.ToolButtonRenderer.DrawPopupMenuScrollArea(g,rectangle,this,this.toolbarManager);  
+					ToolbarPainting.Office2000Painter.DrawPopupMenuScrollArea(g,rectangle,this,this.toolbarManager);  
 					break;				
 				case ToolbarStyles.Office2003:   
 					ToolbarPainting.Office2003Painter.PaintPopupMenu(g,rectangle,this,this.toolbarManager);  
@@ -344,7 +344,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			switch (style)
 			{
 				case ToolbarStyles.OfficeXP: return ToolbarPainting.BandPainter.LayoutMetric37;
-				case ToolbarStyles.Office2000: return ToolbarPainting.ToolButtonRenderer.PinIconOffset;
+				case ToolbarStyles.Office2000: return ToolbarPainting.Office2000Painter.PinIconOffset;
 				case ToolbarStyles.Office2003: return ToolbarPainting.Office2003Painter.FloatingCloseSize;
 				case ToolbarStyles.IE: return ToolbarPainting.IEPainter.LayoutMetric38;
 				default: return (0);

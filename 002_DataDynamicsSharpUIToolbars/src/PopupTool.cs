@@ -997,7 +997,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter.DrawArrowGlyphRightToLeft(theGraphics,rect,this,ownerBand.UiToolbarManager);
 					break;
 				case DataDynamics.SharpUI.Toolbars.ToolbarStyles.Office2000:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.ToolButtonRenderer.DrawDropdownArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2000Painter.DrawDropdownArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
 					break;
 				case DataDynamics.SharpUI.Toolbars.ToolbarStyles.Office2003:
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2003Painter.PaintButtonArrow(theGraphics,rect,this,ownerBand.UiToolbarManager);
@@ -1069,7 +1069,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.BandPainter.DrawArrowGlyph(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2000:
-					DataDynamics.SharpUI.Toolbars.ToolbarPainting.ToolButtonRenderer.DrawDropDownTriangle(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
+					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2000Painter.DrawDropDownTriangle(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2003:
 					DataDynamics.SharpUI.Toolbars.ToolbarPainting.Office2003Painter.PaintArrowTriangle(theGraphics, rect,this,ownerBand.UiToolbarManager,horizontal);

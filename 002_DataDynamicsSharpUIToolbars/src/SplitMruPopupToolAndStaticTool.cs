@@ -586,7 +586,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawStaticText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawStaticToolText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawStaticToolText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);
 					break;
                 case ToolbarStyles.Office2003:
                     ToolbarPainting.Office2003Painter.PaintStaticText(theGraphics, rect, this, ownerBand.UiToolbarManager, horizontal);

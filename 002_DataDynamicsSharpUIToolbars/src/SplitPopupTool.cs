@@ -492,7 +492,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric05;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.ChevronMargin;
+					return ToolbarPainting.Office2000Painter.ChevronMargin;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ToolPaddingY;
 				case ToolbarStyles.IE:
@@ -507,7 +507,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric34;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.CloseIconSize;
+					return ToolbarPainting.Office2000Painter.CloseIconSize;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.FloatingHeaderHeight;
 				case ToolbarStyles.IE:
@@ -522,7 +522,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric03;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.GripWidth;
+					return ToolbarPainting.Office2000Painter.GripWidth;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.SeparatorThickness;
 				case ToolbarStyles.IE:
@@ -537,7 +537,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				case ToolbarStyles.OfficeXP:
 					return ToolbarPainting.BandPainter.LayoutMetric04;
 				case ToolbarStyles.Office2000:
-					return ToolbarPainting.ToolButtonRenderer.GripGap;
+					return ToolbarPainting.Office2000Painter.GripGap;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.RightMargin;
 				case ToolbarStyles.IE:
@@ -950,7 +950,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitPopupPressed(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.FillSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.FillSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitToolPressedFill(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -968,7 +968,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawSplitPopupSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawSplitPopupSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitSeparator(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -986,7 +986,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawArrowGlyphRightToLeft(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawDropdownArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawDropdownArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintButtonArrow(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -1053,7 +1053,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitPopupCaption(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitToolText(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
@@ -1071,7 +1071,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitPopupBackground(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.FillCheckedButtonHatch(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.FillCheckedButtonHatch(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitDropDownGradient(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -1089,7 +1089,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitPopupFrame(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawSplitPopupBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawSplitPopupBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitDropDownBorder(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -1107,7 +1107,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawSplitPopupImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawButtonImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
+					ToolbarPainting.Office2000Painter.DrawButtonImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintSplitToolImage(theGraphics, rect, this, this.ownerBand.UiToolbarManager);
@@ -1125,7 +1125,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					ToolbarPainting.BandPainter.DrawArrowGlyph(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2000:
-					ToolbarPainting.ToolButtonRenderer.DrawDropDownTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
+					ToolbarPainting.Office2000Painter.DrawDropDownTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);
 					return;
 				case ToolbarStyles.Office2003:
 					ToolbarPainting.Office2003Painter.PaintArrowTriangle(theGraphics, rect, this, this.ownerBand.UiToolbarManager, horizontal);

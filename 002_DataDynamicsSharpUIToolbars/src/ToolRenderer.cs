@@ -21,7 +21,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				switch (bar.ToolbarStyle) {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawToolBorderSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawMenuSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.Office2000: ToolbarPainting.Office2000Painter.DrawMenuSeparator(theGraphics, tool, bar); return;
 				    case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.PaintSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.IE: ToolbarPainting.IEPainter.DrawToolSeparator(theGraphics, tool, bar); return;
 				}
@@ -31,7 +31,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				switch (bar.ToolbarStyle) {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawToolSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawBandSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.Office2000: ToolbarPainting.Office2000Painter.DrawBandSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.DrawToolSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.IE: ToolbarPainting.IEPainter.PaintToolSeparator(theGraphics, tool, bar); return;
 				}
@@ -40,7 +40,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				switch (bar.ToolbarStyle) {
 					default: return;
 					case ToolbarStyles.OfficeXP: ToolbarPainting.BandPainter.DrawBandSeparator(theGraphics, tool, bar); return;
-					case ToolbarStyles.Office2000: ToolbarPainting.ToolButtonRenderer.DrawPopupSeparator(theGraphics, tool, bar); return;
+					case ToolbarStyles.Office2000: ToolbarPainting.Office2000Painter.DrawPopupSeparator(theGraphics, tool, bar); return;
 					case ToolbarStyles.Office2003: ToolbarPainting.Office2003Painter.DrawToolPlaceholder(theGraphics, tool, bar); return;
 					case ToolbarStyles.IE: ToolbarPainting.IEPainter.PaintPopupSeparator(theGraphics, tool, bar); return;
 				}

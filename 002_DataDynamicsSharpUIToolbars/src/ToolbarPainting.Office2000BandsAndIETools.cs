@@ -8,7 +8,7 @@ namespace DataDynamics.SharpUI.Toolbars
     internal partial class ToolbarPainting
     {
 
-        internal partial class ToolButtonRenderer
+        internal partial class Office2000Painter
         {
             internal static void DrawBandSeparator(Graphics theGraphics, Tool tool, UiToolbarManager ab)
             {
@@ -540,7 +540,7 @@ namespace DataDynamics.SharpUI.Toolbars
             internal static int PopupItemGap = 8;
             internal static int PopupEdgeMargin = 3;
 
-        } // ToolButtonRenderer
+        } // Office2000Painter
 
         internal partial class IEPainter
         {

@@ -11,7 +11,7 @@ namespace DataDynamics.SharpUI.Toolbars
 {
 	internal partial class ToolbarPainting
 	{
-		internal partial class ToolButtonRenderer
+		internal partial class Office2000Painter
 		{
 			/// <summary>
 			/// Draws the disabled image only when the tool or its band is disabled and the band is

@@ -156,7 +156,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			#endregion
 		}
 
-		internal partial class ToolButtonRenderer
+		internal partial class Office2000Painter
 		{
 			#region Methods
 
