@@ -432,19 +432,19 @@ namespace DataDynamics.SharpUI.Toolbars
 				
 				int bandcount = toolbarManager.Bands.Count;
 				bool refreshed = false;
-				for(int j1 = 0; j1 < bandcount; j1++)
+				for(int bandIndex = 0; bandIndex < bandcount; bandIndex++)
 				{
-					Band p1 = toolbarManager.Bands[j1];
-					for(j = p1.Tools.Count,i = 0; i < j; i++)
+					Band band = toolbarManager.Bands[bandIndex];
+					for(j = band.Tools.Count,i = 0; i < j; i++)
 					{
-						Tool tool = p1.Tools[i];
+						Tool tool = band.Tools[i];
 						if(tool is MdiListTool)
 						{
 							tool.NeedsCalcSize = true;
 							refreshed = true;
 						}
 					}
-					if(refreshed)	{p1.Refresh();refreshed=false;}
+					if(refreshed)	{band.Refresh();refreshed=false;}
 				}
 				
 			}
@@ -2283,11 +2283,11 @@ namespace DataDynamics.SharpUI.Toolbars
 							else if(split.Bounds.Top + 2 == paneNew.Rect.Top)
 							{
 								// Panes on the far side of this split that overlap the new pane
-								// horizontally are moved into alTemp to be pushed aside. j1 is
+								// horizontally are moved into alTemp to be pushed aside. paneIndex is
 								// stepped back after each Remove so no entry is skipped.
-								for(int j1 = 0; j1 < split.SecondPanes.Count;j1++)
+								for(int paneIndex = 0; paneIndex < split.SecondPanes.Count;paneIndex++)
 								{
-									int id = (int)split.SecondPanes[j1];
+									int id = (int)split.SecondPanes[paneIndex];
 									Pane p = this.paneLayout.GetPaneById(id);
 									if(p != null)
 									{
@@ -2297,7 +2297,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										{
 											alTemp.Add(id);
 											split.SecondPanes.Remove(id);
-											j1--;
+											paneIndex--;
 										}
 									}
 								}
@@ -2384,8 +2384,8 @@ namespace DataDynamics.SharpUI.Toolbars
 									continue;
 								}
 								int t = p.Bottom;
-								int sng1 = paneNew.Height;
-								p.SetBounds(p.Left, p.Top + sng1, 0, 0, BoundsSpecified.Y);
+								int shift = paneNew.Height;
+								p.SetBounds(p.Left, p.Top + shift, 0, 0, BoundsSpecified.Y);
 								// A pane pushed down must not end within 23 pixels of the dock
 								// bottom. If it starts within 46 of the bottom, it shares its
 								// height with the new pane by halving. Otherwise it is cut so it
@@ -2399,26 +2399,26 @@ namespace DataDynamics.SharpUI.Toolbars
 										paneNew.Height = sng - p.Height;
 										p.SetBounds(p.Left,paneNew.Bottom,0,0,
 											BoundsSpecified.Location);
-										// sng1 holds how far this pane's bottom really moved.
+										// shift holds how far this pane's bottom really moved.
 										// Panes below it are shifted by this amount, not by the
 										// new pane's full height.
-										sng1 = p.Bottom - t;
+										shift = p.Bottom - t;
 									}
 									else
 									{
 										p.Height = DockBounds.Bottom - 23 - p.Top;
-										sng1 = p.Bottom - t;
+										shift = p.Bottom - t;
 									}
 									// The shift is passed on as a magnitude, so a negative move is
 									// flipped.
-									if(sng1 < 0)
-										sng1 *= -1;
+									if(shift < 0)
+										shift *= -1;
 								}
 								alTops.Add(paneId);
 								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.BottomSplitId);
 								if(!rlItem.IsEmpty() && rlItem.SecondPanes.Count > 0)
 								{
-									paneLayout.AdjustTopPinnedPanes(rlItem.SecondPanes, ref alTops, sng1);
+									paneLayout.AdjustTopPinnedPanes(rlItem.SecondPanes, ref alTops, shift);
 								}
 								fpRigntLeft.SecondPanes.Add(p.IdentityId);
 								p.TopSplitId = fpRigntLeft.Id;
@@ -2455,9 +2455,9 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if(split.Bounds.Left + 2 == paneNew.Rect.Right)
 							{
-								for(int j1 = 0;j1 < split.FirstPanes.Count;j1++)
+								for(int paneIndex = 0;paneIndex < split.FirstPanes.Count;paneIndex++)
 								{
-									int id = (int)split.FirstPanes[j1];
+									int id = (int)split.FirstPanes[paneIndex];
 									Pane p = paneLayout.GetPaneById(id);
 									if(p != null)
 									{
@@ -2467,7 +2467,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										{
 											alTemp.Add(id);
 											split.FirstPanes.Remove(id);
-											j1--;
+											paneIndex--;
 										}
 									}
 								}
@@ -2535,7 +2535,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									continue;
 								}
 								int t = p.Left;
-								int sng1 = paneNew.Width;
+								int shift = paneNew.Width;
 								p.SetBounds(p.Left - paneNew.Width, p.Top, 0, 0, BoundsSpecified.X);
 
 								// This mirrors the bottom-edge rule for the left edge. A pane
@@ -2553,22 +2553,22 @@ namespace DataDynamics.SharpUI.Toolbars
 										// anchored on the right after its width changes.
 										paneNew.X = rightleft - paneNew.Width;
 										p.X = paneNew.Left - p.Width;
-										sng1 = p.Left - t;
+										shift = p.Left - t;
 									}
 									else
 									{
 										p.Width = p.Right - (DockBounds.Left + 23);
 										p.X = DockBounds.Left + 23;
-										sng1 = p.Left - t;
+										shift = p.Left - t;
 									}
-									if(sng1 < 0)
-										sng1 *= -1;
+									if(shift < 0)
+										shift *= -1;
 								}
 								alTops.Add(paneId);
 								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.LeftSplitId);
 								if(!rlItem.IsEmpty() && rlItem.FirstPanes.Count > 0)
 								{
-									paneLayout.AdjustRightPinnedPanes(rlItem.FirstPanes, ref alTops, sng1);
+									paneLayout.AdjustRightPinnedPanes(rlItem.FirstPanes, ref alTops, shift);
 								}
 								
 								fpRigntLeft.FirstPanes.Add(p.IdentityId);
@@ -2604,9 +2604,9 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if(split.Bounds.Top + 2 == paneNew.Rect.Bottom)
 							{
-								for(int j1 = 0; j1 < split.FirstPanes.Count;j1++)
+								for(int paneIndex = 0; paneIndex < split.FirstPanes.Count;paneIndex++)
 								{
-									int id = (int)split.FirstPanes[j1];
+									int id = (int)split.FirstPanes[paneIndex];
 									Pane p = this.paneLayout.GetPaneById(id);
 									if(p != null)
 									{
@@ -2616,7 +2616,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										{
 											alTemp.Add(id);
 											split.FirstPanes.Remove(id);
-											j1--;
+											paneIndex--;
 										}
 									}
 								}
@@ -2683,7 +2683,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									continue;
 								}
 								int t = p.Top;
-								int sng1 = paneNew.Height;
+								int shift = paneNew.Height;
 								p.SetBounds(p.Left, p.Top-paneNew.Height, 0, 0, BoundsSpecified.Y);
 
 								// A pane pushed up keeps 23 pixels from the dock top, or splits
@@ -2698,22 +2698,22 @@ namespace DataDynamics.SharpUI.Toolbars
 										paneNew.Height = sng - p.Height;
 										paneNew.Y = topbottom - paneNew.Height;
 										p.Y = paneNew.Top - p.Height;
-										sng1 = p.Top - t;
+										shift = p.Top - t;
 									}
 									else
 									{
 										p.Height = p.Bottom - (DockBounds.Top + 23);
 										p.Y = DockBounds.Top + 23;
-										sng1 = p.Top - t;
+										shift = p.Top - t;
 									}
-									if(sng1 < 0)
-										sng1 *= -1;
+									if(shift < 0)
+										shift *= -1;
 								}
 								alTops.Add(paneId);
 								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.TopSplitId);
 								if(!rlItem.IsEmpty() && rlItem.FirstPanes.Count > 0)
 								{
-									paneLayout.AdjustBottomPinnedPanes(rlItem.FirstPanes, ref alTops, sng1);
+									paneLayout.AdjustBottomPinnedPanes(rlItem.FirstPanes, ref alTops, shift);
 								}
 								fpTopBottom.FirstPanes.Add(p.IdentityId);
 								p.BottomSplitId = fpTopBottom.Id;
@@ -2748,9 +2748,9 @@ namespace DataDynamics.SharpUI.Toolbars
 							}
 							else if(split.Bounds.Left + 2 == paneNew.Rect.Left)
 							{
-								for(int j1 = 0; j1 < split.SecondPanes.Count;j1++)
+								for(int paneIndex = 0; paneIndex < split.SecondPanes.Count;paneIndex++)
 								{
-									int id = (int)split.SecondPanes[j1];
+									int id = (int)split.SecondPanes[paneIndex];
 									Pane p = this.paneLayout.GetPaneById(id);
 									if(p != null)
 									{
@@ -2760,7 +2760,7 @@ namespace DataDynamics.SharpUI.Toolbars
 										{
 											alTemp.Add(id);
 											split.SecondPanes.Remove(id);
-											j1--;
+											paneIndex--;
 										}
 									}
 								}
@@ -2827,7 +2827,7 @@ namespace DataDynamics.SharpUI.Toolbars
 									continue;
 								}
 								int t = p.Right;
-								int sng1 = paneNew.Width;
+								int shift = paneNew.Width;
 								p.SetBounds(p.Left + paneNew.Width, p.Top, 0, 0, BoundsSpecified.X);
 								// A pane pushed right keeps 23 pixels from the dock right, or
 								// halves its width with the new pane near the edge.
@@ -2840,15 +2840,15 @@ namespace DataDynamics.SharpUI.Toolbars
 										paneNew.Width = sng - p.Width;
 										p.SetBounds(paneNew.Right,p.Top,0,0,
 											BoundsSpecified.Location);
-										sng1 = p.Right - t;
+										shift = p.Right - t;
 									}
 									else
 									{
 										p.Width = DockBounds.Right - 23 - p.Left;
-										sng1 = p.Right - t;
+										shift = p.Right - t;
 									}
-									if(sng1 < 0)
-										sng1 *= -1;
+									if(shift < 0)
+										shift *= -1;
 								}
 								alTops.Add(paneId);
 								
@@ -2862,7 +2862,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								SplitData rlItem = this.paneLayout.splitLayout.FindById(p.RightSplitId);
 								if(!rlItem.IsEmpty() && rlItem.SecondPanes.Count > 0)
 								{
-									paneLayout.AdjustLeftPinnedPanes(rlItem.SecondPanes, ref alTops, sng1);
+									paneLayout.AdjustLeftPinnedPanes(rlItem.SecondPanes, ref alTops, shift);
 								}
 								
 							}
@@ -3813,11 +3813,11 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal void RebuildSplitEdges()
 		{
-			int j1 = this.Layout.Panes.PaneCount;
+			int paneCount = this.Layout.Panes.PaneCount;
 			Pane p = null;
 			ArrayList alTW = new ArrayList(),alDir = new ArrayList();
 			// Index 0 is skipped because it is the main pane.
-			for(int j = 1; j < j1; j++)
+			for(int j = 1; j < paneCount; j++)
 			{
 				p = this.Layout.Panes[j];
 				if(p == null) continue;
@@ -5750,25 +5750,25 @@ namespace DataDynamics.SharpUI.Toolbars
 					tool.AdaptiveUICounter = 100;
 					paneMenu.Tools.Add(tool);
 
-					ButtonTool tool1 = new ButtonTool();
-					tool1.Click += objHndlr;
-					tool1.Command = new Command();
-					tool1.Command.Name = "DD_Hide";
-					tool1.Command.Enabled = pane.SelectedToolWindow.AllowHide && pane.Pinned;
-					tool1.Command.Checked = false;
-					tool1.Text = Localization.ResourceStrings.GetStringOrDefault("HideToolWindow","&Hide");
-					tool1.AdaptiveUICounter = 100;
-					paneMenu.Tools.Add(tool1);
+					ButtonTool hideTool = new ButtonTool();
+					hideTool.Click += objHndlr;
+					hideTool.Command = new Command();
+					hideTool.Command.Name = "DD_Hide";
+					hideTool.Command.Enabled = pane.SelectedToolWindow.AllowHide && pane.Pinned;
+					hideTool.Command.Checked = false;
+					hideTool.Text = Localization.ResourceStrings.GetStringOrDefault("HideToolWindow","&Hide");
+					hideTool.AdaptiveUICounter = 100;
+					paneMenu.Tools.Add(hideTool);
 
-					ButtonTool tool2 = new ButtonTool();
-					tool2.Click += objHndlr;
-					tool2.Command = new Command();
-					tool2.Command.Name = "DD_Floating";
-					tool2.Command.Enabled = pane.AllowFloat && pane.Pinned;
-					tool2.Text = Localization.ResourceStrings.GetStringOrDefault("FloatingToolWindow","&Floating");
-					tool2.Command.Checked = (pane.Floating && pane.ToolWindowCount == 1);
-					tool2.AdaptiveUICounter = 100;
-					paneMenu.Tools.Add(tool2);
+					ButtonTool floatingTool = new ButtonTool();
+					floatingTool.Click += objHndlr;
+					floatingTool.Command = new Command();
+					floatingTool.Command.Name = "DD_Floating";
+					floatingTool.Command.Enabled = pane.AllowFloat && pane.Pinned;
+					floatingTool.Text = Localization.ResourceStrings.GetStringOrDefault("FloatingToolWindow","&Floating");
+					floatingTool.Command.Checked = (pane.Floating && pane.ToolWindowCount == 1);
+					floatingTool.AdaptiveUICounter = 100;
+					paneMenu.Tools.Add(floatingTool);
 				}
 				else
 				{
@@ -5796,58 +5796,58 @@ namespace DataDynamics.SharpUI.Toolbars
 				tool.AdaptiveUICounter = 100;
 				paneMenu.Tools.Add(tool);
 
-				ButtonTool tool1 = new ButtonTool();
-				tool1.Click += objHndlr;
-				tool1.Command = new Command();
-				tool1.Command.Name = "DD_Hide";
-				tool1.Command.Enabled = pane.SelectedToolWindow.AllowHide && pane.Pinned;
-				tool1.Command.Checked = false;
-				tool1.Text = Localization.ResourceStrings.GetStringOrDefault("HideToolWindow","&Hide");
-				tool1.AdaptiveUICounter = 100;
-				paneMenu.Tools.Add(tool1);
+				ButtonTool hideTool = new ButtonTool();
+				hideTool.Click += objHndlr;
+				hideTool.Command = new Command();
+				hideTool.Command.Name = "DD_Hide";
+				hideTool.Command.Enabled = pane.SelectedToolWindow.AllowHide && pane.Pinned;
+				hideTool.Command.Checked = false;
+				hideTool.Text = Localization.ResourceStrings.GetStringOrDefault("HideToolWindow","&Hide");
+				hideTool.AdaptiveUICounter = 100;
+				paneMenu.Tools.Add(hideTool);
 
-				ButtonTool tool2 = new ButtonTool();
-				tool2.Click += objHndlr;
-				tool2.Command = new Command();
-				tool2.Command.Name = "DD_Floating";
-				tool2.Command.Enabled = pane.AllowFloat && pane.Pinned;
-				tool2.Text = Localization.ResourceStrings.GetStringOrDefault("FloatingToolWindow","&Floating");
-				tool2.Command.Checked = (pane.Floating && pane.ToolWindowCount == 1);
-				tool2.AdaptiveUICounter = 100;
-				paneMenu.Tools.Add(tool2);
+				ButtonTool floatingTool = new ButtonTool();
+				floatingTool.Click += objHndlr;
+				floatingTool.Command = new Command();
+				floatingTool.Command.Name = "DD_Floating";
+				floatingTool.Command.Enabled = pane.AllowFloat && pane.Pinned;
+				floatingTool.Text = Localization.ResourceStrings.GetStringOrDefault("FloatingToolWindow","&Floating");
+				floatingTool.Command.Checked = (pane.Floating && pane.ToolWindowCount == 1);
+				floatingTool.AdaptiveUICounter = 100;
+				paneMenu.Tools.Add(floatingTool);
 
 				if(!pane.Floating)
 				{
-					ButtonTool tool3 = new ButtonTool();
-					tool3.Click += objHndlr;
-					tool3.Command = new Command();
-					tool3.Command.Name = "DD_Auto_Hide";
-					tool3.Command.Enabled = toolbarManager.AllowAutoHide;
-					tool3.Command.Checked = (pane.PaneState == PaneStates.AutoVisible);
-					tool3.Text = Localization.ResourceStrings.GetStringOrDefault("AutoHideToolWindow","&Auto Hide");
-					tool3.AdaptiveUICounter = 100;
-					paneMenu.Tools.Add(tool3);
+					ButtonTool autoHideTool = new ButtonTool();
+					autoHideTool.Click += objHndlr;
+					autoHideTool.Command = new Command();
+					autoHideTool.Command.Name = "DD_Auto_Hide";
+					autoHideTool.Command.Enabled = toolbarManager.AllowAutoHide;
+					autoHideTool.Command.Checked = (pane.PaneState == PaneStates.AutoVisible);
+					autoHideTool.Text = Localization.ResourceStrings.GetStringOrDefault("AutoHideToolWindow","&Auto Hide");
+					autoHideTool.AdaptiveUICounter = 100;
+					paneMenu.Tools.Add(autoHideTool);
 
 					if(this.toolbarManager.AllowExpandCollapse && pane.Pinned)
 					{
-						ButtonTool tool4 = new ButtonTool();
-						tool4.Click += objHndlr;
-						tool4.Command = new Command();
-						tool4.Command.Name = "DD_Expand";
-						tool4.Command.Enabled = !pane.ExpandButtonBounds.IsEmpty;
-						tool4.AdaptiveUICounter = 100;
-						tool4.Text = Localization.ResourceStrings.GetStringOrDefault("ExpandToolWindow","&Expand");
-						tool4.BeginGroup = true;
-						paneMenu.Tools.Add(tool4);
+						ButtonTool expandTool = new ButtonTool();
+						expandTool.Click += objHndlr;
+						expandTool.Command = new Command();
+						expandTool.Command.Name = "DD_Expand";
+						expandTool.Command.Enabled = !pane.ExpandButtonBounds.IsEmpty;
+						expandTool.AdaptiveUICounter = 100;
+						expandTool.Text = Localization.ResourceStrings.GetStringOrDefault("ExpandToolWindow","&Expand");
+						expandTool.BeginGroup = true;
+						paneMenu.Tools.Add(expandTool);
 						
-						ButtonTool tool5 = new ButtonTool();
-						tool5.Click += objHndlr;
-						tool5.Command = new Command();
-						tool5.Command.Name = "DD_Collapse";
-						tool5.Command.Enabled = !pane.CollapseButtonBounds.IsEmpty;
-						tool5.Text = Localization.ResourceStrings.GetStringOrDefault("CollapseToolWindow","&Collapse");
-						tool5.AdaptiveUICounter = 100;
-						paneMenu.Tools.Add(tool5);
+						ButtonTool collapseTool = new ButtonTool();
+						collapseTool.Click += objHndlr;
+						collapseTool.Command = new Command();
+						collapseTool.Command.Name = "DD_Collapse";
+						collapseTool.Command.Enabled = !pane.CollapseButtonBounds.IsEmpty;
+						collapseTool.Text = Localization.ResourceStrings.GetStringOrDefault("CollapseToolWindow","&Collapse");
+						collapseTool.AdaptiveUICounter = 100;
+						paneMenu.Tools.Add(collapseTool);
 					}
 				}
 			}
