@@ -64,128 +64,127 @@ namespace DataDynamics.SharpUI.Toolbars
                 Pen pen = new Pen(new SolidBrush(SystemColors.ControlDark), 1f);
                 // Text height is measured with a sample that has both an ascender and a descender.
                 // It is used to center captions.
-                int num = (int) theGraphics.MeasureString("Iy", this.ownerBand.UiToolbarManager.Font).Height;
-                // flag is true for a horizontal strip, meaning the band is not docked left or
-                // right.
-                bool flag = (this.ownerBand is DockableBand) && ((((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Left) && (((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Right));
+                int textHeight = (int) theGraphics.MeasureString("Iy", this.ownerBand.UiToolbarManager.Font).Height;
+                // The strip is horizontal when the band is not docked left or right.
+                bool horizontal = (this.ownerBand is DockableBand) && ((((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Left) && (((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Right));
                 int count = this.tabLayout.Items.Count;
-                Rectangle empty = Rectangle.Empty;
+                Rectangle bounds = Rectangle.Empty;
                 TabLayout layout = this.tabLayout;
                 Rectangle rect = Rectangle.Empty;
                 ToolWindow window = null;
-                Point point3 = Point.Empty;
-                Point point4 = Point.Empty;
-                Point point5 = Point.Empty;
+                Point contentPoint = Point.Empty;
+                Point lineStart = Point.Empty;
+                Point lineEnd = Point.Empty;
                 theGraphics.FillRectangle(new SolidBrush(this.ownerBand.UiToolbarManager.BackColor), layout.Bounds);
-                empty = layout.Bounds;
-                int num2 = layout.Items.Count;
+                bounds = layout.Bounds;
+                int tabCount = layout.Items.Count;
                 int index;
-                if (flag)
+                if (horizontal)
                 {
-                    for (index = 0; index < num2; index++)
+                    for (index = 0; index < tabCount; index++)
                     {
                         rect = (Rectangle) layout.Items[index];
                         window = this.toolWindows[index];
                         // Each tab after the first gets a separator line at its leading edge.
                         if (index != 0)
                         {
-                            point4 = rect.Location;
-                            point5 = Point.Empty;
-                            point5.X = rect.Left;
-                            point5.Y = rect.Bottom - 1;
-                            theGraphics.DrawLine(pen, point4, point5);
+                            lineStart = rect.Location;
+                            lineEnd = Point.Empty;
+                            lineEnd.X = rect.Left;
+                            lineEnd.Y = rect.Bottom - 1;
+                            theGraphics.DrawLine(pen, lineStart, lineEnd);
                         }
-                        point3.X = rect.Left + 3;
-                        point3.Y = rect.Top + 1;
+                        contentPoint.X = rect.Left + 3;
+                        contentPoint.Y = rect.Top + 1;
                         Image image = window.Image;
                         if (image != null)
                         {
                             // Images are centered on the strip's cross axis. Then the Y is reset
                             // so text centering starts again from the tab top.
-                            point3.Y += (empty.Height - image.Height) / 2;
-                            theGraphics.DrawImageUnscaled(image, point3);
-                            point3.X += image.Width;
-                            point3.Y = rect.Top + 1;
+                            contentPoint.Y += (bounds.Height - image.Height) / 2;
+                            theGraphics.DrawImageUnscaled(image, contentPoint);
+                            contentPoint.X += image.Width;
+                            contentPoint.Y = rect.Top + 1;
                         }
                         if (this.selectedIndex == index)
                         {
-                            point3.Y += (empty.Height - num) / 2;
-                            theGraphics.DrawString(window.Text, this.ownerBand.UiToolbarManager.Font, new SolidBrush(this.ownerBand.UiToolbarManager.TextColor), point3);
+                            contentPoint.Y += (bounds.Height - textHeight) / 2;
+                            theGraphics.DrawString(window.Text, this.ownerBand.UiToolbarManager.Font, new SolidBrush(this.ownerBand.UiToolbarManager.TextColor), contentPoint);
                         }
                     }
                     // Frame of the strip. The bottom edge is drawn at Bottom rather than Bottom -
                     // 1.
-                    point4 = empty.Location;
-                    point5 = Point.Empty;
-                    point5.X = empty.Left;
-                    point5.Y = empty.Bottom - 1;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4.X = empty.Right - 1;
-                    point4.Y = empty.Top;
-                    point5.X = empty.Right - 1;
-                    point5.Y = empty.Bottom - 1;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4.X = empty.Left;
-                    point4.Y = empty.Bottom;
-                    point5.X = empty.Right - 1;
-                    point5.Y = empty.Bottom;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4.X = empty.Left;
-                    point4.Y = empty.Top;
-                    point5.X = empty.Right - 1;
-                    point5.Y = empty.Top;
-                    theGraphics.DrawLine(pen, point4, point5);
+                    lineStart = bounds.Location;
+                    lineEnd = Point.Empty;
+                    lineEnd.X = bounds.Left;
+                    lineEnd.Y = bounds.Bottom - 1;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart.X = bounds.Right - 1;
+                    lineStart.Y = bounds.Top;
+                    lineEnd.X = bounds.Right - 1;
+                    lineEnd.Y = bounds.Bottom - 1;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart.X = bounds.Left;
+                    lineStart.Y = bounds.Bottom;
+                    lineEnd.X = bounds.Right - 1;
+                    lineEnd.Y = bounds.Bottom;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart.X = bounds.Left;
+                    lineStart.Y = bounds.Top;
+                    lineEnd.X = bounds.Right - 1;
+                    lineEnd.Y = bounds.Top;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
                 }
                 else
                 {
-                    for (index = 0; index < num2; index++)
+                    for (index = 0; index < tabCount; index++)
                     {
                         rect = (Rectangle) layout.Items[index];
                         window = this.toolWindows[index];
                         if (index != 0)
                         {
-                            point4 = rect.Location;
-                            point5.X = rect.Right - 1;
-                            point5.Y = rect.Top;
-                            theGraphics.DrawLine(pen, point4, point5);
+                            lineStart = rect.Location;
+                            lineEnd.X = rect.Right - 1;
+                            lineEnd.Y = rect.Top;
+                            theGraphics.DrawLine(pen, lineStart, lineEnd);
                         }
-                        point3.X = rect.Left + 1;
-                        point3.Y = rect.Top + 3;
-                        Image image2 = window.Image;
-                        if (image2 != null)
+                        contentPoint.X = rect.Left + 1;
+                        contentPoint.Y = rect.Top + 3;
+                        Image image = window.Image;
+                        if (image != null)
                         {
-                            point3.X += (empty.Width - image2.Width) / 2;
-                            theGraphics.DrawImageUnscaled(image2, point3);
-                            point3.Y += image2.Height;
-                            point3.X = rect.Left + 1;
+                            contentPoint.X += (bounds.Width - image.Width) / 2;
+                            theGraphics.DrawImageUnscaled(image, contentPoint);
+                            contentPoint.Y += image.Height;
+                            contentPoint.X = rect.Left + 1;
                         }
                         if (this.selectedIndex == index)
                         {
-                            point3.X += (empty.Width - num) / 2;
+                            contentPoint.X += (bounds.Width - textHeight) / 2;
                             // Vertical strips draw text with vertical direction so it reads along
                             // the tab.
                             StringFormat format = new StringFormat(StringFormatFlags.DirectionVertical);
-                            theGraphics.DrawString(window.Text, this.ownerBand.UiToolbarManager.Font, new SolidBrush(this.ownerBand.UiToolbarManager.TextColor), point3, format);
+                            theGraphics.DrawString(window.Text, this.ownerBand.UiToolbarManager.Font, new SolidBrush(this.ownerBand.UiToolbarManager.TextColor), contentPoint, format);
                         }
                     }
-                    point4 = empty.Location;
-                    point5.X = empty.Right - 1;
-                    point5.Y = empty.Top;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4.X = empty.Left;
-                    point4.Y = empty.Bottom - 1;
-                    point5.X = empty.Right - 1;
-                    point5.Y = empty.Bottom - 1;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4.X = empty.Right;
-                    point4.Y = empty.Top;
-                    point5.X = empty.Right;
-                    point5.Y = empty.Bottom - 1;
-                    theGraphics.DrawLine(pen, point4, point5);
-                    point4 = empty.Location;
-                    point5.X = empty.Left;
-                    point5.Y = empty.Bottom - 1;
-                    theGraphics.DrawLine(pen, point4, point5);
+                    lineStart = bounds.Location;
+                    lineEnd.X = bounds.Right - 1;
+                    lineEnd.Y = bounds.Top;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart.X = bounds.Left;
+                    lineStart.Y = bounds.Bottom - 1;
+                    lineEnd.X = bounds.Right - 1;
+                    lineEnd.Y = bounds.Bottom - 1;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart.X = bounds.Right;
+                    lineStart.Y = bounds.Top;
+                    lineEnd.X = bounds.Right;
+                    lineEnd.Y = bounds.Bottom - 1;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
+                    lineStart = bounds.Location;
+                    lineEnd.X = bounds.Left;
+                    lineEnd.Y = bounds.Bottom - 1;
+                    theGraphics.DrawLine(pen, lineStart, lineEnd);
                 }
             }
         }
@@ -197,31 +196,31 @@ namespace DataDynamics.SharpUI.Toolbars
         protected override void SetLocation(Point point)
         {
             this.locationPoint = point;
-            bool flag = (this.ownerBand is DockableBand) && ((((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Left) && (((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Right));
+            bool horizontal = (this.ownerBand is DockableBand) && ((((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Left) && (((DockableBand) this.ownerBand).DockingArea != DockAreaTypes.Right));
             int count = this.tabLayout.Items.Count;
-            int num2 = 0;
-            if (flag)
+            int position = 0;
+            if (horizontal)
             {
-                num2 = point.X;
+                position = point.X;
             }
             else
             {
-                num2 = point.Y;
+                position = point.Y;
             }
             for (int i = 0; i < count; i++)
             {
                 Rectangle rectangle = (Rectangle) this.tabLayout.Items[i];
-                if (flag)
+                if (horizontal)
                 {
-                    rectangle.X = num2;
+                    rectangle.X = position;
                     rectangle.Y = point.Y;
-                    num2 += rectangle.Width;
+                    position += rectangle.Width;
                 }
                 else
                 {
-                    rectangle.Y = num2;
+                    rectangle.Y = position;
                     rectangle.X = point.X;
-                    num2 += rectangle.Height;
+                    position += rectangle.Height;
                 }
                 this.tabLayout.Items[i] = rectangle;
             }
@@ -238,31 +237,30 @@ namespace DataDynamics.SharpUI.Toolbars
         {
             if (this.ownerBand != null)
             {
-                string str = "ChannelTop";
-                bool flag = true;
+                string channel = "ChannelTop";
+                bool horizontal = true;
                 if (this.ownerBand is DockableBand)
                 {
                     switch (((DockableBand) this.ownerBand).DockingArea)
                     {
                         case DockAreaTypes.Left:
-                            str = "ChannelLeft";
-                            flag = false;
+                            channel = "ChannelLeft";
+                            horizontal = false;
                             break;
 
                         case DockAreaTypes.Right:
-                            str = "ChannelRight";
-                            flag = false;
+                            channel = "ChannelRight";
+                            horizontal = false;
                             break;
 
                         case DockAreaTypes.Bottom:
-                            str = "ChannelBottom";
+                            channel = "ChannelBottom";
                             break;
                     }
                 }
                 Size size = this.toolSize;
                 int height = 0;
-                // Here index holds the text line height, not an index.
-                int index = (int) theGraphics.MeasureString("Iy", this.ownerBand.UiToolbarManager.Font).Height;
+                int textHeight = (int) theGraphics.MeasureString("Iy", this.ownerBand.UiToolbarManager.Font).Height;
                 int count = 0;
                 count = this.toolWindows.Count;
                 for (int j = 0; j < count; j++)
@@ -270,31 +268,31 @@ namespace DataDynamics.SharpUI.Toolbars
                     ToolWindow window = this.toolWindows[j];
                     if (window != null)
                     {
-                        int num6 = 0;
+                        int thickness = 0;
                         // The thickness needed by each window is the larger of its text height and
                         // its image extent across the strip. Empty text contributes 0.
                         if ((window.Text != null) && (window.Text.Length > 0))
                         {
-                            num6 += index;
+                            thickness += textHeight;
                         }
                         if (window.Image != null)
                         {
-                            int num7 = flag ? window.Image.Height : window.Image.Width;
-                            if (num7 > num6)
+                            int imageExtent = horizontal ? window.Image.Height : window.Image.Width;
+                            if (imageExtent > thickness)
                             {
-                                num6 = num7;
+                                thickness = imageExtent;
                             }
                         }
-                        if (num6 > height)
+                        if (thickness > height)
                         {
-                            height = num6;
+                            height = thickness;
                         }
                     }
                 }
                 // Example: a text height of 15 with channelOffset 2 and channelPadding 2 gives a
                 // thickness of 21.
                 height += (channelOffset + (2 * channelPadding));
-                if (flag)
+                if (horizontal)
                 {
                     if (size.Height != height)
                     {
@@ -306,80 +304,80 @@ namespace DataDynamics.SharpUI.Toolbars
                     size.Width = height;
                 }
                 this.tabLayout.Reset();
-                int num8 = -1;
+                int tabWidth = -1;
                 // The tab cross size is 3 less than the thickness. Bottom and right channels are
                 // shifted by channelOffset toward the inside.
-                int num9 = size.Height - 3;
+                int tabHeight = size.Height - 3;
                 int x = 0;
                 int y = 0;
-                switch (str)
+                switch (channel)
                 {
                     case "ChannelBottom":
                         y = channelOffset;
-                        num9++;
+                        tabHeight++;
                         break;
 
                     case "ChannelLeft":
-                        num8 = size.Width - 3;
+                        tabWidth = size.Width - 3;
                         break;
 
                     case "ChannelRight":
-                        num8 = size.Width - 2;
+                        tabWidth = size.Width - 2;
                         x = channelOffset;
                         break;
                 }
                 Rectangle rect = Rectangle.Empty;
                 TabLayout layout = new TabLayout();
                 layout.Reset();
-                if (flag)
+                if (horizontal)
                 {
-                    int num11 = 0;
+                    int widest = 0;
                     x++;
                     layout.Bounds.X = x;
                     layout.Bounds.Y = y;
-                    layout.Bounds.Height = num9;
-                    SizeF ef = Size.Empty;
-                    int num10 = 0;
+                    layout.Bounds.Height = tabHeight;
+                    SizeF captionSize = Size.Empty;
+                    int imagesLength = 0;
                     count = this.toolWindows.Count;
                     for (int k = 0; k < count; k++)
                     {
-                        ToolWindow window2 = this.toolWindows[k];
-                        ef = theGraphics.MeasureString(window2.Text, this.ownerBand.UiToolbarManager.Font);
-                        Image image = window2.Image;
+                        ToolWindow window = this.toolWindows[k];
+                        captionSize = theGraphics.MeasureString(window.Text, this.ownerBand.UiToolbarManager.Font);
+                        Image image = window.Image;
                         if (image != null)
                         {
-                            ef.Width += image.Width;
-                            num10 += image.Width;
+                            captionSize.Width += image.Width;
+                            imagesLength += image.Width;
                         }
-                        if (ef.Width > num11)
+                        if (captionSize.Width > widest)
                         {
-                            num11 = Convert.ToInt32(ef.Width);
+                            widest = Convert.ToInt32(captionSize.Width);
                         }
                     }
                     // The strip length is the widest text-plus-image, plus tabSpacing per tab,
                     // plus all image widths. Example: widest 60, 3 tabs and 32 of images gives 60
                     // + 33 + 32 = 125.
-                    layout.Bounds.Width = (num11 + (count * tabSpacing)) + num10;
+                    layout.Bounds.Width = (widest + (count * tabSpacing)) + imagesLength;
                     for (int m = 0; m < count; m++)
                     {
-                        ToolWindow window3 = this.toolWindows[m];
-                        Image image2 = window3.Image;
+                        ToolWindow window = this.toolWindows[m];
+                        Image image = window.Image;
                         // Each tab is 10 pixels plus its image. Only the selected tab is widened
                         // to fit the widest caption, and a 1-pixel gap follows each tab.
-                        int num12 = 10;
+                        int tabLength = 10;
                         if (m == this.selectedIndex)
                         {
-                            num12 += num11;
+                            tabLength += widest;
                         }
-                        if (image2 != null)
+                        if (image != null)
                         {
-                            num12 += image2.Width;
+                            tabLength += image.Width;
                         }
                         rect = Rectangle.Empty;
                         rect.X = x;
                         rect.Y = y;
-                        rect.Width = num12;
-                        rect.Height = num9;
+                        rect.Width = tabLength;
+                        rect.Height = tabHeight;
                         layout.Items.Add(rect);
                         x += rect.Width;
                         x++;
@@ -389,48 +387,48 @@ namespace DataDynamics.SharpUI.Toolbars
                 else
                 {
                     StringFormat format = new StringFormat(StringFormatFlags.DirectionVertical);
-                    int num14 = 0;
+                    int widest = 0;
                     y++;
                     layout.Bounds.X = x;
                     layout.Bounds.Y = y;
-                    layout.Bounds.Width = num8;
-                    SizeF ef2 = Size.Empty;
-                    int num15 = 0;
+                    layout.Bounds.Width = tabWidth;
+                    SizeF captionSize = Size.Empty;
+                    int imagesLength = 0;
                     count = this.toolWindows.Count;
                     for (int n = 0; n < count; n++)
                     {
-                        ToolWindow window4 = this.toolWindows[n];
-                        ef2 = theGraphics.MeasureString(window4.Text, this.ownerBand.UiToolbarManager.Font, Point.Empty, format);
-                        Image image3 = window4.Image;
-                        if (image3 != null)
+                        ToolWindow window = this.toolWindows[n];
+                        captionSize = theGraphics.MeasureString(window.Text, this.ownerBand.UiToolbarManager.Font, Point.Empty, format);
+                        Image image = window.Image;
+                        if (image != null)
                         {
-                            ef2.Height += image3.Height;
-                            num15 += image3.Height;
+                            captionSize.Height += image.Height;
+                            imagesLength += image.Height;
                         }
-                        if (ef2.Height > num14)
+                        if (captionSize.Height > widest)
                         {
-                            num14 = Convert.ToInt32(ef2.Height);
+                            widest = Convert.ToInt32(captionSize.Height);
                         }
                     }
-                    layout.Bounds.Height = (num14 + (count * tabSpacing)) + num15;
-                    for (int num17 = 0; num17 < count; num17++)
+                    layout.Bounds.Height = (widest + (count * tabSpacing)) + imagesLength;
+                    for (int i = 0; i < count; i++)
                     {
-                        ToolWindow window5 = this.toolWindows[num17];
-                        Image image4 = window5.Image;
-                        int num18 = 10;
-                        if (num17 == this.selectedIndex)
+                        ToolWindow window = this.toolWindows[i];
+                        Image image = window.Image;
+                        int tabLength = 10;
+                        if (i == this.selectedIndex)
                         {
-                            num18 += num14;
+                            tabLength += widest;
                         }
-                        if (image4 != null)
+                        if (image != null)
                         {
-                            num18 += image4.Height;
+                            tabLength += image.Height;
                         }
                         rect = Rectangle.Empty;
                         rect.X = x;
                         rect.Y = y;
-                        rect.Width = num8;
-                        rect.Height = num18;
+                        rect.Width = tabWidth;
+                        rect.Height = tabLength;
                         layout.Items.Add(rect);
                         y += rect.Height;
                         y++;
