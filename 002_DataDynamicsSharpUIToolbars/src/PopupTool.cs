@@ -485,11 +485,11 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			//Image Area
 			System.Drawing.Rectangle rImage=imageAreaRect;
-			System.Drawing.Rectangle rectangle2=ImageBorderRect;
+			System.Drawing.Rectangle imageBorder=ImageBorderRect;
 
 			#region Math....
 
-			int border1=GetImageLeftOffset(ownerBand.UiToolbarManager.ToolbarStyle);
+			int imageLeftOffset=GetImageLeftOffset(ownerBand.UiToolbarManager.ToolbarStyle);
 			int buttonVPad=GetImageTopOffset(ownerBand.UiToolbarManager.ToolbarStyle);
 			int borderDouble=1;
 			int iconVPad=GetCheckTopOffset(ownerBand.UiToolbarManager.ToolbarStyle);
@@ -499,17 +499,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			#endregion
 			if (image!=null)
 			{
-				rImage.Width=image.Width + buttonVPad + border1;
-				rImage.Height=image.Height + buttonVPad + border1;
-				rectangle2.Height=rImage.Height + 2*borderDouble;
-				rectangle2.Width=rImage.Width + 2*borderDouble;
+				rImage.Width=image.Width + buttonVPad + imageLeftOffset;
+				rImage.Height=image.Height + buttonVPad + imageLeftOffset;
+				imageBorder.Height=rImage.Height + 2*borderDouble;
+				imageBorder.Width=rImage.Width + 2*borderDouble;
 
 				System.Drawing.Size cur=ButtonSize;
 				// The row only grows to fit the image column plus its top and bottom offsets; it
 				// never shrinks here.
-				if (cur.Height<rectangle2.Height+(iconVPad+captionVPad))
+				if (cur.Height<imageBorder.Height+(iconVPad+captionVPad))
 				{
-					cur.Height=rectangle2.Height+(iconVPad+captionVPad);
+					cur.Height=imageBorder.Height+(iconVPad+captionVPad);
 					ButtonSize=cur;
 				}
 			}
@@ -524,18 +524,18 @@ namespace DataDynamics.SharpUI.Toolbars
 					temp.Height=iPadded;
 					ButtonSize=temp;
 				}
-				rectangle2.Height=temp.Height-(iconVPad+captionVPad);
-				rectangle2.Width=temp.Height-(iconVPad+captionVPad);
-				rImage.Width=rectangle2.Height-2*borderDouble;
-				rImage.Height=rectangle2.Height-2*borderDouble;
+				imageBorder.Height=temp.Height-(iconVPad+captionVPad);
+				imageBorder.Width=temp.Height-(iconVPad+captionVPad);
+				rImage.Width=imageBorder.Height-2*borderDouble;
+				rImage.Height=imageBorder.Height-2*borderDouble;
 			}
 			System.Drawing.Rectangle rArrow=arrowRect;
 			rArrow.Width=4;
 			rArrow.Height=8;
 			arrowRect=rArrow;
 
-			ImageAreaRect=rectangle2;
-			ImageBorderRect=rectangle2;
+			ImageAreaRect=imageBorder;
+			ImageBorderRect=imageBorder;
 			imageAreaRect=rImage;
 
 			System.Drawing.Rectangle rectBack=extraArea;
@@ -644,17 +644,17 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						if (horizontal)
 						{
-							System.Drawing.Point under1=System.Drawing.Point.Empty;
-							System.Drawing.Point under2=System.Drawing.Point.Empty;
+							System.Drawing.Point start=System.Drawing.Point.Empty;
+							System.Drawing.Point end=System.Drawing.Point.Empty;
 							// The underline runs along the caption's bottom row, starting
 							// extraSpacing pixels in. On vertical bands it runs down the caption's
 							// left column.
-							under1.X=extraSpacing+caption.X;
-							under2.X=under1.X + separatorWidth;
-							under1.Y=caption.Bottom-1;
-							under2.Y=under1.Y;
-								separatorStart=under1;
-								separatorEnd=under2;
+							start.X=extraSpacing+caption.X;
+							end.X=start.X + separatorWidth;
+							start.Y=caption.Bottom-1;
+							end.Y=start.Y;
+								separatorStart=start;
+								separatorEnd=end;
 						}
 						else
 						{
@@ -787,14 +787,14 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (horizontal)
 					{
-						System.Drawing.Point under1=System.Drawing.Point.Empty;
-						System.Drawing.Point under2=System.Drawing.Point.Empty;
-						under1.X=extraSpacing+caption.X;
-						under2.X=under1.X + separatorWidth;
-						under1.Y=caption.Bottom-1;
-						under2.Y=under1.Y;
-						separatorStart=under1;
-						separatorEnd=under2;
+						System.Drawing.Point start=System.Drawing.Point.Empty;
+						System.Drawing.Point end=System.Drawing.Point.Empty;
+						start.X=extraSpacing+caption.X;
+						end.X=start.X + separatorWidth;
+						start.Y=caption.Bottom-1;
+						end.Y=start.Y;
+						separatorStart=start;
+						separatorEnd=end;
 					}
 					else
 					{
@@ -876,14 +876,14 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				textOffset += ParentBand.GetTextPadding(popStyle);
 			}
-			int border1 = GetCheckTopOffset(popStyle);
+			int imageTopOffset = GetCheckTopOffset(popStyle);
 			
 			int imageMargin = GetImageTopMargin(popStyle);
 			
 			int borderDouble = GetImageHeightOffset(popStyle);
 			int buttonVPad = GetImageLeftOffset(popStyle);
 
-			Rectangle rectangle1=textAreaRect;
+			Rectangle textArea=textAreaRect;
 			if (ownerBand.UiToolbarManager.RightToLeftInternal==true)
 			{
 				pt.X = temp.Right;
@@ -900,36 +900,36 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				System.Drawing.Size cur=ButtonSize;
 
-				Rectangle rectangle2=ImageBorderRect;
-				rectangle2.X=pt.X - rectangle2.Width - (int) borderDouble;
-				rectangle2.Y=pt.Y + (int) border1;
-				ImageBorderRect=rectangle2;
+				Rectangle imageBorder=ImageBorderRect;
+				imageBorder.X=pt.X - imageBorder.Width - (int) borderDouble;
+				imageBorder.Y=pt.Y + (int) imageTopOffset;
+				ImageBorderRect=imageBorder;
 				ImageAreaRect=ImageBorderRect;
 
 
-				Rectangle rectangle3=imageAreaRect;
-				rectangle3.X=rectangle2.X + buttonVPad;
-				rectangle3.Y=rectangle2.Y + buttonVPad;
-				imageAreaRect=rectangle3;
+				Rectangle imageArea=imageAreaRect;
+				imageArea.X=imageBorder.X + buttonVPad;
+				imageArea.Y=imageBorder.Y + buttonVPad;
+				imageAreaRect=imageArea;
 
 				pt.X -= (int) textOffset;
 
-				rectangle1=textAreaRect;
-				pt.X -= rectangle1.Width;
-				rectangle1.X=pt.X;
-				rectangle1.Y=pt.Y + (cur.Height- rectangle1.Height)/2;
-				textAreaRect=rectangle1;
+				textArea=textAreaRect;
+				pt.X -= textArea.Width;
+				textArea.X=pt.X;
+				textArea.Y=pt.Y + (cur.Height- textArea.Height)/2;
+				textAreaRect=textArea;
 
-				Rectangle rectangle4=ShortcutRect;
-				rectangle4.Y=rectangle1.Y;
-				ShortcutRect=rectangle4;
+				Rectangle shortcut=ShortcutRect;
+				shortcut.Y=textArea.Y;
+				ShortcutRect=shortcut;
 
-				Rectangle rectangle5=arrowRect;
-				rectangle5.Y=pt.Y + (cur.Height- rectangle5.Height)/2;
+				Rectangle arrow=arrowRect;
+				arrow.Y=pt.Y + (cur.Height- arrow.Height)/2;
 				// In right-to-left menus the submenu arrow is fixed 7 pixels from the left edge.
 				// In left-to-right menus its X comes from SetPopupWidth.
-				rectangle5.X = temp.Left+7;
-				arrowRect=rectangle5;
+				arrow.X = temp.Left+7;
+				arrowRect=arrow;
 			}
 			else
 			{
@@ -941,43 +941,43 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 				}
 
-				rectangle1.X=pt.X + textOffset;
-				System.Drawing.Size size1 =ButtonSize;
-				rectangle1.Y=pt.Y + (size1.Height- rectangle1.Height)/2;
-				textAreaRect=rectangle1;
+				textArea.X=pt.X + textOffset;
+				System.Drawing.Size buttonSize =ButtonSize;
+				textArea.Y=pt.Y + (buttonSize.Height- textArea.Height)/2;
+				textAreaRect=textArea;
 
-				Rectangle rectangle4=ShortcutRect;
-				rectangle4.Y=rectangle1.Y;
-				ShortcutRect=rectangle4;
+				Rectangle shortcut=ShortcutRect;
+				shortcut.Y=textArea.Y;
+				ShortcutRect=shortcut;
 
 				
-				Rectangle rectangle5=arrowRect;
-				rectangle5.Y=pt.Y + (size1.Height- rectangle5.Height)/2;
-				arrowRect=rectangle5;
+				Rectangle arrow=arrowRect;
+				arrow.Y=pt.Y + (buttonSize.Height- arrow.Height)/2;
+				arrowRect=arrow;
 
 
-				Rectangle rectangle2=ImageBorderRect;
-				rectangle2.X=pt.X + (int) imageMargin;
-				rectangle2.Y=pt.Y + (int) border1;
-				ImageBorderRect=rectangle2;
+				Rectangle imageBorder=ImageBorderRect;
+				imageBorder.X=pt.X + (int) imageMargin;
+				imageBorder.Y=pt.Y + (int) imageTopOffset;
+				ImageBorderRect=imageBorder;
 				ImageAreaRect=ImageBorderRect;
 
-				Rectangle rectangle3=imageAreaRect;
-				rectangle3.X=rectangle2.X + (int) buttonVPad;
-				rectangle3.Y=rectangle2.Y + (int) buttonVPad;
-				imageAreaRect=rectangle3;			
+				Rectangle imageArea=imageAreaRect;
+				imageArea.X=imageBorder.X + (int) buttonVPad;
+				imageArea.Y=imageBorder.Y + (int) buttonVPad;
+				imageAreaRect=imageArea;			
 			}
 
 			if (separatorWidth>0)
 			{
-				System.Drawing.Point under1=System.Drawing.Point.Empty;
-				System.Drawing.Point under2=System.Drawing.Point.Empty;
-				under1.X=extraSpacing+rectangle1.X;
-				under2.X=under1.X + separatorWidth;
-				under1.Y=rectangle1.Bottom-1;
-				under2.Y=under1.Y;
-				separatorStart=under1;
-				separatorEnd=under2;
+				System.Drawing.Point start=System.Drawing.Point.Empty;
+				System.Drawing.Point end=System.Drawing.Point.Empty;
+				start.X=extraSpacing+textArea.X;
+				end.X=start.X + separatorWidth;
+				start.Y=textArea.Bottom-1;
+				end.Y=start.Y;
+				separatorStart=start;
+				separatorEnd=end;
 			}
 			else
 			{
