@@ -124,9 +124,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				temp.X = this.Location.X + iWidth - temp.Width;
 				this._dropDownArea = temp;
 			}
-			Size temp2 = this.ButtonSize;
-			temp2.Width = iWidth;
-			this.ButtonSize = temp2;
+			Size buttonSize = this.ButtonSize;
+			buttonSize.Width = iWidth;
+			this.ButtonSize = buttonSize;
 		}
 		/// <summary>
 		/// Returns early, and leaves needsSizeCalc set, when the band, manager or host control is
@@ -465,12 +465,12 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			this.ButtonSize = temp;
 
-			Rectangle temp2 = this.extraArea;
-			temp2.Size = this.ButtonSize;
-			this.extraArea = temp2;
-			Rectangle temp3 = this.borderAreaRect;
-			temp3.Size = this.ButtonSize;
-			this.borderAreaRect = temp3;
+			Rectangle extraRect = this.extraArea;
+			extraRect.Size = this.ButtonSize;
+			this.extraArea = extraRect;
+			Rectangle borderRect = this.borderAreaRect;
+			borderRect.Size = this.ButtonSize;
+			this.borderAreaRect = borderRect;
 
 			if (!this.Size.Equals(previousSize))
 			{
@@ -557,19 +557,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			Size size = this.Size;
 
 			Size temp = Size.Empty;
-			Rectangle temp2;
+			Rectangle textArea;
 			if (this.textWithoutAccelerator != null && this.textWithoutAccelerator.Length > 0)
 			{
 				// temp is the size of the text element of the tool.
 				temp = Size.Empty;
-				SizeF size1 = SizeF.Empty;
+				SizeF textSize = SizeF.Empty;
 				try
 				{
 					StringFormat stringFormat = new StringFormat(StringFormat.GenericTypographic);
 					stringFormat.FormatFlags = StringFormatFlags.NoWrap;
-					size1 = graphics.MeasureString(this.textWithoutAccelerator, this.ParentBand.UiToolbarManager.MenuFont, 2000, stringFormat);
+					textSize = graphics.MeasureString(this.textWithoutAccelerator, this.ParentBand.UiToolbarManager.MenuFont, 2000, stringFormat);
 
-					size1.Height += 0.19f;
+					textSize.Height += 0.19f;
 
 					if (this.acceleratorIndex != -1)
 					{
@@ -607,16 +607,16 @@ namespace DataDynamics.SharpUI.Toolbars
 
 				ToolbarStyles style = this.ownerBand.UiToolbarManager.ToolbarStyle;
 
-				temp2 = this.textAreaRect;
-				temp2.Height = Convert.ToInt32(size1.Height);
-				temp2.Width = Convert.ToInt32(size1.Width);
-				this.textAreaRect = temp2;
+				textArea = this.textAreaRect;
+				textArea.Height = Convert.ToInt32(textSize.Height);
+				textArea.Width = Convert.ToInt32(textSize.Width);
+				this.textAreaRect = textArea;
 
 				// Set the height and width of the popup menu tool element
-				temp.Width = temp2.Width + this.ParentBand.ToolsHPadding * 2 + this.GetIconSpacingX(style);
+				temp.Width = textArea.Width + this.ParentBand.ToolsHPadding * 2 + this.GetIconSpacingX(style);
 				// The horizontal and vertical padding both use ToolsHPadding/ToolsVPadding from
 				// the band, plus the icon spacing of the style.
-				temp.Height = temp2.Height + this.ParentBand.ToolsVPadding * 2 + this.GetIconPaddingY(style);
+				temp.Height = textArea.Height + this.ParentBand.ToolsVPadding * 2 + this.GetIconPaddingY(style);
 			}
 			else
 			{
@@ -625,13 +625,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					temp.Height = image.Height + this.ParentBand.ToolsVPadding * 2;
 				else
 					temp.Height = 0;
-				temp2 = this.textAreaRect;
-				temp2.Size = Size.Empty;
-				this.textAreaRect = temp2;
+				textArea = this.textAreaRect;
+				textArea.Size = Size.Empty;
+				this.textAreaRect = textArea;
 			}
 
-			Rectangle temp3 = this.ShortcutRect;
-			temp3.Size = Size.Empty;
+			Rectangle shortcut = this.ShortcutRect;
+			shortcut.Size = Size.Empty;
 			try
 			{
 				StringFormat stringFormat2 = new StringFormat(StringFormat.GenericTypographic);
@@ -641,16 +641,16 @@ namespace DataDynamics.SharpUI.Toolbars
 				// and DrawForPopup draws it only when its width is above zero.
 				if (this.Command != null && this.Command.ShortcutDisplayText != null && this.Command.ShortcutDisplayText.Length > 0)
 				{
-					temp3.Size = graphics.MeasureString(this.Command.ShortcutDisplayText, this.ParentBand.UiToolbarManager.MenuFont, 2000, stringFormat2).ToSize();
+					shortcut.Size = graphics.MeasureString(this.Command.ShortcutDisplayText, this.ParentBand.UiToolbarManager.MenuFont, 2000, stringFormat2).ToSize();
 				}
 			}
 			catch (ArithmeticException)
 			{
 			}
-			this.ShortcutRect = temp3;
+			this.ShortcutRect = shortcut;
 			// Set up the frames for drawing
-			Rectangle temp4 = this.imageAreaRect;
-			Rectangle temp5 = this.ImageBorderRect;
+			Rectangle imageArea = this.imageAreaRect;
+			Rectangle imageBorder = this.ImageBorderRect;
 
 			ToolbarStyles style2 = this.ownerBand.UiToolbarManager.ToolbarStyle;
 
@@ -661,66 +661,65 @@ namespace DataDynamics.SharpUI.Toolbars
 			int popupMenuImageLeftBuffer = this.GetCheckLeftOffset(style2);
 			int popupMenuHeight = this.GetArrowSize(style2);
 
-			Size size3;
-			Size size4;
+			Size buttonSize;
 			if (image != null)
 			{
-				temp4.Width = image.Width + popupToolInnerBufferY + popupImageBackBorder;
-				temp4.Height = image.Height + popupToolInnerBufferY + popupImageBackBorder;
-				temp5.Height = temp4.Height + 2 * popupToolImageSelectedBorder;
-				temp5.Width = temp4.Width + 2 * popupToolImageSelectedBorder;
-				size3 = this.ButtonSize;
+				imageArea.Width = image.Width + popupToolInnerBufferY + popupImageBackBorder;
+				imageArea.Height = image.Height + popupToolInnerBufferY + popupImageBackBorder;
+				imageBorder.Height = imageArea.Height + 2 * popupToolImageSelectedBorder;
+				imageBorder.Width = imageArea.Width + 2 * popupToolImageSelectedBorder;
+				buttonSize = this.ButtonSize;
 				// The button only grows here, never shrinks, so it is at least tall enough for the
 				// bordered image plus the top and left buffers.
-				if (size3.Height < temp5.Height + (popupMenuTopBuffer + popupMenuImageLeftBuffer))
+				if (buttonSize.Height < imageBorder.Height + (popupMenuTopBuffer + popupMenuImageLeftBuffer))
 				{
-					size3.Height = temp5.Height + (popupMenuTopBuffer + popupMenuImageLeftBuffer);
-					this.ButtonSize = size3;
+					buttonSize.Height = imageBorder.Height + (popupMenuTopBuffer + popupMenuImageLeftBuffer);
+					this.ButtonSize = buttonSize;
 				}
 			}
 			else
 			{
-				temp4.Size = Size.Empty;
-				size4 = this.ButtonSize;
+				imageArea.Size = Size.Empty;
+				buttonSize = this.ButtonSize;
 				// With no image, the height is at least the arrow size of the style, and the check
 				// box square is taken from that height.
-				if (size4.Height < popupMenuHeight)
+				if (buttonSize.Height < popupMenuHeight)
 				{
-					size4.Height = popupMenuHeight;
-					this.ButtonSize = size4;
+					buttonSize.Height = popupMenuHeight;
+					this.ButtonSize = buttonSize;
 				}
-				temp5.Height = size4.Height - (popupMenuTopBuffer + popupMenuImageLeftBuffer);
-				temp5.Width = size4.Height - (popupMenuTopBuffer + popupMenuImageLeftBuffer);
-				temp4.Width = temp5.Height - 2 * popupToolImageSelectedBorder;
-				temp4.Height = temp5.Height - 2 * popupToolImageSelectedBorder;
+				imageBorder.Height = buttonSize.Height - (popupMenuTopBuffer + popupMenuImageLeftBuffer);
+				imageBorder.Width = buttonSize.Height - (popupMenuTopBuffer + popupMenuImageLeftBuffer);
+				imageArea.Width = imageBorder.Height - 2 * popupToolImageSelectedBorder;
+				imageArea.Height = imageBorder.Height - 2 * popupToolImageSelectedBorder;
 			}
-			// The triangle gets a fixed 4x8 size; the image size worked out above is kept in temp4.
+			// The triangle gets a fixed 4x8 size; the image size worked out above is kept in imageArea.
 			Rectangle triangleFrame = this._dropDownTriangle;
 			triangleFrame.Width = 4;
 			triangleFrame.Height = 8;
 			this._dropDownTriangle = triangleFrame;
 			// ImageAreaRect (property) and imageAreaRect (field) are separate values here: the
 			// property gets the border frame.
-			this.ImageAreaRect = temp5;
-			this.ImageBorderRect = temp5;
-			this.imageAreaRect = temp4;
+			this.ImageAreaRect = imageBorder;
+			this.ImageBorderRect = imageBorder;
+			this.imageAreaRect = imageArea;
 
-			Rectangle temp6 = this.extraArea;
-			temp6 = this.extraArea;
-			temp6.Size = this.ButtonSize;
-			this.extraArea = temp6;
-			temp6 = this.borderAreaRect;
-			temp6.Size = this.ButtonSize;
-			this.borderAreaRect = temp6;
+			Rectangle area = this.extraArea;
+			area = this.extraArea;
+			area.Size = this.ButtonSize;
+			this.extraArea = area;
+			area = this.borderAreaRect;
+			area.Size = this.ButtonSize;
+			this.borderAreaRect = area;
 
-			Rectangle temp7 = this._dropDownArea;
+			Rectangle dropDownArea = this._dropDownArea;
 
 			// In menus the arrow area has a width that comes from the style, unlike the toolbar
 			// case, which adds up paddings.
 			int popupToolDropDownRectSize = this.GetDropDownWidth(this.ownerBand.UiToolbarManager.ToolbarStyle);
-			temp7.Width = popupToolDropDownRectSize;
-			temp7.Height = temp6.Height;
-			this._dropDownArea = temp7;
+			dropDownArea.Width = popupToolDropDownRectSize;
+			dropDownArea.Height = area.Height;
+			this._dropDownArea = dropDownArea;
 
 			if (!this.Size.Equals(size))
 			{
@@ -782,11 +781,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					temp.X += this._dropDownArea.Width;
 					this.imageAreaRect = temp;
 				}
-				Rectangle temp2 = this.textAreaRect;
-				if( ! temp2.Size.IsEmpty )
+				Rectangle textArea = this.textAreaRect;
+				if( ! textArea.Size.IsEmpty )
 				{
-					temp2.X += this._dropDownArea.Width;
-					this.textAreaRect = temp2;
+					textArea.X += this._dropDownArea.Width;
+					this.textAreaRect = textArea;
 				}
 			}
 			else
@@ -1018,8 +1017,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.DrawPopupArrow(theGraphics,this._dropDownTriangle, manager.ToolbarStyle);
 			this.DrawPopupFrame(theGraphics, this.borderAreaRect, manager.ToolbarStyle);
 			this.DrawTextBackground(theGraphics, this.textAreaRect, manager.ToolbarStyle);
-			Rectangle temp2 = this.ShortcutRect;
-			if ((this.Command != null) && (temp2.Width > 0))
+			Rectangle shortcut = this.ShortcutRect;
+			if ((this.Command != null) && (shortcut.Width > 0))
 			{
 				this.DrawShortcutText(theGraphics, this.ShortcutRect, manager.ToolbarStyle);
 			}
