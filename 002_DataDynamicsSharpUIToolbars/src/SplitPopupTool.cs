@@ -705,7 +705,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.imageAreaRect = imageArea;
 
 			Rectangle area = this.extraArea;
-			area = this.extraArea;
 			area.Size = this.ButtonSize;
 			this.extraArea = area;
 			area = this.borderAreaRect;
