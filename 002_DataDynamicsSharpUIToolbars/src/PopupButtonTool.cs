@@ -18,13 +18,13 @@ namespace DataDynamics.SharpUI.Toolbars
 
         /// <summary>
         /// The check rectangles share a top-left corner, offset from the popup point by the image
-        /// top margin and the check top offset. num2 is read but not applied.
+        /// top margin and the check top offset. checkLeftOffset is read but not applied.
         /// </summary>
         protected override void SetPopupLocation(Point pt)
         {
-            int num = this.GetCheckTopOffset(this.ownerBand.UiToolbarManager.ToolbarStyle);
-            int num2 = this.GetCheckLeftOffset(this.ownerBand.UiToolbarManager.ToolbarStyle);
-            int num3 = this.GetImageTopMargin(this.ownerBand.UiToolbarManager.ToolbarStyle);
+            int checkTopOffset = this.GetCheckTopOffset(this.ownerBand.UiToolbarManager.ToolbarStyle);
+            int checkLeftOffset = this.GetCheckLeftOffset(this.ownerBand.UiToolbarManager.ToolbarStyle);
+            int imageTopMargin = this.GetImageTopMargin(this.ownerBand.UiToolbarManager.ToolbarStyle);
             // In right-to-left layout they are anchored to the border's right edge minus the
             // content width, and the margin is subtracted instead of added.
             if (this.ownerBand.UiToolbarManager.RightToLeftInternal)
@@ -34,32 +34,32 @@ namespace DataDynamics.SharpUI.Toolbars
                 point.X = rect.Right;
                 rect = this.ContentBounds;
                 point.X -= rect.Width;
-                rect.X = point.X - num3;
-                rect.Y = pt.Y + num;
+                rect.X = point.X - imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
                 this.ContentBounds = rect;
                 rect = this.MiddleBounds;
-                rect.X = point.X - num3;
-                rect.Y = pt.Y + num;
+                rect.X = point.X - imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
                 this.MiddleBounds = rect;
                 rect = this.OuterBounds;
-                rect.X = point.X - num3;
-                rect.Y = pt.Y + num;
+                rect.X = point.X - imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
                 this.OuterBounds = rect;
             }
             else
             {
-                Rectangle rectangle2 = this.ContentBounds;
-                rectangle2.X = pt.X + num3;
-                rectangle2.Y = pt.Y + num;
-                this.ContentBounds = rectangle2;
-                rectangle2 = this.MiddleBounds;
-                rectangle2.X = pt.X + num3;
-                rectangle2.Y = pt.Y + num;
-                this.MiddleBounds = rectangle2;
-                rectangle2 = this.OuterBounds;
-                rectangle2.X = pt.X + num3;
-                rectangle2.Y = pt.Y + num;
-                this.OuterBounds = rectangle2;
+                Rectangle rect = this.ContentBounds;
+                rect.X = pt.X + imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
+                this.ContentBounds = rect;
+                rect = this.MiddleBounds;
+                rect.X = pt.X + imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
+                this.MiddleBounds = rect;
+                rect = this.OuterBounds;
+                rect.X = pt.X + imageTopMargin;
+                rect.Y = pt.Y + checkTopOffset;
+                this.OuterBounds = rect;
             }
             // The base placement runs after the check rectangles so the base tool's own areas are
             // set last.
@@ -75,33 +75,33 @@ namespace DataDynamics.SharpUI.Toolbars
                     // Sizing is skipped while the manager's parent is missing or disposing.
                     if ((this.ParentBand.UiToolbarManager.Parent != null) && !this.ParentBand.UiToolbarManager.Parent.Disposing)
                     {
-                        int num = this.GetShortcutSpacing(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num2 = this.GetShortcutOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num3 = this.GetImageLeftOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num4 = this.GetImageTopOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num5 = this.GetCheckTopOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num6 = this.GetCheckLeftOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num7 = this.GetImageHeightOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
-                        int num8 = this.GetImageTopMargin(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int shortcutSpacing = this.GetShortcutSpacing(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int shortcutOffset = this.GetShortcutOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int imageLeftOffset = this.GetImageLeftOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int imageTopOffset = this.GetImageTopOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int checkTopOffset = this.GetCheckTopOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int checkLeftOffset = this.GetCheckLeftOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int imageHeightOffset = this.GetImageHeightOffset(base.ownerBand.UiToolbarManager.ToolbarStyle);
+                        int imageTopMargin = this.GetImageTopMargin(base.ownerBand.UiToolbarManager.ToolbarStyle);
                         // The base size runs first because ImageArea, used for the height, comes
                         // from it.
                         base.CalcSize(graphics);
                         Rectangle rect = this.OuterBounds;
                         // The outer width comes from the style metrics. Its height is the image
                         // height plus both check offsets, and the middle rectangle copies it.
-                        rect.Width = (num - num8) - num7;
-                        rect.Height = base.ImageArea.Height + (num5 + num6);
+                        rect.Width = (shortcutSpacing - imageTopMargin) - imageHeightOffset;
+                        rect.Height = base.ImageArea.Height + (checkTopOffset + checkLeftOffset);
                         this.OuterBounds = rect;
-                        Rectangle rectangle2 = this.MiddleBounds;
-                        rectangle2.Width = rect.Width;
-                        rectangle2.Height = rect.Height;
-                        this.MiddleBounds = rectangle2;
-                        Rectangle rectangle3 = this.ContentBounds;
+                        Rectangle middle = this.MiddleBounds;
+                        middle.Width = rect.Width;
+                        middle.Height = rect.Height;
+                        this.MiddleBounds = middle;
+                        Rectangle content = this.ContentBounds;
                         // The content is inset on each axis by the image left and top offsets
                         // combined.
-                        rectangle3.Width = (rect.Width - num3) - num4;
-                        rectangle3.Height = (rect.Height - num3) - num4;
-                        this.ContentBounds = rectangle3;
+                        content.Width = (rect.Width - imageLeftOffset) - imageTopOffset;
+                        content.Height = (rect.Height - imageLeftOffset) - imageTopOffset;
+                        this.ContentBounds = content;
                     }
                 }
             }
