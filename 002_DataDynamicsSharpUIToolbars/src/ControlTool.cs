@@ -505,25 +505,25 @@ namespace DataDynamics.SharpUI.Toolbars
 					else
 						ControlBounds.X = pt.X + 1;
 
-					System.Drawing.Rectangle rect3 = this.extraArea;
-					rect3.Location = pt;
-					this.extraArea = rect3;
+					System.Drawing.Rectangle extraRect = this.extraArea;
+					extraRect.Location = pt;
+					this.extraArea = extraRect;
 
-					System.Drawing.Rectangle rect4 = this.borderAreaRect;
-					rect4.Location = pt; 
-					this.borderAreaRect = rect4;
+					System.Drawing.Rectangle borderRect = this.borderAreaRect;
+					borderRect.Location = pt; 
+					this.borderAreaRect = borderRect;
 					
 					return;
 				}
 				else
 				{
-					System.Drawing.Rectangle rect2 = this.extraArea;
-					rect2.Location = pt;
-					this.extraArea = rect2;
+					System.Drawing.Rectangle area = this.extraArea;
+					area.Location = pt;
+					this.extraArea = area;
                     
-					rect2 = this.borderAreaRect;
-					rect2.Location = pt;
-					this.borderAreaRect = rect2;
+					area = this.borderAreaRect;
+					area.Location = pt;
+					this.borderAreaRect = area;
 
 					// In popups a spring control is aligned to the bottom-right corner of the
 					// tool.
@@ -559,13 +559,13 @@ namespace DataDynamics.SharpUI.Toolbars
 							if (!((ISpringSizable)this).IsSpring)
 								ControlBounds.X += rectText.Width + hMargin;
 							
-							System.Drawing.Rectangle rect33 = this.extraArea;
-							rect33.X += rectText.Width + hMargin;
-							extraArea = rect33;
+							System.Drawing.Rectangle extraRect = this.extraArea;
+							extraRect.X += rectText.Width + hMargin;
+							extraArea = extraRect;
 
-							System.Drawing.Rectangle rect44 = this.borderAreaRect;
-							rect44.X += rectText.Width + hMargin;
-							borderAreaRect = rect44;
+							System.Drawing.Rectangle borderRect = this.borderAreaRect;
+							borderRect.X += rectText.Width + hMargin;
+							borderAreaRect = borderRect;
 						}
 					}
 					else
@@ -983,12 +983,12 @@ namespace DataDynamics.SharpUI.Toolbars
 				if(ParentBand is PopupMenu)
 				{
 					HostedControl.BringToFront();
-					System.Drawing.Rectangle rect2 = System.Drawing.Rectangle.Empty;
-					rect2.Location = HostedControl.Location;
-					rect2.Size = HostedControl.Size;
+					System.Drawing.Rectangle frame = System.Drawing.Rectangle.Empty;
+					frame.Location = HostedControl.Location;
+					frame.Size = HostedControl.Size;
 					// The frame is drawn one pixel outside the control, so it stays visible around
 					// the child window.
-					rect2.Inflate(1,1);
+					frame.Inflate(1,1);
 
 					// In customize mode the hover background and the border are left out.
 					if (State != ToolState.Customize)
@@ -997,7 +997,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						DrawHighlight(theGraphics, borderAreaRect, style);
 					}
 					DrawBackground(theGraphics, textAreaRect, style, true);
-					DrawFrame(theGraphics, rect2, style);
+					DrawFrame(theGraphics, frame, style);
 				}
 				else
 				{
