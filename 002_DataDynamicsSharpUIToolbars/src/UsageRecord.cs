@@ -779,25 +779,25 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					Tool tool2 = activeBar.Bands.FindTool(this.objectName);
-					if (tool2 == null)
+					Tool tool = activeBar.Bands.FindTool(this.objectName);
+					if (tool == null)
 					{
 						return;
 					}
 					// Moves a tool: it is detached from its current band before being inserted
 					// into the band named by propertyName, at the position stored in
 					// propertyValue. If that band is missing, the tool stays detached.
-					if (((tool2.ParentBand != null) && tool2.ParentBand.Tools.Contains(tool2)))
+					if (((tool.ParentBand != null) && tool.ParentBand.Tools.Contains(tool)))
 					{
-						tool2.ParentBand.Tools.Remove(tool2);
+						tool.ParentBand.Tools.Remove(tool);
 					}
-					Band band2 = activeBar.Bands.FindBandByName(this.propertyName);
-					if (band2 == null)
+					Band targetBand = activeBar.Bands.FindBandByName(this.propertyName);
+					if (targetBand == null)
 					{
 						return;
 					}
 					int index = (int) this.propertyValue;
-					band2.Tools.Insert(index, tool2);
+					targetBand.Tools.Insert(index, tool);
 					return;
 				}
 				case ToolbarSizeMode.StringCollection:
@@ -806,8 +806,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					Band band3 = activeBar.Bands.FindBandByName(this.objectName);
-					if (band3 == null)
+					Band band = activeBar.Bands.FindBandByName(this.objectName);
+					if (band == null)
 					{
 						// When the band does not exist, propertyValue holds a type name. A
 						// parameterless instance of that type is created and added under
@@ -828,18 +828,18 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							return;
 						}
-						band3 = instance as Band;
-						activeBar.Bands.Add(band3);
-						band3.Name = this.objectName;
+						band = instance as Band;
+						activeBar.Bands.Add(band);
+						band.Name = this.objectName;
 					}
 					// className here names a tool whose SubBand is pointed at this band.
 					if (((this.className != null) && (this.className.Length > 0)))
 					{
-						Tool tool3 = activeBar.Bands.FindTool(this.className);
-						if (((tool3 != null) && (tool3.SubBand != null)))
+						Tool ownerTool = activeBar.Bands.FindTool(this.className);
+						if (((ownerTool != null) && (ownerTool.SubBand != null)))
 						{
-							tool3.SubBand.ClonedBand = band3 as DockableBand;
-							tool3.SubBand.Detach();
+							ownerTool.SubBand.ClonedBand = band as DockableBand;
+							ownerTool.SubBand.Detach();
 						}
 					}
 					return;
@@ -850,8 +850,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						return;
 					}
-					Tool tool4 = activeBar.Bands.FindTool(this.objectName);
-					if (tool4 == null)
+					Tool tool = activeBar.Bands.FindTool(this.objectName);
+					if (tool == null)
 					{
 						// Same creation path as for bands: the tool type comes from propertyValue
 						// and it is placed in the band named by propertyName when that band
@@ -871,13 +871,13 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							return;
 						}
-						tool4 = toolInstance as Tool;
-						Band band4 = activeBar.Bands.FindBandByName(this.propertyName);
-						if (band4 != null)
+						tool = toolInstance as Tool;
+						Band targetBand = activeBar.Bands.FindBandByName(this.propertyName);
+						if (targetBand != null)
 						{
-							band4.Tools.Add(tool4);
+							targetBand.Tools.Add(tool);
 						}
-						tool4.Name = this.objectName;
+						tool.Name = this.objectName;
 					}
 					return;
 				}
