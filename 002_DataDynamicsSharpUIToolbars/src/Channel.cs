@@ -695,11 +695,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			// h shrinks the tab to leave room for the edge lines. The bottom channel shifts tabs
 			// down by m_ChnSpace and gives back one pixel.
 			int h=Height-3;
-			int h0=0;
+			int tabTop=0;
 
 			if (Name.StartsWith(BottomChannelName))
 			{
-				h0=m_ChnSpace;
+				tabTop=m_ChnSpace;
 				h++;
 			}
 			else if (Name.StartsWith(LeftChannelName))
@@ -733,7 +733,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							x++;
 						
 						rect.Bounds.X = x;
-						rect.Bounds.Y = h0;
+						rect.Bounds.Y = tabTop;
 						rect.Bounds.Height = h;
 
 						SizeF sizef = (SizeF) Size.Empty;
@@ -805,7 +805,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 							Rectangle rTab=Rectangle.Empty;
 							rTab.X=x;
-							rTab.Y=h0;							
+							rTab.Y=tabTop;							
 							rTab.Width=widthTab;
 							rTab.Height=h;
 							rect.ToolWindowBounds.Add(rTab);
@@ -825,10 +825,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						int widthTextSum=0;
 
 						if (iPanes==0)
-							h0++;
+							tabTop++;
 
 						rect.Bounds.X = x;
-						rect.Bounds.Y = h0;
+						rect.Bounds.Y = tabTop;
 						rect.Bounds.Width = y;
 
 						SizeF sizef = (SizeF) Size.Empty;
@@ -895,17 +895,17 @@ namespace DataDynamics.SharpUI.Toolbars
 
 							Rectangle rTab=Rectangle.Empty;
 							rTab.X=x;
-							rTab.Y=h0;							
+							rTab.Y=tabTop;							
 							rTab.Width=y;
 							rTab.Height=widthTab;
 							rect.ToolWindowBounds.Add(rTab);
 
-							h0+=rTab.Height;
+							tabTop+=rTab.Height;
 							
-							h0++;
+							tabTop++;
 						}
 						// The next pane starts GAP - 1 = 10 pixels below this pane's rectangle.
-						h0 = rect.Bounds.Bottom+(GAP-1);
+						tabTop = rect.Bounds.Bottom+(GAP-1);
 					}
 					m_tabInfos.Add(rect);
 				}
