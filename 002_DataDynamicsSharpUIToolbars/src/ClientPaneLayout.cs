@@ -2890,16 +2890,16 @@ namespace DataDynamics.SharpUI.Toolbars
 				int iTop = SumPinnedExtent(PinAreaTypes.Top, pane.X);
 				int iBottom = SumPinnedExtent(PinAreaTypes.Bottom, pane.X);
 				int iOldPinnedRange = iOldBeginHeight - (iTop + iBottom);
-				float flBAK = ((Convert.ToSingle(pane.Height) / Convert.ToSingle(iOldPinnedRange)));
+				float flHeightRatio = ((Convert.ToSingle(pane.Height) / Convert.ToSingle(iOldPinnedRange)));
 				int iNewPinnedRange = iNewBeginHeight - (iTop + iBottom);
 				// For example, an old span of 400, a pane height of 100 and a new span of 600
 				// gives a new height of 150. Its offset within the span scales the same way. A
 				// span of 0 divides by zero in float and gives infinity or NaN.
-				int iNewPaneHeight = Convert.ToInt32((iNewPinnedRange * flBAK));
+				int iNewPaneHeight = Convert.ToInt32((iNewPinnedRange * flHeightRatio));
 				pane.Height = iNewPaneHeight;
-				float temp8888 = (Convert.ToSingle(pane.Y) - Convert.ToSingle(iTop)) /
+				float flOffsetRatio = (Convert.ToSingle(pane.Y) - Convert.ToSingle(iTop)) /
 					Convert.ToSingle(iOldPinnedRange);
-				pane.Y = Convert.ToInt32(iNewPinnedRange * temp8888) + iTop;
+				pane.Y = Convert.ToInt32(iNewPinnedRange * flOffsetRatio) + iTop;
 				pane.SetPaneRect(iNewBeginHeight,
                     Convert.ToInt32((1 / (flRect.Width / 100)) * pane.Width));
 				return;
