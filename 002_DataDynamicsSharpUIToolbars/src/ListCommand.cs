@@ -216,9 +216,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			if ( !ImageSerializer.XmlAttributeHelper.TryGetInt ( elm, "MaxDisplayItems", ref maxDisplayItems ) )
 				maxDisplayItems = 4;
 
-			int n1 = 0;
-			if ( ImageSerializer.XmlAttributeHelper.TryGetInt ( elm, "DisplayType", ref n1) )
-				displayAs = (ListToolDisplayTypes) n1;
+			int displayType = 0;
+			if ( ImageSerializer.XmlAttributeHelper.TryGetInt ( elm, "DisplayType", ref displayType) )
+				displayAs = (ListToolDisplayTypes) displayType;
 
 			// Read list items
 			items.Clear();
