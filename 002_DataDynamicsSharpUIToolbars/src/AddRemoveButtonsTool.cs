@@ -98,27 +98,27 @@ namespace DataDynamics.SharpUI.Toolbars
                 if (uiToolbarManager != null)
                 {
                     base.CalcSize(graphics);
-                    int num = this.GetStyleWidthPadding(uiToolbarManager.ToolbarStyle);
-                    int num2 = this.GetStyleBorderWidth(uiToolbarManager.ToolbarStyle);
+                    int widthPadding = this.GetStyleWidthPadding(uiToolbarManager.ToolbarStyle);
+                    int extraHeight = this.GetStyleBorderWidth(uiToolbarManager.ToolbarStyle);
                     Rectangle rectangle = this.textAreaRect;
                     // The text, border and extra areas all get the same width padding so the drawn
                     // layers keep a common width.
-                    rectangle.Width += num;
+                    rectangle.Width += widthPadding;
                     this.textAreaRect = rectangle;
                     rectangle = this.borderAreaRect;
-                    rectangle.Width += num;
-                    rectangle.Height += num2;
+                    rectangle.Width += widthPadding;
+                    rectangle.Height += extraHeight;
                     this.borderAreaRect = rectangle;
                     rectangle = this.extraArea;
-                    rectangle.Width += num;
-                    rectangle.Height += num2;
+                    rectangle.Width += widthPadding;
+                    rectangle.Height += extraHeight;
                     this.extraArea = rectangle;
-                    // num2 is reused here, now holding height padding. ButtonSize grows by width
+                    // extraHeight is reused here, now holding height padding. ButtonSize grows by width
                     // padding and height padding, while the areas above grew by the border width.
-                    num2 = this.GetStyleHeightPadding(uiToolbarManager.ToolbarStyle);
+                    extraHeight = this.GetStyleHeightPadding(uiToolbarManager.ToolbarStyle);
                     rectangle.Size = this.ButtonSize;
-                    rectangle.Width += num;
-                    rectangle.Height += num2;
+                    rectangle.Width += widthPadding;
+                    rectangle.Height += extraHeight;
                     this.ButtonSize = rectangle.Size;
                 }
             }
@@ -339,17 +339,17 @@ namespace DataDynamics.SharpUI.Toolbars
                         // pixel so the edges overlap.
                         empty.X = ((form.Left + this.Location.X) + this.Size.Width) - 1;
                         empty.Y = (form.Top + this.Location.Y) + 2;
-                        Screen screen2 = Screen.FromPoint(empty);
-                        Rectangle rectangle2 = screen2.WorkingArea;
+                        Screen screen = Screen.FromPoint(empty);
+                        Rectangle workingArea = screen.WorkingArea;
                         // When it would overflow on the right, it flips to the left of the entry.
                         // The shift is popup width plus entry width minus 2.
-                        if ((empty.X + this.subBandPopup.Size.Width) > rectangle2.Right)
+                        if ((empty.X + this.subBandPopup.Size.Width) > workingArea.Right)
                         {
                             empty.X -= (this.subBandPopup.Size.Width + this.Size.Width) - 2;
                         }
-                        if ((empty.Y + this.subBandPopup.Size.Height) > rectangle2.Bottom)
+                        if ((empty.Y + this.subBandPopup.Size.Height) > workingArea.Bottom)
                         {
-                            empty.Y -= (empty.Y + this.subBandPopup.Size.Height) - rectangle2.Bottom;
+                            empty.Y -= (empty.Y + this.subBandPopup.Size.Height) - workingArea.Bottom;
                         }
                     }
                 }
