@@ -32,37 +32,37 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				ControlPaint.DrawStringDisabled(e.Graphics, this.Text, this.Font, this.BackColor, ClientRectangle, stringFormat);
 			}
-			Pen pen1 = new Pen(ControlPaint.LightLight(BackColor), SystemInformation.BorderSize.Height);
-			Pen pen2 = new Pen(ControlPaint.Dark(BackColor), SystemInformation.BorderSize.Height);
+			Pen lightPen = new Pen(ControlPaint.LightLight(BackColor), SystemInformation.BorderSize.Height);
+			Pen darkPen = new Pen(ControlPaint.Dark(BackColor), SystemInformation.BorderSize.Height);
 			// The divider line sits at half the font height, through the middle of the caption
 			// text.
-			Point point = new Point(ClientRectangle.Left, ClientRectangle.Top + (int)(Font.Height / 2f));
-			Point point1 = new Point(ClientRectangle.Right, ClientRectangle.Top + (int)(Font.Height / 2f));
+			Point lineStart = new Point(ClientRectangle.Left, ClientRectangle.Top + (int)(Font.Height / 2f));
+			Point lineEnd = new Point(ClientRectangle.Right, ClientRectangle.Top + (int)(Font.Height / 2f));
 			if (RightToLeft != RightToLeft.Yes)
 			{
 				// The line runs from the end of the text to the far edge, on the side that depends
 				// on reading direction.
-				point.X = point.X + (int)sizeF.Width;
+				lineStart.X = lineStart.X + (int)sizeF.Width;
 			}
 			else
 			{
-				point1.X = point1.X - (int)sizeF.Width;
+				lineEnd.X = lineEnd.X - (int)sizeF.Width;
 			}
 			// Flat style draws one dark line. The other styles add a light line below it for an
 			// etched look.
 			if (FlatStyle == FlatStyle.Flat)
 			{
-				e.Graphics.DrawLine(pen2, point, point1);
+				e.Graphics.DrawLine(darkPen, lineStart, lineEnd);
 			}
 			else
 			{
-				e.Graphics.DrawLine(pen2, point, point1);
-				point.Offset(0, (int)Math.Ceiling((double)(SystemInformation.BorderSize.Height / 2f)));
-				point1.Offset(0, (int)Math.Ceiling((double)(SystemInformation.BorderSize.Height / 2f)));
-				e.Graphics.DrawLine(pen1, point, point1);
+				e.Graphics.DrawLine(darkPen, lineStart, lineEnd);
+				lineStart.Offset(0, (int)Math.Ceiling((double)(SystemInformation.BorderSize.Height / 2f)));
+				lineEnd.Offset(0, (int)Math.Ceiling((double)(SystemInformation.BorderSize.Height / 2f)));
+				e.Graphics.DrawLine(lightPen, lineStart, lineEnd);
 			}
-			pen1.Dispose();
-			pen2.Dispose();
+			lightPen.Dispose();
+			darkPen.Dispose();
 		}
 	}
 }
