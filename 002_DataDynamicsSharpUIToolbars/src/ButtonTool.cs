@@ -906,15 +906,15 @@ namespace DataDynamics.SharpUI.Toolbars
                             if (acceleratorIndex == 0)
                             {
                                 extraSpacing = 0;
-                                float f = graphics.MeasureString(Accelerator, ParentBand.UiToolbarManager.MenuFont, 2000, strFormat).Width;
-                                float f2 = 0;
-                                float f3 = f;
+                                float widthA = graphics.MeasureString(Accelerator, ParentBand.UiToolbarManager.MenuFont, 2000, strFormat).Width;
+                                float widthB = 0;
+                                float widthAB = widthA;
                                 if (textWithoutAccelerator.Length > 1)
                                 {
-                                    f2 = graphics.MeasureString(textWithoutAccelerator.Substring(1, 1), font, 2000, strFormat).Width;
-                                    f3 = graphics.MeasureString(textWithoutAccelerator.Substring(0, 2), font, 2000, strFormat).Width;
+                                    widthB = graphics.MeasureString(textWithoutAccelerator.Substring(1, 1), font, 2000, strFormat).Width;
+                                    widthAB = graphics.MeasureString(textWithoutAccelerator.Substring(0, 2), font, 2000, strFormat).Width;
                                 }
-                                separatorWidth = Convert.ToInt32(Math.Round((double)(f3 - f2), 0));
+                                separatorWidth = Convert.ToInt32(Math.Round((double)(widthAB - widthB), 0));
                             }
                             else
                             {
@@ -923,10 +923,10 @@ namespace DataDynamics.SharpUI.Toolbars
                                 // 20.4 - 0.19 = 7.01, which rounds to 7, and the decrement below
                                 // gives 6. extraSpacing becomes Convert.ToInt32(20.21) = 20, the
                                 // underline's start offset.
-                                float f = graphics.MeasureString(textWithoutAccelerator.Substring(0, acceleratorIndex + 1), font, 2000, strFormat).Width;
-                                float f2 = graphics.MeasureString(textWithoutAccelerator.Substring(0, acceleratorIndex), font, 2000, strFormat).Width;
-                                separatorWidth = Convert.ToInt32(Math.Round((double)(f - f2 - 0.19), 0));
-                                extraSpacing = Convert.ToInt32((double)(f2 - 0.19));
+                                float widthAB = graphics.MeasureString(textWithoutAccelerator.Substring(0, acceleratorIndex + 1), font, 2000, strFormat).Width;
+                                float widthA = graphics.MeasureString(textWithoutAccelerator.Substring(0, acceleratorIndex), font, 2000, strFormat).Width;
+                                separatorWidth = Convert.ToInt32(Math.Round((double)(widthAB - widthA - 0.19), 0));
+                                extraSpacing = Convert.ToInt32((double)(widthA - 0.19));
                             }
                             // The underline is one pixel shorter than the measured character
                             // width.
