@@ -281,16 +281,16 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(this.m_uiToolbarManager.ToolShadowBottom.Height != 4)
 				return;
 			
-			Point p = Point.Empty;
-			Point p2 = Point.Empty;
-			p2.Y = 4;
+			Point gradientStart = Point.Empty;
+			Point gradientEnd = Point.Empty;
+			gradientEnd.Y = 4;
 
-			System.Drawing.Drawing2D.LinearGradientBrush topGrad = new System.Drawing.Drawing2D.LinearGradientBrush(p, p2, Color.DarkGray, Color.LightGray);
+			System.Drawing.Drawing2D.LinearGradientBrush topGrad = new System.Drawing.Drawing2D.LinearGradientBrush(gradientStart, gradientEnd, Color.DarkGray, Color.LightGray);
 			e.Graphics.FillRectangle(topGrad, this.m_uiToolbarManager.ToolShadowBottom.ClientRectangle);
 
 			// Create a gradient brush whose colors blend from
 			// black to white.
-			System.Drawing.Drawing2D.LinearGradientBrush brush = new System.Drawing.Drawing2D.LinearGradientBrush(p, p2,
+			System.Drawing.Drawing2D.LinearGradientBrush brush = new System.Drawing.Drawing2D.LinearGradientBrush(gradientStart, gradientEnd,
 				System.Drawing.Color.FromArgb(0, 0, 0), System.Drawing.Color.FromArgb(255, 255, 255) );
 
 			// Build a stepped region from the client rectangle.
@@ -322,16 +322,16 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(this.m_uiToolbarManager.ToolShadowRight.Width != 4)
 				return;
 
-			Point p = Point.Empty;
-			Point p2 = Point.Empty;
-			p2.X = 4;
+			Point gradientStart = Point.Empty;
+			Point gradientEnd = Point.Empty;
+			gradientEnd.X = 4;
 
-			System.Drawing.Drawing2D.LinearGradientBrush leftGrad = new System.Drawing.Drawing2D.LinearGradientBrush(p, p2, Color.DarkGray, Color.LightGray);
+			System.Drawing.Drawing2D.LinearGradientBrush leftGrad = new System.Drawing.Drawing2D.LinearGradientBrush(gradientStart, gradientEnd, Color.DarkGray, Color.LightGray);
 			e.Graphics.FillRectangle(leftGrad, this.m_uiToolbarManager.ToolShadowRight.ClientRectangle);
 
 			// Create a gradient brush whose colors blend from
 			// black to white.
-			System.Drawing.Drawing2D.LinearGradientBrush brush = new System.Drawing.Drawing2D.LinearGradientBrush(p, p2,
+			System.Drawing.Drawing2D.LinearGradientBrush brush = new System.Drawing.Drawing2D.LinearGradientBrush(gradientStart, gradientEnd,
 				System.Drawing.Color.FromArgb(0, 0, 0), System.Drawing.Color.FromArgb(255, 255, 255) );
 
 			// Build a stepped region from the client rectangle.
