@@ -707,16 +707,16 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 // When AutoSize is on, the computed size plus margins becomes the band size that
                 // the Size property returns.
-                Size size1 = Size.Empty;
+                Size size = Size.Empty;
 
                 // set area width
-                size1.Width = iToolbarWidth + Margins.Left + Margins.Right;
+                size.Width = iToolbarWidth + Margins.Left + Margins.Right;
 
                 // set area height
-                size1.Height = iToolbarHeight + Margins.Top + Margins.Bottom;
+                size.Height = iToolbarHeight + Margins.Top + Margins.Bottom;
 
                 // save off size
-                this.bandSize = size1;
+                this.bandSize = size;
             }
 
             // dirty flag
@@ -1062,12 +1062,12 @@ namespace DataDynamics.SharpUI.Toolbars
                                 {
                                     if (this.UiToolbarManager.RightToLeftInternal)
                                     {
-                                        Point p1 = Point.Empty;
+                                        Point location = Point.Empty;
                                         // In right-to-left mode the spring grows leftwards, so its
                                         // position moves by diff as well as its width.
-                                        p1.X = springTool.Location.X - diff;
-                                        p1.Y = springTool.Location.Y;
-                                        springTool.InvokeSetLocation(p1);
+                                        location.X = springTool.Location.X - diff;
+                                        location.Y = springTool.Location.Y;
+                                        springTool.InvokeSetLocation(location);
                                     }
 
                                     Size size = new Size();
