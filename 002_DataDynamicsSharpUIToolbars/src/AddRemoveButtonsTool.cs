@@ -41,10 +41,10 @@ namespace DataDynamics.SharpUI.Toolbars
         /// </summary>
         protected override ToolHitTestValues HitTest(Point pt)
         {
-            Rectangle empty = Rectangle.Empty;
-            empty.Location = this.Location;
-            empty.Size = this.Size;
-            if (empty.Contains(pt))
+            Rectangle bounds = Rectangle.Empty;
+            bounds.Location = this.Location;
+            bounds.Size = this.Size;
+            if (bounds.Contains(pt))
             {
                 if (this.SubBand != null)
                 {
@@ -303,7 +303,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     this.subBandPopup.Refresh();
                 }
                 UiToolbarManager uiToolbarManager = this.ownerBand.UiToolbarManager;
-                Point empty = Point.Empty;
+                Point popupLocation = Point.Empty;
                 PopupForm form = uiToolbarManager.BandDockManager.FindPopupForm(this.ownerBand);
                 // When no popup form is found, the location stays at Point.Empty.
                 if (form != null)
@@ -313,49 +313,49 @@ namespace DataDynamics.SharpUI.Toolbars
                     // in SetLocation.
                     if (uiToolbarManager.RightToLeftInternal)
                     {
-                        empty.X = (form.Left - this.subBandPopup.Size.Width) + 3;
-                        empty.Y = (form.Top + this.Location.Y) + 2;
+                        popupLocation.X = (form.Left - this.subBandPopup.Size.Width) + 3;
+                        popupLocation.Y = (form.Top + this.Location.Y) + 2;
                         // The screen is taken from the form's position here, but from the computed
                         // point in the left-to-right branch.
                         Screen screen = Screen.FromPoint(form.Location);
                         Rectangle workingArea = screen.WorkingArea;
                         // When it would run off the left edge, it opens on the right of the entry
                         // instead, 1 pixel overlapped.
-                        if (empty.X < workingArea.Left)
+                        if (popupLocation.X < workingArea.Left)
                         {
-                            empty.X = ((form.Left + this.Location.X) + this.Size.Width) - 1;
+                            popupLocation.X = ((form.Left + this.Location.X) + this.Size.Width) - 1;
                         }
                         // It is moved up just enough that its bottom meets the working-area
                         // bottom. For example, a top of 900, height 200 and bottom 1040 gives a
                         // new top of 840.
-                        if ((empty.Y + this.subBandPopup.Size.Height) > workingArea.Bottom)
+                        if ((popupLocation.Y + this.subBandPopup.Size.Height) > workingArea.Bottom)
                         {
-                            empty.Y -= (empty.Y + this.subBandPopup.Size.Height) - workingArea.Bottom;
+                            popupLocation.Y -= (popupLocation.Y + this.subBandPopup.Size.Height) - workingArea.Bottom;
                         }
                     }
                     else
                     {
                         // In left-to-right layout it opens at the entry's right edge, minus 1
                         // pixel so the edges overlap.
-                        empty.X = ((form.Left + this.Location.X) + this.Size.Width) - 1;
-                        empty.Y = (form.Top + this.Location.Y) + 2;
-                        Screen screen = Screen.FromPoint(empty);
+                        popupLocation.X = ((form.Left + this.Location.X) + this.Size.Width) - 1;
+                        popupLocation.Y = (form.Top + this.Location.Y) + 2;
+                        Screen screen = Screen.FromPoint(popupLocation);
                         Rectangle workingArea = screen.WorkingArea;
                         // When it would overflow on the right, it flips to the left of the entry.
                         // The shift is popup width plus entry width minus 2.
-                        if ((empty.X + this.subBandPopup.Size.Width) > workingArea.Right)
+                        if ((popupLocation.X + this.subBandPopup.Size.Width) > workingArea.Right)
                         {
-                            empty.X -= (this.subBandPopup.Size.Width + this.Size.Width) - 2;
+                            popupLocation.X -= (this.subBandPopup.Size.Width + this.Size.Width) - 2;
                         }
-                        if ((empty.Y + this.subBandPopup.Size.Height) > workingArea.Bottom)
+                        if ((popupLocation.Y + this.subBandPopup.Size.Height) > workingArea.Bottom)
                         {
-                            empty.Y -= (empty.Y + this.subBandPopup.Size.Height) - workingArea.Bottom;
+                            popupLocation.Y -= (popupLocation.Y + this.subBandPopup.Size.Height) - workingArea.Bottom;
                         }
                     }
                 }
                 // The location and owner are set before showing, so the popup opens already
                 // positioned and knows which tool to report back to.
-                this.subBandPopup.FloatLocation = empty;
+                this.subBandPopup.FloatLocation = popupLocation;
                 this.subBandPopup.OwnerTool = this;
                 this.subBandPopup.ShowWithAnimation(bUseAnimation);
                 this.subBandShown = true;
