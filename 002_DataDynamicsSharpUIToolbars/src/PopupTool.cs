@@ -901,8 +901,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				System.Drawing.Size cur=ButtonSize;
 
 				Rectangle imageBorder=ImageBorderRect;
-				imageBorder.X=pt.X - imageBorder.Width - (int) borderDouble;
-				imageBorder.Y=pt.Y + (int) imageTopOffset;
+				imageBorder.X=pt.X - imageBorder.Width - borderDouble;
+				imageBorder.Y=pt.Y + imageTopOffset;
 				ImageBorderRect=imageBorder;
 				ImageAreaRect=ImageBorderRect;
 
@@ -912,7 +912,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				imageArea.Y=imageBorder.Y + buttonVPad;
 				imageAreaRect=imageArea;
 
-				pt.X -= (int) textOffset;
+				pt.X -= textOffset;
 
 				textArea=textAreaRect;
 				pt.X -= textArea.Width;
@@ -957,14 +957,14 @@ namespace DataDynamics.SharpUI.Toolbars
 
 
 				Rectangle imageBorder=ImageBorderRect;
-				imageBorder.X=pt.X + (int) imageMargin;
-				imageBorder.Y=pt.Y + (int) imageTopOffset;
+				imageBorder.X=pt.X + imageMargin;
+				imageBorder.Y=pt.Y + imageTopOffset;
 				ImageBorderRect=imageBorder;
 				ImageAreaRect=ImageBorderRect;
 
 				Rectangle imageArea=imageAreaRect;
-				imageArea.X=imageBorder.X + (int) buttonVPad;
-				imageArea.Y=imageBorder.Y + (int) buttonVPad;
+				imageArea.X=imageBorder.X + buttonVPad;
+				imageArea.Y=imageBorder.Y + buttonVPad;
 				imageAreaRect=imageArea;			
 			}
 
