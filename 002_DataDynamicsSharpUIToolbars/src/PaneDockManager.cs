@@ -2307,10 +2307,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						// The new split is created with id -1 and an empty rectangle. It gets its
 						// real position when it is added and the layout is recomputed below.
-						SplitData fpRigntLeft = new SplitData(-1, ToolRowMode.Vertical, Rectangle.Empty);
+						SplitData newSplit = new SplitData(-1, ToolRowMode.Vertical, Rectangle.Empty);
 
-						fpRigntLeft.FirstPanes.Add(paneNew.IdentityId);
-						paneNew.BottomSplitId = fpRigntLeft.Id;
+						newSplit.FirstPanes.Add(paneNew.IdentityId);
+						paneNew.BottomSplitId = newSplit.Id;
 						foreach(int paneId in alTemp)
 						{
 							Pane p = this.paneLayout.GetPaneById(paneId);
@@ -2351,8 +2351,8 @@ namespace DataDynamics.SharpUI.Toolbars
 								// pane takes the top strip the main pane gave up.
 								p.SetBounds(p.Left, p.Top + paneNew.Height, 0, 0, BoundsSpecified.Y);
 								alTops.Add(paneId);
-								fpRigntLeft.SecondPanes.Add(p.IdentityId);
-								p.TopSplitId = fpRigntLeft.Id;
+								newSplit.SecondPanes.Add(p.IdentityId);
+								p.TopSplitId = newSplit.Id;
 								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
@@ -2366,8 +2366,8 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									ArrayList rg = new ArrayList();
 									rg.Add(paneId);
-									p.TopSplitId = fpRigntLeft.Id;
-									fpRigntLeft.SecondPanes.Add(p.IdentityId);
+									p.TopSplitId = newSplit.Id;
+									newSplit.SecondPanes.Add(p.IdentityId);
 									// The alTops list records panes already adjusted, so a pane
 									// reachable by two splits is shifted only once.
 									if(!alTops.Contains(paneId))
@@ -2420,8 +2420,8 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									paneLayout.AdjustTopPinnedPanes(rlItem.SecondPanes, ref alTops, shift);
 								}
-								fpRigntLeft.SecondPanes.Add(p.IdentityId);
-								p.TopSplitId = fpRigntLeft.Id;
+								newSplit.SecondPanes.Add(p.IdentityId);
+								p.TopSplitId = newSplit.Id;
 								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
@@ -2430,7 +2430,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						// registered, and the split layout is recomputed last, once every pane id
 						// it names exists.
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.AddSplit(fpRigntLeft);
+						paneLayout.splitLayout.AddSplit(newSplit);
 						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
@@ -2475,9 +2475,9 @@ namespace DataDynamics.SharpUI.Toolbars
 								paneNew.RightSplitId = split.Id;
 							}
 						}
-						SplitData fpRigntLeft = new SplitData(-1, ToolRowMode.Horizontal, Rectangle.Empty);
-						fpRigntLeft.SecondPanes.Add(paneNew.IdentityId);
-						paneNew.LeftSplitId = fpRigntLeft.Id;
+						SplitData newSplit = new SplitData(-1, ToolRowMode.Horizontal, Rectangle.Empty);
+						newSplit.SecondPanes.Add(paneNew.IdentityId);
+						paneNew.LeftSplitId = newSplit.Id;
 						foreach(int paneId in alTemp)
 						{
 							Pane p = this.paneLayout.GetPaneById(paneId);
@@ -2510,8 +2510,8 @@ namespace DataDynamics.SharpUI.Toolbars
 								else
 									p.Width -= paneNew.Width;
 								alTops.Add(paneId);
-								fpRigntLeft.FirstPanes.Add(p.IdentityId);
-								p.RightSplitId = fpRigntLeft.Id;
+								newSplit.FirstPanes.Add(p.IdentityId);
+								p.RightSplitId = newSplit.Id;
 								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
@@ -2521,13 +2521,13 @@ namespace DataDynamics.SharpUI.Toolbars
 								{
 									ArrayList al = new ArrayList();
 									al.Add(paneId);
-									p.RightSplitId = fpRigntLeft.Id;
+									p.RightSplitId = newSplit.Id;
 									paneLayout.AdjustRightPinnedPanes(al, ref alTops, paneNew.Width);
 									
 									bool vis = p.Visible;
 									if(vis)
 										p.Visible = false;
-									fpRigntLeft.FirstPanes.Add(p.IdentityId);
+									newSplit.FirstPanes.Add(p.IdentityId);
 									p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 									if(vis)
 										p.Visible = true;
@@ -2571,14 +2571,14 @@ namespace DataDynamics.SharpUI.Toolbars
 									paneLayout.AdjustRightPinnedPanes(rlItem.FirstPanes, ref alTops, shift);
 								}
 								
-								fpRigntLeft.FirstPanes.Add(p.IdentityId);
-								p.RightSplitId = fpRigntLeft.Id;
+								newSplit.FirstPanes.Add(p.IdentityId);
+								p.RightSplitId = newSplit.Id;
 								p.SetPaneRect(DockBounds.Height, DockBounds.Width);
 								paneLayout.ReplacePane(p);
 							}
 						}
 						paneLayout.AddPane(paneNew);
-						paneLayout.splitLayout.AddSplit(fpRigntLeft);
+						paneLayout.splitLayout.AddSplit(newSplit);
 						paneLayout.splitLayout.RecalculateBounds();
 						break;
 					}
