@@ -180,22 +180,22 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				return;
 			}
-			Dock dock = base.List[0] as Dock;
-			Dock dock2 = base.List[1] as Dock;
-			Dock dock3 = base.List[2] as Dock;
-			Dock dock4 = base.List[3] as Dock;
-			dock.Dock = DockStyle.Top;
-			dock3.Dock = DockStyle.Bottom;
-			dock2.Dock = DockStyle.Right;
-			dock4.Dock = DockStyle.Left;
+			Dock topDock = base.List[0] as Dock;
+			Dock rightDock = base.List[1] as Dock;
+			Dock bottomDock = base.List[2] as Dock;
+			Dock leftDock = base.List[3] as Dock;
+			topDock.Dock = DockStyle.Top;
+			bottomDock.Dock = DockStyle.Bottom;
+			rightDock.Dock = DockStyle.Right;
+			leftDock.Dock = DockStyle.Left;
 			if (!this.toolbarManager.TopBottomFull)
 			{
-				dock2.SendToBack();
-				dock4.SendToBack();
+				rightDock.SendToBack();
+				leftDock.SendToBack();
 				return;
 			}
-			dock.SendToBack();
-			dock3.SendToBack();
+			topDock.SendToBack();
+			bottomDock.SendToBack();
 		}
 
 		internal UiToolbarManager ToolbarManager
@@ -398,8 +398,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		private void RenumberRows()
 		{
-			int num = 0;
-			DockAreaTypes dockAreaTypes = DockAreaTypes.Top;
+			int nextRow = 0;
+			DockAreaTypes area = DockAreaTypes.Top;
 			BandCollection bands = this.toolbarManager.Bands;
 			int count = bands.Count;
 			for (int i = 0; i < count; i++)
@@ -409,30 +409,30 @@ namespace DataDynamics.SharpUI.Toolbars
 					DockableBand dockableBand = (DockableBand)bands[i];
 					if (dockableBand.Visible)
 					{
-						if (dockableBand.DockingArea != dockAreaTypes)
+						if (dockableBand.DockingArea != area)
 						{
-							num = 0;
-							dockAreaTypes = dockableBand.DockingArea;
+							nextRow = 0;
+							area = dockableBand.DockingArea;
 						}
-						if (dockableBand.DockingRow > num)
+						if (dockableBand.DockingRow > nextRow)
 						{
-							int num2 = 1;
-							while (i + num2 < count && bands[i + num2] is DockableBand && ((DockableBand)bands[i + num2]).DockingArea == dockAreaTypes && ((DockableBand)bands[i + num2]).DockingRow == dockableBand.DockingRow)
+							int rowBandCount = 1;
+							while (i + rowBandCount < count && bands[i + rowBandCount] is DockableBand && ((DockableBand)bands[i + rowBandCount]).DockingArea == area && ((DockableBand)bands[i + rowBandCount]).DockingRow == dockableBand.DockingRow)
 							{
-								((DockableBand)bands[i + num2]).DockingRowInternal = num;
-								num2++;
+								((DockableBand)bands[i + rowBandCount]).DockingRowInternal = nextRow;
+								rowBandCount++;
 							}
-							dockableBand.DockingRowInternal = num;
-							num++;
+							dockableBand.DockingRowInternal = nextRow;
+							nextRow++;
 							// Skip the bands just given the shared row index so they are not
 							// numbered again.
-							i += num2 - 1;
+							i += rowBandCount - 1;
 						}
 						else
 						{
 							// A row number not above the counter keeps its value, and the next row
 							// must land above it.
-							num = dockableBand.DockingRow + 1;
+							nextRow = dockableBand.DockingRow + 1;
 						}
 					}
 				}
@@ -876,16 +876,16 @@ namespace DataDynamics.SharpUI.Toolbars
 				floatingForm.Visible = false;
 				floatingForm.ActivateOnShow = false;
 				floatingForm.TopLevel = true;
-				Point point = Point.Empty;
-				point.X = this.draggedBand.GrabBandOffset;
-				point.Y = 5;
-				floatingForm.flc = point;
-				Point point2 = Point.Empty;
+				Point grabOffset = Point.Empty;
+				grabOffset.X = this.draggedBand.GrabBandOffset;
+				grabOffset.Y = 5;
+				floatingForm.flc = grabOffset;
+				Point formLocation = Point.Empty;
 				// Window position is the cursor minus (GrabBandOffset, 5). Example: cursor (400,
 				// 300) with offset 12 gives (388, 295).
-				point2.X = Control.MousePosition.X - floatingForm.flc.X;
-				point2.Y = Control.MousePosition.Y - floatingForm.flc.Y;
-				floatingForm.Location = point2;
+				formLocation.X = Control.MousePosition.X - floatingForm.flc.X;
+				formLocation.Y = Control.MousePosition.Y - floatingForm.flc.Y;
+				floatingForm.Location = formLocation;
 				floatingForm.flg = true;
 				this.draggedBand.RecalcAllTools();
 				this.draggedBand.Refresh();
@@ -901,14 +901,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Flush pending paints before the XOR outline, so a later repaint does not wipe half
 			// of it and break the erase.
 			this.Host.Update();
-			Point point3 = Point.Empty;
+			Point frameLocation = Point.Empty;
 			// The outline starts GrabBandOffset to the left of the band. Example: band at (120,
 			// 40) with offset 15 gives a frame at (105, 40).
-			point3.X = this.draggedBand.BandArea.Location.X - this.draggedBand.GrabBandOffset;
-			point3.Y = this.draggedBand.BandArea.Location.Y;
-			this.bandFrameRect.Location = point3;
+			frameLocation.X = this.draggedBand.BandArea.Location.X - this.draggedBand.GrabBandOffset;
+			frameLocation.Y = this.draggedBand.BandArea.Location.Y;
+			this.bandFrameRect.Location = frameLocation;
 			this.bandFrameRect.Size = this.draggedBand.Size;
-			this.dragFrameRect.Location = point3;
+			this.dragFrameRect.Location = frameLocation;
 			this.dragFrameRect.Size = this.draggedBand.Size;
 			this.DrawBandFrame();
 		}
@@ -919,12 +919,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			Dock dock = this.GetDock(DockAreaTypes.Top);
 			if (bndFloat.AllowDockTop && dock != null)
 			{
-				Rectangle clientRectangle = this.Host.ClientRectangle;
-				Rectangle clientRectangle2 = dock.ClientRectangle;
+				Rectangle hostClient = this.Host.ClientRectangle;
+				Rectangle dockClient = dock.ClientRectangle;
 				// Hit zone in host client coordinates: Y from the top minus dragThreshold down to
 				// the dock's height plus dragThreshold, and X within the dock width plus or minus
 				// dragThreshold. Example: height 26 and threshold 8 give Y from -8 to 34.
-				if (iMouseY <= clientRectangle.Top + clientRectangle2.Height + dragThreshold && iMouseY >= clientRectangle.Top - dragThreshold && iMouseX > clientRectangle2.Left - dragThreshold && iMouseX < clientRectangle2.Width + dragThreshold)
+				if (iMouseY <= hostClient.Top + dockClient.Height + dragThreshold && iMouseY >= hostClient.Top - dragThreshold && iMouseX > dockClient.Left - dragThreshold && iMouseX < dockClient.Width + dragThreshold)
 				{
 					bndFloat.DockingAreaInternal = DockAreaTypes.Top;
 					Point point = this.GetDockPoint(Control.MousePosition, dock);
@@ -944,7 +944,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					else
 					{
-						if (iMouseY > clientRectangle.Top + clientRectangle2.Height)
+						if (iMouseY > hostClient.Top + dockClient.Height)
 						{
 							dock.AppendBand(bndFloat, true, true);
 						}
@@ -969,19 +969,19 @@ namespace DataDynamics.SharpUI.Toolbars
 				dock = this.GetDock(DockAreaTypes.Bottom);
 				if (dock != null)
 				{
-					Rectangle clientRectangle3 = this.Host.ClientRectangle;
-					Rectangle clientRectangle4 = dock.ClientRectangle;
-					if (iMouseY >= clientRectangle3.Height - (clientRectangle4.Height + dragThreshold) && iMouseY <= clientRectangle3.Height + dragThreshold && iMouseX > clientRectangle4.Left - dragThreshold && iMouseX < clientRectangle4.Width + dragThreshold)
+					Rectangle hostClient = this.Host.ClientRectangle;
+					Rectangle dockClient = dock.ClientRectangle;
+					if (iMouseY >= hostClient.Height - (dockClient.Height + dragThreshold) && iMouseY <= hostClient.Height + dragThreshold && iMouseX > dockClient.Left - dragThreshold && iMouseX < dockClient.Width + dragThreshold)
 					{
 						bndFloat.DockingAreaInternal = DockAreaTypes.Bottom;
-						Point point2 = this.GetDockPoint(Control.MousePosition, dock);
-						int dockingOffsetInternal2 = point2.X - bndFloat.GrabBandOffset;
-						bndFloat.DockingOffsetInternal = dockingOffsetInternal2;
+						Point point = this.GetDockPoint(Control.MousePosition, dock);
+						int dockingOffsetInternal = point.X - bndFloat.GrabBandOffset;
+						bndFloat.DockingOffsetInternal = dockingOffsetInternal;
 						if (this.dragForm.flj == bndFloat)
 						{
 							this.dragForm.Visible = false;
 						}
-						if (iMouseY > clientRectangle3.Height)
+						if (iMouseY > hostClient.Height)
 						{
 							// Below the client area the band is inserted at row 1 when
 							// dock.Rows.FirstRowIsStatusbar is set, otherwise at row 0.
@@ -994,16 +994,16 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						else
 						{
-							if (iMouseY < clientRectangle3.Height - clientRectangle4.Height)
+							if (iMouseY < hostClient.Height - dockClient.Height)
 							{
 								dock.AppendBand(bndFloat, true, true);
 							}
 							else
 							{
-								Point value2 = Point.Empty;
-								value2.X = iMouseX;
-								value2.Y = iMouseY;
-								dock.InsertBandAtPoint(bndFloat, true, this.Host.PointToScreen(value2), false, true);
+								Point value = Point.Empty;
+								value.X = iMouseX;
+								value.Y = iMouseY;
+								dock.InsertBandAtPoint(bndFloat, true, this.Host.PointToScreen(value), false, true);
 							}
 						}
 						this.IsDragging = false;
@@ -1024,9 +1024,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = this.GetDock(DockAreaTypes.Right);
 				if (dock != null)
 				{
-					Rectangle clientRectangle = this.Host.ClientRectangle;
-					Rectangle clientRectangle2 = dock.ClientRectangle;
-					if (iMouseX >= clientRectangle.Width - (clientRectangle2.Width + dragThreshold) && iMouseX <= clientRectangle.Width + dragThreshold && iMouseY > clientRectangle.Top - dragThreshold && iMouseY < clientRectangle.Height + dragThreshold)
+					Rectangle hostClient = this.Host.ClientRectangle;
+					Rectangle dockClient = dock.ClientRectangle;
+					if (iMouseX >= hostClient.Width - (dockClient.Width + dragThreshold) && iMouseX <= hostClient.Width + dragThreshold && iMouseY > hostClient.Top - dragThreshold && iMouseY < hostClient.Height + dragThreshold)
 					{
 						bndFloat.DockingAreaInternal = DockAreaTypes.Right;
 						Point point = this.GetDockPoint(Control.MousePosition, dock);
@@ -1036,13 +1036,13 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							this.dragForm.Visible = false;
 						}
-						if (iMouseX > clientRectangle.Width)
+						if (iMouseX > hostClient.Width)
 						{
 							dock.InsertBandIntoRow(bndFloat, true, 0, true, true);
 						}
 						else
 						{
-							if (iMouseX < clientRectangle.Width - clientRectangle2.Width)
+							if (iMouseX < hostClient.Width - dockClient.Width)
 							{
 								dock.AppendBand(bndFloat, true, true);
 							}
@@ -1065,14 +1065,14 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = this.GetDock(DockAreaTypes.Left);
 				if (dock != null)
 				{
-					Rectangle clientRectangle3 = this.Host.ClientRectangle;
-					Rectangle clientRectangle4 = dock.ClientRectangle;
-					if (iMouseX <= clientRectangle3.Left + clientRectangle4.Width + dragThreshold && iMouseX >= clientRectangle3.Left - dragThreshold && iMouseY > clientRectangle3.Top - dragThreshold && iMouseY < clientRectangle3.Height + dragThreshold)
+					Rectangle hostClient = this.Host.ClientRectangle;
+					Rectangle dockClient = dock.ClientRectangle;
+					if (iMouseX <= hostClient.Left + dockClient.Width + dragThreshold && iMouseX >= hostClient.Left - dragThreshold && iMouseY > hostClient.Top - dragThreshold && iMouseY < hostClient.Height + dragThreshold)
 					{
 						bndFloat.DockingAreaInternal = DockAreaTypes.Left;
-						Point point2 = this.GetDockPoint(Control.MousePosition, dock);
-						int dockingOffsetInternal2 = point2.Y - bndFloat.GrabBandOffset;
-						bndFloat.DockingOffsetInternal = dockingOffsetInternal2;
+						Point point = this.GetDockPoint(Control.MousePosition, dock);
+						int dockingOffsetInternal = point.Y - bndFloat.GrabBandOffset;
+						bndFloat.DockingOffsetInternal = dockingOffsetInternal;
 						if (this.dragForm.flj == bndFloat)
 						{
 							this.dragForm.Visible = false;
@@ -1086,16 +1086,16 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						else
 						{
-							if (iMouseX > clientRectangle3.Left + clientRectangle4.Width)
+							if (iMouseX > hostClient.Left + dockClient.Width)
 							{
 								dock.AppendBand(bndFloat, true, true);
 							}
 							else
 							{
-								Point value2 = Point.Empty;
-								value2.X = iMouseX;
-								value2.Y = iMouseY;
-								dock.InsertBandAtPoint(bndFloat, true, this.Host.PointToScreen(value2), true, true);
+								Point value = Point.Empty;
+								value.X = iMouseX;
+								value.Y = iMouseY;
+								dock.InsertBandAtPoint(bndFloat, true, this.Host.PointToScreen(value), true, true);
 							}
 						}
 						this.IsDragging = false;
@@ -1129,13 +1129,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					}
 					if (form is FloatingWindow)
 					{
-						FloatingWindow result2 = (FloatingWindow)form;
-						return result2;
+						FloatingWindow floatingWindow = (FloatingWindow)form;
+						return floatingWindow;
 					}
 				}
 			}
-			int count2 = base.Count;
-			for (int j = 0; j < count2; j++)
+			int dockCount = base.Count;
+			for (int j = 0; j < dockCount; j++)
 			{
 				Dock dock = this[j];
 				// Dock bounds are relative to the host, so pt must be in host client coordinates.
@@ -1159,9 +1159,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						PopupForm popupForm = (PopupForm)form;
 						PopupBand popupBand = popupForm.OwnerBand;
-						Point pt2 = this.GetPopupBandPoint(pt, popupBand);
-						pt2 = this.GetPopupBandLocation(pt2, popupBand);
-						if (popupForm.Bounds.Contains(pt2))
+						Point popupPoint = this.GetPopupBandPoint(pt, popupBand);
+						popupPoint = this.GetPopupBandLocation(popupPoint, popupBand);
+						if (popupForm.Bounds.Contains(popupPoint))
 						{
 							return popupBand;
 						}
@@ -1172,9 +1172,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							FloatingWindow floatingForm = (FloatingWindow)form;
 							DockableBand dockableBand = floatingForm.flj;
-							Point pt3 = this.GetDockedBandReverseOffset(pt, dockableBand);
-							pt3 = this.GetDockedBandLocation(pt3, dockableBand);
-							if (floatingForm.Bounds.Contains(pt3))
+							Point floatingPoint = this.GetDockedBandReverseOffset(pt, dockableBand);
+							floatingPoint = this.GetDockedBandLocation(floatingPoint, dockableBand);
+							if (floatingForm.Bounds.Contains(floatingPoint))
 							{
 								return dockableBand;
 							}
@@ -1183,8 +1183,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 			}
 			BandCollection bands = this.ToolbarManager.Bands;
-			int count2 = bands.Count;
-			for (int j = 0; j < count2; j++)
+			int bandCount = bands.Count;
+			for (int j = 0; j < bandCount; j++)
 			{
 				Band band = bands[j];
 				bool flag = band is DockableBand;
