@@ -1243,18 +1243,18 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.DockedBand = band;
 				if (band == null)
 				{
-					this.menuState = ToolbarDisplayMode.ust2;
+					this.menuState = ToolbarDisplayMode.ContextMenu;
 				}
 				else
 				{
-					this.menuState = ToolbarDisplayMode.ust3;
+					this.menuState = ToolbarDisplayMode.Docked;
 				}
 			}
 			else
 			{
 				// DockedBand stays null when the tool's parent band is not dockable.
 				this.DockedBand = (tool.ParentBand as DockableBand);
-				this.menuState = ToolbarDisplayMode.ust1;
+				this.menuState = ToolbarDisplayMode.Dropdown;
 			}
 			// The message loop runs only when capture is asked for and startup is not complete.
 			if (bCapture && !this.isStartupComplete)
@@ -1277,7 +1277,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		private bool customizeStarted = false;
 		private bool customizeDragActive = false;
 		private Point anchorPoint;
-		private ToolbarDisplayMode menuState = ToolbarDisplayMode.ust0;
+		private ToolbarDisplayMode menuState = ToolbarDisplayMode.None;
 		internal int MenuVisibility = 0;
 		internal bool isInitialized = false;
 		internal bool RedrawPending = false;
