@@ -550,9 +550,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						// Only the first tool found with its sub band open is handled. If it is
 						// another tool, its sub band is closed. If it is this tool, its state is
 						// made SubBandDisplayed.
-						for (int num3 = curtl.ParentBand.Tools.Count, num4 = 0; num4 < num3; num4++)
+						for (int toolCount = curtl.ParentBand.Tools.Count, toolIndex = 0; toolIndex < toolCount; toolIndex++)
 						{
-							Tool tlInc = curtl.ParentBand.Tools[num4];
+							Tool tlInc = curtl.ParentBand.Tools[toolIndex];
 							if (tlInc.ToolSubBandDisplayed == true)
 							{
 								if (tlInc != curtl)
@@ -741,19 +741,19 @@ namespace DataDynamics.SharpUI.Toolbars
 
 								if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 								{
-									Rectangle rc2 = Rectangle.Empty;
-									rc2.Location = curtl.Location;
-									rc2.Size = curtl.Size;
+									Rectangle hoverRect = Rectangle.Empty;
+									hoverRect.Location = curtl.Location;
+									hoverRect.Size = curtl.Size;
 									// A spring-sized tool uses its minimum size for the hover
 									// rectangle rather than its stretched size.
 									if (curtl is ISpringSizable)
 									{
 										ISpringSizable dext = (ISpringSizable)curtl;
 										if(dext.IsSpring == true)
-											rc2.Size = dext.MinimumSize;
+											hoverRect.Size = dext.MinimumSize;
 									}
-									rc2 = ctrl.RectangleToScreen(rc2);
-									BeginToolHover(curtl, rc2, ctrl);
+									hoverRect = ctrl.RectangleToScreen(hoverRect);
+									BeginToolHover(curtl, hoverRect, ctrl);
 								}
 								dropIndicatorVisible = false;
 							}
@@ -764,17 +764,17 @@ namespace DataDynamics.SharpUI.Toolbars
 								activeTool.State = ToolState.SubBandDisplayed;
 								if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 								{
-									Rectangle rc3 = Rectangle.Empty;
-									rc3.Location = curtl.Location;
-									rc3.Size = curtl.Size;
+									Rectangle hoverRect = Rectangle.Empty;
+									hoverRect.Location = curtl.Location;
+									hoverRect.Size = curtl.Size;
 									if (curtl is ISpringSizable)
 									{
 										ISpringSizable dext = (ISpringSizable)curtl;
 										if(dext.IsSpring == true)
-											rc3.Size = dext.MinimumSize;
+											hoverRect.Size = dext.MinimumSize;
 									}
-									rc3 = ctrl.RectangleToScreen(rc3);
-									BeginToolHover(curtl, rc3, ctrl);
+									hoverRect = ctrl.RectangleToScreen(hoverRect);
+									BeginToolHover(curtl, hoverRect, ctrl);
 								}
 								if (ToolbarManager.AdaptiveMenus && activeTool.SubBand != null && activeTool.SubBand is PopupMenu)
 								{
@@ -839,23 +839,23 @@ namespace DataDynamics.SharpUI.Toolbars
 							activeTool.State = ToolState.SubBandDisplayed;
 							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
-								Rectangle rc4 = Rectangle.Empty;
-								rc4.Location = curtl.Location;
-								rc4.Size = curtl.Size;
+								Rectangle hoverRect = Rectangle.Empty;
+								hoverRect.Location = curtl.Location;
+								hoverRect.Size = curtl.Size;
 								if (curtl is ISpringSizable)
 								{
 									ISpringSizable dext = (ISpringSizable)curtl;
 									if(dext.IsSpring == true)
-										rc4.Size = dext.MinimumSize;
+										hoverRect.Size = dext.MinimumSize;
 								}
-								rc4 = ctrl.RectangleToScreen(rc4);
-								BeginToolHover(curtl, rc4, ctrl);
+								hoverRect = ctrl.RectangleToScreen(hoverRect);
+								BeginToolHover(curtl, hoverRect, ctrl);
 							}
-							Rectangle rc5 = Rectangle.Empty;
-							rc5.Location = curtl.Location;
-							rc5.Size = curtl.Size;
-							rc5 = ctrl.RectangleToScreen(rc5);
-							BeginToolOpen(curtl, rc5);
+							Rectangle toolRect = Rectangle.Empty;
+							toolRect.Location = curtl.Location;
+							toolRect.Size = curtl.Size;
+							toolRect = ctrl.RectangleToScreen(toolRect);
+							BeginToolOpen(curtl, toolRect);
 							menuState = ToolbarDisplayMode.Dropdown;
 						}
 						else 
@@ -872,17 +872,17 @@ namespace DataDynamics.SharpUI.Toolbars
 							}					
 							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
-								Rectangle rc6 = Rectangle.Empty;
-								rc6.Location = curtl.Location;
-								rc6.Size = curtl.Size;
+								Rectangle hoverRect = Rectangle.Empty;
+								hoverRect.Location = curtl.Location;
+								hoverRect.Size = curtl.Size;
 								if (curtl is ISpringSizable)
 								{
 									ISpringSizable dext = (ISpringSizable)curtl;
 									if(dext.IsSpring == true)
-										rc6.Size = dext.MinimumSize;
+										hoverRect.Size = dext.MinimumSize;
 								}
-								rc6 = ctrl.RectangleToScreen(rc6);
-								BeginToolHover(curtl, rc6, ctrl);
+								hoverRect = ctrl.RectangleToScreen(hoverRect);
+								BeginToolHover(curtl, hoverRect, ctrl);
 							}
 						}
 					}
@@ -890,9 +890,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// Reset all other menu tools by traversing
 						// the ToolCollection.
-						for (int num3 = curtl.ParentBand.Tools.Count, num4 = 0; num4 < num3; num4++)
+						for (int toolCount = curtl.ParentBand.Tools.Count, toolIndex = 0; toolIndex < toolCount; toolIndex++)
 						{
-							Tool tlInc = curtl.ParentBand.Tools[num4];
+							Tool tlInc = curtl.ParentBand.Tools[toolIndex];
 							if (tlInc.ToolSubBandDisplayed == true)
 							{
 								if (tlInc != curtl)
@@ -1075,17 +1075,17 @@ namespace DataDynamics.SharpUI.Toolbars
 							curtl.State = ToolState.Raised;
 							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
-								Rectangle rc7 = Rectangle.Empty;
-								rc7.Location = curtl.Location;
-								rc7.Size = curtl.Size;
+								Rectangle hoverRect = Rectangle.Empty;
+								hoverRect.Location = curtl.Location;
+								hoverRect.Size = curtl.Size;
 								if (curtl is ISpringSizable)
 								{
 									ISpringSizable dext = (ISpringSizable)curtl;
 									if(dext.IsSpring == true)
-										rc7.Size = dext.MinimumSize;
+										hoverRect.Size = dext.MinimumSize;
 								}
-								rc7 = ctrl.RectangleToScreen(rc7);
-								BeginToolHover(curtl, rc7, ctrl);
+								hoverRect = ctrl.RectangleToScreen(hoverRect);
+								BeginToolHover(curtl, hoverRect, ctrl);
 							}
 						}
 					}
@@ -1132,17 +1132,17 @@ namespace DataDynamics.SharpUI.Toolbars
 							bStateChanged = true;
 							if (isKeyboardNavigating == false && curtl.HasInputFocusTool == false)
 							{
-								Rectangle rc8 = Rectangle.Empty;
-								rc8.Location = curtl.Location;
-								rc8.Size = curtl.Size;
+								Rectangle hoverRect = Rectangle.Empty;
+								hoverRect.Location = curtl.Location;
+								hoverRect.Size = curtl.Size;
 								if (curtl is ISpringSizable)
 								{
 									ISpringSizable dext = (ISpringSizable)curtl;
 									if(dext.IsSpring == true)
-										rc8.Size = dext.MinimumSize;
+										hoverRect.Size = dext.MinimumSize;
 								}
-								rc8 = ctrl.RectangleToScreen(rc8);
-								BeginToolHover(curtl, rc8, ctrl);
+								hoverRect = ctrl.RectangleToScreen(hoverRect);
+								BeginToolHover(curtl, hoverRect, ctrl);
 							}
 							else
 							{
