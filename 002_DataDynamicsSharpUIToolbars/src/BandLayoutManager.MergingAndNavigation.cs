@@ -42,13 +42,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			// sides are Replace the child tool survives.
 			for (int i = menubar.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = menubar.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool childTool = menubar.Tools[i];
+				if (childTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.Text.Equals(childTool.Text) && parentTool.MergeOrder == childTool.MergeOrder)
 						{
 							mbParent.Tools.RemoveAt(j);
 							break;
@@ -60,13 +60,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			// parent version is kept.
 			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = mbParent.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool parentTool = mbParent.Tools[i];
+				if (parentTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = menubar.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = menubar.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool childTool = menubar.Tools[j];
+						if (childTool.Text.Equals(parentTool.Text) && childTool.MergeOrder == parentTool.MergeOrder)
 						{
 							menubar.Tools.RemoveAt(j);
 							break;
@@ -80,65 +80,65 @@ namespace DataDynamics.SharpUI.Toolbars
 			// either sub band is null.
 			for (int i = menubar.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = menubar.Tools[i];
-				if (tool.MergeType == MergeTypes.MergeItems)
+				Tool childTool = menubar.Tools[i];
+				if (childTool.MergeType == MergeTypes.MergeItems)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.MergeType == MergeTypes.MergeItems && parentTool.MergeOrder == childTool.MergeOrder && parentTool.Text.Equals(childTool.Text))
 						{
 							menubar.Tools.RemoveAt(i);
-							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							this.MergePopupBandTools(parentTool.SubBand, childTool.SubBand);
 							break;
 						}
 					}
 				}
 			}
-			// Child tools are inserted level by level. On pass num, every remaining child tool
-			// with MergeOrder <= num goes right after the last parent tool whose MergeOrder <=
-			// num. Example: parent orders [0,0,2] and child orders [1,1] give [0,0,c,c,2]. There
+			// Child tools are inserted level by level. On the pass for a level, every remaining child tool
+			// with MergeOrder <= level goes right after the last parent tool whose MergeOrder <=
+			// level. Example: parent orders [0,0,2] and child orders [1,1] give [0,0,c,c,2]. There
 			// is one pass per level up to the highest child MergeOrder, and negative orders are
 			// placed on the first pass.
-			int num = 0;
-			ToolCollection toolCollection = menubar.Tools;
-			ToolCollection tools = mbParent.Tools;
-			while (toolCollection.Count > 0)
+			int level = 0;
+			ToolCollection childTools = menubar.Tools;
+			ToolCollection parentTools = mbParent.Tools;
+			while (childTools.Count > 0)
 			{
 				bool flag = false;
-				int count = tools.Count;
-				int num2 = 0;
+				int count = parentTools.Count;
+				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
-					if (tools[i].MergeOrder <= num)
+					if (parentTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						num2 = i;
+						insertIndex = i;
 					}
 				}
 				flag = false;
-				count = toolCollection.Count;
+				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
-					if (toolCollection[i].MergeOrder <= num)
+					if (childTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						// num2 grows with each insert, so child tools of one level keep their own
-						// relative order. With no parent tool at or below the level, num2 stays 0
+						// insertIndex grows with each insert, so child tools of one level keep their own
+						// relative order. With no parent tool at or below the level, insertIndex stays 0
 						// and the first insert lands at index 1.
-						if (++num2 >= mbParent.Tools.Count)
+						if (++insertIndex >= mbParent.Tools.Count)
 						{
-							mbParent.Tools.Add(toolCollection[i]);
+							mbParent.Tools.Add(childTools[i]);
 						}
 						else
 						{
-							mbParent.Tools.Insert(num2, toolCollection[i]);
+							mbParent.Tools.Insert(insertIndex, childTools[i]);
 						}
-						toolCollection[i].InvokeResetImageReload();
+						childTools[i].InvokeResetImageReload();
 						// Sub bands of each inserted tool are marked pinned and added to the
 						// manager's Bands.
 						BandCollection bandCollection = new BandCollection();
-						this.CollectSubBands(toolCollection[i], bandCollection);
+						this.CollectSubBands(childTools[i], bandCollection);
 						foreach (Band band in bandCollection)
 						{
 							band.isPinned = true;
@@ -152,13 +152,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					// Walking backwards keeps the unvisited indices stable while removing.
 					for (int i = count - 1; i >= 0; i--)
 					{
-						if (toolCollection[i].MergeOrder <= num)
+						if (childTools[i].MergeOrder <= level)
 						{
-							toolCollection.Remove(toolCollection[i]);
+							childTools.Remove(childTools[i]);
 						}
 					}
 				}
-				num++;
+				level++;
 			}
 		}
 		private void MergeToolbarTools(Toolbar mbParent, Toolbar mbChild)
@@ -190,13 +190,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = toolbar.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = toolbar.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool childTool = toolbar.Tools[i];
+				if (childTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.Text.Equals(childTool.Text) && parentTool.MergeOrder == childTool.MergeOrder)
 						{
 							mbParent.Tools.RemoveAt(j);
 							break;
@@ -206,13 +206,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = mbParent.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool parentTool = mbParent.Tools[i];
+				if (parentTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = toolbar.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = toolbar.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool childTool = toolbar.Tools[j];
+						if (childTool.Text.Equals(parentTool.Text) && childTool.MergeOrder == parentTool.MergeOrder)
 						{
 							toolbar.Tools.RemoveAt(j);
 							break;
@@ -222,55 +222,55 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = toolbar.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = toolbar.Tools[i];
-				if (tool.MergeType == MergeTypes.MergeItems)
+				Tool childTool = toolbar.Tools[i];
+				if (childTool.MergeType == MergeTypes.MergeItems)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.MergeType == MergeTypes.MergeItems && parentTool.MergeOrder == childTool.MergeOrder && parentTool.Text.Equals(childTool.Text))
 						{
 							toolbar.Tools.RemoveAt(i);
-							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							this.MergePopupBandTools(parentTool.SubBand, childTool.SubBand);
 							break;
 						}
 					}
 				}
 			}
-			int num = 0;
-			ToolCollection toolCollection = toolbar.Tools;
-			ToolCollection tools = mbParent.Tools;
-			while (toolCollection.Count > 0)
+			int level = 0;
+			ToolCollection childTools = toolbar.Tools;
+			ToolCollection parentTools = mbParent.Tools;
+			while (childTools.Count > 0)
 			{
 				bool flag = false;
-				int count = tools.Count;
-				int num2 = 0;
+				int count = parentTools.Count;
+				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
-					if (tools[i].MergeOrder <= num)
+					if (parentTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						num2 = i;
+						insertIndex = i;
 					}
 				}
 				flag = false;
-				count = toolCollection.Count;
+				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
-					if (toolCollection[i].MergeOrder <= num)
+					if (childTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						if (++num2 >= mbParent.Tools.Count)
+						if (++insertIndex >= mbParent.Tools.Count)
 						{
-							mbParent.Tools.Add(toolCollection[i]);
+							mbParent.Tools.Add(childTools[i]);
 						}
 						else
 						{
-							mbParent.Tools.Insert(num2, toolCollection[i]);
+							mbParent.Tools.Insert(insertIndex, childTools[i]);
 						}
-						toolCollection[i].InvokeResetImageReload();
+						childTools[i].InvokeResetImageReload();
 						BandCollection bandCollection = new BandCollection();
-						this.CollectSubBands(toolCollection[i], bandCollection);
+						this.CollectSubBands(childTools[i], bandCollection);
 						foreach (Band band in bandCollection)
 						{
 							band.isPinned = true;
@@ -283,15 +283,15 @@ namespace DataDynamics.SharpUI.Toolbars
 					Tool tool = null;
 					for (int i = count - 1; i >= 0; i--)
 					{
-						if (toolCollection[i].MergeOrder <= num)
+						if (childTools[i].MergeOrder <= level)
 						{
-							tool = toolCollection[i];
-							toolCollection.Remove(toolCollection[i]);
+							tool = childTools[i];
+							childTools.Remove(childTools[i]);
 							tool.Tools = mbParent.Tools;
 						}
 					}
 				}
-				num++;
+				level++;
 			}
 		}
 		private void MergePopupBandTools(PopupBand mbParent, PopupBand mbChild)
@@ -333,13 +333,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = popupBand.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = popupBand.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool childTool = popupBand.Tools[i];
+				if (childTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.Text.Equals(childTool.Text) && parentTool.MergeOrder == childTool.MergeOrder)
 						{
 							mbParent.Tools.RemoveAt(j);
 							break;
@@ -349,13 +349,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = mbParent.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = mbParent.Tools[i];
-				if (tool.MergeType == MergeTypes.Replace)
+				Tool parentTool = mbParent.Tools[i];
+				if (parentTool.MergeType == MergeTypes.Replace)
 				{
 					for (int j = popupBand.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = popupBand.Tools[j];
-						if (tool2.Text.Equals(tool.Text) && tool2.MergeOrder == tool.MergeOrder)
+						Tool childTool = popupBand.Tools[j];
+						if (childTool.Text.Equals(parentTool.Text) && childTool.MergeOrder == parentTool.MergeOrder)
 						{
 							popupBand.Tools.RemoveAt(j);
 							break;
@@ -365,55 +365,55 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			for (int i = popupBand.Tools.Count - 1; i >= 0; i--)
 			{
-				Tool tool = popupBand.Tools[i];
-				if (tool.MergeType == MergeTypes.MergeItems)
+				Tool childTool = popupBand.Tools[i];
+				if (childTool.MergeType == MergeTypes.MergeItems)
 				{
 					for (int j = mbParent.Tools.Count - 1; j >= 0; j--)
 					{
-						Tool tool2 = mbParent.Tools[j];
-						if (tool2.MergeType == MergeTypes.MergeItems && tool2.MergeOrder == tool.MergeOrder && tool2.Text.Equals(tool.Text))
+						Tool parentTool = mbParent.Tools[j];
+						if (parentTool.MergeType == MergeTypes.MergeItems && parentTool.MergeOrder == childTool.MergeOrder && parentTool.Text.Equals(childTool.Text))
 						{
 							popupBand.Tools.RemoveAt(i);
-							this.MergePopupBandTools(tool2.SubBand, tool.SubBand);
+							this.MergePopupBandTools(parentTool.SubBand, childTool.SubBand);
 							break;
 						}
 					}
 				}
 			}
-			int num = 0;
-			ToolCollection toolCollection = popupBand.Tools;
-			ToolCollection tools = mbParent.Tools;
-			while (toolCollection.Count > 0)
+			int level = 0;
+			ToolCollection childTools = popupBand.Tools;
+			ToolCollection parentTools = mbParent.Tools;
+			while (childTools.Count > 0)
 			{
 				bool flag = false;
-				int count = tools.Count;
-				int num2 = 0;
+				int count = parentTools.Count;
+				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
-					if (tools[i].MergeOrder <= num)
+					if (parentTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						num2 = i;
+						insertIndex = i;
 					}
 				}
 				flag = false;
-				count = toolCollection.Count;
+				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
-					if (toolCollection[i].MergeOrder <= num)
+					if (childTools[i].MergeOrder <= level)
 					{
 						flag = true;
-						if (++num2 >= mbParent.Tools.Count)
+						if (++insertIndex >= mbParent.Tools.Count)
 						{
-							mbParent.Tools.Add(toolCollection[i]);
+							mbParent.Tools.Add(childTools[i]);
 						}
 						else
 						{
-							mbParent.Tools.Insert(num2, toolCollection[i]);
+							mbParent.Tools.Insert(insertIndex, childTools[i]);
 						}
-						toolCollection[i].InvokeResetImageReload();
+						childTools[i].InvokeResetImageReload();
 						BandCollection bandCollection = new BandCollection();
-						this.CollectSubBands(toolCollection[i], bandCollection);
+						this.CollectSubBands(childTools[i], bandCollection);
 						foreach (Band band in bandCollection)
 						{
 							if (band is Menubar)
@@ -432,13 +432,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					for (int i = count - 1; i >= 0; i--)
 					{
-						if (toolCollection[i].MergeOrder <= num)
+						if (childTools[i].MergeOrder <= level)
 						{
-							toolCollection.Remove(toolCollection[i]);
+							childTools.Remove(childTools[i]);
 						}
 					}
 				}
-				num++;
+				level++;
 			}
 		}
 		internal bool CanNavigate()
@@ -491,57 +491,57 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.shortcutMenu.Name = "SystemMenuPopup";
 			}
 			this.shortcutMenu.Refresh();
-			EventHandler value = new EventHandler(this.OnSystemCommandClick);
-			ButtonTool buttonTool = new ButtonTool();
-			buttonTool.AdaptiveUICounter = 100;
-			buttonTool.Command = new Command();
-			buttonTool.Command.Name = "DDCommand_Restore";
-			buttonTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuRestore", "&Restore");
-			this.shortcutMenu.Tools.Add(buttonTool);
-			buttonTool.Image = Dock.MaxRestoreImage;
-			buttonTool.Click += value;
-			ButtonTool buttonTool2 = new ButtonTool();
-			buttonTool2.AdaptiveUICounter = 100;
-			buttonTool2.Command = new Command();
+			EventHandler clickHandler = new EventHandler(this.OnSystemCommandClick);
+			ButtonTool restoreTool = new ButtonTool();
+			restoreTool.AdaptiveUICounter = 100;
+			restoreTool.Command = new Command();
+			restoreTool.Command.Name = "DDCommand_Restore";
+			restoreTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuRestore", "&Restore");
+			this.shortcutMenu.Tools.Add(restoreTool);
+			restoreTool.Image = Dock.MaxRestoreImage;
+			restoreTool.Click += clickHandler;
+			ButtonTool moveTool = new ButtonTool();
+			moveTool.AdaptiveUICounter = 100;
+			moveTool.Command = new Command();
 			// Move, Size and Maximize are shown disabled and get no click handler. Only Restore,
 			// Minimize and Close reach OnSystemCommandClick.
-			buttonTool2.Command.Enabled = false;
-			buttonTool2.Text = ResourceStrings.GetStringOrDefault("SystemMenuMove", "&Move");
-			buttonTool2.Command.Name = "DDCommand_Move";
-			this.shortcutMenu.Tools.Add(buttonTool2);
-			ButtonTool buttonTool3 = new ButtonTool();
-			buttonTool3.AdaptiveUICounter = 100;
-			buttonTool3.Command = new Command();
-			buttonTool3.Command.Enabled = false;
-			buttonTool3.Text = ResourceStrings.GetStringOrDefault("SystemMenuSize", "&Size");
-			buttonTool3.Command.Name = "DDCommand_Size";
-			this.shortcutMenu.Tools.Add(buttonTool3);
-			ButtonTool buttonTool4 = new ButtonTool();
-			buttonTool4.AdaptiveUICounter = 100;
-			buttonTool4.Command = new Command();
-			buttonTool4.Command.Enabled = false;
-			buttonTool4.Text = ResourceStrings.GetStringOrDefault("SystemMenuMaximize", "&Maximize");
-			buttonTool4.Command.Name = "DDCommand_Maximize";
-			this.shortcutMenu.Tools.Add(buttonTool4);
-			ButtonTool buttonTool5 = new ButtonTool();
-			buttonTool5.AdaptiveUICounter = 100;
-			buttonTool5.Command = new Command();
-			buttonTool5.Command.Name = "DDCommand_Minimize";
-			this.shortcutMenu.Tools.Add(buttonTool5);
-			buttonTool5.Text = ResourceStrings.GetStringOrDefault("SystemMenuMinimize", "&Minimize");
-			buttonTool5.Image = Dock.MinimizeImage;
-			buttonTool5.Click += value;
-			ButtonTool buttonTool6 = new ButtonTool();
+			moveTool.Command.Enabled = false;
+			moveTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuMove", "&Move");
+			moveTool.Command.Name = "DDCommand_Move";
+			this.shortcutMenu.Tools.Add(moveTool);
+			ButtonTool sizeTool = new ButtonTool();
+			sizeTool.AdaptiveUICounter = 100;
+			sizeTool.Command = new Command();
+			sizeTool.Command.Enabled = false;
+			sizeTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuSize", "&Size");
+			sizeTool.Command.Name = "DDCommand_Size";
+			this.shortcutMenu.Tools.Add(sizeTool);
+			ButtonTool maximizeTool = new ButtonTool();
+			maximizeTool.AdaptiveUICounter = 100;
+			maximizeTool.Command = new Command();
+			maximizeTool.Command.Enabled = false;
+			maximizeTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuMaximize", "&Maximize");
+			maximizeTool.Command.Name = "DDCommand_Maximize";
+			this.shortcutMenu.Tools.Add(maximizeTool);
+			ButtonTool minimizeTool = new ButtonTool();
+			minimizeTool.AdaptiveUICounter = 100;
+			minimizeTool.Command = new Command();
+			minimizeTool.Command.Name = "DDCommand_Minimize";
+			this.shortcutMenu.Tools.Add(minimizeTool);
+			minimizeTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuMinimize", "&Minimize");
+			minimizeTool.Image = Dock.MinimizeImage;
+			minimizeTool.Click += clickHandler;
+			ButtonTool closeTool = new ButtonTool();
 			// BeginGroup starts a new group before Close.
-			buttonTool6.BeginGroup = true;
-			buttonTool6.AdaptiveUICounter = 100;
-			buttonTool6.Command = new Command();
-			buttonTool6.Command.Shortcuts.Add(new ShortcutKey("W", "", false, false, true));
-			buttonTool6.Command.Name = "DDCommand_Close";
-			buttonTool6.Text = ResourceStrings.GetStringOrDefault("SystemMenuClose", "&Close");
-			this.shortcutMenu.Tools.Add(buttonTool6);
-			buttonTool6.Image = Dock.CloseImage;
-			buttonTool6.Click += value;
+			closeTool.BeginGroup = true;
+			closeTool.AdaptiveUICounter = 100;
+			closeTool.Command = new Command();
+			closeTool.Command.Shortcuts.Add(new ShortcutKey("W", "", false, false, true));
+			closeTool.Command.Name = "DDCommand_Close";
+			closeTool.Text = ResourceStrings.GetStringOrDefault("SystemMenuClose", "&Close");
+			this.shortcutMenu.Tools.Add(closeTool);
+			closeTool.Image = Dock.CloseImage;
+			closeTool.Click += clickHandler;
 			this.ToolbarManager.Bands.Add(this.shortcutMenu);
 			this.shortcutMenu.FullMenu = true;
 			this.shortcutMenu.FloatLocation = point;
@@ -611,11 +611,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (this.toolbarManager.Parent is Form)
 			{
-				Form form = this.toolbarManager.Parent as Form;
-				Form form2 = form.ActiveMdiChild;
-				if (form2 != null)
+				Form mdiParent = this.toolbarManager.Parent as Form;
+				Form activeChild = mdiParent.ActiveMdiChild;
+				if (activeChild != null)
 				{
-					form2.Close();
+					activeChild.Close();
 				}
 			}
 		}
@@ -627,13 +627,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (this.toolbarManager.Parent is Form)
 			{
-				Form form = this.toolbarManager.Parent as Form;
-				Form form2 = form.ActiveMdiChild;
-				if (form2 == null)
+				Form mdiParent = this.toolbarManager.Parent as Form;
+				Form activeChild = mdiParent.ActiveMdiChild;
+				if (activeChild == null)
 				{
 					return;
 				}
-				form2.WindowState = FormWindowState.Minimized;
+				activeChild.WindowState = FormWindowState.Minimized;
 			}
 		}
 		internal void RestoreActiveMdiChild()
@@ -644,13 +644,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			if (this.toolbarManager.Parent is Form)
 			{
-				Form form = this.toolbarManager.Parent as Form;
-				Form form2 = form.ActiveMdiChild;
-				if (form2 == null)
+				Form mdiParent = this.toolbarManager.Parent as Form;
+				Form activeChild = mdiParent.ActiveMdiChild;
+				if (activeChild == null)
 				{
 					return;
 				}
-				form2.WindowState = FormWindowState.Normal;
+				activeChild.WindowState = FormWindowState.Normal;
 			}
 		}
 		internal void ExitMenuMode()
@@ -693,11 +693,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					this.HideOptionsPopup();
 					if (this.DockedBand.DockingArea == DockAreaTypes.Floating)
 					{
-						FloatingWindow floatingWindow2 = this.FindFloatingForm(this.DockedBand);
-						if (floatingWindow2 != null)
+						FloatingWindow floatingWindow = this.FindFloatingForm(this.DockedBand);
+						if (floatingWindow != null)
 						{
-							floatingWindow2.AlignMode = ToolbarAlignMode.Normal;
-							floatingWindow2.ToolWindowState = ToolWindowState.Normal;
+							floatingWindow.AlignMode = ToolbarAlignMode.Normal;
+							floatingWindow.ToolWindowState = ToolWindowState.Normal;
 						}
 					}
 				}
