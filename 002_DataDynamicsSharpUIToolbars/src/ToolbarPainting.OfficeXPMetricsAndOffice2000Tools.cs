@@ -277,18 +277,18 @@ namespace DataDynamics.SharpUI.Toolbars
 					&& !ab.BandDockManager.IsKeyboardNavigating)
 					return;
 
-				Rectangle rectangle2 = Rectangle.Empty;
+				Rectangle frame = Rectangle.Empty;
 
 				// The frame runs from the main rectangle to the far edge of the drop-down area.
 				// The drop-down sits on the left in right-to-left layouts and on the right
 				// otherwise.
 				if (ab.RightToLeftInternal)
 				{
-					rectangle2 = Rectangle.FromLTRB(button.DropDownArea.Left, rectangle.Top, rectangle.Right, rectangle.Bottom);
+					frame = Rectangle.FromLTRB(button.DropDownArea.Left, rectangle.Top, rectangle.Right, rectangle.Bottom);
 				}
 				else
 				{
-					rectangle2 = Rectangle.FromLTRB(rectangle.Left, rectangle.Top, button.DropDownArea.Right, rectangle.Bottom);
+					frame = Rectangle.FromLTRB(rectangle.Left, rectangle.Top, button.DropDownArea.Right, rectangle.Bottom);
 				}
 
 				switch (button.State)
@@ -297,10 +297,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							// Offset by one and shrink by two so that the two-pixel black pen
 							// stays inside the combined frame.
-							rectangle2.Offset(1, 1);
-							rectangle2.Height -= 2;
-							rectangle2.Width -= 2;
-							theGraphics.DrawRectangle(new Pen(Brushes.Black, 2), rectangle2);
+							frame.Offset(1, 1);
+							frame.Height -= 2;
+							frame.Width -= 2;
+							theGraphics.DrawRectangle(new Pen(Brushes.Black, 2), frame);
 							break;
 						}
 					case ToolState.Sunken:
@@ -631,31 +631,31 @@ namespace DataDynamics.SharpUI.Toolbars
 			#region Menu popup liner
 			internal static void DrawMenuSeparator(Graphics theGraphics, Tool tool, UiToolbarManager ab)
 			{
-				System.Drawing.Point point1 = System.Drawing.Point.Empty;
-				System.Drawing.Point point2 = System.Drawing.Point.Empty;
+				System.Drawing.Point lineStart = System.Drawing.Point.Empty;
+				System.Drawing.Point lineEnd = System.Drawing.Point.Empty;
 
 				// The separator sits BorderOffsetY pixels above the tool, inset by BorderInsetX on
 				// both sides. A second line one pixel lower, in ControlLightLight, gives an etched
 				// look.
-				point1.Y = tool.BorderArea.Y - BorderOffsetY;
-				point1.X = tool.BorderArea.X + BorderInsetX;
-				point2.Y = point1.Y;
-				point2.X = tool.BorderArea.Right - BorderInsetX;
+				lineStart.Y = tool.BorderArea.Y - BorderOffsetY;
+				lineStart.X = tool.BorderArea.X + BorderInsetX;
+				lineEnd.Y = lineStart.Y;
+				lineEnd.X = tool.BorderArea.Right - BorderInsetX;
 
 				// Under adaptive menus, a tool whose counter is zero or less is drawn with a faint
 				// Control-coloured top line instead of ControlDark.
 				if (ab.AdaptiveMenus && tool.AdaptiveUICounter <= 0)
 				{
-					theGraphics.DrawLine(new Pen(SystemColors.Control), point1, point2);
-					point1.Y += 1;
-					point2.Y += 1;
-					theGraphics.DrawLine(new Pen(SystemColors.ControlLightLight), point1, point2);
+					theGraphics.DrawLine(new Pen(SystemColors.Control), lineStart, lineEnd);
+					lineStart.Y += 1;
+					lineEnd.Y += 1;
+					theGraphics.DrawLine(new Pen(SystemColors.ControlLightLight), lineStart, lineEnd);
 					return;
 				}
-				theGraphics.DrawLine(new Pen(SystemColors.ControlDark), point1, point2);
-				point1.Y += 1;
-				point2.Y += 1;
-				theGraphics.DrawLine(new Pen(SystemColors.ControlLightLight), point1, point2);
+				theGraphics.DrawLine(new Pen(SystemColors.ControlDark), lineStart, lineEnd);
+				lineStart.Y += 1;
+				lineEnd.Y += 1;
+				theGraphics.DrawLine(new Pen(SystemColors.ControlLightLight), lineStart, lineEnd);
 			}
 			#endregion
 
@@ -834,12 +834,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			#region PopupButton
 			internal static void FillMenuItemHighlight(Graphics theGraphics, System.Drawing.Rectangle rectangle, Tool menuItem, UiToolbarManager ab)
 			{
-				// flag is true when the parent popup menu reserves a check column. flag2 is true
-				// for popup buttons. flag3 is true when the item has an image, or is checked but
-				// is not a popup button.
-				bool flag = menuItem.ParentBand is PopupMenu && ((PopupMenu)menuItem.ParentBand).hasCheckTools;
-				bool flag2 = menuItem is PopupButtonTool;
-				bool flag3 = menuItem is ButtonTool && (((ButtonTool)menuItem).NormalImage != null || menuItem.Checked && !flag2);
+				// hasImageColumn is true when the item has an image, or is checked but is not a popup
+				// button.
+				bool hasCheckColumn = menuItem.ParentBand is PopupMenu && ((PopupMenu)menuItem.ParentBand).hasCheckTools;
+				bool isPopupButton = menuItem is PopupButtonTool;
+				bool hasImageColumn = menuItem is ButtonTool && (((ButtonTool)menuItem).NormalImage != null || menuItem.Checked && !isPopupButton);
 
 				if (!menuItem.Enabled || !menuItem.ParentBand.Enabled)
 				{
@@ -864,11 +863,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					case ToolState.Sunken:
 					case ToolState.SunkenAway:
 					case ToolState.SubBandDisplayed:
-						if (flag)
+						if (hasCheckColumn)
 						{
-							if (flag2)
+							if (isPopupButton)
 							{
-								if (flag3)
+								if (hasImageColumn)
 								{
 									// This skips the image column so the highlight starts after
 									// it. For example, an image border of 20 plus HighlightWidth,
@@ -889,15 +888,15 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 							}
 						}
-						else if (flag3)
+						else if (hasImageColumn)
 						{
-							int num2 = ((ButtonTool)menuItem).ImageBorderArea.Width + HighlightWidth + FocusWidth;
-							rectangle.Width -= num2;
+							int imageColumnWidth = ((ButtonTool)menuItem).ImageBorderArea.Width + HighlightWidth + FocusWidth;
+							rectangle.Width -= imageColumnWidth;
 							// In right-to-left the image column is on the right, so only the width
 							// shrinks and X stays where it is.
 							if (!ab.RightToLeftInternal)
 							{
-								rectangle.X += num2;
+								rectangle.X += imageColumnWidth;
 							}
 						}
 						theGraphics.FillRectangle(new SolidBrush(ab.HighlightColor), rectangle);
