@@ -85,13 +85,13 @@ namespace DataDynamics.SharpUI.Toolbars
 						// The gradient spans the whole band area, not just the rectangle being
 						// filled, so partial repaints still line up with the full band. Top and
 						// bottom docking shade vertically, across the short side.
-						LinearGradientBrush linearGradientBrush1 = new LinearGradientBrush(band.BandArea, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Vertical);
-						theGraphics.FillRectangle(linearGradientBrush1, rectangle);                          
+						LinearGradientBrush bandBrush = new LinearGradientBrush(band.BandArea, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Vertical);
+						theGraphics.FillRectangle(bandBrush, rectangle);                          
 					}
 					else if (band.DockingArea == DockAreaTypes.Right || band.DockingArea == DockAreaTypes.Left)
 					{
-						LinearGradientBrush linearGradientBrush1 = new LinearGradientBrush(band.BandArea, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Horizontal);
-						theGraphics.FillRectangle(linearGradientBrush1, rectangle); 						
+						LinearGradientBrush bandBrush = new LinearGradientBrush(band.BandArea, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Horizontal);
+						theGraphics.FillRectangle(bandBrush, rectangle); 						
 					}
 					else if (band.DockingArea == DockAreaTypes.Floating)
 					{
@@ -107,8 +107,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						// returns early when the band has no width or no first-row height.
 						if (r.Width == 0 || r.Height == 0) return;
 
-						LinearGradientBrush linearGradientBrush1 = new LinearGradientBrush(r, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Vertical);
-						theGraphics.FillRectangle(linearGradientBrush1, rectangle); 						
+						LinearGradientBrush bandBrush = new LinearGradientBrush(r, ab.BandBeginGradient, ab.BandEndGradient, LinearGradientMode.Vertical);
+						theGraphics.FillRectangle(bandBrush, rectangle); 						
 					}
 				}
 				else if (band is Statusbar)
@@ -129,19 +129,19 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (isXP)
 					{
-						Pen pen1 = new Pen(ab.BandBorder,1);                        
+						Pen borderPen = new Pen(ab.BandBorder,1);                        
                         // A single edge line is drawn on the side that faces the docked content:
                         // right for vertical bands, bottom for horizontal ones. It stops 2 px
                         // short of each end, matching the rounded corners.
                         if (band.DockingArea == DockAreaTypes.Left || band.DockingArea == DockAreaTypes.Right)
                         {
-                            theGraphics.DrawLine(pen1, rectangle.Right - 1, rectangle.Top + 2, rectangle.Right - 1, rectangle.Bottom - 2);
+                            theGraphics.DrawLine(borderPen, rectangle.Right - 1, rectangle.Top + 2, rectangle.Right - 1, rectangle.Bottom - 2);
                         }
                         else if (band.DockingArea == DockAreaTypes.Top || band.DockingArea == DockAreaTypes.Bottom)
                         {
-                            theGraphics.DrawLine(pen1, rectangle.Left + 2, rectangle.Bottom - 1, rectangle.Right - 2, rectangle.Bottom - 1);
+                            theGraphics.DrawLine(borderPen, rectangle.Left + 2, rectangle.Bottom - 1, rectangle.Right - 2, rectangle.Bottom - 1);
                         }						
-                        pen1.Dispose();
+                        borderPen.Dispose();
 					}
 				}
 			}
@@ -247,11 +247,11 @@ namespace DataDynamics.SharpUI.Toolbars
                 pd.Dispose();
                 
                 //off colors
-				Pen pen1 = new Pen(ab.FloatingBandBorderColor,1);
+				Pen borderPen = new Pen(ab.FloatingBandBorderColor,1);
 				// These single pixels fill the two bottom corners in the floating border colour.
-				theGraphics.FillRectangle(pen1.Brush, rectangle.X, rectangle.Bottom - 1, 1, 1);
-				theGraphics.FillRectangle(pen1.Brush, rectangle.Right - 1, rectangle.Bottom - 1, 1, 1);
-				pen1.Dispose();
+				theGraphics.FillRectangle(borderPen.Brush, rectangle.X, rectangle.Bottom - 1, 1, 1);
+				theGraphics.FillRectangle(borderPen.Brush, rectangle.Right - 1, rectangle.Bottom - 1, 1, 1);
+				borderPen.Dispose();
                 theGraphics.FillRectangle(new SolidBrush(ab.FloatingBandBorderColor), floatWin.menuRect);
 
 				if (floatWin.FloatingBand.AllowHide)
@@ -286,16 +286,16 @@ namespace DataDynamics.SharpUI.Toolbars
                 // bottom.
                 r.Width = floatWin.menuButtonRect.X - floatWin.menuRect.X;
                 r.Height = floatWin.menuRect.Height - 2;
-                string s3;
+                string caption;
                 if (ab.RightToLeftInternal)
                 {
                     // The title is cut to fit the available width before drawing, with a separate
                     // routine for right-to-left text.
-                    s3 = Pane.FindTextFitRightToLeft(floatWin.FloatingBand.Text, ab.Font, r.Width, theGraphics);
+                    caption = Pane.FindTextFitRightToLeft(floatWin.FloatingBand.Text, ab.Font, r.Width, theGraphics);
                 }
                 else
                 {
-                    s3 = Pane.FindTextFit(floatWin.FloatingBand.Text, ab.Font, r.Width, theGraphics);
+                    caption = Pane.FindTextFit(floatWin.FloatingBand.Text, ab.Font, r.Width, theGraphics);
                 }
                 StringFormat stringFormat = new StringFormat(StringFormat.GenericTypographic);
                 if (ab.RightToLeftInternal)
@@ -303,7 +303,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     stringFormat.Alignment = StringAlignment.Far;
                 }
                 // The caption text is always drawn in white, whatever the theme colours are.
-                theGraphics.DrawString(s3, ab.Font, Brushes.White, r, stringFormat);
+                theGraphics.DrawString(caption, ab.Font, Brushes.White, r, stringFormat);
 			}
 
 
@@ -503,8 +503,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					case ToolState.Raised:
                         if (isXP)
                         {
-                            LinearGradientBrush linearGradientBrush1 = new LinearGradientBrush(rectangle, ab.HoverColor, ab.HoverColorEndGradient, LinearGradientMode.Vertical);
-                            theGraphics.FillRectangle(linearGradientBrush1, rectangle);
+                            LinearGradientBrush gradientBrush = new LinearGradientBrush(rectangle, ab.HoverColor, ab.HoverColorEndGradient, LinearGradientMode.Vertical);
+                            theGraphics.FillRectangle(gradientBrush, rectangle);
                         }
                         else
                         {
@@ -516,8 +516,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					case ToolState.SubBandDisplayed:
                         if (isXP)
                         {
-                            LinearGradientBrush linearGradientBrush1 = new LinearGradientBrush(rectangle, ab.PressedColor, ab.PressedColorGradientEnd, LinearGradientMode.Vertical);
-                            theGraphics.FillRectangle(linearGradientBrush1, rectangle);
+                            LinearGradientBrush gradientBrush = new LinearGradientBrush(rectangle, ab.PressedColor, ab.PressedColorGradientEnd, LinearGradientMode.Vertical);
+                            theGraphics.FillRectangle(gradientBrush, rectangle);
                         }
                         else
                         {
