@@ -159,84 +159,84 @@ namespace DataDynamics.SharpUI.Toolbars
 
                         if((mdiButtonsFlag & 0x4) == 0x4)
                         {
-                            Rectangle r1 = band.MdiMinArea;
+                            Rectangle glyphRect = band.MdiMinArea;
                             // The pressed look reverses the two bevel rings, dark outside and
                             // light inside. The glyph moves one pixel right and one pixel down
                             // against the unpressed offset, (2,-1) versus (1,-2), so it appears to
                             // sink.
                             if(mb.State == PaneContentKind.MdiMinimizePressed)
                             {
-                                r1.Offset(2,-1);
-                                Rectangle r2 = band.MdiMinArea;
+                                glyphRect.Offset(2,-1);
+                                Rectangle bevelRect = band.MdiMinArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
                                 // Each button gets a two-ring bevel. The inner ring is drawn one
                                 // pixel inside the outer one, with softer colours.
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
                             }
                             else
                             {
-                                r1.Offset(1,-2);
-                                Rectangle r2 = band.MdiMinArea;
+                                glyphRect.Offset(1,-2);
+                                Rectangle bevelRect = band.MdiMinArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
                             }
-                            theGraphics.DrawImageUnscaled(Dock.MinimizeImage,r1);
+                            theGraphics.DrawImageUnscaled(Dock.MinimizeImage,glyphRect);
                         }
 
                         if((mdiButtonsFlag & 0x2) == 0x2)
                         {
-                            Rectangle r1 = band.MdiRestoreArea;
+                            Rectangle glyphRect = band.MdiRestoreArea;
                             // The pressed offset (1,0) is one pixel right and down of the
                             // unpressed (0,-1), matching the minimize button.
                             if(mb.State == PaneContentKind.MdiRestorePressed)
                             {
-                                r1.Offset(1,0);
-                                Rectangle r2 = band.MdiRestoreArea;
+                                glyphRect.Offset(1,0);
+                                Rectangle bevelRect = band.MdiRestoreArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
                             }
                             else
                             {
-                                r1.Offset(0,-1);
-                                Rectangle r2 = band.MdiRestoreArea;
+                                glyphRect.Offset(0,-1);
+                                Rectangle bevelRect = band.MdiRestoreArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
                             }
-                            theGraphics.DrawImageUnscaled(Dock.MaxRestoreImage,r1);
+                            theGraphics.DrawImageUnscaled(Dock.MaxRestoreImage,glyphRect);
                         }
 
                         if((mdiButtonsFlag & 0x1) == 0x1)
                         {
-                            Rectangle r1 = band.MdiCloseArea;
+                            Rectangle glyphRect = band.MdiCloseArea;
                             // The pressed offset (2,0) is one pixel right and down of the
                             // unpressed (1,-1).
                             if(mb.State == PaneContentKind.MdiClosePressed)
                             {
-                                r1.Offset(2,0);
-                                Rectangle r2 = band.MdiCloseArea;
+                                glyphRect.Offset(2,0);
+                                Rectangle bevelRect = band.MdiCloseArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlDark,1,SystemColors.ControlDark,1,SystemColors.ControlLight,1,SystemColors.ControlLight,1);
                             }
                             else
                             {
-                                r1.Offset(1,-1);
-                                Rectangle r2 = band.MdiCloseArea;
+                                glyphRect.Offset(1,-1);
+                                Rectangle bevelRect = band.MdiCloseArea;
                                 //Draw borders
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
-                                r2.Inflate(-1,-1);
-                                BorderPainter.DrawBevelBorder(theGraphics,r2,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLightLight,1,SystemColors.ControlLightLight,1,SystemColors.ControlDarkDark,1,SystemColors.ControlDarkDark,1);
+                                bevelRect.Inflate(-1,-1);
+                                BorderPainter.DrawBevelBorder(theGraphics,bevelRect,SystemColors.ControlLight,1,SystemColors.ControlLight,1,SystemColors.ControlDark,1,SystemColors.ControlDark,1);
                             }
-                            theGraphics.DrawImageUnscaled(Dock.CloseImage,r1);
+                            theGraphics.DrawImageUnscaled(Dock.CloseImage,glyphRect);
                         }
                     }
                 }
