@@ -645,23 +645,23 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.popupMenu.Tools.Add(tlAddToolbar);
 
 			// Only offer a menubar or a statusbar when the manager does not have one yet.
-			bool test1 = true;
-			bool test2 = true;
+			bool noMenubar = true;
+			bool noStatusbar = true;
 			int count = this.toolbarManager.Bands.Count;
 			int ub;
 			for (ub = 0; ub < count; ub++)
 			{
 				if (this.toolbarManager.Bands[ub] is Menubar)
 				{
-					test1 = false;
+					noMenubar = false;
 				}
 				else if (this.toolbarManager.Bands[ub] is Statusbar)
 				{
-					test2 = false;
+					noStatusbar = false;
 				}
 			}
 
-			if (test1)
+			if (noMenubar)
 			{
 				ButtonTool tlAddMenubar = new ButtonTool();
 				tlAddMenubar.Command = new Command();
@@ -693,7 +693,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			tlAddPopup.Image = Dock.ToolbarImage;
 			this.popupMenu.Tools.Add(tlAddPopup);
 
-			if (test2)
+			if (noStatusbar)
 			{
 				ButtonTool tlAddStatusbar = new ButtonTool();
 				tlAddStatusbar.Command = new Command();

@@ -300,15 +300,15 @@ namespace DataDynamics.SharpUI.Toolbars
         // While a floating drag is running, the point goes through screen coordinates into host
         // client coordinates. This is because the popup handlers work relative to the host, not
         // this dock.
-        Point ptScreen1;
-        Point ptScreen2;
+        Point ptScreen;
+        Point ptHost;
 
         // Determine the mouse position, in terms of the manager windows.
-        ptScreen1 = dock.PointToScreen (ptDock);
-        ptScreen2 = hostControl.PointToClient (ptScreen1);
+        ptScreen = dock.PointToScreen (ptDock);
+        ptHost = hostControl.PointToClient (ptScreen);
 
         // And perform the move from the manager, not the child dock.
-        HandlePopupMouseMove (ptScreen2);
+        HandlePopupMouseMove (ptHost);
         return;
       }
 
@@ -623,13 +623,13 @@ namespace DataDynamics.SharpUI.Toolbars
           return;
 
         // Determine the mouse position, in terms of the manager windows.
-        Point ptScreen1;
-        Point ptScreen2;
-        ptScreen1 = dock.PointToScreen (ptDockMouse);
-        ptScreen2 = hostControl.PointToClient (ptScreen1);
+        Point ptScreen;
+        Point ptHost;
+        ptScreen = dock.PointToScreen (ptDockMouse);
+        ptHost = hostControl.PointToClient (ptScreen);
 
         // And perform the move from the manager, not the child dock.
-        HandlePopupMouseUp (ptScreen2);
+        HandlePopupMouseUp (ptHost);
         return;
       }
 
@@ -769,15 +769,15 @@ namespace DataDynamics.SharpUI.Toolbars
             bool TempDockFromTopOrRight;
 
             dragForm.ControlDockableBand.RestoreCachedDockState (out TempDockingArea, out TempRowIndex, out TempDockFromTopOrRight);
-            Dock dock2 = GetDock (TempDockingArea);
-            if (dock2 != null)
+            Dock cachedDock = GetDock (TempDockingArea);
+            if (cachedDock != null)
             {
               // make sure that row index is not set to -1
               if (TempRowIndex == -1)
                 TempRowIndex = 0;
 
               // drop
-              dock2.AddBandToRow (
+              cachedDock.AddBandToRow (
                 dragForm.ControlDockableBand,
                 TempRowIndex,
                 TempDockFromTopOrRight
@@ -1161,9 +1161,9 @@ namespace DataDynamics.SharpUI.Toolbars
                 ndb.Visible = true;
                 ndb.Refresh ();
                 ndb.FloatGrabBandOffset = anchorPoint;
-                FloatingWindow fake2 = FindFloatingForm (ndb);
-                fake2.AlignMode = ToolbarAlignMode.Dragged;
-                fake2.Capture = true;
+                FloatingWindow floatingWindow = FindFloatingForm (ndb);
+                floatingWindow.AlignMode = ToolbarAlignMode.Dragged;
+                floatingWindow.Capture = true;
                 // anchorPoint is cleared so the tear-off happens once per press.
                 anchorPoint = Point.Empty;
                 BeginBandDrag (ndb, true);

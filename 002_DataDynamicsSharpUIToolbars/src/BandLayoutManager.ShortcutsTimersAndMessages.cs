@@ -1188,8 +1188,8 @@ namespace DataDynamics.SharpUI.Toolbars
 									// auto-repeat. A repeated Alt is left for the block below to
 									// remove and drop, so holding Alt does not keep toggling the
 									// menus.
-									int iTest = ( msg.LParam.ToInt32() >> 30 ) & 0x1;
-									if( iTest > 0 )
+									int previousKeyState = ( msg.LParam.ToInt32() >> 30 ) & 0x1;
+									if( previousKeyState > 0 )
 										break;
 								}
 								// The key is removed before ProcessToolKey runs, so a key it
@@ -1199,9 +1199,9 @@ namespace DataDynamics.SharpUI.Toolbars
 								User32.GetMessage( ref msg, 0, 0, 0 );
 								bMessageUnprocessed = false;
 								// Bit 29 is the context code, 1 while Alt is held down.
-								int iTest2 = ( msg.LParam.ToInt32() >> 29 ) & 0x1;
-								bool bTest = ProcessToolKey( msg.WParam.ToInt32(), iTest2 == 1 );
-								if( bTest == false )
+								int altDown = ( msg.LParam.ToInt32() >> 29 ) & 0x1;
+								bool handled = ProcessToolKey( msg.WParam.ToInt32(), altDown == 1 );
+								if( handled == false )
 								{
 									User32.TranslateMessage( ref msg );
 									User32.DispatchMessage( ref msg );
