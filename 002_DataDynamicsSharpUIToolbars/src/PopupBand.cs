@@ -131,11 +131,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				toolbar.Name          = detachableSettings.Name;
 			}
-			catch(Exception exception1)
+			catch(Exception ex)
 			{
-				if (exception1.InnerException != null)
+				if (ex.InnerException != null)
 				{
-					throw exception1.InnerException;
+					throw ex.InnerException;
 				}
 			}
 			toolbar.Stretch           = detachableSettings.Stretch;

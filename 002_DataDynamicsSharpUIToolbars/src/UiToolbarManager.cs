@@ -2844,9 +2844,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				this.fullMenusDelay = 1500;
 			if(!ImageSerializer.XmlAttributeHelper.TryGetInt(docElem, "AdaptiveUIThreshold", ref this.adaptiveThreshold))
 				this.adaptiveThreshold = 100;
-			double d1 = 0d;
-			if(ImageSerializer.XmlAttributeHelper.TryGetDouble(docElem, "TWOptionsAlphaDockOpacity", ref d1))
-				this._tws.AlphaDockOpacity = d1;
+			double opacity = 0d;
+			if(ImageSerializer.XmlAttributeHelper.TryGetDouble(docElem, "TWOptionsAlphaDockOpacity", ref opacity))
+				this._tws.AlphaDockOpacity = opacity;
 			// Enum attributes are stored as integers. A non-numeric value makes Int32.Parse throw
 			// a FormatException.
 			node = xac.GetNamedItem("ToolbarStyle");
@@ -3075,10 +3075,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				// add the item
 				if(tempTool == null)
 				{
-					string s2 = string.Empty;
-					if(ImageSerializer.XmlAttributeHelper.TryGetString(node, "CommandType", ref s2))
+					string commandTypeName = string.Empty;
+					if(ImageSerializer.XmlAttributeHelper.TryGetString(node, "CommandType", ref commandTypeName))
 					{
-						Type t = Type.GetType(s2);
+						Type t = Type.GetType(commandTypeName);
 						if (t == null || !typeof(Command).IsAssignableFrom(t))
 						{
 							continue;
@@ -5857,12 +5857,12 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				return;
 			}
-			UsageRecord d = new UsageRecord(toolWindow.Name, string.Empty, ToolbarSizeMode.ToolWindowCreation, ToolbarFeature.Object, null, typeof(ToolWindow).ToString(), this);
-			differenceEngine.AddOrReplace(d);
-			UsageRecord d1 = new UsageRecord(toolWindow.Name, "DockedSize", ToolbarSizeMode.ToolWindow, ToolbarFeature.Size, toolWindow.DockedSize, typeof(ToolWindow).ToString(), this);
-			differenceEngine.AddOrReplace(d1);
-			UsageRecord d2 = new UsageRecord(toolWindow.Name, "Floating", ToolbarSizeMode.ToolWindow, ToolbarFeature.Boolean, toolWindow.Floating, typeof(ToolWindow).ToString(), this);
-			differenceEngine.AddOrReplace(d2);
+			UsageRecord creationRecord = new UsageRecord(toolWindow.Name, string.Empty, ToolbarSizeMode.ToolWindowCreation, ToolbarFeature.Object, null, typeof(ToolWindow).ToString(), this);
+			differenceEngine.AddOrReplace(creationRecord);
+			UsageRecord dockedSizeRecord = new UsageRecord(toolWindow.Name, "DockedSize", ToolbarSizeMode.ToolWindow, ToolbarFeature.Size, toolWindow.DockedSize, typeof(ToolWindow).ToString(), this);
+			differenceEngine.AddOrReplace(dockedSizeRecord);
+			UsageRecord floatingRecord = new UsageRecord(toolWindow.Name, "Floating", ToolbarSizeMode.ToolWindow, ToolbarFeature.Boolean, toolWindow.Floating, typeof(ToolWindow).ToString(), this);
+			differenceEngine.AddOrReplace(floatingRecord);
 			
 			this.BandDockManager.FlagBandDiff();
 		}

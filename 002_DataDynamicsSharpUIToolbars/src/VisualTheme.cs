@@ -64,15 +64,15 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (returnValue)
 			{
 				// Each buffer holds 1000 characters, which matches the lengths passed to the call.
-				StringBuilder builder = new StringBuilder(" ", 1000);
-				StringBuilder builder2 = new StringBuilder(" ", 1000);
-				StringBuilder builder3 = new StringBuilder(" ", 1000);
-				int result = UxThemeNative.GetCurrentThemeName(builder, 1000, builder3, 1000, builder2, 1000);
+				StringBuilder themeFileName = new StringBuilder(" ", 1000);
+				StringBuilder sizeName = new StringBuilder(" ", 1000);
+				StringBuilder colorName = new StringBuilder(" ", 1000);
+				int result = UxThemeNative.GetCurrentThemeName(themeFileName, 1000, colorName, 1000, sizeName, 1000);
 				if (result == 0)
 				{
-					// builder3 receives the colour scheme name. Names the code does not list map
+					// colorName receives the colour scheme name. Names the code does not list map
 					// to unknown. If the call fails, currentTheme keeps its previous value.
-					switch (builder3.ToString().ToLower())
+					switch (colorName.ToString().ToLower())
 					{
 						case "metallic":
 							currentTheme = DragSource.metallic;
