@@ -387,7 +387,7 @@ namespace DataDynamics.SharpUI.Toolbars
    tlFile.Text = "&File";
    menu.Tools.Add(tlFile);
 
-   PopupMenu popup1 = new PopupMenu();
+   PopupMenu fileMenu = new PopupMenu();
 
    ButtonTool btnSaveFile = new ButtonTool();
    btnSaveFile.Command = cmdSave;
@@ -404,11 +404,11 @@ namespace DataDynamics.SharpUI.Toolbars
    btnClose.BeginGroup = true;
 
    this.manFadeTest.Commands.Add(cmdClose);
-   this.manFadeTest.Bands.Add(popup1);
-   popup1.Tools.Add(btnLoadFile);
-   popup1.Tools.Add(btnSaveFile);
-   popup1.Tools.Add(btnClose);
-   tlFile.SubBand = popup1;
+   this.manFadeTest.Bands.Add(fileMenu);
+   fileMenu.Tools.Add(btnLoadFile);
+   fileMenu.Tools.Add(btnSaveFile);
+   fileMenu.Tools.Add(btnClose);
+   tlFile.SubBand = fileMenu;
 
    #endregion
 
@@ -419,12 +419,12 @@ namespace DataDynamics.SharpUI.Toolbars
    tlEdit.Name = "miEdit";
    menu.Tools.Add(tlEdit);
 
-   PopupMenu popup2 = new PopupMenu();
-   tlEdit.SubBand = popup2;
-   // The Edit menu has no fixed items. popup2_Open rebuilds it on every open from the node
+   PopupMenu editMenu = new PopupMenu();
+   tlEdit.SubBand = editMenu;
+   // The Edit menu has no fixed items. editMenu_Open rebuilds it on every open from the node
    // selected in the visible tree.
-   popup2.Open += new ToolbarManagerEventHandler(popup2_Open);
-   this.manFadeTest.Bands.Add(popup2);
+   editMenu.Open += new ToolbarManagerEventHandler(editMenu_Open);
+   this.manFadeTest.Bands.Add(editMenu);
 
    #endregion
 
@@ -1212,7 +1212,7 @@ namespace DataDynamics.SharpUI.Toolbars
    this.toolbarManager.About();
   }
 
-  private void popup2_Open(object sender, ToolbarManagerEventArgs e)
+  private void editMenu_Open(object sender, ToolbarManagerEventArgs e)
   {
    PopupMenu popup = sender as PopupMenu;
 
