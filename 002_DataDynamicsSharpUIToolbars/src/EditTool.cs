@@ -1297,13 +1297,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			switch (style)
 			{
 				case ToolbarStyles.OfficeXP:
-					return ToolbarPainting.BandPainter.LayoutMetric11;
+					return ToolbarPainting.BandPainter.EditArrowOffset;
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.Office2000Painter.IconMargin;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.FocusWidth;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.IEPainter.LayoutMetric11;
+                    return ToolbarPainting.IEPainter.EditArrowOffset;
 				default:
 					return 0;
 			}
@@ -1314,7 +1314,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			switch (style)
 			{
 				case ToolbarStyles.OfficeXP:
-					return ToolbarPainting.BandPainter.LayoutMetric08;
+					return ToolbarPainting.BandPainter.EditArrowWidth;
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.Office2000Painter.ArrowWidth;
 				case ToolbarStyles.Office2003:
@@ -1331,13 +1331,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			switch (style)
 			{
 				case ToolbarStyles.OfficeXP:
-					return ToolbarPainting.BandPainter.LayoutMetric09;
+					return ToolbarPainting.BandPainter.EditArrowHeightPadding;
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.Office2000Painter.ArrowInset;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.IconOffsetX;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.IEPainter.LayoutMetric09;
+                    return ToolbarPainting.IEPainter.EditArrowHeightPadding;
 				default:
 					return 0;
 			}
@@ -1348,13 +1348,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			switch (style)
 			{
 				case ToolbarStyles.OfficeXP:
-					return ToolbarPainting.BandPainter.LayoutMetric10;
+					return ToolbarPainting.BandPainter.EditArrowTopOffset;
 				case ToolbarStyles.Office2000:
 					return ToolbarPainting.Office2000Painter.ArrowSpacing;
 				case ToolbarStyles.Office2003:
 					return ToolbarPainting.Office2003Painter.ZeroOffset;
                 case ToolbarStyles.IE:
-                    return ToolbarPainting.IEPainter.LayoutMetric10;
+                    return ToolbarPainting.IEPainter.EditArrowTopOffset;
 				default:
 					return 0;
 			}

@@ -67,12 +67,12 @@ namespace DataDynamics.SharpUI.Toolbars
             {
                 System.Drawing.Point start = System.Drawing.Point.Empty;
                 System.Drawing.Point end = System.Drawing.Point.Empty;
-                // The separator sits above BorderArea, offset by LayoutMetric16, and is inset by
-                // LayoutMetric15 at both ends.
-                start.Y = (tool.BorderArea.Y - IEPainter.LayoutMetric16);
-                start.X = (tool.BorderArea.X + IEPainter.LayoutMetric15);
+                // The separator sits above BorderArea, offset by BorderOffsetY, and is inset by
+                // BorderInsetX at both ends.
+                start.Y = (tool.BorderArea.Y - IEPainter.BorderOffsetY);
+                start.X = (tool.BorderArea.X + IEPainter.BorderInsetX);
                 end.Y = start.Y;
-                end.X = (tool.BorderArea.Right - IEPainter.LayoutMetric15);
+                end.X = (tool.BorderArea.Right - IEPainter.BorderInsetX);
                 // With adaptive menus, a tool whose AdaptiveUICounter is zero or less gets a faint
                 // Control-colored upper line instead of ControlDark. Both styles draw a second,
                 // lighter line one pixel lower to form an etched groove.

@@ -652,10 +652,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						// instead of before its left edge, so the offset is added past the last
 						// column of the tool.
 						lineStart.X += tool.Size.Width - 1;
-						lineStart.X += LayoutMetric47;
+						lineStart.X += ToolSeparatorGap;
 					}
 					else
-						lineStart.X -= LayoutMetric47;
+						lineStart.X -= ToolSeparatorGap;
 
 					// Centres the line on the row: the tool sits centred in the taller row, so
 					// half the difference is taken off its top. Example: row 26, tool 22 starts
@@ -671,7 +671,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					lineStart.X = tool.Location.X;
 					lineStart.X -= (rowSize - tool.Size.Width) / 2;
 					lineStart.Y = tool.Location.Y;
-					lineStart.Y -= LayoutMetric47;
+					lineStart.Y -= ToolSeparatorGap;
 					lineEnd = lineStart;
 					lineEnd.X += rowSize;
 				}
@@ -705,7 +705,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 
 				Point lineStart = Point.Empty;
-				lineStart.Y = tool.Location.Y - LayoutMetric48;
+				lineStart.Y = tool.Location.Y - BandSeparatorGap;
 				lineStart.Y -= (rowHeight - tool.Size.Height) / 2;
 				// The line starts one pixel inside the band and spans Width - 3, leaving the
 				// band's edge pixels untouched.

@@ -94,10 +94,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			internal static int LayoutMetric05 = 1;
 			internal static int LayoutMetric06 = 11;
 			internal static int LayoutMetric07 = 1;
-			internal static int LayoutMetric08 = 14;
-			internal static int LayoutMetric09 = 3;
-			internal static int LayoutMetric10 = 0;
-			internal static int LayoutMetric11 = 1;
+			internal static int EditArrowWidth = 14;
+			internal static int EditArrowHeightPadding = 3;
+			internal static int EditArrowTopOffset = 0;
+			internal static int EditArrowOffset = 1;
 			internal static int LayoutMetric12 = 1;
 			internal static int LayoutMetric13 = -3;
 
@@ -144,8 +144,8 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			internal static int LayoutMetric45 = 6;
 			internal static int LayoutMetric46 = 6;
-			internal static int LayoutMetric47 = 4;
-			internal static int LayoutMetric48 = 4;
+			internal static int ToolSeparatorGap = 4;
+			internal static int BandSeparatorGap = 4;
 			internal static int LayoutMetric49 = 16;
 			internal static int LayoutMetric50 = 17;
 			internal static int LayoutMetric51 = 6;
