@@ -269,7 +269,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// The more-tools strip is only reserved while rarely used tools are hidden.
 				if (!this._fullMenu)
 				{
-					moreTools.Height = GetStyleBorderWidth(Style);
+					moreTools.Height = GetMoreToolsHeight(Style);
 					moreTools.Width = textWidth;
 					height += moreTools.Height;
 				}
@@ -339,14 +339,14 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		#endregion CalcSize
 
-		internal int GetStyleBorderWidth(ToolbarStyles style)
+		internal int GetMoreToolsHeight(ToolbarStyles style)
 		{
 			switch (style)
 			{
-				case ToolbarStyles.OfficeXP: return ToolbarPainting.BandPainter.LayoutMetric37;
+				case ToolbarStyles.OfficeXP: return ToolbarPainting.BandPainter.MoreToolsHeight;
 				case ToolbarStyles.Office2000: return ToolbarPainting.Office2000Painter.PinIconOffset;
 				case ToolbarStyles.Office2003: return ToolbarPainting.Office2003Painter.FloatingCloseSize;
-				case ToolbarStyles.IE: return ToolbarPainting.IEPainter.LayoutMetric38;
+				case ToolbarStyles.IE: return ToolbarPainting.IEPainter.MoreToolsHeight;
 				default: return (0);
 			}
 		}

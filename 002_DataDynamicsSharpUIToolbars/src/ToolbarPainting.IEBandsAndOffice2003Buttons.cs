@@ -575,7 +575,7 @@ namespace DataDynamics.SharpUI.Toolbars
             internal static int LayoutMetric35 = 20;
             internal static int LayoutMetric36 = 17;
             internal static int LayoutMetric37 = 22;
-            internal static int LayoutMetric38 = 12;
+            internal static int MoreToolsHeight = 12;
             internal static int LayoutMetric39 = 3;
             internal static int LayoutMetric40 = 7;
             internal static int LayoutMetric41 = 2;

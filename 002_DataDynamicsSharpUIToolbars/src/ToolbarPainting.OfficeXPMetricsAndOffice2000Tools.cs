@@ -131,7 +131,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			internal static int LayoutMetric35 = 14;
 			internal static int LayoutMetric36 = 21;
 
-			internal static int LayoutMetric37 = 12;
+			internal static int MoreToolsHeight = 12;
 			internal static int LayoutMetric38 = 3;
 			internal static int LayoutMetric39 = 7;
 			internal static int LayoutMetric40 = 2;
