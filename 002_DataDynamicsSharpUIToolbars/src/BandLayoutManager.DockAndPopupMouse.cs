@@ -93,8 +93,7 @@ namespace DataDynamics.SharpUI.Toolbars
           typeof (IDesignerHost)) as IDesignerHost;
         if (host != null)
         {
-          DesignerTransaction transaction = host.CreateTransaction ();
-          return transaction;
+          return host.CreateTransaction ();
         }
       }
 

@@ -928,7 +928,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (this.toolbarManager.CustomizationForm != null && this.toolbarManager.CustomizationForm.Visible)
 				{
-					((Control)this.toolbarManager.CustomizationForm).Focus();
+					this.toolbarManager.CustomizationForm.Focus();
 				}
 				else if (this.hostControl != null && !flag)
 				{

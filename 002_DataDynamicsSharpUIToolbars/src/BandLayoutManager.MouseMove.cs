@@ -338,7 +338,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				if (bAdd)
 				{
-					if ((toolbarManager.CustomizationForm != null && ((Control)toolbarManager.CustomizationForm).Visible) || (InMenuMode && isToolDragging))
+					if ((toolbarManager.CustomizationForm != null && toolbarManager.CustomizationForm.Visible) || (InMenuMode && isToolDragging))
 					{
 						// A drag starts only once the pointer has moved from dragStartPoint, and
 						// even one pixel is enough. For example, a start of (10,5) and a current

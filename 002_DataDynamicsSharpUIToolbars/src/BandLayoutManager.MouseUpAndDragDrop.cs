@@ -1164,7 +1164,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			//Capture Control
 			if ( toolbarManager.CustomizationForm != null && toolbarManager.CustomizationForm.Visible == true )
-				((Control)fwForm).Capture = false;
+				fwForm.Capture = false;
 
 			
 			System.Drawing.Point ptBand = System.Drawing.Point.Empty;

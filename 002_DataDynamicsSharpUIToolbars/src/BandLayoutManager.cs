@@ -697,10 +697,10 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Zero-size docks are skipped. The owned-form loop below needs toolbarManager
 					// set.
-					if ((this[i] as Control).Height > 0 && (this[i] as Control).Width > 0)
+					if (this[i].Height > 0 && this[i].Width > 0)
 					{
 						this[i].ClearBackgroundCache();
-						((this[i] as Control)).Invalidate();
+						this[i].Invalidate();
 					}
 				}
 			}
@@ -1124,13 +1124,11 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if (form is PopupForm)
 					{
-						PopupForm result = (PopupForm)form;
-						return result;
+						return form;
 					}
 					if (form is FloatingWindow)
 					{
-						FloatingWindow floatingWindow = (FloatingWindow)form;
-						return floatingWindow;
+						return form;
 					}
 				}
 			}
@@ -1196,8 +1194,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						Rectangle bandArea = (band as DockableBand).BandArea;
 						// Band areas are relative to their dock. Adding the dock location puts
 						// them in host coordinates before the test.
-						bandArea.X += (dock as Control).Location.X;
-						bandArea.Y += (dock as Control).Location.Y;
+						bandArea.X += dock.Location.X;
+						bandArea.Y += dock.Location.Y;
 						if (bandArea.Contains(pt))
 						{
 							return band;
