@@ -2532,17 +2532,17 @@ namespace DataDynamics.SharpUI.Panels
 					height = height + (tabRowMaxHeight + fudge);
 
 					// size the tabpages of the finished row.
-					int k2 = i - 1;
+					int rowTabIndex = i - 1;
 					// Walks back over the finished row to give every tab the row's height and its
 					// share of the filler.
-					for (; k2 >= 0; k2--)
+					for (; rowTabIndex >= 0; rowTabIndex--)
 					{
-						t = this._tabPages[k2];
+						t = this._tabPages[rowTabIndex];
 
 						if (t.DisplayRow != row)
 							break;
 
-						this.CalcTabArea(t,tabRowMaxHeight,-1,nFiller,graphics,true, (k2 == m_iSelectedIndex) ? selectedStyle : tabStyle);
+						this.CalcTabArea(t,tabRowMaxHeight,-1,nFiller,graphics,true, (rowTabIndex == m_iSelectedIndex) ? selectedStyle : tabStyle);
 					}
 
 					tabRowMaxHeight = 0;
@@ -2714,15 +2714,15 @@ namespace DataDynamics.SharpUI.Panels
 					// adds tangent(angle)*30 - tangent(angle)*20 pixels.
 					if (this.m_iRightAngle > 0)
 					{
-						int vert = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, r.Height);
-						int vert2 = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, height);
-						r.Width += (vert2-vert);
+						int oldSlant = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, r.Height);
+						int newSlant = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, height);
+						r.Width += (newSlant-oldSlant);
 					}
 					if (this.m_iLeftAngle > 0)
 					{
-						int vert = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, r.Height);
-						int vert2 = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, height);
-						r.Width += (vert2-vert);
+						int oldSlant = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, r.Height);
+						int newSlant = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, height);
+						r.Width += (newSlant-oldSlant);
 					}
 					r.Height = height;
 				}
@@ -2918,12 +2918,12 @@ namespace DataDynamics.SharpUI.Panels
 			// only a single-line strip can scroll.
 			x = this._rcTab.X+this.m_rcScrollPages.Left;
 			yStart = _rcTab.Y;
-			int height2 = 0;		// size of rightmost portion of most recent row
+			int rowGap = 0;		// size of rightmost portion of most recent row
 			if (this.m_eTabStyle == TabStyle.Button)
-				height2 = 2;
+				rowGap = 2;
 
 			if (this._tabPosition!=TabPosition.Top)
-				yStart = yStart+height2;
+				yStart = yStart+rowGap;
 
 			// Row 0's filler positions the first row. Later rows read their own entry.
 			if (m_iTabRows.Count > 0)
@@ -2954,7 +2954,7 @@ namespace DataDynamics.SharpUI.Panels
 
 			Rectangle tr;
 			UiTabPage tab;
-			int y1=0;
+			int lastTabHeight=0;
 			int row=0;
 			int tabCount = this._tabPages.Count;
 			int currentRow=-1;
@@ -2995,8 +2995,8 @@ namespace DataDynamics.SharpUI.Panels
 					if (row != tab.DisplayRow)
 					{
 						x = this._rcTab.X;
-						yStart = yStart+y1;
-						yStart = yStart+height2;
+						yStart = yStart+lastTabHeight;
+						yStart = yStart+rowGap;
 						row = tab.DisplayRow;
 						if (m_iTabRows.Count > row)
 						{
@@ -3097,28 +3097,28 @@ namespace DataDynamics.SharpUI.Panels
 							// The left slant moves text and image right by the slant width. For
 							// top tabs the slant narrows the top-left corner, and for bottom tabs
 							// the bottom-left corner.
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tr.Height);
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tr.Height);
 							Rectangle textRect = tab.TextArea;
-							textRect.X += vert;
+							textRect.X += slant;
 							tab.TextArea = textRect;
 
 							Rectangle imageRect = tab.ImageArea;
-							imageRect.X += vert;
+							imageRect.X += slant;
 							tab.ImageArea = imageRect;
 
 							if (_tabPosition == TabPosition.Top)
-								pts[0].X += vert;
+								pts[0].X += slant;
 							else
-								pts[3].X += vert;
+								pts[3].X += slant;
 						}
 
 						if (m_iRightAngle > 0)
 						{
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tr.Height);
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tr.Height);
 							if (_tabPosition == TabPosition.Top)
-								pts[1].X -= vert;
+								pts[1].X -= slant;
 							else
-								pts[2].X -= vert;
+								pts[2].X -= slant;
 						}
 						tab.SetPoints(pts,this.m_Style.TabStyle.Normal.ResolvedStyle.Corners.RoundedCorners);
 					}
@@ -3134,7 +3134,7 @@ namespace DataDynamics.SharpUI.Panels
 						tab.SetPoints(pts,this.m_Style.TabStyle.Normal.ResolvedStyle.Corners.RoundedCorners);
 					}
 					tab.TabArea = tr;
-					y1 = tr.Height;
+					lastTabHeight = tr.Height;
 					x += tr.Width + this.m_iTabSpacing;
 				}
 				if (atBottom)
@@ -3263,15 +3263,15 @@ namespace DataDynamics.SharpUI.Panels
 					width = width + (tabRowMaxWidth + fudge);
 
 					// size the tabpages of the finished row.
-					int k2 = i - 1;
-					for (; k2 >= 0; k2--)
+					int rowTabIndex = i - 1;
+					for (; rowTabIndex >= 0; rowTabIndex--)
 					{
-						t = this._tabPages[k2];
+						t = this._tabPages[rowTabIndex];
 
 						if (t.DisplayRow != row)
 							break;
 
-						this.CalcTabAreaVert(t,-1,tabRowMaxWidth,nFiller,graphics,true,(k2 == m_iSelectedIndex) ? selectedStyle : tabStyle);
+						this.CalcTabAreaVert(t,-1,tabRowMaxWidth,nFiller,graphics,true,(rowTabIndex == m_iSelectedIndex) ? selectedStyle : tabStyle);
 					}
 
 					tabRowMaxWidth = 0;
@@ -3745,23 +3745,23 @@ namespace DataDynamics.SharpUI.Panels
 						if (m_iLeftAngle > 0 && (this._tabPosition == TabPosition.Left || 
 							this.m_eTabStyle==TabStyle.Button))
 						{
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tabRect.Height);
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tabRect.Height);
 							Rectangle textRect = t.TextArea;
-							textRect.X += vert;
+							textRect.X += slant;
 							t.TextArea = textRect;
 
 							Rectangle imageRect = t.ImageArea;
-							imageRect.X += vert;
+							imageRect.X += slant;
 							t.ImageArea = imageRect;
 
-							pts[0].X += vert;
+							pts[0].X += slant;
 						}
 
 						if (m_iRightAngle > 0 && (this._tabPosition == TabPosition.Right || 
 							this.m_eTabStyle==TabStyle.Button))
 						{
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tabRect.Height);
-							pts[1].X -= vert;
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tabRect.Height);
+							pts[1].X -= slant;
 						}
 						t.SetPoints(pts,m_Style.TabStyle.Normal.ResolvedStyle.Corners.RoundedCorners);
 					}
@@ -3908,15 +3908,15 @@ namespace DataDynamics.SharpUI.Panels
 					width = width + (tabRowMaxWidth + fudge);
 
 					// size the tabpages of the finished row.
-					int k2 = i - 1;
-					for (; k2 >= 0; k2--)
+					int rowTabIndex = i - 1;
+					for (; rowTabIndex >= 0; rowTabIndex--)
 					{
-						t = this._tabPages[k2];
+						t = this._tabPages[rowTabIndex];
 
 						if (t.DisplayRow != row)
 							break;
 
-						this.CalcTabAreaVertRot(t,-1,tabRowMaxWidth,nFiller,graphics,true, (k2 == m_iSelectedIndex) ? selectedStyle : tabStyle);
+						this.CalcTabAreaVertRot(t,-1,tabRowMaxWidth,nFiller,graphics,true, (rowTabIndex == m_iSelectedIndex) ? selectedStyle : tabStyle);
 					}
 
 					tabRowMaxWidth = 0;
@@ -4075,15 +4075,15 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					if (this.m_iRightAngle > 0)
 					{
-						int vert = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, r.Width);
-						int vert2 = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, width);
-						r.Height += (vert2-vert);
+						int oldSlant = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, r.Width);
+						int newSlant = SlopeCalculator.CalculateTangentOffset(this.m_iRightAngle, width);
+						r.Height += (newSlant-oldSlant);
 					}
 					if (this.m_iLeftAngle > 0)
 					{
-						int vert = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, r.Width);
-						int vert2 = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, width);
-						r.Height += (vert2-vert);
+						int oldSlant = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, r.Width);
+						int newSlant = SlopeCalculator.CalculateTangentOffset(this.m_iLeftAngle, width);
+						r.Height += (newSlant-oldSlant);
 					}
 					r.Width = width;
 				}
@@ -4399,30 +4399,30 @@ namespace DataDynamics.SharpUI.Panels
 
 						if (m_iLeftAngle > 0)
 						{
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tabRect.Width);
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iLeftAngle, tabRect.Width);
 							Rectangle textRect = t.TextArea;
-							textRect.Y += vert;
+							textRect.Y += slant;
 							t.TextArea = textRect;
 
 							Rectangle imageRect = t.ImageArea;
-							imageRect.Y += vert;
+							imageRect.Y += slant;
 							t.ImageArea = imageRect;
 
 							// For left tabs the slant shortens the top-left corner. For right tabs
 							// it shortens the top-right corner.
 							if (this._tabPosition == TabPosition.Left)
-								pts[0].Y += vert;
+								pts[0].Y += slant;
 							else
-								pts[1].Y += vert;
+								pts[1].Y += slant;
 						}
 
 						if (m_iRightAngle > 0)
 						{
-							int vert = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tabRect.Width);
+							int slant = SlopeCalculator.CalculateTangentOffset(m_iRightAngle, tabRect.Width);
 							if (this._tabPosition == TabPosition.Left)
-								pts[3].Y -= vert;
+								pts[3].Y -= slant;
 							else
-								pts[2].Y -= vert;
+								pts[2].Y -= slant;
 						}
 						t.SetPoints(pts,m_Style.TabStyle.Normal.ResolvedStyle.Corners.RoundedCorners);
 					}
@@ -4668,9 +4668,9 @@ namespace DataDynamics.SharpUI.Panels
 				if (this.SelectedTab!=null && !this.SelectedTab.Pinned)
 				{
 					UiTabPage tab = this.SelectedTab;
-					UiTabViewCancelEventArgs e2 = new UiTabViewCancelEventArgs(tab);
-					this.OnTabPageClosing(e2);
-					if (!e2.Cancel)
+					UiTabViewCancelEventArgs closingArgs = new UiTabViewCancelEventArgs(tab);
+					this.OnTabPageClosing(closingArgs);
+					if (!closingArgs.Cancel)
 					{
 						this._tabPages.RemoveAt(this.SelectedIndex);
 						this.OnTabPageClosed(new UiTabViewEventArgs(tab));
