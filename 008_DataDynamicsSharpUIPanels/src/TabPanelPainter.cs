@@ -143,62 +143,62 @@ namespace DataDynamics.SharpUI.Panels
 			// Each flag turns one bevel line on or off. A button-style tab leaves out the edge
 			// that faces the pages; for example, with TabPosition.Top the bottom line is not
 			// drawn.
-			int r1 = 1, r2 = 1, r3 = 1, r4 = 1;
+			int topLine = 1, bottomLine = 1, leftLine = 1, rightLine = 1;
 
 			if (_reg.TabStyle == TabStyle.Button)
 			{
 				switch (_reg.TabPosition)
 				{
 					case TabPosition.Top:
-						r2 = 0;
+						bottomLine = 0;
 						break;
 					case TabPosition.Bottom:
-						r1 = 0;
+						topLine = 0;
 						break;
 					case TabPosition.Left:
-						r4 = 0;
+						rightLine = 0;
 						break;
 					case TabPosition.Right:
-						r3 = 0;
+						leftLine = 0;
 						break;
 				}
 			}
 
-			if (r4 > 0)	g.DrawLine(ra, quad.BottomRight, quad.TopRight);
-			if (r2 > 0)	g.DrawLine(ra, quad.BottomLeft, quad.BottomRight);
-			if (r3 > 0)	g.DrawLine(rb, quad.TopLeft, quad.BottomLeft);
-			if (r1 > 0)	g.DrawLine(rb, quad.TopLeft, quad.TopRight);
+			if (rightLine > 0)	g.DrawLine(ra, quad.BottomRight, quad.TopRight);
+			if (bottomLine > 0)	g.DrawLine(ra, quad.BottomLeft, quad.BottomRight);
+			if (leftLine > 0)	g.DrawLine(rb, quad.TopLeft, quad.BottomLeft);
+			if (topLine > 0)	g.DrawLine(rb, quad.TopLeft, quad.TopRight);
 			
 			// Each rounded corner first restores a 2x2 patch from bmpBack to wipe the square
 			// corner, then draws a 3-point curve across it. This depends on bmpBack matching the
 			// Graphics coordinates pixel for pixel.
 			if ((_reg.RoundedCorners & UiRoundedCorners.TopLeft) == UiRoundedCorners.TopLeft)
 			{
-				bool b2 = true;
+				bool round = true;
 
 				// A slanted side (a LeftAngle or RightAngle value above zero) has no square corner
 				// to round, so rounding is skipped there. Button tabs also skip the corners that
 				// face the pages.
 				if (_reg.LeftAngle > 0)
 				{
-					b2 = false;
+					round = false;
 				}
 				else if (_reg.TabStyle == TabStyle.Button)
 				{
 					if (_reg.TabPosition == TabPosition.Right || _reg.TabPosition == TabPosition.Bottom) 
 					{
-						b2 = false;
+						round = false;
 					}
 				}
 				
-				if (b2)
+				if (round)
 				{
-					Rectangle rc12 = Rectangle.Empty;
-					rc12.X = quad.TopLeft.X;
-					rc12.Y = quad.TopLeft.Y;
-					rc12.Height = 2;
-					rc12.Width = 2;
-					g.DrawImage(bmpBack, rc12, rc12, GraphicsUnit.Pixel);
+					Rectangle patch = Rectangle.Empty;
+					patch.X = quad.TopLeft.X;
+					patch.Y = quad.TopLeft.Y;
+					patch.Height = 2;
+					patch.Width = 2;
+					g.DrawImage(bmpBack, patch, patch, GraphicsUnit.Pixel);
 					Point[] apt = new Point[3];
 					apt[0] = quad.TopLeft;
 					apt[0].Y += 2;
@@ -212,65 +212,65 @@ namespace DataDynamics.SharpUI.Panels
 
 			if ((_reg.RoundedCorners & UiRoundedCorners.TopRight) == UiRoundedCorners.TopRight)
 			{
-				bool b1 = true;
+				bool round = true;
 
 				if (_reg.TabPosition == TabPosition.Left)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b1 = false;
+						round = false;
 					}
 					else if (_reg.RightAngle > 0)
 					{
-						b1 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Bottom)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b1 = false;
+						round = false;
 					}
 					else if (_reg.RightAngle > 0)
 					{
-						b1 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Top)
 				{
 					if (_reg.RightAngle > 0)
 					{
-						b1 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Right)
 				{
 					if (_reg.LeftAngle > 0)
 					{
-						b1 = false;
+						round = false;
 					}
 				}
 				
-				if (b1)
+				if (round)
 				{
 					// The patch starts one pixel further left because TopRight was already moved
 					// in by one pixel above.
-					Rectangle rc13 = Rectangle.Empty;
-					rc13.X = quad.TopRight.X - 1;
-					rc13.Y = quad.TopRight.Y;
-					rc13.Height = 2;
-					rc13.Width = 2;
-					g.DrawImage(bmpBack, rc13, rc13, GraphicsUnit.Pixel);
-					Point[] apt1 = new Point[3];
+					Rectangle patch = Rectangle.Empty;
+					patch.X = quad.TopRight.X - 1;
+					patch.Y = quad.TopRight.Y;
+					patch.Height = 2;
+					patch.Width = 2;
+					g.DrawImage(bmpBack, patch, patch, GraphicsUnit.Pixel);
+					Point[] apt = new Point[3];
 
-					apt1[0] = quad.TopRight;
-					apt1[0].Offset(-2, 0);
-					apt1[1] = quad.TopRight;
-					apt1[1].Offset(-1, 1);
-					apt1[2] = quad.TopRight;
-					apt1[2].Offset(0, 2);
+					apt[0] = quad.TopRight;
+					apt[0].Offset(-2, 0);
+					apt[1] = quad.TopRight;
+					apt[1].Offset(-1, 1);
+					apt[2] = quad.TopRight;
+					apt[2].Offset(0, 2);
 
-					g.DrawCurve(ra, apt1);
+					g.DrawCurve(ra, apt);
 				}
 			}
 
@@ -278,129 +278,129 @@ namespace DataDynamics.SharpUI.Panels
 			// the BottomLeft block below rounds quad.BottomRight with pen ra.
 			if ((_reg.RoundedCorners & UiRoundedCorners.BottomRight) == UiRoundedCorners.BottomRight)
 			{
-				bool b3 = true;
+				bool round = true;
 
 				if (_reg.TabPosition == TabPosition.Right)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b3 = false;
+						round = false;
 					}
 					else if (_reg.LeftAngle > 0)
 					{
-						b3 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Top)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b3 = false;
+						round = false;
 					}
 					else if (_reg.LeftAngle > 0)
 					{
-						b3 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Bottom)
 				{
 					if (_reg.LeftAngle > 0)
 					{
-						b3 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Left)
 				{
 					if (_reg.RightAngle > 0)
 					{
-						b3 = false;
+						round = false;
 					}
 				}
 				
-				if (b3)
+				if (round)
 				{
-					Rectangle rc14 = Rectangle.Empty;
-					rc14.X = quad.BottomLeft.X;
-					rc14.Y = quad.BottomLeft.Y - 1;
-					rc14.Height = 2;
-					rc14.Width = 2;
+					Rectangle patch = Rectangle.Empty;
+					patch.X = quad.BottomLeft.X;
+					patch.Y = quad.BottomLeft.Y - 1;
+					patch.Height = 2;
+					patch.Width = 2;
 
-					g.DrawImage(bmpBack, rc14, rc14, GraphicsUnit.Pixel);
+					g.DrawImage(bmpBack, patch, patch, GraphicsUnit.Pixel);
 					
-					Point[] apt2 = new Point[3];
+					Point[] apt = new Point[3];
 
-					apt2[0] = quad.BottomLeft;
-					apt2[0].Offset(2, 0);
-					apt2[1] = quad.BottomLeft;
-					apt2[1].Offset(1, -1);
-					apt2[2] = quad.BottomLeft;
-					apt2[2].Offset(0, -2);
+					apt[0] = quad.BottomLeft;
+					apt[0].Offset(2, 0);
+					apt[1] = quad.BottomLeft;
+					apt[1].Offset(1, -1);
+					apt[2] = quad.BottomLeft;
+					apt[2].Offset(0, -2);
 					
-					g.DrawCurve(rb, apt2);
+					g.DrawCurve(rb, apt);
 				}
 			}
 
 			if ((_reg.RoundedCorners & UiRoundedCorners.BottomLeft) == UiRoundedCorners.BottomLeft)
 			{
-				bool b4 = true;
+				bool round = true;
 
 				if (_reg.TabPosition == TabPosition.Left)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b4 = false;
+						round = false;
 					}
 					else if (_reg.RightAngle > 0)
 					{
-						b4 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Top)
 				{
 					if (_reg.TabStyle == TabStyle.Button)
 					{
-						b4 = false;
+						round = false;
 					}
 					else if (_reg.RightAngle > 0)
 					{
-						b4 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Bottom)
 				{
 					if (_reg.RightAngle > 0)
 					{
-						b4 = false;
+						round = false;
 					}
 				}
 				else if (_reg.TabPosition == TabPosition.Right)
 				{
 					if (_reg.RightAngle > 0)
 					{
-						b4 = false;
+						round = false;
 					}
 				}
 				
-				if (b4)
+				if (round)
 				{
-					Rectangle rc15 = Rectangle.Empty;
-					rc15.X = quad.BottomRight.X - 1;
-					rc15.Y = quad.BottomRight.Y - 1;
-					rc15.Height = 2;
-					rc15.Width = 2;
+					Rectangle patch = Rectangle.Empty;
+					patch.X = quad.BottomRight.X - 1;
+					patch.Y = quad.BottomRight.Y - 1;
+					patch.Height = 2;
+					patch.Width = 2;
 					
-					g.DrawImage(bmpBack, rc15, rc15, GraphicsUnit.Pixel);
+					g.DrawImage(bmpBack, patch, patch, GraphicsUnit.Pixel);
 					
-					Point [] apt3 = new Point[3];
+					Point [] apt = new Point[3];
 					
-					apt3[0] = quad.BottomRight;
-					apt3[0].Offset(-2, 0);
-					apt3[1] = quad.BottomRight;
-					apt3[1].Offset(-1, -1);
-					apt3[2] = quad.BottomRight;
-					apt3[2].Offset(0, -2);
+					apt[0] = quad.BottomRight;
+					apt[0].Offset(-2, 0);
+					apt[1] = quad.BottomRight;
+					apt[1].Offset(-1, -1);
+					apt[2] = quad.BottomRight;
+					apt[2].Offset(0, -2);
 					
-					g.DrawCurve(ra, apt3);
+					g.DrawCurve(ra, apt);
 				}
 			}	
 			
