@@ -463,34 +463,34 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
-			Color color1 = Color.Black;
-			Color color2 = Color.Black;
+			Color topLeftColor = Color.Black;
+			Color bottomRightColor = Color.Black;
 
 			Color bkColor = style.BackColor.IsEmpty ? _reg.BackColor : style.BackColor;
 			
 			switch (drawState)
 			{
 				case DrawState.Disabled:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
 				case DrawState.Normal:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Hot:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Pressed:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 			}
@@ -509,10 +509,10 @@ namespace DataDynamics.SharpUI.Panels
 			d.DrawForeground(g, style, rc);
 
 			s.Border.Width = 1;
-			s.Border.Color = color1;
+			s.Border.Color = topLeftColor;
 			s.Border.Style = BorderStyle.Outset;
-			s.BorderBottom.Color = color2;
-			s.BorderRight.Color = color2;
+			s.BorderBottom.Color = bottomRightColor;
+			s.BorderRight.Color = bottomRightColor;
 
 			d.DrawBorders(g, s, rc);
 			s.Dispose();
@@ -529,34 +529,34 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
-			Color color1 = Color.Black;
-			Color color2 = Color.Black;
+			Color topLeftColor = Color.Black;
+			Color bottomRightColor = Color.Black;
 
 			Color bkColor = style.BackColor.IsEmpty ? _reg.BackColor : style.BackColor;
 			
 			switch (drawState)
 			{
 				case DrawState.Disabled:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
 				case DrawState.Normal:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Hot:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Pressed:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 			}
@@ -572,10 +572,10 @@ namespace DataDynamics.SharpUI.Panels
 			d.DrawForeground(g, style, rc);
 
 			s.Border.Width = 1;
-			s.Border.Color = color1;
+			s.Border.Color = topLeftColor;
 			s.Border.Style = BorderStyle.Outset;
-			s.BorderBottom.Color = color2;
-			s.BorderRight.Color = color2;
+			s.BorderBottom.Color = bottomRightColor;
+			s.BorderRight.Color = bottomRightColor;
 
 			d.DrawBorders(g, s, rc);
 			s.Dispose();
@@ -592,34 +592,34 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
-			Color color1 = Color.Black;
-			Color color2 = Color.Black;
+			Color topLeftColor = Color.Black;
+			Color bottomRightColor = Color.Black;
 
 			Color bkColor = style.BackColor.IsEmpty ? _reg.BackColor : style.BackColor;
 			
 			switch (drawState)
 			{
 				case DrawState.Disabled:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
 				case DrawState.Normal:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Hot:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Pressed:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 			}
@@ -635,10 +635,10 @@ namespace DataDynamics.SharpUI.Panels
 			d.DrawForeground(g, style, rc);
 
 			s.Border.Width = 1;
-			s.Border.Color = color1;
+			s.Border.Color = topLeftColor;
 			s.Border.Style = BorderStyle.Outset;
-			s.BorderBottom.Color = color2;
-			s.BorderRight.Color = color2;
+			s.BorderBottom.Color = bottomRightColor;
+			s.BorderRight.Color = bottomRightColor;
 
 			d.DrawBorders(g, s, rc);
 			s.Dispose();
@@ -655,34 +655,34 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
-			Color color1 = Color.Black;
-			Color color2 = Color.Black;
+			Color topLeftColor = Color.Black;
+			Color bottomRightColor = Color.Black;
 
 			Color bkColor = style.BackColor.IsEmpty ? _reg.BackColor : style.BackColor;
 			
 			switch (drawState)
 			{
 				case DrawState.Disabled:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
 				case DrawState.Normal:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Hot:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Pressed:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 			}
@@ -698,10 +698,10 @@ namespace DataDynamics.SharpUI.Panels
 			d.DrawForeground(g, style, rc);
 
 			s.Border.Width = 1;
-			s.Border.Color = color1;
+			s.Border.Color = topLeftColor;
 			s.Border.Style = BorderStyle.Outset;
-			s.BorderBottom.Color = color2;
-			s.BorderRight.Color = color2;
+			s.BorderBottom.Color = bottomRightColor;
+			s.BorderRight.Color = bottomRightColor;
 
 			d.DrawBorders(g, s, rc);
 			s.Dispose();
@@ -718,34 +718,34 @@ namespace DataDynamics.SharpUI.Panels
 			UiStyle style = TabPainter.SelectStyle(styleSheet, drawState);
 
 			Color color = style.ForeColor.IsEmpty ? _reg.ForeColor : style.ForeColor;
-			Color color1 = Color.Black;
-			Color color2 = Color.Black;
+			Color topLeftColor = Color.Black;
+			Color bottomRightColor = Color.Black;
 
 			Color bkColor = style.BackColor.IsEmpty ? _reg.BackColor : style.BackColor;
 			
 			switch (drawState)
 			{
 				case DrawState.Disabled:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = ControlPaint.Dark(bkColor);
 					break;
 				
 				case DrawState.Normal:
-					color1 = ControlPaint.Dark(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.Dark(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Hot:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 
 				case DrawState.Pressed:
-					color1 = ControlPaint.LightLight(bkColor);
-					color2 = ControlPaint.Dark(bkColor);
+					topLeftColor = ControlPaint.LightLight(bkColor);
+					bottomRightColor = ControlPaint.Dark(bkColor);
 					color = _reg.ForeColor;
 					break;
 			}
@@ -761,10 +761,10 @@ namespace DataDynamics.SharpUI.Panels
 			d.DrawForeground(g, style, rc);
 
 			s.Border.Width = 1;
-			s.Border.Color = color1;
+			s.Border.Color = topLeftColor;
 			s.Border.Style = BorderStyle.Outset;
-			s.BorderBottom.Color = color2;
-			s.BorderRight.Color = color2;
+			s.BorderBottom.Color = bottomRightColor;
+			s.BorderRight.Color = bottomRightColor;
 
 			d.DrawBorders(g, s, rc);
 			s.Dispose();
