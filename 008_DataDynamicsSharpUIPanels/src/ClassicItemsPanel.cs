@@ -65,11 +65,11 @@ namespace DataDynamics.SharpUI.Panels
 
             CDS.BorderStyle bs = CDS.BorderStyle.None;
             int borderWidth = 0;
-            Color c1 = Color.Empty;
-            Color c2 = Color.Empty;
-            // c3 keeps the base background from before any Light() below, so disabled text is
-            // embossed from the real panel colour and not from the lightened highlight.
-            Color c3 = clrBack;
+            Color topLeftColor = Color.Empty;
+            Color bottomRightColor = Color.Empty;
+            // The base background from before any Light() below, so disabled text is embossed
+            // from the real panel colour and not from the lightened highlight.
+            Color baseBackColor = clrBack;
             switch(drawState)
             {
                 case DrawState.Normal:
@@ -77,8 +77,8 @@ namespace DataDynamics.SharpUI.Panels
                     {
                         bs = CDS.BorderStyle.Outset;
                         borderWidth = 1;
-                        c1 = ControlPaint.Dark(clrBack);
-                        c2 = ControlPaint.LightLight(clrBack);
+                        topLeftColor = ControlPaint.Dark(clrBack);
+                        bottomRightColor = ControlPaint.LightLight(clrBack);
                         // Selected items are drawn on a lighter shade than their own background,
                         // for example Control grey becomes a paler grey.
                         clrBack = ControlPaint.Light(clrBack);
@@ -89,16 +89,16 @@ namespace DataDynamics.SharpUI.Panels
                     {
                         bs = CDS.BorderStyle.Outset;
                         borderWidth = 1;
-                        c1 = ControlPaint.Dark(clrBack);
-                        c2 = ControlPaint.LightLight(clrBack);    
+                        topLeftColor = ControlPaint.Dark(clrBack);
+                        bottomRightColor = ControlPaint.LightLight(clrBack);    
                     }
                     else
                     {
                         // A hovered item that is not selected is drawn sunken: the light and dark
                         // colours are the reverse of the outset case.
                         bs = CDS.BorderStyle.Inset;
-                        c2 = ControlPaint.Dark(clrBack);
-                        c1 = ControlPaint.LightLight(clrBack);
+                        bottomRightColor = ControlPaint.Dark(clrBack);
+                        topLeftColor = ControlPaint.LightLight(clrBack);
                         borderWidth = 1;
                     }
                     break;
@@ -106,8 +106,8 @@ namespace DataDynamics.SharpUI.Panels
                 case DrawState.Down:
                     bs = CDS.BorderStyle.Outset;
                     borderWidth = 1;
-                    c1 = ControlPaint.Dark(clrBack);
-                    c2 = ControlPaint.LightLight(clrBack);    
+                    topLeftColor = ControlPaint.Dark(clrBack);
+                    bottomRightColor = ControlPaint.LightLight(clrBack);    
                     clrBack = ControlPaint.Light(clrBack);    
                     break;
 
@@ -116,8 +116,8 @@ namespace DataDynamics.SharpUI.Panels
                     {
                         bs = CDS.BorderStyle.Outset;
                         borderWidth = 1;
-                        c1 = ControlPaint.Dark(clrBack);
-                        c2 = ControlPaint.LightLight(clrBack);
+                        topLeftColor = ControlPaint.Dark(clrBack);
+                        bottomRightColor = ControlPaint.LightLight(clrBack);
                         clrBack = ControlPaint.Light(clrBack);
                     }
                     break;
@@ -140,9 +140,9 @@ namespace DataDynamics.SharpUI.Panels
                 {
                     styleBack.Border.Width = (short)borderWidth;
                     styleBack.Border.Style = bs;
-                    styleBack.Border.Color = c1;
-                    styleBack.BorderBottom.Color = c2;
-                    styleBack.BorderRight.Color = c2;
+                    styleBack.Border.Color = topLeftColor;
+                    styleBack.BorderBottom.Color = bottomRightColor;
+                    styleBack.BorderRight.Color = bottomRightColor;
                     dr.DrawBorders(g,styleBack,item.HighlightBounds);
                 }
 
@@ -176,14 +176,14 @@ namespace DataDynamics.SharpUI.Panels
                 // font.
                 if(drawState == DrawState.Disable )
                 {
-                    Rectangle rc3 = item.TextBounds;
+                    Rectangle rcText = item.TextBounds;
                     if(sunken)
-                        rc3.Offset(1,1);
-                    Rectangle rc4 = rc3;
-                    rc4.Offset(1,1);
+                        rcText.Offset(1,1);
+                    Rectangle rcHighlight = rcText;
+                    rcHighlight.Offset(1,1);
                     
-                    g.DrawString(item.Text,iv.Font,new SolidBrush(ControlPaint.LightLight(c3)),rc4,sf);
-                    g.DrawString(item.Text,iv.Font,new SolidBrush(ControlPaint.Dark(c3)), item.TextBounds, sf);
+                    g.DrawString(item.Text,iv.Font,new SolidBrush(ControlPaint.LightLight(baseBackColor)),rcHighlight,sf);
+                    g.DrawString(item.Text,iv.Font,new SolidBrush(ControlPaint.Dark(baseBackColor)), item.TextBounds, sf);
                 }
                 else
                 {
@@ -198,10 +198,10 @@ namespace DataDynamics.SharpUI.Panels
             {
                 if(item.Image!=null)
                 {
-                    Rectangle rc2 = item.ImageBounds;
+                    Rectangle rcImage = item.ImageBounds;
                     if(sunken)
-                        rc2.Offset(1,1);
-                    g.DrawImageUnscaled(item.Image,rc2);
+                        rcImage.Offset(1,1);
+                    g.DrawImageUnscaled(item.Image,rcImage);
                 }
             }
                             
@@ -223,37 +223,37 @@ namespace DataDynamics.SharpUI.Panels
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
                    
-            Color c1 = sts.ForeColor.IsEmpty? iv.ForeColor:sts.ForeColor ;
+            Color arrowColor = sts.ForeColor.IsEmpty? iv.ForeColor:sts.ForeColor ;
     
-            Color c2 = Color.Black;
-            Color c3 = Color.Black;
+            Color bottomRightColor = Color.Black;
+            Color topLeftColor = Color.Black;
 
             Color bc = sts.BackColor.IsEmpty? iv.BackColor:sts.BackColor;
 
             switch(drawState)
             {
                 case DrawState.Disable:
-                    c3 = ControlPaint.Dark(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = ControlPaint.Dark(bc);
+                    topLeftColor = ControlPaint.Dark(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = ControlPaint.Dark(bc);
                     break;
                     
                 case DrawState.Normal:
-                    c3 = ControlPaint.Dark(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.Dark(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
 
                 case DrawState.Hover:
-                    c3 = ControlPaint.LightLight(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.LightLight(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
 
                 case DrawState.Down:     
-                    c3 = ControlPaint.LightLight(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.LightLight(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
             }
 
@@ -266,52 +266,51 @@ namespace DataDynamics.SharpUI.Panels
             dr.DrawBackground(g,sts,rc);
 
             styleBack.Border.Width = 1;
-            // c3 colours the top and left edges and c2 the bottom and right; on hover and down the
-            // top-left edge goes light.
-            styleBack.Border.Color = c3;
+            // On hover and down the top-left edge goes light.
+            styleBack.Border.Color = topLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c2;
-            styleBack.BorderRight.Color = c2;
+            styleBack.BorderBottom.Color = bottomRightColor;
+            styleBack.BorderRight.Color = bottomRightColor;
             dr.DrawBorders(g,styleBack,rc);
             styleBack.Dispose();
-            ArrowGlyphs.DrawDownArrow(g,rc,c1,sts);
+            ArrowGlyphs.DrawDownArrow(g,rc,arrowColor,sts);
         }
 
         public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet,drawState);
                    
-            Color c1 = sts.ForeColor.IsEmpty? iv.ForeColor:sts.ForeColor ;
+            Color arrowColor = sts.ForeColor.IsEmpty? iv.ForeColor:sts.ForeColor ;
     
-            Color c2 = Color.Black;
-            Color c3 = Color.Black;
+            Color bottomRightColor = Color.Black;
+            Color topLeftColor = Color.Black;
 
             Color bc = sts.BackColor.IsEmpty? iv.BackColor:sts.BackColor;
 
             switch(drawState)
             {
                 case DrawState.Disable:
-                    c3 = ControlPaint.Dark(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = ControlPaint.Dark(bc);
+                    topLeftColor = ControlPaint.Dark(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = ControlPaint.Dark(bc);
                     break;
                     
                 case DrawState.Normal:
-                    c3 = ControlPaint.Dark(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.Dark(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
 
                 case DrawState.Hover:
-                    c3 = ControlPaint.LightLight(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.LightLight(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
 
                 case DrawState.Down:     
-                    c3 = ControlPaint.LightLight(bc);
-                    c2 = ControlPaint.Dark(bc);
-                    c1 = iv.ForeColor;
+                    topLeftColor = ControlPaint.LightLight(bc);
+                    bottomRightColor = ControlPaint.Dark(bc);
+                    arrowColor = iv.ForeColor;
                     break;
             }
 
@@ -323,16 +322,16 @@ namespace DataDynamics.SharpUI.Panels
             dr.DrawBackground(g,sts,rc);
 
             styleBack.Border.Width = 1;
-            styleBack.Border.Color = c3;
+            styleBack.Border.Color = topLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c2;
-            styleBack.BorderRight.Color = c2;
+            styleBack.BorderBottom.Color = bottomRightColor;
+            styleBack.BorderRight.Color = bottomRightColor;
 
             dr.DrawBorders(g,styleBack,rc);
 
             styleBack.Dispose();
 
-            ArrowGlyphs.DrawUpArrow(g,rc,c1,sts);
+            ArrowGlyphs.DrawUpArrow(g,rc,arrowColor,sts);
         }       
 			
 		#endregion
