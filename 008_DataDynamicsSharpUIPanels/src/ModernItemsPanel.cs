@@ -125,10 +125,10 @@ namespace DataDynamics.SharpUI.Panels
                         break;
                 }
 
-                Rectangle rc2 = item.TextBounds;
+                Rectangle rcText = item.TextBounds;
                 if (sunken)
-                    rc2.Offset(1, 1);
-                g.DrawString(item.Text, fnt, new SolidBrush(clrFore), rc2, sf);
+                    rcText.Offset(1, 1);
+                g.DrawString(item.Text, fnt, new SolidBrush(clrFore), rcText, sf);
 
             }
 
@@ -136,10 +136,10 @@ namespace DataDynamics.SharpUI.Panels
             {
                 if (item.Image != null)
                 {
-                    Rectangle rc2 = item.ImageBounds;
+                    Rectangle rcImage = item.ImageBounds;
                     if (sunken)
-                        rc2.Offset(1, 1);
-                    g.DrawImageUnscaled(item.Image, rc2);
+                        rcImage.Offset(1, 1);
+                    g.DrawImageUnscaled(item.Image, rcImage);
                 }
             }
 
@@ -156,39 +156,39 @@ namespace DataDynamics.SharpUI.Panels
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
 
-            Color c1 = sts.ForeColor.IsEmpty ? iv.ForeColor : sts.ForeColor;
+            Color arrowColor = sts.ForeColor.IsEmpty ? iv.ForeColor : sts.ForeColor;
 
-            Color c2 = Color.Black;
-            Color c3 = Color.Black;
-            // c4 and c5 are for the outer 2-pixel ring and c2 and c3 for the inner 1-pixel ring;
+            Color innerTopLeftColor = Color.Black;
+            Color innerBottomRightColor = Color.Black;
+            // The outer colours are for the 2-pixel ring and the inner ones for the 1-pixel ring;
             // when the button is disabled the outer ring stays black.
-            Color c4 = Color.Black;
-            Color c5 = Color.Black;
+            Color outerTopLeftColor = Color.Black;
+            Color outerBottomRightColor = Color.Black;
 
             Color bc = sts.BackColor.IsEmpty ? iv.BackColor : sts.BackColor;
             switch (drawState)
             {
                 case DrawState.Disable:
-                    c2 = ControlPaint.LightLight(bc);
-                    c3 = ControlPaint.Light(ControlPaint.Dark(bc));
-                    c1 = ControlPaint.Dark(bc);
+                    innerTopLeftColor = ControlPaint.LightLight(bc);
+                    innerBottomRightColor = ControlPaint.Light(ControlPaint.Dark(bc));
+                    arrowColor = ControlPaint.Dark(bc);
                     break;
 
                 case DrawState.Normal:
                 case DrawState.Hover:
-                    c2 = ControlPaint.LightLight(bc);
-                    c3 = ControlPaint.DarkDark(bc);
-                    c4 = ControlPaint.Light(bc);
-                    c5 = ControlPaint.Dark(bc);
+                    innerTopLeftColor = ControlPaint.LightLight(bc);
+                    innerBottomRightColor = ControlPaint.DarkDark(bc);
+                    outerTopLeftColor = ControlPaint.Light(bc);
+                    outerBottomRightColor = ControlPaint.Dark(bc);
                     break;
 
                 case DrawState.Down:
                     // The pressed state is based on the view's BackColor, not the style colour, so
                     // every ring edge has the same flat dark shade.
-                    c2 = ControlPaint.Dark(iv.BackColor);
-                    c4 = ControlPaint.Dark(iv.BackColor);
-                    c5 = ControlPaint.Dark(iv.BackColor);
-                    c3 = ControlPaint.Dark(iv.BackColor);
+                    innerTopLeftColor = ControlPaint.Dark(iv.BackColor);
+                    outerTopLeftColor = ControlPaint.Dark(iv.BackColor);
+                    outerBottomRightColor = ControlPaint.Dark(iv.BackColor);
+                    innerBottomRightColor = ControlPaint.Dark(iv.BackColor);
                     break;
             }
 
@@ -201,59 +201,59 @@ namespace DataDynamics.SharpUI.Panels
             dr.DrawBackground(g, sts, rc);
 
             styleBack.Border.Width = 2;
-            styleBack.Border.Color = c4;
+            styleBack.Border.Color = outerTopLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c5;
-            styleBack.BorderRight.Color = c5;
+            styleBack.BorderBottom.Color = outerBottomRightColor;
+            styleBack.BorderRight.Color = outerBottomRightColor;
             // The outer ring is drawn first so that the inner 1-pixel ring painted after it shows
             // on top.
             dr.DrawBorders(g, styleBack, rc);
 
             styleBack.Border.Width = 1;
-            styleBack.Border.Color = c2;
+            styleBack.Border.Color = innerTopLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c3;
-            styleBack.BorderRight.Color = c3;
+            styleBack.BorderBottom.Color = innerBottomRightColor;
+            styleBack.BorderRight.Color = innerBottomRightColor;
             dr.DrawBorders(g, styleBack, rc);
 
             styleBack.Dispose();
-            ArrowGlyphs.DrawDownArrow(g, rc, c1, sts);           
+            ArrowGlyphs.DrawDownArrow(g, rc, arrowColor, sts);           
         }
 
         public void DrawUpScrollButton(Graphics g, Rectangle rc, UiPanelStyle styleSheet, DrawState drawState)
         {
             CDS.UiStyle sts = TabPainter.SelectStyle(styleSheet, drawState);
 
-            Color c1 = sts.ForeColor.IsEmpty ? iv.ForeColor : sts.ForeColor;
+            Color arrowColor = sts.ForeColor.IsEmpty ? iv.ForeColor : sts.ForeColor;
 
-            Color c2 = Color.Black;
-            Color c3 = Color.Black;
-            Color c4 = Color.Black;
-            Color c5 = Color.Black;
+            Color innerTopLeftColor = Color.Black;
+            Color innerBottomRightColor = Color.Black;
+            Color outerTopLeftColor = Color.Black;
+            Color outerBottomRightColor = Color.Black;
 
             Color bc = sts.BackColor.IsEmpty ? iv.BackColor : sts.BackColor;
 
             switch (drawState)
             {
                 case DrawState.Disable:
-                    c2 = ControlPaint.LightLight(bc);
-                    c3 = ControlPaint.Light(ControlPaint.Dark(bc));
-                    c1 = ControlPaint.Dark(bc);
+                    innerTopLeftColor = ControlPaint.LightLight(bc);
+                    innerBottomRightColor = ControlPaint.Light(ControlPaint.Dark(bc));
+                    arrowColor = ControlPaint.Dark(bc);
                     break;
 
                 case DrawState.Normal:
                 case DrawState.Hover:
-                    c2 = ControlPaint.LightLight(bc);
-                    c3 = ControlPaint.DarkDark(bc);
-                    c4 = ControlPaint.Light(bc);
-                    c5 = ControlPaint.Dark(bc);
+                    innerTopLeftColor = ControlPaint.LightLight(bc);
+                    innerBottomRightColor = ControlPaint.DarkDark(bc);
+                    outerTopLeftColor = ControlPaint.Light(bc);
+                    outerBottomRightColor = ControlPaint.Dark(bc);
                     break;
 
                 case DrawState.Down:
-                    c2 = ControlPaint.Dark(iv.BackColor);
-                    c4 = ControlPaint.Dark(iv.BackColor);
-                    c5 = ControlPaint.Dark(iv.BackColor);
-                    c3 = ControlPaint.Dark(iv.BackColor);
+                    innerTopLeftColor = ControlPaint.Dark(iv.BackColor);
+                    outerTopLeftColor = ControlPaint.Dark(iv.BackColor);
+                    outerBottomRightColor = ControlPaint.Dark(iv.BackColor);
+                    innerBottomRightColor = ControlPaint.Dark(iv.BackColor);
                     break;
             }
 
@@ -266,21 +266,21 @@ namespace DataDynamics.SharpUI.Panels
             dr.DrawBackground(g, sts, rc);
 
             styleBack.Border.Width = 2;
-            styleBack.Border.Color = c4;
+            styleBack.Border.Color = outerTopLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c5;
-            styleBack.BorderRight.Color = c5;
+            styleBack.BorderBottom.Color = outerBottomRightColor;
+            styleBack.BorderRight.Color = outerBottomRightColor;
             dr.DrawBorders(g, styleBack, rc);
 
             styleBack.Border.Width = 1;
-            styleBack.Border.Color = c2;
+            styleBack.Border.Color = innerTopLeftColor;
             styleBack.Border.Style = CDS.BorderStyle.Raised;
-            styleBack.BorderBottom.Color = c3;
-            styleBack.BorderRight.Color = c3;
+            styleBack.BorderBottom.Color = innerBottomRightColor;
+            styleBack.BorderRight.Color = innerBottomRightColor;
             dr.DrawBorders(g, styleBack, rc);
 
             styleBack.Dispose();
-            ArrowGlyphs.DrawUpArrow(g, rc, c1, sts);            
+            ArrowGlyphs.DrawUpArrow(g, rc, arrowColor, sts);            
         }       
 
 		#endregion
