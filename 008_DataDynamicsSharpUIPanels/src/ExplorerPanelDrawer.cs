@@ -89,32 +89,32 @@ namespace DataDynamics.SharpUI.Panels
 				drawState = DrawState.Disabled;
 			}
 			
-            // state1 drives the header and the expand or collapse button. state2 follows the close
-            // button's own draw state, so the two can be highlighted separately.
-            NativeMethods.ExplorerBarState state1 = NativeMethods.ExplorerBarState.Normal;
-            NativeMethods.ExplorerBarState state2 = NativeMethods.ExplorerBarState.Normal;
+            // headerState drives the header and the expand or collapse button. closeButtonState
+            // follows the close button's own draw state, so the two can be highlighted separately.
+            NativeMethods.ExplorerBarState headerState = NativeMethods.ExplorerBarState.Normal;
+            NativeMethods.ExplorerBarState closeButtonState = NativeMethods.ExplorerBarState.Normal;
 			switch(drawState)
 			{
 				case DrawState.Hovered:
-					state1 = NativeMethods.ExplorerBarState.Hot;
+					headerState = NativeMethods.ExplorerBarState.Hot;
 					break;
 				case DrawState.Pressed:
-					state1 = NativeMethods.ExplorerBarState.Pressed;
+					headerState = NativeMethods.ExplorerBarState.Pressed;
 					break;
 				default:
-					state1 = NativeMethods.ExplorerBarState.Normal;
+					headerState = NativeMethods.ExplorerBarState.Normal;
 					break;
 			}
             switch (group.CloseButtonDrawState)
             {
                 case DrawState.Hovered:
-                    state2 = NativeMethods.ExplorerBarState.Hot;
+                    closeButtonState = NativeMethods.ExplorerBarState.Hot;
                     break;
                 case DrawState.Pressed:
-                    state2 = NativeMethods.ExplorerBarState.Pressed;
+                    closeButtonState = NativeMethods.ExplorerBarState.Pressed;
                     break;
                 default:
-                    state2 = NativeMethods.ExplorerBarState.Normal;
+                    closeButtonState = NativeMethods.ExplorerBarState.Normal;
                     break;
             }
 			// _fillColor is set only when the shell style library loaded. Otherwise it keeps its
@@ -128,7 +128,7 @@ namespace DataDynamics.SharpUI.Panels
                     //draw special header
 					if (_xpSpecialHeader == null)
 					{
-                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.HeaderBounds, NativeMethods.ExplorerBarPart.SpecialGroupHead, state1);
+                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.HeaderBounds, NativeMethods.ExplorerBarPart.SpecialGroupHead, headerState);
 					}
 					else
 					{
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Panels
 							{
                                 // The expanded state shows the theme's collapse part, because
                                 // clicking it collapses the group.
-                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupCollapse, state1);
+                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupCollapse, headerState);
 							}
 							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
@@ -163,7 +163,7 @@ namespace DataDynamics.SharpUI.Panels
 							if (_xpSpecialCollapsedButton == null)
 							{
                                 // The collapsed state shows the theme's expand part.
-                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupExpand, state1);
+                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.SpecialGroupExpand, headerState);
 							}
 							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
@@ -180,7 +180,7 @@ namespace DataDynamics.SharpUI.Panels
 					{
                         // The close button is always drawn through the theme, since no bitmap is
                         // loaded for it.
-                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.CloseButtonBounds, NativeMethods.ExplorerBarPart.HeaderClose, state2);
+                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.CloseButtonBounds, NativeMethods.ExplorerBarPart.HeaderClose, closeButtonState);
 					}
 
 					if (group.Text != null && group.Text.Length > 0)
@@ -208,12 +208,12 @@ namespace DataDynamics.SharpUI.Panels
 					
 					if (group == _taskBar.FocusedGroup && _taskBar.Focused)
 					{
-						Rectangle rc3 = group.HeaderBounds;
+						Rectangle focusRect = group.HeaderBounds;
 						// Same inset as the classic painter: 2 pixels off each side and 1 off top
 						// and bottom, then moved down 1 pixel.
-						rc3.Inflate(-2, -1);
-						rc3.Y += 1;
-						ControlPaint.DrawBorder(g, rc3, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+						focusRect.Inflate(-2, -1);
+						focusRect.Y += 1;
+						ControlPaint.DrawBorder(g, focusRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 					}
 				}
 			}
@@ -223,7 +223,7 @@ namespace DataDynamics.SharpUI.Panels
 				{
 					if (_xpNormalHeader == null)
 					{
-                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.HeaderBounds, NativeMethods.ExplorerBarPart.NormalGroupHead, state1);
+                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.HeaderBounds, NativeMethods.ExplorerBarPart.NormalGroupHead, headerState);
 					}
 					else
 					{
@@ -236,7 +236,7 @@ namespace DataDynamics.SharpUI.Panels
 						{
 							if (_xpNormalExpandedButton == null)
 							{
-                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupCollapse, state1);
+                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupCollapse, headerState);
 							}
 							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
@@ -251,7 +251,7 @@ namespace DataDynamics.SharpUI.Panels
 						{
 							if (_xpNormalCollapsedButton == null)
 							{
-                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupExpand, state1);
+                                _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.ButtonBounds, NativeMethods.ExplorerBarPart.NormalGroupExpand, headerState);
 							}
 							else if (drawState == DrawState.Hovered || drawState == DrawState.Pressed)
 							{
@@ -265,7 +265,7 @@ namespace DataDynamics.SharpUI.Panels
 					}
 					if (group.ShowCloseButton)
 					{
-                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.CloseButtonBounds, NativeMethods.ExplorerBarPart.HeaderClose, state2);
+                        _xptheme.DrawExplorerBar(_taskBar.Handle, g, group.CloseButtonBounds, NativeMethods.ExplorerBarPart.HeaderClose, closeButtonState);
 					}
 					if (group.Text != null && group.Text.Length > 0)
 					{
@@ -289,10 +289,10 @@ namespace DataDynamics.SharpUI.Panels
 
 					if (group == _taskBar.FocusedGroup && _taskBar.Focused)
 					{
-						Rectangle rc3 = group.HeaderBounds;
-						rc3.Inflate(-2, -1);
-						rc3.Y += 1;
-						ControlPaint.DrawBorder(g, rc3, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+						Rectangle focusRect = group.HeaderBounds;
+						focusRect.Inflate(-2, -1);
+						focusRect.Y += 1;
+						ControlPaint.DrawBorder(g, focusRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 					}
 				}
 			}
@@ -355,28 +355,28 @@ namespace DataDynamics.SharpUI.Panels
 						// right pixel is kept as the background that the buttons are blended
 						// against.
 						_xpSpecialHeader.MakeTransparent(_xpSpecialHeader.GetPixel(0, 0));
-						Color colorBack = _xpSpecialHeader.GetPixel(_xpSpecialHeader.Width - 1, _xpSpecialHeader.Height - 1);
+						Color specialHeaderBack = _xpSpecialHeader.GetPixel(_xpSpecialHeader.Width - 1, _xpSpecialHeader.Height - 1);
 						res = ThemeNativeMethods.LoadImage(dll, 112, 0, 0, 0, 0);
 						_xpNormalHeader = Image.FromHbitmap(res);
 						_xpNormalHeader.MakeTransparent(_xpNormalHeader.GetPixel(0, 0));
-						Color colorBack2 = _xpNormalHeader.GetPixel(_xpNormalHeader.Width - 1, _xpNormalHeader.Height - 1);
+						Color normalHeaderBack = _xpNormalHeader.GetPixel(_xpNormalHeader.Width - 1, _xpNormalHeader.Height - 1);
 						
 						// Only this load passes a nonzero flags value. The other loads pass 0.
 						res = ThemeNativeMethods.LoadImage(dll, 100, 0, 0, 0, 8192 | 32);
 						_xpNormalExpandedButton = Image.FromHbitmap(res);
-						PremultiplyAlpha(ref _xpNormalExpandedButton, colorBack2);						 
+						PremultiplyAlpha(ref _xpNormalExpandedButton, normalHeaderBack);						 
 						
 						res = ThemeNativeMethods.LoadImage(dll, 101, 0, 0, 0, 0);						
 						_xpHotExpandedButton = Image.FromHbitmap(res);
-						PremultiplyAlpha(ref _xpHotExpandedButton, colorBack2);
+						PremultiplyAlpha(ref _xpHotExpandedButton, normalHeaderBack);
 						
 						res = ThemeNativeMethods.LoadImage(dll, 102, 0, 0, 0, 0);						
 						_xpNormalCollapsedButton = Image.FromHbitmap(res);
-						PremultiplyAlpha(ref _xpNormalCollapsedButton, colorBack2);
+						PremultiplyAlpha(ref _xpNormalCollapsedButton, normalHeaderBack);
 						
 						res = ThemeNativeMethods.LoadImage(dll, 103, 0, 0, 0, 0);						
 						_xpHotCollapsedButton = Image.FromHbitmap(res);
-						PremultiplyAlpha(ref _xpHotCollapsedButton, colorBack2);
+						PremultiplyAlpha(ref _xpHotCollapsedButton, normalHeaderBack);
 						
 						// Special group buttons are loaded only for the metallic skin. Otherwise
 						// they stay null and the themed parts are drawn instead.
@@ -384,19 +384,19 @@ namespace DataDynamics.SharpUI.Panels
 						{
 							res = ThemeNativeMethods.LoadImage(dll, 104, 0, 0, 0, 0);						
 							_xpSpecialExpandedButton = Image.FromHbitmap(res);
-							PremultiplyAlpha(ref _xpSpecialExpandedButton, colorBack);
+							PremultiplyAlpha(ref _xpSpecialExpandedButton, specialHeaderBack);
 							
 							res = ThemeNativeMethods.LoadImage(dll, 105, 0, 0, 0, 0);						
 							_xpSpecialHotExpandedButton = Image.FromHbitmap(res);
-							PremultiplyAlpha(ref _xpSpecialHotExpandedButton, colorBack);
+							PremultiplyAlpha(ref _xpSpecialHotExpandedButton, specialHeaderBack);
 							
 							res = ThemeNativeMethods.LoadImage(dll, 106, 0, 0, 0, 0);						
 							_xpSpecialCollapsedButton = Image.FromHbitmap(res);
-							PremultiplyAlpha(ref _xpSpecialCollapsedButton, colorBack);
+							PremultiplyAlpha(ref _xpSpecialCollapsedButton, specialHeaderBack);
 							
 							res = ThemeNativeMethods.LoadImage(dll, 107, 0, 0, 0, 0);						
 							_xpSpecialHotCollapsedButton = Image.FromHbitmap(res);
-							PremultiplyAlpha(ref _xpSpecialHotCollapsedButton, colorBack);
+							PremultiplyAlpha(ref _xpSpecialHotCollapsedButton, specialHeaderBack);
 						}
 
 						//Change body color
