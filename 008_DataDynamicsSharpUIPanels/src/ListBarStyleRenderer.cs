@@ -144,20 +144,20 @@ namespace DataDynamics.SharpUI.Panels
             // rectangle.
             if (rcClip.IntersectsWith(group.HeaderBounds))
             {
-                UiStyle p1 = (UiStyle) ps.Clone();
-                p1.BackColor = backColor;
+                UiStyle gradientStyle = (UiStyle) ps.Clone();
+                gradientStyle.BackColor = backColor;
                 // A vertical gradient is painted in the resolved back color first, and then the
                 // style's own background is painted over it.
-                p1.BackOptions.Style = FillStyle.GradientVertical;
-                render.DrawBackground(g, p1, group.HeaderBounds);
+                gradientStyle.BackOptions.Style = FillStyle.GradientVertical;
+                render.DrawBackground(g, gradientStyle, group.HeaderBounds);
 
                 render.DrawBackground(g, ps, group.HeaderBounds);
 
-                p1.Border.Width = 1;
-                p1.Border.Style = BorderStyle.Solid;
-                p1.Border.Color = outterColor;
-                render.DrawBorders(g, p1, group.HeaderBounds);
-                p1.Dispose();
+                gradientStyle.Border.Width = 1;
+                gradientStyle.Border.Style = BorderStyle.Solid;
+                gradientStyle.Border.Color = outterColor;
+                render.DrawBorders(g, gradientStyle, group.HeaderBounds);
+                gradientStyle.Dispose();
 
                 if (group.Text != null && group.Text.Length > 0)
                 {
@@ -210,24 +210,23 @@ namespace DataDynamics.SharpUI.Panels
 
             render.DrawBackground(g, ps, rc);
 
-            // Despite its name, light holds a darker shade. Top and left take this darker shade,
-            // while bottom and right take the lighter one.
-            Color light = ControlPaint.Dark(backColor);
-            Color lightlight = ControlPaint.LightLight(backColor);
+            // Top and left take the darker shade, while bottom and right take the lighter one.
+            Color topLeftColor = ControlPaint.Dark(backColor);
+            Color bottomRightColor = ControlPaint.LightLight(backColor);
             if (drawState == DrawState.Disable)
             {
-                lightlight = ControlPaint.LightLight(backColor);
+                bottomRightColor = ControlPaint.LightLight(backColor);
                 // When disabled, both shades become pale so the edges look flat.
-                light = ControlPaint.LightLight(ControlPaint.Dark(backColor));
+                topLeftColor = ControlPaint.LightLight(ControlPaint.Dark(backColor));
             }
 
             UiStyle styleCopy = (UiStyle) ps.Clone();
             styleCopy.Border.Width = 1;
-            styleCopy.Border.Color = light;
+            styleCopy.Border.Color = topLeftColor;
             styleCopy.Border.Style = BorderStyle.Solid;
 
-            styleCopy.BorderBottom.Color = lightlight;
-            styleCopy.BorderRight.Color = lightlight;
+            styleCopy.BorderBottom.Color = bottomRightColor;
+            styleCopy.BorderRight.Color = bottomRightColor;
 
             render.DrawBorders(g, styleCopy, rc);
 
@@ -250,10 +249,10 @@ namespace DataDynamics.SharpUI.Panels
             if (foreColor==m_listbar.ForeColor)
                 ps.ForeColor= foreColor;
 
-            Color light2 = Color.Empty;
-            Color dark2 = Color.Empty;
-            Color light;
-            Color lightlight;
+            Color outerTopLeftColor = Color.Empty;
+            Color outerBottomRightColor = Color.Empty;
+            Color innerBottomRightColor;
+            Color innerTopLeftColor;
 
             // Normal and Disable states draw only the one-pixel edge; other states add an outer
             // two-pixel edge.
@@ -263,40 +262,40 @@ namespace DataDynamics.SharpUI.Panels
             {
                 case DrawState.Normal:
                 {
-                    light = ControlPaint.Dark(backColor);
-                    lightlight = ControlPaint.LightLight(backColor);
+                    innerBottomRightColor = ControlPaint.Dark(backColor);
+                    innerTopLeftColor = ControlPaint.LightLight(backColor);
                     bottomLeftWidth = 0;
                 }
                     break;
                 case DrawState.Disable:
                 {
-                    light = ControlPaint.LightLight(backColor);
-                    lightlight = ControlPaint.LightLight(backColor);
+                    innerBottomRightColor = ControlPaint.LightLight(backColor);
+                    innerTopLeftColor = ControlPaint.LightLight(backColor);
                     bottomLeftWidth = 0;
                 }
                     break;
                 case DrawState.Popup:
                 {
-                    light = ControlPaint.DarkDark(backColor);
-                    dark2 = ControlPaint.Dark(backColor);
-                    lightlight = ControlPaint.LightLight(backColor);
-                    light2 = ControlPaint.Light(backColor);
+                    innerBottomRightColor = ControlPaint.DarkDark(backColor);
+                    outerBottomRightColor = ControlPaint.Dark(backColor);
+                    innerTopLeftColor = ControlPaint.LightLight(backColor);
+                    outerTopLeftColor = ControlPaint.Light(backColor);
                 }
                     break;
                 case DrawState.Selected:
                 {
                     // Selected swaps the shades relative to Popup so that the header looks
                     // pressed.
-                    lightlight = ControlPaint.DarkDark(backColor);
-                    light2 = ControlPaint.Dark(backColor);
-                    dark2 = ControlPaint.LightLight(backColor);
-                    light = ControlPaint.Light(backColor);
+                    innerTopLeftColor = ControlPaint.DarkDark(backColor);
+                    outerTopLeftColor = ControlPaint.Dark(backColor);
+                    outerBottomRightColor = ControlPaint.LightLight(backColor);
+                    innerBottomRightColor = ControlPaint.Light(backColor);
                 }
                     break;
                 default:
                 {
-                    light = ControlPaint.Dark(backColor);
-                    lightlight = ControlPaint.LightLight(backColor);
+                    innerBottomRightColor = ControlPaint.Dark(backColor);
+                    innerTopLeftColor = ControlPaint.LightLight(backColor);
                 }
                     break;
             }
@@ -318,20 +317,20 @@ namespace DataDynamics.SharpUI.Panels
                 if (bottomLeftWidth > 0)
                 {
                     styleCopy.Border.Width = 2;
-                    styleCopy.Border.Color = light2;
+                    styleCopy.Border.Color = outerTopLeftColor;
                 
-                    styleCopy.BorderBottom.Color = dark2;
-                    styleCopy.BorderRight.Color = dark2;
+                    styleCopy.BorderBottom.Color = outerBottomRightColor;
+                    styleCopy.BorderRight.Color = outerBottomRightColor;
 
                     render.DrawBorders(g, styleCopy, rcPs);
                 }
 
                 // The same clone is reused, so every border field set earlier is overwritten here.
                 styleCopy.Border.Width = 1;
-                styleCopy.Border.Color = lightlight;
+                styleCopy.Border.Color = innerTopLeftColor;
 
-                styleCopy.BorderBottom.Color = light;
-                styleCopy.BorderRight.Color = light;
+                styleCopy.BorderBottom.Color = innerBottomRightColor;
+                styleCopy.BorderRight.Color = innerBottomRightColor;
 
                 render.DrawBorders(g, styleCopy, rcPs);
 
