@@ -68,27 +68,27 @@ namespace DataDynamics.SharpUI.Panels
 				ss.ForeColor = foreColor;
 			}
 
-			Color clr2, clr3, clr4;
+			Color innerTopLeftColor, outerTopLeftColor, bottomRightColor;
 			switch(drawState)
 			{
 				// Unknown states fall back to the raised bevel used for Normal and Hot.
 				default:
 				case DrawState.Hot:
 				case DrawState.Normal:
-					clr2 = ControlPaint.LightLight(backColor);
-					clr3 = ControlPaint.Light(backColor);
-					clr4 = ControlPaint.Dark(backColor);
+					innerTopLeftColor = ControlPaint.LightLight(backColor);
+					outerTopLeftColor = ControlPaint.Light(backColor);
+					bottomRightColor = ControlPaint.Dark(backColor);
 					break;
 				// Selected swaps dark and light so the header looks pushed in.
 				case DrawState.Selected:
-					clr2 = ControlPaint.DarkDark(backColor);
-					clr3 = ControlPaint.Dark(backColor);
-					clr4 = ControlPaint.Light(backColor);
+					innerTopLeftColor = ControlPaint.DarkDark(backColor);
+					outerTopLeftColor = ControlPaint.Dark(backColor);
+					bottomRightColor = ControlPaint.Light(backColor);
 					break;
 				case DrawState.Disabled:
-					clr2 = ControlPaint.Light(backColor);
-					clr3 = ControlPaint.Light(backColor);
-					clr4 = ControlPaint.Light(backColor);
+					innerTopLeftColor = ControlPaint.Light(backColor);
+					outerTopLeftColor = ControlPaint.Light(backColor);
+					bottomRightColor = ControlPaint.Light(backColor);
 					break;
 			}
 
@@ -110,10 +110,10 @@ namespace DataDynamics.SharpUI.Panels
 				if(drawState == DrawState.Disabled)
 				{
 					sh.Border.Width = 1;
-					sh.Border.Color = clr2;
+					sh.Border.Color = innerTopLeftColor;
 
-					sh.BorderBottom.Color = clr4;
-					sh.BorderRight.Color = clr4;
+					sh.BorderBottom.Color = bottomRightColor;
+					sh.BorderRight.Color = bottomRightColor;
 					d.DrawBorders(g, sh, rcb);
 				}
 				else
@@ -122,17 +122,17 @@ namespace DataDynamics.SharpUI.Panels
 					// right in the back color, then a one-pixel highlight with dark bottom and
 					// right edges.
 					sh.Border.Width = 2;
-					sh.Border.Color = clr3;
+					sh.Border.Color = outerTopLeftColor;
 
 					sh.BorderBottom.Color = backColor;
 					sh.BorderRight.Color = backColor;
 					d.DrawBorders(g, sh, rcb);
 
 					sh.Border.Width = 1;
-					sh.Border.Color = clr2;
+					sh.Border.Color = innerTopLeftColor;
 
-					sh.BorderBottom.Color = clr4;
-					sh.BorderRight.Color = clr4;
+					sh.BorderBottom.Color = bottomRightColor;
+					sh.BorderRight.Color = bottomRightColor;
 					d.DrawBorders(g, sh, rcb);
 				}
 
