@@ -888,8 +888,8 @@ namespace DataDynamics.SharpUI.Panels
             int red = 0;
             int green = 0;
             int blue = 0;
-            int magic1 = 0;
-            int magic2 = 0;
+            int channelLow = 0;
+            int channelHigh = 0;
 
             // With zero saturation the colour is a grey and hue is ignored. Example: lum 120 gives
             // 120*255/240 = 127 for every channel.
@@ -903,34 +903,34 @@ namespace DataDynamics.SharpUI.Panels
             {
                 if (lum <= HslMax / 2)
                 {
-                    // magic2 is the upper bound of the channel range and magic1 is the lower
+                    // channelHigh is the upper bound of the channel range and channelLow is the lower
                     // bound, mirrored around lum. Both are on the 0..240 scale.
-                    magic2 = (lum * (HslMax + sat) + HslMax / 2) / HslMax;
+                    channelHigh = (lum * (HslMax + sat) + HslMax / 2) / HslMax;
                 }
                 else
                 {
-                    magic2 = lum + sat - (lum * sat + HslMax / 2) / HslMax;
+                    channelHigh = lum + sat - (lum * sat + HslMax / 2) / HslMax;
                 }
-                magic1 = 2 * lum - magic2;
+                channelLow = 2 * lum - channelHigh;
 
                 // Red and blue sample the hue a third of the circle (80 units) either side of
                 // green. HueToRgb wraps any result that falls outside 0..240.
-                red = (HueToRgb(magic1, magic2, hue + HslMax / 3) * RgbMax + HslMax / 2) / HslMax;
-                green = (HueToRgb(magic1, magic2, hue) * RgbMax + HslMax / 2) / HslMax;
-                blue = (HueToRgb(magic1, magic2, hue - HslMax / 3) * RgbMax + HslMax / 2) / HslMax;
+                red = (HueToRgb(channelLow, channelHigh, hue + HslMax / 3) * RgbMax + HslMax / 2) / HslMax;
+                green = (HueToRgb(channelLow, channelHigh, hue) * RgbMax + HslMax / 2) / HslMax;
+                blue = (HueToRgb(channelLow, channelHigh, hue - HslMax / 3) * RgbMax + HslMax / 2) / HslMax;
             }
 
             return Color.FromArgb(red, green, blue);
         }
         #endregion
 
-        #region private static int HueToRgb(int n1, int n2, int hue)
+        #region private static int HueToRgb(int low, int high, int hue)
         /// <summary>
-        /// Piecewise-linear ramp across the hue circle: it rises over the first sixth, holds at n2
-        /// up to the half, falls until two thirds, then stays at n1. The hue is wrapped only once,
+        /// Piecewise-linear ramp across the hue circle: it rises over the first sixth, holds at high
+        /// up to the half, falls until two thirds, then stays at low. The hue is wrapped only once,
         /// so the input must lie within -240..480.
         /// </summary>
-        private static int HueToRgb(int n1, int n2, int hue)
+        private static int HueToRgb(int low, int high, int hue)
         {
             if (hue < 0)
             {
@@ -945,17 +945,17 @@ namespace DataDynamics.SharpUI.Panels
             {
                 // The division is rounded, which is why HslMax/12 (half of 40) is added before
                 // dividing by HslMax/6.
-                return n1 + ((n2 - n1) * hue + HslMax / 12) / (HslMax / 6);
+                return low + ((high - low) * hue + HslMax / 12) / (HslMax / 6);
             }
             if (hue < HslMax / 2)
             {
-                return n2;
+                return high;
             }
             if (hue < HslMax * 2 / 3)
             {
-                return n1 + ((n2 - n1) * (HslMax * 2 / 3 - hue) + HslMax / 12) / (HslMax / 6);
+                return low + ((high - low) * (HslMax * 2 / 3 - hue) + HslMax / 12) / (HslMax / 6);
             }
-            return n1;
+            return low;
         }
         #endregion
 
