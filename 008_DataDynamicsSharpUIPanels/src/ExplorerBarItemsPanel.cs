@@ -87,11 +87,11 @@ namespace DataDynamics.SharpUI.Panels
                         break;
                 }
 
-                Rectangle rc2 = item.TextBounds;
+                Rectangle rcText = item.TextBounds;
                 if (sunken)
-                    rc2.Offset(1, 1);
+                    rcText.Offset(1, 1);
                 using (SolidBrush brush = new SolidBrush(clrFore))
-                    g.DrawString(item.Text, fnt, brush, rc2, sf);
+                    g.DrawString(item.Text, fnt, brush, rcText, sf);
                 sf.Dispose();
                 if (fc)
                     fnt.Dispose();
@@ -102,10 +102,10 @@ namespace DataDynamics.SharpUI.Panels
             {
                 if (item.Image != null)
                 {
-                    Rectangle rc2 = item.ImageBounds;
+                    Rectangle rcImage = item.ImageBounds;
                     if (sunken)
-                        rc2.Offset(1, 1);
-                    g.DrawImageUnscaled(item.Image, rc2);
+                        rcImage.Offset(1, 1);
+                    g.DrawImageUnscaled(item.Image, rcImage);
                 }
             }
 
