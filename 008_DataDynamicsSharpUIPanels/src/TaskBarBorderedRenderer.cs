@@ -67,24 +67,24 @@ namespace DataDynamics.SharpUI.Panels
 
             // A solid fill in the header color goes under the client area first, so a partly
             // transparent style background still shows that color.
-            UiStyle s2 = style.Clone() as UiStyle;
-            s2.BackColor = borderColKnown;
-            s2.BackOptions.Style = FillStyle.Solid;
-            d.DrawBackground(g, s2, group.ClientBounds);
-            s2.Dispose();
+            UiStyle borderFillStyle = style.Clone() as UiStyle;
+            borderFillStyle.BackColor = borderColKnown;
+            borderFillStyle.BackOptions.Style = FillStyle.Solid;
+            d.DrawBackground(g, borderFillStyle, group.ClientBounds);
+            borderFillStyle.Dispose();
 
             d.DrawBackground(g, style, group.ClientBounds);
             d.DrawBorders(g, style, group.ClientBounds);
 
 			if (group.ShowHeader && (rcClip.IntersectsWith(group.HeaderBounds)))
             {
-				Rectangle rc2 = group.HeaderBounds;
-                d.DrawBackground(g, style, rc2);
+				Rectangle headerRect = group.HeaderBounds;
+                d.DrawBackground(g, style, headerRect);
 
                 UiStyle s = style.Clone() as UiStyle;
                 s.Border.Color = borderColKnown;
                 s.Border.Style = BorderStyle.HasinBorders;
-                d.DrawBorders(g, s, rc2);
+                d.DrawBorders(g, s, headerRect);
                 s.Dispose();
 
                 // One border style built from the button back color is shared by the expand and
@@ -145,10 +145,10 @@ namespace DataDynamics.SharpUI.Panels
 				// down 1 px.
 				if (group == m_taskBar.FocusedGroup && m_taskBar.Focused)
 				{
-					rc2 = group.HeaderBounds;
-					rc2.Inflate(-2, -1);
-					rc2.Y += 1;
-					ControlPaint.DrawBorder (g, rc2, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+					headerRect = group.HeaderBounds;
+					headerRect.Inflate(-2, -1);
+					headerRect.Y += 1;
+					ControlPaint.DrawBorder (g, headerRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 				}
 			}
 		}

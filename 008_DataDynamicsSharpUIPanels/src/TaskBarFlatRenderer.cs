@@ -131,10 +131,10 @@ namespace DataDynamics.SharpUI.Panels
 				// header.
 				if (group == m_taskBar.FocusedGroup && m_taskBar.Focused)
 				{
-					Rectangle rc2 = group.HeaderBounds;
-					rc2.Inflate(-2, -1);
-					rc2.Y += 1;
-					ControlPaint.DrawBorder (g, rc2, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+					Rectangle focusRect = group.HeaderBounds;
+					focusRect.Inflate(-2, -1);
+					focusRect.Y += 1;
+					ControlPaint.DrawBorder (g, focusRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 				}
 			}
 		}

@@ -101,11 +101,11 @@ namespace DataDynamics.SharpUI.Panels
 
             // Backup the header style and replace the background color with the special color. This will draw
             // the border color around the group.
-            UiStyle s2 = style.Clone() as UiStyle;
-            s2.BackColor = borderColKnown;
-            s2.BackOptions.Style = FillStyle.Solid;
-            d.DrawBackground(g, s2, group.ClientBounds);
-            s2.Dispose();
+            UiStyle borderFillStyle = style.Clone() as UiStyle;
+            borderFillStyle.BackColor = borderColKnown;
+            borderFillStyle.BackOptions.Style = FillStyle.Solid;
+            d.DrawBackground(g, borderFillStyle, group.ClientBounds);
+            borderFillStyle.Dispose();
 
             // Paint only the client area now.
             d.DrawBackground(g, style, group.ClientBounds);
@@ -113,14 +113,14 @@ namespace DataDynamics.SharpUI.Panels
 
             if (group.ShowHeader && (rcClip.IntersectsWith(group.HeaderBounds)))
 			{
-				Rectangle rc2 = group.HeaderBounds;
+				Rectangle headerRect = group.HeaderBounds;
 
                 UiStyle s = style.Clone() as UiStyle;
                 s.BackColor = borderColKnown;
                 s.BackOptions.Style = FillStyle.Solid;
                 s.ForeColor = textColor;
-                d.DrawBackground(g, s, rc2);
-                d.DrawBackground(g, style, rc2);
+                d.DrawBackground(g, s, headerRect);
+                d.DrawBackground(g, style, headerRect);
 
                 // A hot header gets an etched border, other states a solid 1 px border in the
                 // button color.
@@ -134,7 +134,7 @@ namespace DataDynamics.SharpUI.Panels
                 }
                 s.Border.Width = 1;
                 s.Border.Color = buttonBackColor;
-                d.DrawBorders(g, s, rc2);
+                d.DrawBorders(g, s, headerRect);
                 s.Dispose();
 
 				if (group.AllowExpandCollapse && group.ShowExpandCollapseButton)
@@ -208,10 +208,10 @@ namespace DataDynamics.SharpUI.Panels
                 }
 				if (group == m_taskBar.FocusedGroup && m_taskBar.Focused)
 				{
-					rc2 = group.HeaderBounds;
-					rc2.Inflate(-2, -1);
-					rc2.Y += 1;
-					ControlPaint.DrawBorder (g, rc2, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+					headerRect = group.HeaderBounds;
+					headerRect.Inflate(-2, -1);
+					headerRect.Y += 1;
+					ControlPaint.DrawBorder (g, headerRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 				}
 			}
 		}
