@@ -86,14 +86,14 @@ namespace DataDynamics.SharpUI.Panels
 			Color fore = (group.Special) ? SystemColors.ActiveCaptionText : SystemColors.ControlText;
 
 			//style for clearing area under header
-			UiStyle style1 = (UiStyle)gs.Clone();
-			style1.BackColor = back;
-			style1.BackOptions.Style = FillStyle.Solid;
+			UiStyle clearStyle = (UiStyle)gs.Clone();
+			clearStyle.BackColor = back;
+			clearStyle.BackOptions.Style = FillStyle.Solid;
 
 			// Clear the area under header
-			dr.DrawBackground(g, style1, group.ClientBounds);
+			dr.DrawBackground(g, clearStyle, group.ClientBounds);
 			// The clone belongs to this method, so it is released as soon as it has been drawn.
-			style1.Dispose();
+			clearStyle.Dispose();
 
 			dr.DrawBackground(g, gs, group.ClientBounds);
 			dr.DrawBorders(g, gs, group.ClientBounds);
@@ -237,12 +237,12 @@ namespace DataDynamics.SharpUI.Panels
 
 				if (group == _taskBar.FocusedGroup && _taskBar.Focused)
 				{
-					Rectangle rc3 = group.HeaderBounds;
+					Rectangle focusRect = group.HeaderBounds;
 					// Shrinks the rectangle by 2 pixels at each side and 1 at top and bottom, then
 					// moves it down 1. A 100x24 header at y=0 gives a 96x22 focus box at y=2.
-					rc3.Inflate(-2, -1);
-					rc3.Y += 1;
-					ControlPaint.DrawBorder(g, rc3, SystemColors.ControlText, ButtonBorderStyle.Dotted);
+					focusRect.Inflate(-2, -1);
+					focusRect.Y += 1;
+					ControlPaint.DrawBorder(g, focusRect, SystemColors.ControlText, ButtonBorderStyle.Dotted);
 				}
 			} //if header
 		} //func DrawGroup()
