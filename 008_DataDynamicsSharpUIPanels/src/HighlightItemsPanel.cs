@@ -212,10 +212,10 @@ namespace DataDynamics.SharpUI.Panels
 
 			// A back colour set in the style overrides the state-derived one, so hot and pushed
 			// shading only shows when the style leaves it empty.
-			Color backColor2 = (style.BackColor == Color.Empty) ? backColor : style.BackColor;
+			Color fillColor = (style.BackColor == Color.Empty) ? backColor : style.BackColor;
 
 			UiStyle bs = style.Clone() as UiStyle;
-			bs.BackColor = backColor2;
+			bs.BackColor = fillColor;
 			bs.BackOptions.Style = FillStyle.Default;
 			Drawing drawing = new Drawing(_cache);
 			drawing.DrawBackground(g, bs, rc);
@@ -269,9 +269,9 @@ namespace DataDynamics.SharpUI.Panels
 					break;
 			}
 
-			Color backColor2 = (style.BackColor == Color.Empty) ? backColor : style.BackColor;
+			Color fillColor = (style.BackColor == Color.Empty) ? backColor : style.BackColor;
 			UiStyle bs = style.Clone() as UiStyle;
-			bs.BackColor = backColor2;
+			bs.BackColor = fillColor;
 			bs.BackOptions.Style = FillStyle.Default;
 			Drawing drawing = new Drawing(_cache);
 			drawing.DrawBackground(g, bs, rc);
