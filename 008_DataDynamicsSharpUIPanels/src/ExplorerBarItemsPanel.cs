@@ -212,9 +212,9 @@ namespace DataDynamics.SharpUI.Panels
 
                     // Resource 14 in that module is loaded as a bitmap, and its top-left pixel
                     // gives the panel background colour.
-                    IntPtr colour = ThemeNativeMethods.LoadImage(h,14,0,0,0,0);
+                    IntPtr hBitmap = ThemeNativeMethods.LoadImage(h,14,0,0,0,0);
 
-                    Bitmap bmap = Bitmap.FromHbitmap(colour);
+                    Bitmap bmap = Bitmap.FromHbitmap(hBitmap);
                     backColor = bmap.GetPixel(0, 0);
                     bmap.Dispose();
                     ThemeNativeMethods.FreeLibrary(h);        
