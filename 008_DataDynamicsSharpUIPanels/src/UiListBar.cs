@@ -1276,19 +1276,19 @@ namespace DataDynamics.SharpUI.Panels
 				case Keys.Tab:
 					if (e.Shift)
 					{
-						UiListBarGroup group2 = this.GetPreviousGroup();
-						if (group2 != null)
+						UiListBarGroup previousGroup = this.GetPreviousGroup();
+						if (previousGroup != null)
 						{
-							if (group2.HostedControl != null)
+							if (previousGroup.HostedControl != null)
 							{
-								if (group2.HostedControl.CanSelect == true)
+								if (previousGroup.HostedControl.CanSelect == true)
 								{
-									group2.HostedControl.Select();
+									previousGroup.HostedControl.Select();
 									e.Handled = true;
 									return;
 								}
 							}
-							this.FocusedGroup = group2;
+							this.FocusedGroup = previousGroup;
 						}
 					}
 					else
@@ -1305,10 +1305,10 @@ namespace DataDynamics.SharpUI.Panels
 								}
 							}
 						}
-						UiListBarGroup group4 = this.GetNextGroup();
-						if (group4 != null)
+						UiListBarGroup nextGroup = this.GetNextGroup();
+						if (nextGroup != null)
 						{
-							this.FocusedGroup = group4;
+							this.FocusedGroup = nextGroup;
 						}
 					}
 					e.Handled = true;
@@ -1316,19 +1316,19 @@ namespace DataDynamics.SharpUI.Panels
 
 				case Keys.Up:
 					{
-						UiListBarGroup group3 = this.GetPreviousGroup();
-						if (group3 != null)
+						UiListBarGroup previousGroup = this.GetPreviousGroup();
+						if (previousGroup != null)
 						{
-							if (group3.HostedControl != null)
+							if (previousGroup.HostedControl != null)
 							{
-								if (group3.HostedControl.CanSelect == true)
+								if (previousGroup.HostedControl.CanSelect == true)
 								{
-									group3.HostedControl.Select();
+									previousGroup.HostedControl.Select();
 									e.Handled = true;
 									return;
 								}
 							}
-							this.FocusedGroup = group3;
+							this.FocusedGroup = previousGroup;
 						}
 
 						e.Handled = true;
