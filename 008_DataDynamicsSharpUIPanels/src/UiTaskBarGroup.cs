@@ -670,10 +670,10 @@ namespace DataDynamics.SharpUI.Panels
                         m_imageBounds.X += offset;
                         break;
                     case AlignType.Center:
-                        int offset2 = x - nx;
-                        offset2 = offset2 / 2;
-                        m_textBounds.X += offset2;
-                        m_imageBounds.X += offset2;
+                        int centerOffset = x - nx;
+                        centerOffset = centerOffset / 2;
+                        m_textBounds.X += centerOffset;
+                        m_imageBounds.X += centerOffset;
                         break;
                 }
             }
@@ -740,10 +740,10 @@ namespace DataDynamics.SharpUI.Panels
                         m_imageBounds.X += offset;
                         break;
                     case AlignType.Center:
-                        int offset2 = m_headerBounds.Right - styleInfo.ContentOffsetRight - 2 - nx;
-                        offset2 = offset2 / 2;
-                        m_textBounds.X += offset2;
-                        m_imageBounds.X += offset2;
+                        int centerOffset = m_headerBounds.Right - styleInfo.ContentOffsetRight - 2 - nx;
+                        centerOffset = centerOffset / 2;
+                        m_textBounds.X += centerOffset;
+                        m_imageBounds.X += centerOffset;
                         break;
                 } 
             }
