@@ -279,25 +279,25 @@ namespace DataDynamics.SharpUI.Panels
 			if (control is UiTabView)
 			{
 				UiTabView tabView = control as UiTabView;
-				UiTabView tabView2 = originalControl as UiTabView;
+				UiTabView originalTabView = originalControl as UiTabView;
 
-				tabView.BackColor = tabView2.BackColor;
-				tabView.BackgroundImage = tabView2.BackgroundImage;
-				tabView.FlatStyle = tabView2.FlatStyle;
-				tabView.Font = tabView2.Font;
-				tabView.ForeColor = tabView2.ForeColor;
-				tabView.LeftAngle = tabView2.LeftAngle;
-				tabView.RightAngle = tabView2.RightAngle;
-				tabView.RoundedCorners = tabView2.RoundedCorners;
+				tabView.BackColor = originalTabView.BackColor;
+				tabView.BackgroundImage = originalTabView.BackgroundImage;
+				tabView.FlatStyle = originalTabView.FlatStyle;
+				tabView.Font = originalTabView.Font;
+				tabView.ForeColor = originalTabView.ForeColor;
+				tabView.LeftAngle = originalTabView.LeftAngle;
+				tabView.RightAngle = originalTabView.RightAngle;
+				tabView.RoundedCorners = originalTabView.RoundedCorners;
 				tabView.ShowToolTips = false;
 				tabView.TabButtons = TabButtons.CloseTab;
 				tabView.TabPosition = TabPosition.Top;
 				tabView.TabsAlignment = TabsAlignment.Near;
 				tabView.TabSpacing = 1;
-				tabView.TabStyle = tabView2.TabStyle;
+				tabView.TabStyle = originalTabView.TabStyle;
 
-				tabView.StyleManager = tabView2.StyleManager;
-				tabView.Styles = tabView2.Styles;
+				tabView.StyleManager = originalTabView.StyleManager;
+				tabView.Styles = originalTabView.Styles;
 
 				// The preview group box in its own coordinates, shrunk by 10 on each side; for the
 				// 256 by 192 box this gives 10, 10, 236, 172.
@@ -308,43 +308,43 @@ namespace DataDynamics.SharpUI.Panels
 				tabView.SetBounds (r.X, r.Y, r.Width, r.Height);
 
 				// Add tab pages.
-				UiTabPage tabPage1 = new UiTabPage();
-				tabPage1.Text = "Selected Tab";
+				UiTabPage selectedTab = new UiTabPage();
+				selectedTab.Text = "Selected Tab";
 
-				UiTabPage tabPage2 = new UiTabPage();
-				tabPage2.Text = "Disabled Tab";
+				UiTabPage disabledTab = new UiTabPage();
+				disabledTab.Text = "Disabled Tab";
 				// A disabled page, a selected item and a selected group show each state next to
 				// the others in one preview.
-				tabPage2.Enabled = false;
+				disabledTab.Enabled = false;
 
-				UiTabPage tabPage3 = new UiTabPage();
-				tabPage3.Text = "Normal Tab";
+				UiTabPage normalTab = new UiTabPage();
+				normalTab.Text = "Normal Tab";
 
-				UiTabPage tabPage4 = new UiTabPage();
-				tabPage4.Text = "Filler Tab";
+				UiTabPage fillerTab = new UiTabPage();
+				fillerTab.Text = "Filler Tab";
 
-				tabView.TabPages.Add (tabPage1);
-				tabView.TabPages.Add (tabPage2);
-				tabView.TabPages.Add (tabPage3);
-				tabView.TabPages.Add (tabPage4);
+				tabView.TabPages.Add (selectedTab);
+				tabView.TabPages.Add (disabledTab);
+				tabView.TabPages.Add (normalTab);
+				tabView.TabPages.Add (fillerTab);
 				tabView.Visible = true;
 			}
 			else if (control is UiItemsView)
 			{
 				UiItemsView itemsView = control as UiItemsView;
-				UiItemsView itemsView2 = originalControl as UiItemsView;
+				UiItemsView originalItemsView = originalControl as UiItemsView;
 
-				itemsView.BackColor = itemsView2.BackColor;
-				itemsView.BackgroundImage = itemsView2.BackgroundImage;
-				itemsView.FlatStyle = itemsView2.FlatStyle;
-				itemsView.Font = itemsView2.Font;
-				itemsView.ForeColor = itemsView2.ForeColor;
+				itemsView.BackColor = originalItemsView.BackColor;
+				itemsView.BackgroundImage = originalItemsView.BackgroundImage;
+				itemsView.FlatStyle = originalItemsView.FlatStyle;
+				itemsView.Font = originalItemsView.Font;
+				itemsView.ForeColor = originalItemsView.ForeColor;
 				itemsView.LayoutFlow = LayoutType.List;
 				itemsView.ScrollbarAppearance = ScrollbarStyle.ScrollButtons;
 				itemsView.SelectionType = SelectionType.Multiple;
 				itemsView.ShowToolTips = false;
-				itemsView.StyleManager = itemsView2.StyleManager;
-				itemsView.Styles = itemsView2.Styles;
+				itemsView.StyleManager = originalItemsView.StyleManager;
+				itemsView.Styles = originalItemsView.Styles;
 
 				Rectangle r = this.gbxControlPreview.Bounds;
 				r.Location = Point.Empty;
@@ -353,39 +353,39 @@ namespace DataDynamics.SharpUI.Panels
 				itemsView.SetBounds (r.X, r.Y, r.Width, r.Height);
 
 				// Add items.
-				UiItem item1 = new UiItem();
-				UiItem item2 = new UiItem();
-				UiItem item3 = new UiItem();
-				UiItem item4 = new UiItem();
-				item1.Text = "Selected Item";
-				item2.Text = "Disabled Item";
-				item2.Enabled = false;
-				item3.Text = "Normal Item";
-				item4.Text = "Filler Item";
-				itemsView.Items.Add (item1);
-				itemsView.Items.Add (item2);
-				itemsView.Items.Add (item3);
-				itemsView.Items.Add (item4);
+				UiItem selectedItem = new UiItem();
+				UiItem disabledItem = new UiItem();
+				UiItem normalItem = new UiItem();
+				UiItem fillerItem = new UiItem();
+				selectedItem.Text = "Selected Item";
+				disabledItem.Text = "Disabled Item";
+				disabledItem.Enabled = false;
+				normalItem.Text = "Normal Item";
+				fillerItem.Text = "Filler Item";
+				itemsView.Items.Add (selectedItem);
+				itemsView.Items.Add (disabledItem);
+				itemsView.Items.Add (normalItem);
+				itemsView.Items.Add (fillerItem);
 
-				item1.Selected = true;
+				selectedItem.Selected = true;
 
 				itemsView.Visible = true;
 			}
 			else if (control is UiListBar)
 			{
 				UiListBar listBar = control as UiListBar;
-				UiListBar listBar2 = originalControl as UiListBar;
+				UiListBar originalListBar = originalControl as UiListBar;
 
-				listBar.BackColor = listBar2.BackColor;
-				listBar.BackgroundImage = listBar2.BackgroundImage;
-				listBar.FlatStyle = listBar2.FlatStyle;
-				listBar.Font = listBar2.Font;
-				listBar.ForeColor = listBar2.ForeColor;
+				listBar.BackColor = originalListBar.BackColor;
+				listBar.BackgroundImage = originalListBar.BackgroundImage;
+				listBar.FlatStyle = originalListBar.FlatStyle;
+				listBar.Font = originalListBar.Font;
+				listBar.ForeColor = originalListBar.ForeColor;
 				listBar.Orientation = ButtonBarOrientation.Vertical;
 				listBar.TextAlignment = AlignType.Near;
 				listBar.ShowToolTips = false;
-				listBar.StyleManager = listBar2.StyleManager;
-				listBar.Styles = listBar2.Styles;
+				listBar.StyleManager = originalListBar.StyleManager;
+				listBar.Styles = originalListBar.Styles;
 
 				Rectangle r = this.gbxControlPreview.Bounds;
 				r.Location = Point.Empty;
@@ -394,39 +394,39 @@ namespace DataDynamics.SharpUI.Panels
 				listBar.SetBounds (r.X, r.Y, r.Width, r.Height);
 
 				// Add items.
-				UiListBarGroup group1 = new UiListBarGroup();
-				UiListBarGroup group2 = new UiListBarGroup();
-				UiListBarGroup group3 = new UiListBarGroup();
-				UiListBarGroup group4 = new UiListBarGroup();
-				group1.Text = "First Group";
-				group2.Text = "Second Group";
-				group3.Text = "Third Group";
-				group4.Text = "Fourth Group";
-				listBar.Groups.Add (group1);
-				listBar.Groups.Add (group2);
-				listBar.Groups.Add (group3);
-				listBar.Groups.Add (group4);
+				UiListBarGroup firstGroup = new UiListBarGroup();
+				UiListBarGroup secondGroup = new UiListBarGroup();
+				UiListBarGroup thirdGroup = new UiListBarGroup();
+				UiListBarGroup fourthGroup = new UiListBarGroup();
+				firstGroup.Text = "First Group";
+				secondGroup.Text = "Second Group";
+				thirdGroup.Text = "Third Group";
+				fourthGroup.Text = "Fourth Group";
+				listBar.Groups.Add (firstGroup);
+				listBar.Groups.Add (secondGroup);
+				listBar.Groups.Add (thirdGroup);
+				listBar.Groups.Add (fourthGroup);
 
-				group2.Selected = true;
+				secondGroup.Selected = true;
 
 				listBar.Visible = true;
 			}
 			else if (control is UiTaskBar)
 			{
 				UiTaskBar taskBar = control as UiTaskBar;
-				UiTaskBar taskBar2 = originalControl as UiTaskBar;
+				UiTaskBar originalTaskBar = originalControl as UiTaskBar;
 
-				taskBar.BackColor = taskBar2.BackColor;
-				taskBar.BackgroundImage = taskBar2.BackgroundImage;
-				taskBar.FlatStyle = taskBar2.FlatStyle;
-				taskBar.Font = taskBar2.Font;
-				taskBar.ForeColor = taskBar2.ForeColor;
+				taskBar.BackColor = originalTaskBar.BackColor;
+				taskBar.BackgroundImage = originalTaskBar.BackgroundImage;
+				taskBar.FlatStyle = originalTaskBar.FlatStyle;
+				taskBar.Font = originalTaskBar.Font;
+				taskBar.ForeColor = originalTaskBar.ForeColor;
 				taskBar.GroupLayoutType = GroupLayoutType.Vertical;
 				taskBar.Spacing = new Point (12, 12);
 				taskBar.DockPadding.All = 12;
 				taskBar.ShowToolTips = false;
-				taskBar.StyleManager = taskBar2.StyleManager;
-				taskBar.Styles = taskBar2.Styles;
+				taskBar.StyleManager = originalTaskBar.StyleManager;
+				taskBar.Styles = originalTaskBar.Styles;
 
 				Rectangle r = this.gbxControlPreview.Bounds;
 				r.Location = Point.Empty;
@@ -435,13 +435,13 @@ namespace DataDynamics.SharpUI.Panels
 				taskBar.SetBounds (r.X, r.Y, r.Width, r.Height);
 
 				// Add items.
-				UiTaskBarGroup group1 = new UiTaskBarGroup();
-				UiTaskBarGroup group2 = new UiTaskBarGroup();
-				group1.Text = "First Group";
-				group2.Text = "Special Group";
-				group2.Special = true;
-				taskBar.Groups.Add (group1);
-				taskBar.Groups.Add (group2);
+				UiTaskBarGroup firstGroup = new UiTaskBarGroup();
+				UiTaskBarGroup specialGroup = new UiTaskBarGroup();
+				firstGroup.Text = "First Group";
+				specialGroup.Text = "Special Group";
+				specialGroup.Special = true;
+				taskBar.Groups.Add (firstGroup);
+				taskBar.Groups.Add (specialGroup);
 			}
 		}
 		#endregion
