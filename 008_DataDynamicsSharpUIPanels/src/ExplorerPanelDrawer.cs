@@ -307,10 +307,10 @@ namespace DataDynamics.SharpUI.Panels
 		/// </summary>
 		private void InitializeXP()
 		{
-			int i = 0;
+			int hr = 0;
 			// The 1000-character capacity matches the sizes passed to GetCurrentThemeName.
 			StringBuilder path = new StringBuilder(" ", 1000);
-			StringBuilder color = new StringBuilder(" ", 1000);
+			StringBuilder colorName = new StringBuilder(" ", 1000);
 			StringBuilder skinName = new StringBuilder(" ", 1000);
 			string homestead = "homestead";
 			string metallic = "metallic";
@@ -319,7 +319,7 @@ namespace DataDynamics.SharpUI.Panels
 			{
 				SecurityPermission sp = new SecurityPermission(SecurityPermissionFlag.UnmanagedCode);
 				// Demand fails with a SecurityException when the callers lack unmanaged code
-				// rights. That leaves i at 0 with the buffers unchanged, so the skin name test
+				// rights. That leaves hr at 0 with the buffers unchanged, so the skin name test
 				// below will not match.
 				sp.Demand();
 				sp.Assert();
@@ -327,15 +327,15 @@ namespace DataDynamics.SharpUI.Panels
 				CodeAccessPermission.RevertAssert();
 	
 				ThemeNativeMethods.OpenThemeData(_taskBar.Handle, "ExplorerBar");
-				i = ThemeNativeMethods.GetCurrentThemeName(path, 1000, skinName, 1000, color, 1000);
+				hr = ThemeNativeMethods.GetCurrentThemeName(path, 1000, skinName, 1000, colorName, 1000);
 			}
 			catch (SecurityException)
 			{
-				i = 0;
+				hr = 0;
 			}
 			// A zero return from GetCurrentThemeName is treated as success, and only then are the
 			// buffers read.
-			if (i == 0)
+			if (hr == 0)
 			{
 				if (skinName.ToString().ToLower() == homestead ||
 					skinName.ToString().ToLower() == metallic)
