@@ -370,14 +370,13 @@ namespace DataDynamics.SharpUI.Panels
         {
             get
             {
-                Point[] upperArray3 = new[]
+                return new[]
                 {
                     this.bottomLeft,
                     this.topLeft,
                     this.topRight,
                     this.bottomRight
                 };
-                return upperArray3;
             }
         }
 
