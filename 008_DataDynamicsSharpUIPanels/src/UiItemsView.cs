@@ -606,8 +606,8 @@ namespace DataDynamics.SharpUI.Panels
 
 			bInitAdjust=true;
 
-			IStyleDesigner temp=this;
-			UiPanelStylesBase panelStyles=temp.PanelStyles;
+			IStyleDesigner styleDesigner=this;
+			UiPanelStylesBase panelStyles=styleDesigner.PanelStyles;
 
 			if(panelStyles!=null)
 			{
