@@ -1639,11 +1639,11 @@ namespace DataDynamics.SharpUI.Panels
 			// Wraps from the last page to the first. With a single page the index stays put and
 			// null is returned.
 			int k = this.SelectedIndex;
-			int tmp = k;
+			int startIndex = k;
 			k++;
 			if (k >= this.TabPages.Count)
 				k = 0;
-			if (tmp!=k)
+			if (startIndex!=k)
 				return this.TabPages[k];
 			return null;
 		}
@@ -1659,11 +1659,11 @@ namespace DataDynamics.SharpUI.Panels
 			if (this.SelectedIndex==-1)
 				return null;
 			int k = this.SelectedIndex;
-			int tmp = k;
+			int startIndex = k;
 			k--;
 			if (k < 0)
 				k = this.TabPages.Count-1;
-			if (tmp!=k)
+			if (startIndex!=k)
 				return this.TabPages[k];
 			return null;
 		}

@@ -1509,11 +1509,11 @@ namespace DataDynamics.SharpUI.Panels
 				ind = m_aTaskBarGroups.IndexOf(m_pPrevFocusedGroup);
 			if (ind == -1)
 				return null;
-			int temp = ind;
+			int startIndex = ind;
 			ind++;
 			if (ind >= m_aTaskBarGroups.Count)
 				return null;
-			if (temp != ind)
+			if (startIndex != ind)
 				return m_aTaskBarGroups[ind];		
 			return null;
 		}
@@ -1524,11 +1524,11 @@ namespace DataDynamics.SharpUI.Panels
 				ind = m_aTaskBarGroups.IndexOf(m_pPrevFocusedGroup);
 			if (ind == -1)
 				return null;
-			int temp = ind;
+			int startIndex = ind;
 			ind--;
 			if (ind < 0)
 				return null;
-			if (temp != ind)
+			if (startIndex != ind)
 				return m_aTaskBarGroups[ind];		
 			return null;
 		}
