@@ -166,23 +166,23 @@ internal partial class ClassicPanelRenderer : PanelRenderer
 		var rectRightButton = rectLeftButton;
 		var widthLeft = 0;
 		var widthRight = 0;
-		foreach (PanelButton ct in ctl.Buttons)
+		foreach (PanelButton button in ctl.Buttons)
 		{
-			var MinWidth = g.MeasureString(ct.Caption, ct.Font);
+			var captionSize = g.MeasureString(button.Caption, button.Font);
 			// A button is at least as wide as the caption is tall, so a short caption still gives
 			// a square button.
-			var width = Math.Max((int) MinWidth.Width + CaptionHeightMargin, rectLeftButton.Height);
-			if (ct.Position == ButtonPosition.Near)
+			var width = Math.Max((int) captionSize.Width + CaptionHeightMargin, rectLeftButton.Height);
+			if (button.Position == ButtonPosition.Near)
 			{
 				rectLeftButton.Width = width;
-				ct.hitBounds = rectLeftButton;
+				button.hitBounds = rectLeftButton;
 				rectLeftButton.Offset(width, 0);
 				widthLeft += width;
 			}
 			else
 			{
 				rectRightButton.Width = width;
-				ct.hitBounds = rectRightButton;
+				button.hitBounds = rectRightButton;
 				// Far buttons are first packed from the left edge and shifted right afterwards,
 				// once their total width is known.
 				rectRightButton.Offset(width, 0);
@@ -196,12 +196,12 @@ internal partial class ClassicPanelRenderer : PanelRenderer
 			{
 				// Example: caption width 200 and far buttons totalling 40 shift each far button
 				// right by 160.
-				var btwidth = CaptionRectangle.Width - widthRight;
-				foreach (PanelButton ct in ctl.Buttons)
+				var farShift = CaptionRectangle.Width - widthRight;
+				foreach (PanelButton button in ctl.Buttons)
 				{
-					if (ct.Position == ButtonPosition.Far)
+					if (button.Position == ButtonPosition.Far)
 					{
-						ct.hitBounds.Offset(btwidth, 0);
+						button.hitBounds.Offset(farShift, 0);
 					}
 				}
 			}
