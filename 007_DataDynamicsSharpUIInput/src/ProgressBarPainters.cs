@@ -124,19 +124,19 @@ namespace DataDynamics.SharpUI.Input
                 return;
 
             //draw percent
-            Rectangle rc1 = ScaleRectByPercent(percent, rc, orientation);
+            Rectangle filledRect = ScaleRectByPercent(percent, rc, orientation);
 
-            d.DrawBorders(g, progressStyle, rc1);
+            d.DrawBorders(g, progressStyle, filledRect);
 
             UiStyleInfo info = new UiStyleInfo(progressStyle);
             // Borders are drawn on the scaled rectangle first, then the fill is limited to the
             // content inside them.
-            rc1 = info.GetContentRectangle(rc1);
+            filledRect = info.GetContentRectangle(filledRect);
 
             Region oldClip = g.Clip;
             // Intersecting with the existing clip keeps the fill inside any clip the caller
             // already set.
-            Region clip = new Region(rc1);
+            Region clip = new Region(filledRect);
             clip.Intersect(oldClip);
             g.Clip = clip;
 
@@ -147,7 +147,7 @@ namespace DataDynamics.SharpUI.Input
                     progressStyle = ButtonPainter.ToggleGradientStyle(progressStyle);
                 }
 
-                // The fill is painted over the whole content rectangle, not rc1, so a gradient or
+                // The fill is painted over the whole content rectangle, not filledRect, so a gradient or
                 // tile keeps the same position at any percent; the clip shows only the filled
                 // share.
                 d.DrawBackground(g, progressStyle, rc); 
@@ -170,7 +170,7 @@ namespace DataDynamics.SharpUI.Input
                 UiStyleInfo info = new UiStyleInfo(progressStyle);
                 rc = info.GetContentRectangle(rc);
                 
-                Rectangle rc1 = ScaleRectByPercent(percent, rc, orientation);
+                Rectangle filledRect = ScaleRectByPercent(percent, rc, orientation);
 
                 StringFormat fmt = ButtonPainter.CreateStringFormat(progressStyle, null);
                 // NoWrap keeps the percent text on one line in narrow bars.
@@ -211,7 +211,7 @@ namespace DataDynamics.SharpUI.Input
                     Region oldClip = g.Clip;
                     // This clip replaces the caller's clip rather than intersecting it, and it is
                     // restored right after the second pass.
-                    g.Clip = new Region(rc1);
+                    g.Clip = new Region(filledRect);
 
                     g.DrawString(text, font, selTextBrush, rc, fmt);
                     g.Clip = oldClip;
@@ -291,14 +291,14 @@ namespace DataDynamics.SharpUI.Input
             // Inset by one pixel so the fill does not cover the outer border.
             rc.Inflate(-1,-1);
 
-            Rectangle rc1 = ProgressBarPainter.ScaleRectByPercent(percent, rc,orientation);
+            Rectangle filledRect = ProgressBarPainter.ScaleRectByPercent(percent, rc,orientation);
 
             Region oldClip = g.Clip;
             // Unlike the basic painter, this replaces the caller's clip instead of intersecting
             // it; percent is not checked for zero or less here.
-            g.Clip = new Region(rc1);
+            g.Clip = new Region(filledRect);
 
-            d.DrawBorders(g, progressStyle, rc1);
+            d.DrawBorders(g, progressStyle, filledRect);
 
             if (progressStyle.Image == null)
             {

@@ -305,13 +305,13 @@ namespace DataDynamics.SharpUI.Input
                     rc.Width -= 1;
                     // The point starts 17 pixels below the top, so the thumb is at least 22 pixels
                     // tall.
-                    Rectangle rc1 = new Rectangle(rc.X,rc.Y+17,rc.Width,5);
-                    Point TopLeft = new Point(rc1.X+5,rc1.Bottom);
-                    Point[] pts = new Point[5] {TopLeft,
-						new Point(rc.Right,rc1.Top),
+                    Rectangle pointBand = new Rectangle(rc.X,rc.Y+17,rc.Width,5);
+                    Point tip = new Point(pointBand.X+5,pointBand.Bottom);
+                    Point[] pts = new Point[5] {tip,
+						new Point(rc.Right,pointBand.Top),
 						new Point(rc.Right,rc.Top),
 						new Point(rc.Left,rc.Top),
-						new Point(rc1.Left,rc1.Top)};
+						new Point(pointBand.Left,pointBand.Top)};
                     return pts;
                 }
 
@@ -319,14 +319,14 @@ namespace DataDynamics.SharpUI.Input
             {
                 rc.Width -= 1;
 				
-                Rectangle rc1 = new Rectangle(rc.X,rc.Y,rc.Width,5);
-                Point TopLeft = new Point(rc1.X+5,rc1.Top);
+                Rectangle pointBand = new Rectangle(rc.X,rc.Y,rc.Width,5);
+                Point tip = new Point(pointBand.X+5,pointBand.Top);
 				
-                Point[] pts = new Point[5]{TopLeft,
-                    new Point(rc.Right,rc1.Bottom),
+                Point[] pts = new Point[5]{tip,
+                    new Point(rc.Right,pointBand.Bottom),
                     new Point(rc.Right,rc.Bottom),
                     new Point(rc.Left,rc.Bottom),
-                    new Point(rc.Left,rc1.Bottom)};
+                    new Point(rc.Left,pointBand.Bottom)};
                 return pts;
             }
 
@@ -334,28 +334,28 @@ namespace DataDynamics.SharpUI.Input
                 if(orientation == Orientation.Vertical)
                 {
                     rc.Height -= 1;
-                    Rectangle rc1 = new Rectangle(rc.X+17,rc.Y,5,rc.Height);
-                    Point TopLeft = new Point(rc1.Right,rc.Top+5);
+                    Rectangle pointBand = new Rectangle(rc.X+17,rc.Y,5,rc.Height);
+                    Point tip = new Point(pointBand.Right,rc.Top+5);
                     Point[] pts = new Point[5] {
-						TopLeft,
-						new Point(rc1.Left,rc.Bottom),
+						tip,
+						new Point(pointBand.Left,rc.Bottom),
 						new Point(rc.Left,rc.Bottom),
 						new Point(rc.Left,rc.Top),
-						new Point(rc1.Left,rc.Top)};
+						new Point(pointBand.Left,rc.Top)};
                     return pts;
                 }
 
             if(tickStyle == TickStyle.TopLeft && orientation == Orientation.Vertical)
             {
                 rc.Height -= 1;
-                Rectangle rc1 = new Rectangle(rc.X,rc.Y,5,rc.Height);
-                Point TopLeft = new Point(rc.X,rc.Top+5);
+                Rectangle pointBand = new Rectangle(rc.X,rc.Y,5,rc.Height);
+                Point tip = new Point(rc.X,rc.Top+5);
                 Point[] pts = new Point[5]{
-					TopLeft,
-					new Point(rc1.Right,rc.Bottom),
+					tip,
+					new Point(pointBand.Right,rc.Bottom),
 					new Point(rc.Right,rc.Bottom),
 					new Point(rc.Right,rc.Top),
-					new Point(rc1.Right,rc.Top)};
+					new Point(pointBand.Right,rc.Top)};
                 return pts;
             }
 

@@ -219,9 +219,9 @@ namespace DataDynamics.SharpUI.Input {
 				// Lines of light color
 				for (int iYcount = 0; iYcount < 7; iYcount += 2)
 				{
-					Point pt1 = new Point(iX1, iY + iYcount);
-					Point pt2 = new Point(iX2, iY + iYcount);
-					g.DrawLine(lightPen, pt1, pt2);
+					Point lineStart = new Point(iX1, iY + iYcount);
+					Point lineEnd = new Point(iX2, iY + iYcount);
+					g.DrawLine(lightPen, lineStart, lineEnd);
 				}
 
 				// Lines of dark color
@@ -229,9 +229,9 @@ namespace DataDynamics.SharpUI.Input {
 				iX2 = iX2 + 1;
 				for (int iYcount = 1; iYcount < 8; iYcount += 2)
 				{
-					Point pt1 = new Point(iX1, iY + iYcount);
-					Point pt2 = new Point(iX2, iY + iYcount);
-					g.DrawLine(darkPen, pt1, pt2);
+					Point lineStart = new Point(iX1, iY + iYcount);
+					Point lineEnd = new Point(iX2, iY + iYcount);
+					g.DrawLine(darkPen, lineStart, lineEnd);
 				}
 			}
 			else
@@ -243,9 +243,9 @@ namespace DataDynamics.SharpUI.Input {
 				// Lines of light color
 				for (int iXcount = 0; iXcount < 7; iXcount += 2)
 				{
-					Point pt1 = new Point(iX + iXcount, iY1);
-					Point pt2 = new Point(iX + iXcount, iY2);
-					g.DrawLine(lightPen, pt1, pt2);
+					Point lineStart = new Point(iX + iXcount, iY1);
+					Point lineEnd = new Point(iX + iXcount, iY2);
+					g.DrawLine(lightPen, lineStart, lineEnd);
 				}
 
 				// Lines of dark color
@@ -253,9 +253,9 @@ namespace DataDynamics.SharpUI.Input {
 				iY2 = iY2 + 1;
 				for (int iXcount = 1; iXcount < 8; iXcount += 2)
 				{
-					Point pt1 = new Point(iX + iXcount, iY1);
-					Point pt2 = new Point(iX + iXcount, iY2);
-					g.DrawLine(darkPen, pt1, pt2);
+					Point lineStart = new Point(iX + iXcount, iY1);
+					Point lineEnd = new Point(iX + iXcount, iY2);
+					g.DrawLine(darkPen, lineStart, lineEnd);
 				}
 			}
 			lightPen.Dispose();

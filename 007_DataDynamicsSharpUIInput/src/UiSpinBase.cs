@@ -688,12 +688,12 @@ namespace DataDynamics.SharpUI.Input
 		{
 			try
 			{
-				Point pt = Cursor.Position;
-				Point pt2= PointToScreen(new Point(0, 0));
-				pt2.X += rect.Left;
-				Rectangle r = new Rectangle(pt2, rect.Size);
+				Point cursorPosition = Cursor.Position;
+				Point areaOrigin= PointToScreen(new Point(0, 0));
+				areaOrigin.X += rect.Left;
+				Rectangle r = new Rectangle(areaOrigin, rect.Size);
 				
-				return r.Contains(pt);
+				return r.Contains(cursorPosition);
 			}
 			catch(Exception ex)
 			{

@@ -164,12 +164,12 @@ namespace DataDynamics.SharpUI.Input
                 else
                     DrawNormalBorder(g, imageRect, ButtonState.Flat, style);
                 
-                Rectangle rc1 = Rectangle.Inflate(imageRect, -2, -2);
+                Rectangle markRect = Rectangle.Inflate(imageRect, -2, -2);
                 // The mark box is shrunk by 2 on each side and then moved 1 left and 2 up: for a
                 // 13x13 box at (0,0) that gives (1,0,9,9).
-                rc1.X -= 1;
-                rc1.Y -= 2;
-                DrawingHelpers.DrawCheckMark(g, rc1, Color.Black);
+                markRect.X -= 1;
+                markRect.Y -= 2;
+                DrawingHelpers.DrawCheckMark(g, markRect, Color.Black);
             }
             else if (checkState == CheckState.Indeterminate)
             {
@@ -178,11 +178,11 @@ namespace DataDynamics.SharpUI.Input
                 // mark.
                 if (drawState != DrawState.Focused)
                 {
-                    Rectangle rc1 = Rectangle.Inflate(imageRect, -2, -2);
-                    ButtonPainter.FillPatternRectangle(g, rc1, Color.White, SystemColors.Control, 255);
-                    rc1.X -= 1;
-                    rc1.Y -= 2;
-                    DrawingHelpers.DrawCheckMark(g, rc1, SystemColors.ControlDark);
+                    Rectangle markRect = Rectangle.Inflate(imageRect, -2, -2);
+                    ButtonPainter.FillPatternRectangle(g, markRect, Color.White, SystemColors.Control, 255);
+                    markRect.X -= 1;
+                    markRect.Y -= 2;
+                    DrawingHelpers.DrawCheckMark(g, markRect, SystemColors.ControlDark);
                 }
             }
         }
