@@ -122,26 +122,26 @@ namespace Barcode {
 			if (posCode != -1)
 			{
 				// Mode transfer
-				if (mode != 0x386)
-					codewords[posCode++] = 0x386;
+				if (mode != NumericLatch)
+					codewords[posCode++] = NumericLatch;
 				// Storing it in codewords
-				for (; textD.Length >= 44; )
+				for (; textD.Length >= NumericGroupDigits; )
 				{
 					// A leading '1' is added to each group before conversion so that leading zeros
 					// in the digits are not lost.
-					posCode += AppendBase900(BigNumber.FromString("\x0031" + textD.Substring(0, 44)), posCode);
-					textD = textD.Substring(44);
+					posCode += AppendBase900(BigNumber.FromString("\x0031" + textD.Substring(0, NumericGroupDigits)), posCode);
+					textD = textD.Substring(NumericGroupDigits);
 				}
 				if (textD.Length != 0)
 				{
 					posCode += AppendBase900(BigNumber.FromString("\x0031" + textD), posCode);
 				}
 			}
-			Int32 r = len%(44);
+			Int32 r = len%(NumericGroupDigits);
 			// This is the estimate: 15 codewords for each full 44-digit group, plus r/3 + 1 for
 			// the rest, plus 1 latch unless the mode is already numeric. For 50 digits from text
 			// mode, 15 + 2 + 1 + 1 = 19.
-			return (len/(44))*(15) + (r/(3)) + (((r == 0)?0: 1)) + ((((mode == 0x386))?0: 1));
+			return (len/(NumericGroupDigits))*(NumericGroupCodewords) + (r/(3)) + (((r == 0)?0: 1)) + ((((mode == NumericLatch))?0: 1));
 		}
 
 		/// <summary>
@@ -313,12 +313,12 @@ namespace Barcode {
 				// Six bytes pack into five codewords and the leftover bytes take one codeword
 				// each; 13 bytes give 2*5 + 1 = 11.
 				lenCodeAll_ = lenCodeAll_/(6)*5 + (lenCodeAll_%(6));
-				if (mode_lenD != 0x0385)
+				if (mode_lenD != ByteLatch)
 					lenCodeAll_++;
 				Int32 len1 = lenD;
 				// A single byte in text mode can use a one-character shift, which costs 2
 				// codewords, before text resumes.
-				if (lenD == 1 && mode == 0x0384)
+				if (lenD == 1 && mode == TextLatch)
 				{
 					len1 = 2 + lenCodeAll;
 				}
@@ -339,17 +339,17 @@ namespace Barcode {
 			Int32 lenResult = len/(6)*5 + (len%(6));
 			// A single byte from text mode is written with the byte shift, and the mode stays
 			// text.
-			if (len == 1 && mode == 0x0384)
+			if (len == 1 && mode == TextLatch)
 			{
 				newMode = (System.Int16)mode;
 				if (posCode != -1)
-					codewords[posCode++] = 0x0391;
+					codewords[posCode++] = ByteShift;
 				lenResult++;
 			}
-			else if (mode != 0x0385)
+			else if (mode != ByteLatch)
 			{
 				if (posCode != -1)
-					codewords[posCode++] = (newMode = (System.Int16)((len%(6) == 0)?0x039c: 0x0385));
+					codewords[posCode++] = (newMode = (System.Int16)((len%(6) == 0)?ByteLatch6: ByteLatch));
 				lenResult++;
 			}
 			// Addition processing
@@ -418,20 +418,20 @@ namespace Barcode {
 			{
 				// Polynomial division mod 929: rest holds the remainder as it is built, with the
 				// highest term at index correctionNum-1.
-				temp = (System.UInt32)((rest[(System.Int32)correctionNum-1] + codewords[j])%929);
+				temp = (System.UInt32)((rest[(System.Int32)correctionNum-1] + codewords[j])%CodewordLimit);
 				for (k = correctionNum-1; k > 0; k--)
 				{
-					temp2 = (correction[(System.Int32)correctionNum-1-k] * temp)%929;
-					temp2 = (929-temp2)%929;
-					rest[k] = (rest[k-1] + temp2)%929;
+					temp2 = (correction[(System.Int32)correctionNum-1-k] * temp)%CodewordLimit;
+					temp2 = (CodewordLimit-temp2)%CodewordLimit;
+					rest[k] = (rest[k-1] + temp2)%CodewordLimit;
 				}
-				temp2 = (correction[(System.Int32)correctionNum-1] * temp)%929;
-				temp2 = (929-temp2)%929;
+				temp2 = (correction[(System.Int32)correctionNum-1] * temp)%CodewordLimit;
+				temp2 = (CodewordLimit-temp2)%CodewordLimit;
 				rest[0] = temp2;
 			}
 			// The remainder is negated mod 929 and written highest term first after the data.
 			for (j = 0; j < correctionNum; j++)
-				rest[j] = (929-rest[j])%929;
+				rest[j] = (CodewordLimit-rest[j])%CodewordLimit;
 			Int32 posInputD = dataLength;
 			for (j = 0; j < correctionNum; j++)
 			{
@@ -447,7 +447,7 @@ namespace Barcode {
 			// worst-case padding.
 			codewords = new Int16[929 + ByteData.Length];
 			// Start in text mode; the first codeword holds the length
-			Int16 mode = 0x0384;
+			Int16 mode = TextLatch;
 			Int32 posInput = 0;
 			// Slot 0 is kept for the length codeword, which is filled in at the end.
 			Int32 posCode = posInput + 1;
@@ -470,7 +470,7 @@ namespace Barcode {
 					lenLast = MeasureText(posInput, mode, ref lenPre);
 					if (lenPre != 0 && lenLast < newLast)
 					{
-						newMode = (System.Int16)0x0384;
+						newMode = TextLatch;
 						newLast = lenLast;
 						lenPost = lenPre;
 					}
@@ -483,7 +483,7 @@ namespace Barcode {
 					// characters as text mode.
 					if (lenPre != 0 && lenLast < newLast && lenPre >= lenPost)
 					{
-						newMode = (System.Int16)0x0386;
+						newMode = NumericLatch;
 						newLast = lenLast;
 						lenPost = lenPre;
 					}
@@ -499,20 +499,20 @@ namespace Barcode {
 					Int32 lenCurNew = newLast + lenLast;
 					if (lenCurPost < lenCurNew)
 					{
-						newMode = (System.Int16)0x0385;
+						newMode = ByteLatch;
 						newLast = lenLast;
 						lenPost = lenPre;
 					}
 				}
 				switch (newMode)
 				{
-					case 0x0384:
+					case TextLatch:
 						lenLast = (Int32)EncodeText(posInput, posCode, mode, ref lenPre);
 						break;
-					case 0x0386:
+					case NumericLatch:
 						lenLast = (Int32)EncodeNumeric(posInput, posCode, mode, ref lenPre);
 						break;
-					case 0x0385:
+					case ByteLatch:
 						// EncodeBytes can set newMode to the six-multiple latch or leave text mode
 						// after a shift, and the next pass sees that mode.
 						lenLast = (Int32)EncodeBytes(posInput, posCode, mode, ref newMode, ref lenPre);
@@ -596,7 +596,7 @@ namespace Barcode {
 			// Padding up to a whole row
 			while ((posCode + posCodeRemain)%Columns != 0)
 			{
-				codewords[posCode++] = 0x0384;
+				codewords[posCode++] = PadCodeword;
 			}
 			posCodeA = posCode + posCodeRemain;
 			if (Rows == (-1))
@@ -615,7 +615,7 @@ namespace Barcode {
 			}
 			while (posCode < (Rows*Columns) - posCodeRemain)
 			{
-				codewords[posCode++] = 0x0384;
+				codewords[posCode++] = PadCodeword;
 			}
 			posCodeA = posCode + posCodeRemain;
 			if (((Columns*Rows) < posCodeA) || (929 < posCodeA))
