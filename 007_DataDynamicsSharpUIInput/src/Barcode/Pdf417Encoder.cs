@@ -413,21 +413,21 @@ namespace Barcode {
 				correction[j] = (System.UInt32)CorrectionFactors[level][j];
 			for (j = 0; j < correctionNum; j++)
 				rest[j] = 0;
-			System.UInt32 temp, temp2;
+			System.UInt32 leadingTerm, negatedTerm;
 			for (j = 0; j < dataLength; j++)
 			{
 				// Polynomial division mod 929: rest holds the remainder as it is built, with the
 				// highest term at index correctionNum-1.
-				temp = (System.UInt32)((rest[(System.Int32)correctionNum-1] + codewords[j])%CodewordLimit);
+				leadingTerm = (System.UInt32)((rest[(System.Int32)correctionNum-1] + codewords[j])%CodewordLimit);
 				for (k = correctionNum-1; k > 0; k--)
 				{
-					temp2 = (correction[(System.Int32)correctionNum-1-k] * temp)%CodewordLimit;
-					temp2 = (CodewordLimit-temp2)%CodewordLimit;
-					rest[k] = (rest[k-1] + temp2)%CodewordLimit;
+					negatedTerm = (correction[(System.Int32)correctionNum-1-k] * leadingTerm)%CodewordLimit;
+					negatedTerm = (CodewordLimit-negatedTerm)%CodewordLimit;
+					rest[k] = (rest[k-1] + negatedTerm)%CodewordLimit;
 				}
-				temp2 = (correction[(System.Int32)correctionNum-1] * temp)%CodewordLimit;
-				temp2 = (CodewordLimit-temp2)%CodewordLimit;
-				rest[0] = temp2;
+				negatedTerm = (correction[(System.Int32)correctionNum-1] * leadingTerm)%CodewordLimit;
+				negatedTerm = (CodewordLimit-negatedTerm)%CodewordLimit;
+				rest[0] = negatedTerm;
 			}
 			// The remainder is negated mod 929 and written highest term first after the data.
 			for (j = 0; j < correctionNum; j++)
