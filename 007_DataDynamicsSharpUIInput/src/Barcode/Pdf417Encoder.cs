@@ -59,9 +59,9 @@ namespace Barcode {
 			switch ((rowCnt + ((flgRight) ? 2: 0))%3)
 			{
 				case 0:
-					return y+((Int32)(Rows-1)/3);
+					return y+((Rows-1)/3);
 				case 1:
-					return y+ErrorLevel*3+((Int32)(Rows-1)%3);
+					return y+ErrorLevel*3+((Rows-1)%3);
 				case 2:
 					return y+Columns-1;
 				default:
@@ -341,7 +341,7 @@ namespace Barcode {
 			// text.
 			if (len == 1 && mode == TextLatch)
 			{
-				newMode = (System.Int16)mode;
+				newMode = mode;
 				if (posCode != -1)
 					codewords[posCode++] = ByteShift;
 				lenResult++;
@@ -349,7 +349,7 @@ namespace Barcode {
 			else if (mode != ByteLatch)
 			{
 				if (posCode != -1)
-					codewords[posCode++] = (newMode = (System.Int16)((len%(6) == 0)?ByteLatch6: ByteLatch));
+					codewords[posCode++] = (newMode = ((len%(6) == 0)?ByteLatch6: ByteLatch));
 				lenResult++;
 			}
 			// Addition processing
@@ -391,7 +391,7 @@ namespace Barcode {
 		/// <returns>Number of codewords</returns>
 		private Int32 MeasureBytes(Int32 posSymbol, System.Int16 mode, ref Int32 len)
 		{
-			System.Int16 ignoredMode = (System.Int16)0;
+			System.Int16 ignoredMode = 0;
 			return EncodeBytes(posSymbol, -1, mode, ref ignoredMode, ref len);
 		}
 
@@ -418,14 +418,14 @@ namespace Barcode {
 			{
 				// Polynomial division mod 929: rest holds the remainder as it is built, with the
 				// highest term at index correctionNum-1.
-				leadingTerm = (System.UInt32)((rest[(System.Int32)correctionNum-1] + codewords[j])%CodewordLimit);
+				leadingTerm = (System.UInt32)((rest[correctionNum-1] + codewords[j])%CodewordLimit);
 				for (k = correctionNum-1; k > 0; k--)
 				{
-					negatedTerm = (correction[(System.Int32)correctionNum-1-k] * leadingTerm)%CodewordLimit;
+					negatedTerm = (correction[correctionNum-1-k] * leadingTerm)%CodewordLimit;
 					negatedTerm = (CodewordLimit-negatedTerm)%CodewordLimit;
 					rest[k] = (rest[k-1] + negatedTerm)%CodewordLimit;
 				}
-				negatedTerm = (correction[(System.Int32)correctionNum-1] * leadingTerm)%CodewordLimit;
+				negatedTerm = (correction[correctionNum-1] * leadingTerm)%CodewordLimit;
 				negatedTerm = (CodewordLimit-negatedTerm)%CodewordLimit;
 				rest[0] = negatedTerm;
 			}
@@ -435,7 +435,7 @@ namespace Barcode {
 			Int32 posInputD = dataLength;
 			for (j = 0; j < correctionNum; j++)
 			{
-				codewords[posInputD++] = (System.Int16)rest[(System.Int32)correctionNum-1-j];
+				codewords[posInputD++] = (System.Int16)rest[correctionNum-1-j];
 			}
 			return correctionNum;
 		}
@@ -463,7 +463,7 @@ namespace Barcode {
 				// Codewords of the chosen mode
 				Int32 newLast = 999999;
 				// Chosen mode
-				Int16 newMode = (System.Int16)0;
+				Int16 newMode = 0;
 				// Text compaction
 				if ((attr & 0x0F) != 0)
 				{
@@ -478,7 +478,7 @@ namespace Barcode {
 				// Numeric compaction
 				if ((attr & AttrDigit) != 0)
 				{
-					lenLast = (Int32)MeasureNumeric(posInput, mode, ref lenPre);
+					lenLast = MeasureNumeric(posInput, mode, ref lenPre);
 					// Numeric mode wins only if it is shorter and covers at least as many
 					// characters as text mode.
 					if (lenPre != 0 && lenLast < newLast && lenPre >= lenPost)
@@ -489,7 +489,7 @@ namespace Barcode {
 					}
 				}
 				// Byte compaction
-				lenLast = (Int32)MeasureBytes(posInput, mode, ref lenPre);
+				lenLast = MeasureBytes(posInput, mode, ref lenPre);
 				if (lenPre != 0)
 				{
 					Int32 lenCurPost = lenPost + lenPre;
@@ -507,20 +507,20 @@ namespace Barcode {
 				switch (newMode)
 				{
 					case TextLatch:
-						lenLast = (Int32)EncodeText(posInput, posCode, mode, ref lenPre);
+						lenLast = EncodeText(posInput, posCode, mode, ref lenPre);
 						break;
 					case NumericLatch:
-						lenLast = (Int32)EncodeNumeric(posInput, posCode, mode, ref lenPre);
+						lenLast = EncodeNumeric(posInput, posCode, mode, ref lenPre);
 						break;
 					case ByteLatch:
 						// EncodeBytes can set newMode to the six-multiple latch or leave text mode
 						// after a shift, and the next pass sees that mode.
-						lenLast = (Int32)EncodeBytes(posInput, posCode, mode, ref newMode, ref lenPre);
+						lenLast = EncodeBytes(posInput, posCode, mode, ref newMode, ref lenPre);
 						break;
 					default:
 						throw new BarcodeException(BarcodeException.BarcodeErrorCode.InternalError);
 				}
-				mode = (System.Int16)newMode;
+				mode = newMode;
 				posInput += lenPost;
 				posCode += newLast;
 			}
@@ -548,7 +548,7 @@ namespace Barcode {
 			{
 				// About ten codewords per row to start with, held between 1 and 10 columns, then
 				// the rows needed; 95 codewords give 9 columns and 11 rows.
-				Columns = (Int32)(posCodeA / 10);
+				Columns = posCodeA / 10;
 				if (Columns < 1)
 				{
 					Columns = 1;
@@ -557,7 +557,7 @@ namespace Barcode {
 				{
 					Columns = 10;
 				}
-				Rows = (Int32)(posCodeA / Columns) + (((posCodeA % Columns == 0) ? 0 : 1));
+				Rows = posCodeA / Columns + (((posCodeA % Columns == 0) ? 0 : 1));
 				if (Rows > 90)
 				{
 					Rows = 90;
@@ -565,7 +565,7 @@ namespace Barcode {
 					// once 30 columns cannot stay within 929 cells.
 					for (; ; )
 					{
-						Columns = (Int32)(posCodeA / Rows) + (((posCodeA % Rows == 0) ? 0 : 1));
+						Columns = posCodeA / Rows + (((posCodeA % Rows == 0) ? 0 : 1));
 						if (Columns*Rows <= 929)
 						{
 							break;
@@ -583,7 +583,7 @@ namespace Barcode {
 			}
 			if (Columns == -1)
 			{
-				Columns = (Int32)(posCodeA / Rows) + (((posCodeA % Rows == 0) ? 0 : 1));
+				Columns = posCodeA / Rows + (((posCodeA % Rows == 0) ? 0 : 1));
 				if (Columns < 1)
 				{
 					Columns = 1;
@@ -602,7 +602,7 @@ namespace Barcode {
 			if (Rows == (-1))
 			{
 				// Number of rows required by the columns
-				Rows = (Int32)(posCodeA / Columns);
+				Rows = posCodeA / Columns;
 				// Symbols need at least 3 rows, so short data is padded out to 3 rows below.
 				if (Rows < 3)
 				{
@@ -732,7 +732,7 @@ namespace Barcode {
 			{
 				//-- Left row indicator
 				imageWidth = OriginX + ModuleWidth*17;
-				linePattern = ClusterPatterns[(Int32)(j%3)][(System.Int32)GetRowIndicator(j, false)];
+				linePattern = ClusterPatterns[j%3][GetRowIndicator(j, false)];
 				// A codeword pattern is 17 bits wide, read from bit 16 down, alternating bar runs
 				// and space runs.
 				linePatternBase = 0x10000; // bit check
@@ -745,7 +745,7 @@ namespace Barcode {
 					{
 						num_of_one_length++;
 					}
-					num_of_one_length *= (Int32)ModuleWidth;
+					num_of_one_length *= ModuleWidth;
 					FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(num_of_one_length), imageHeight + rowHeight);
 					imageWidth += num_of_one_length;
 					// Space
@@ -755,14 +755,14 @@ namespace Barcode {
 					{
 						num_of_one_length++;
 					}
-					num_of_one_length *= (Int32)ModuleWidth;
+					num_of_one_length *= ModuleWidth;
 					imageWidth += num_of_one_length;
 				}
 				//-- Data codewords
 				for (Int32 i = 0; i < Columns; i++)
 				{
 					// Codewords are laid out row by row; row j uses cluster j mod 3.
-					linePattern = ClusterPatterns[(Int32)(j%3)][(System.Int32)codewords[imagePos]];
+					linePattern = ClusterPatterns[j%3][(System.Int32)codewords[imagePos]];
 					linePatternBase = 0x10000; // bit check
 					while (linePatternBase != 0)
 					{
@@ -773,7 +773,7 @@ namespace Barcode {
 						{
 							num_of_one_length++;
 						}
-						num_of_one_length *= (Int32)ModuleWidth;
+						num_of_one_length *= ModuleWidth;
 						FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(num_of_one_length), imageHeight + rowHeight);
 						imageWidth += num_of_one_length;
 						// Space
@@ -783,7 +783,7 @@ namespace Barcode {
 						{
 							num_of_one_length++;
 						}
-						num_of_one_length *= (Int32)ModuleWidth;
+						num_of_one_length *= ModuleWidth;
 						imageWidth += num_of_one_length;
 					}
 					imagePos++;
@@ -791,7 +791,7 @@ namespace Barcode {
 				//-- Right row indicator
 				if (Style == Options.ExtendedOptions.PatternStyle.Standard)
 				{
-					linePattern = ClusterPatterns[(Int32)(j%3)][GetRowIndicator(j, true)];
+					linePattern = ClusterPatterns[j%3][GetRowIndicator(j, true)];
 					linePatternBase = 0x10000; // bit check
 					while (linePatternBase != 0)
 					{
@@ -802,7 +802,7 @@ namespace Barcode {
 						{
 							num_of_one_length++;
 						}
-						num_of_one_length *= (Int32)ModuleWidth;
+						num_of_one_length *= ModuleWidth;
 						FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(num_of_one_length), imageHeight + rowHeight);
 						imageWidth += num_of_one_length;
 						// Space
@@ -812,7 +812,7 @@ namespace Barcode {
 						{
 							num_of_one_length++;
 						}
-						num_of_one_length *= (Int32)ModuleWidth;
+						num_of_one_length *= ModuleWidth;
 						imageWidth += num_of_one_length;
 					}
 				}
