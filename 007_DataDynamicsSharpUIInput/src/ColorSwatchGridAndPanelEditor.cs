@@ -228,9 +228,9 @@ namespace DataDynamics.SharpUI.Input
 			using (Pen dotPen = new Pen(Color.Black, 1))
 			{
 				Color color = this._colorFormControl;
-				using (Pen pen2 = new Pen(ColorHelper.GetBorderColor(color)))
-				using (Pen pen3 = new Pen(System.Windows.Forms.ControlPaint.DarkDark(color)))
-				using (Pen pen4 = new Pen(System.Windows.Forms.ControlPaint.LightLight(color)))
+				using (Pen borderPen = new Pen(ColorHelper.GetBorderColor(color)))
+				using (Pen darkPen = new Pen(System.Windows.Forms.ControlPaint.DarkDark(color)))
+				using (Pen lightPen = new Pen(System.Windows.Forms.ControlPaint.LightLight(color)))
 				{
 					// The index advances in row-major order, matching the layout in GetColorRect.
 					int currentIndex = 0;
@@ -246,11 +246,11 @@ namespace DataDynamics.SharpUI.Input
 							{
 								++currentIndex;
 								g.FillRectangle(brush, cellRect);
-								g.DrawRectangle(pen3, cellRect);
-								g.DrawLines(pen4, Get3DRegion(cellRect));
+								g.DrawRectangle(darkPen, cellRect);
+								g.DrawLines(lightPen, Get3DRegion(cellRect));
 								cellRect.Inflate(-1, -1);
-								g.DrawRectangle(pen2, cellRect);
-								g.DrawLines(pen4, Get3DRegion(cellRect));
+								g.DrawRectangle(borderPen, cellRect);
+								g.DrawLines(lightPen, Get3DRegion(cellRect));
 							}
 						}
 					}
@@ -439,10 +439,10 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		private void DrawDiagonalLineRegion(Graphics g, Rectangle rect, Color color)
 		{
-			int x1 = rect.Left + 2;
-			int y1 = rect.Top + 2;
-			int x2 = rect.Left + 1;
-			int y2 = rect.Top + 1;
+			int topRightX = rect.Left + 2;
+			int bottomLeftY = rect.Top + 2;
+			int bottomLeftX = rect.Left + 1;
+			int topRightY = rect.Top + 1;
 			bool bottom = false;
 			bool right = false;
 
@@ -450,35 +450,35 @@ namespace DataDynamics.SharpUI.Input
 
 			for (int i = 0; i<Math.Max(rect.Width, rect.Height)-2; i++)
 			{
-				Point pointbl = new Point(x2, y1);
-				Point pointtr = new Point(x1, y2);
+				Point bottomLeft = new Point(bottomLeftX, bottomLeftY);
+				Point topRight = new Point(topRightX, topRightY);
 
 				// Stops as soon as either endpoint leaves the rectangle.
-				if (!rect.Contains(pointbl) ||!rect.Contains(pointtr)) break;
-				g.DrawLine(pen, pointbl, pointtr);
+				if (!rect.Contains(bottomLeft) ||!rect.Contains(topRight)) break;
+				g.DrawLine(pen, bottomLeft, topRight);
 
 				if (bottom)
-					x2 +=2;
+					bottomLeftX +=2;
 				else
-					y1 +=2;
+					bottomLeftY +=2;
 				if (right)
-					y2 +=2;
+					topRightY +=2;
 				else
-					x1 +=2;
+					topRightX +=2;
 
 				// When an endpoint reaches the bottom or right edge it switches to moving along
 				// that edge, with a one-pixel step to keep the line spacing.
-				if (y1 > rect.Bottom-1 && !bottom)
+				if (bottomLeftY > rect.Bottom-1 && !bottom)
 				{
 					bottom = true;
-					x2++;
-					y1 = rect.Bottom-1;
+					bottomLeftX++;
+					bottomLeftY = rect.Bottom-1;
 				}
-				if (x1 > rect.Right-1 && !right)
+				if (topRightX > rect.Right-1 && !right)
 				{
 					right = true;
-					y2++;
-					x1 = rect.Right-1;
+					topRightY++;
+					topRightX = rect.Right-1;
 				}
 			}
 			pen.Dispose();

@@ -1257,13 +1257,13 @@ namespace DataDynamics.SharpUI.Input
 				return;
 			
 			// Display current +5 and -5 months
-			DateTime tmpDate=Value.AddMonths(-6);
+			DateTime month=Value.AddMonths(-6);
 			string[] monthNames = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.MonthNames;
 			for(int k=1;k<=11;k++)
 			{
-				tmpDate=tmpDate.AddMonths(1);
-				MenuItem item1=new MenuItem(tmpDate.Year.ToString(CultureInfo.CurrentCulture)+" - "+monthNames[tmpDate.Month-1],new System.EventHandler(this.DisplayPopupClicked));
-				ContextMenu.MenuItems.Add(item1);
+				month=month.AddMonths(1);
+				MenuItem monthItem=new MenuItem(month.Year.ToString(CultureInfo.CurrentCulture)+" - "+monthNames[month.Month-1],new System.EventHandler(this.DisplayPopupClicked));
+				ContextMenu.MenuItems.Add(monthItem);
 			}
 
 			// Select current

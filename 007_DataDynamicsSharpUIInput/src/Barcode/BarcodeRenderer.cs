@@ -424,17 +424,17 @@ namespace Barcode
 				x += cw / 2;
 				for(int i = 0; i < slen; i++)
 				{
-					SizeF sz0 = screenGraphics.MeasureString("X" + msg[i].ToString(CultureInfo.CurrentCulture), this.TextFont);
-					sz0.Width -= screenGraphics.MeasureString("X",TextFont).Width;
+					SizeF charSize = screenGraphics.MeasureString("X" + msg[i].ToString(CultureInfo.CurrentCulture), this.TextFont);
+					charSize.Width -= screenGraphics.MeasureString("X",TextFont).Width;
 					if(DpiX != -1)
 						Canvas.DrawString(msg[i].ToString(CultureInfo.CurrentCulture), TextFont, FillBrush,x,ypos);
 					else
 					{
-						sz0.Width = (int)(sz0.Width  * 25400 / Canvas.DpiX);
+						charSize.Width = (int)(charSize.Width  * 25400 / Canvas.DpiX);
 						Canvas.DrawString(msg[i].ToString(CultureInfo.CurrentCulture), TextFont, FillBrush,x / 1000.0f,ypos / 1000.0f);
 					}
 					// Moves on by the char's own width plus its share of the spare width.
-					x += (cw + ((int)sz0.Width));
+					x += (cw + ((int)charSize.Width));
 				}
 			}
 			else

@@ -59,11 +59,11 @@ namespace Barcode
 			public byte PrimaryValue;
 			public byte SecondaryValue;
 
-			public CharCodeMapping(char ch, byte val1, byte val2)
+			public CharCodeMapping(char ch, byte primaryValue, byte secondaryValue)
 			{
 				this.Character = ch;
-				this.PrimaryValue = val1;
-				this.SecondaryValue = val2;
+				this.PrimaryValue = primaryValue;
+				this.SecondaryValue = secondaryValue;
 			}
 
 			/// <summary>
