@@ -349,8 +349,8 @@ namespace DataDynamics.SharpUI.Input
 			{
 				if (prop.CanRead && prop.GetGetMethod().IsStatic)
 				{
-					Color temp = Color.FromName(prop.Name);
-					if (temp.R == color.R && temp.G == color.G && temp.B == color.B)
+					Color namedColor = Color.FromName(prop.Name);
+					if (namedColor.R == color.R && namedColor.G == color.G && namedColor.B == color.B)
 					{
 						return prop.Name;
 					}

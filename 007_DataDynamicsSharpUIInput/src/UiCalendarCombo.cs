@@ -177,13 +177,13 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				string tmp = string.Empty;
+				string format = string.Empty;
 				// An empty string is returned unless the Normal background style is customized,
 				// even if a format was assigned.
 				if ( Styles.BackgroundStyle.IsCustomized(DrawState.Normal) )
-                    tmp = Styles.BackgroundStyle.Normal.TextFormat.CustomFormat;
+                    format = Styles.BackgroundStyle.Normal.TextFormat.CustomFormat;
 
-				return tmp;
+				return format;
 			}
 			set 
 			{

@@ -785,7 +785,7 @@ namespace DataDynamics.SharpUI.Input
 
                 this.m_setPainter(flatStyle);
 
-                bool flag = false;
+                bool valueItemFound = false;
                 string displayStr = string.Empty;
                 try
                 {
@@ -815,7 +815,7 @@ namespace DataDynamics.SharpUI.Input
                         }
                         if (itemValue != null)
                         {
-                            flag = true;
+                            valueItemFound = true;
                             displayStr = itemValue.DisplayValue.ToString();
                             style.Image = itemValue.DisplayPicture;
                         }
@@ -830,7 +830,7 @@ namespace DataDynamics.SharpUI.Input
                 // is cut down to 60x20.
                 Rectangle rect = Rectangle.Ceiling(region.GetBounds(gr));
                 rc = Rectangle.Intersect(rc, rect);
-                if (flag)
+                if (valueItemFound)
                 {
                     m_DrawingHelper.DrawTextItem(gr, style, rc, displayStr);
                 }

@@ -157,10 +157,10 @@ namespace DataDynamics.SharpUI.Input
 			get{return m_style;}
 			set
 			{
-				int num = (int) value;
+				int panels = (int) value;
 				// Only values 0..8 are accepted, and 0 (no panels) is refused in design mode. A
 				// value of 0 hides the drop-down button.
-				if (num < 0 || num > 8 || num == 0 && DesignMode)
+				if (panels < 0 || panels > 8 || panels == 0 && DesignMode)
 				{
 					throw new InvalidEnumArgumentException("ColorPanels",(int) value,typeof(ColorPanels));
 				}
@@ -169,7 +169,7 @@ namespace DataDynamics.SharpUI.Input
 					// Dropping the cached drop-down makes the next OpenDropDown build one for the
 					// new panels.
 					m_colorDropDown = null;
-					ShowButton = (num == 0) ? ShowButton.None : ShowButton.Default;
+					ShowButton = (panels == 0) ? ShowButton.None : ShowButton.Default;
 					m_style = value;
 				}
 			}
@@ -679,8 +679,8 @@ namespace DataDynamics.SharpUI.Input
 				//Determine if the string contains the 'R','G','B' and 'A' keywords...
 				for(int i=0; i<=arrRGB.GetUpperBound(0); i++)
 				{
-					string tmp = (string) arrRGB.GetValue(i);
-					string[] sRGB = tmp.Split(new Char[1] {'=' });
+					string component = (string) arrRGB.GetValue(i);
+					string[] sRGB = component.Split(new Char[1] {'=' });
 
 					// A comma-separated piece without exactly one '=' means the text is not in the
 					// A/R/G/B form, so the stripped text is returned as it is.
@@ -851,8 +851,8 @@ namespace DataDynamics.SharpUI.Input
 					// back from the current value.
 					if(argb != 0)
 					{
-						Color tmpC = Color.FromArgb(argb);
-						Value = Color.FromArgb(tmpC.R, tmpC.G, tmpC.B);
+						Color argbColor = Color.FromArgb(argb);
+						Value = Color.FromArgb(argbColor.R, argbColor.G, argbColor.B);
 						return;
 					}
 				}
@@ -1081,10 +1081,10 @@ namespace DataDynamics.SharpUI.Input
 					{
 						return 0;
 					}
-					int num=(int)gr.MeasureString(v,fontRef.Font).Width;
+					int textWidth=(int)gr.MeasureString(v,fontRef.Font).Width;
 					ButtonPainter.DefaultGdiCache.ReleaseFont(fontRef);
 					Console.WriteLine(v);
-					return num+MARGIN;
+					return textWidth+MARGIN;
 				}
 
 				public int GetHeight(Graphics gr, Value data, object displayValue, UiStyle style, UiFlatStyle flatStyle, int width)
@@ -1096,9 +1096,9 @@ namespace DataDynamics.SharpUI.Input
 					{
 						return 0;
 					}
-					int num=(int)gr.MeasureString(v,fontRef.Font).Height;
+					int textHeight=(int)gr.MeasureString(v,fontRef.Font).Height;
 					ButtonPainter.DefaultGdiCache.ReleaseFont(fontRef);
-					return num;
+					return textHeight;
 				}
 			}
 			#endregion ColorCellPaintLayout
