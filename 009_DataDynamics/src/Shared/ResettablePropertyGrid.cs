@@ -200,13 +200,13 @@ namespace DataDynamics.Shared
 		{
 			Rectangle rec = new Rectangle(0,0,0,0);
 			int numCtrls = Controls.Count;
-			string tmp;
+			string typeName;
 			Control aCtrl;
 			for(int i=0;i<numCtrls;i++)
 			{
 				aCtrl = this.Controls[i];
-				tmp = aCtrl.GetType().ToString();
-				if(tmp.IndexOf("PropertyGridView") >= 0) 
+				typeName = aCtrl.GetType().ToString();
+				if(typeName.IndexOf("PropertyGridView") >= 0) 
 				{
 					rec = aCtrl.DisplayRectangle;
 					rec = aCtrl.RectangleToScreen(rec);
@@ -217,12 +217,12 @@ namespace DataDynamics.Shared
 					for(int j=0;j<numChildCtrls;j++)
 					{
 						sCtrl = aCtrl.Controls[j];
-						tmp = sCtrl.GetType().ToString();
-						if(tmp.IndexOf("VScrollBar") >= 0)
+						typeName = sCtrl.GetType().ToString();
+						if(typeName.IndexOf("VScrollBar") >= 0)
 						{
 							rec.Width -= sCtrl.Width;
 						}
-						else if (tmp.IndexOf("HScrollBar") >= 0)
+						else if (typeName.IndexOf("HScrollBar") >= 0)
 						{
 							rec.Height -= sCtrl.Height;
 						}

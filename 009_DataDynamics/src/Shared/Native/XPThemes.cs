@@ -174,9 +174,9 @@ namespace DataDynamics.Shared.Native
 					if (percentFull != 0)
 					{
 						// Keeps the chunk inside both the theme clip and the Graphics clip.
-						Rectangle temp = itemClipRect.GetRectangle();
-						temp.Intersect(graphicsClip);
-						itemClipRect = new RECT(temp);
+						Rectangle visibleClip = itemClipRect.GetRectangle();
+						visibleClip.Intersect(graphicsClip);
+						itemClipRect = new RECT(visibleClip);
 
 						if (orientation == Orientation.Horizontal)
 						{
