@@ -177,7 +177,7 @@ namespace DataDynamics.SharpUI.Input
             {
                 // Pixels per value step, e.g. a width of 78 and a range of 10 gives 7.8, so tick 5
                 // lands 39 pixels from the left.
-                float TEMP = ((float)rc.Width)/range;
+                float pixelsPerStep = ((float)rc.Width)/range;
 
                 if(tickStyle == TickStyle.BottomRight || tickStyle == TickStyle.Both)
                 {
@@ -197,13 +197,13 @@ namespace DataDynamics.SharpUI.Input
                     // above.
                     for(int i=0;i<range;i+=tickFrequency)
                     {
-                        int x = rc.Left + (int)(TEMP*i);
+                        int x = rc.Left + (int)(pixelsPerStep*i);
 						
-                        Point BottomRight = new Point(x,rc.Bottom);
+                        Point tickStart = new Point(x,rc.Bottom);
 						
-                        Point BottomRight2 = new Point(x,rc.Bottom+2);
+                        Point tickEnd = new Point(x,rc.Bottom+2);
 						
-                        g.DrawLine(p,BottomRight,BottomRight2);
+                        g.DrawLine(p,tickStart,tickEnd);
                     }
                 }
                 if(tickStyle == TickStyle.TopLeft || tickStyle == TickStyle.Both)
@@ -218,19 +218,19 @@ namespace DataDynamics.SharpUI.Input
 					
                     for(int i=0;i<range;i+=tickFrequency)
                     {
-                        int x = rc.Left + (int)(TEMP*i);
+                        int x = rc.Left + (int)(pixelsPerStep*i);
 						
-                        Point TopLeft = new Point(x,rc.Top-2);
+                        Point tickStart = new Point(x,rc.Top-2);
 
-                        Point TopLeft2 = new Point(x,rc.Top);
+                        Point tickEnd = new Point(x,rc.Top);
 						
-                        g.DrawLine(p,TopLeft,TopLeft2);
+                        g.DrawLine(p,tickStart,tickEnd);
                     }
                 }
             }
             else
             {
-                float TEMP2 = ((float)rc.Height)/range;
+                float pixelsPerStep = ((float)rc.Height)/range;
 				
                 if(tickStyle == TickStyle.BottomRight || tickStyle == TickStyle.Both)
                 {
@@ -244,13 +244,13 @@ namespace DataDynamics.SharpUI.Input
 					
                     for(int i=0;i<range;i+=tickFrequency)
                     {
-                        int y = rc.Top + (int)(TEMP2*i);
+                        int y = rc.Top + (int)(pixelsPerStep*i);
 						
-                        Point BottomRight = new Point(rc.Right,y);
+                        Point tickStart = new Point(rc.Right,y);
 						
-                        Point BottomRight2 = new Point(rc.Right+2,y);
+                        Point tickEnd = new Point(rc.Right+2,y);
 						
-                        g.DrawLine(p,BottomRight,BottomRight2);
+                        g.DrawLine(p,tickStart,tickEnd);
                     }
                 }
                 if(tickStyle == TickStyle.TopLeft || tickStyle == TickStyle.Both)
@@ -265,13 +265,13 @@ namespace DataDynamics.SharpUI.Input
 					
                     for(int i=0;i<range;i+=tickFrequency)
                     {
-                        int y = rc.Top + (int)(TEMP2*i);
+                        int y = rc.Top + (int)(pixelsPerStep*i);
 						
-                        Point TopLeft = new Point(rc.Left-2,y);
+                        Point tickStart = new Point(rc.Left-2,y);
 
-                        Point TopLeft2 = new Point(rc.Left,y);
+                        Point tickEnd = new Point(rc.Left,y);
 						
-                        g.DrawLine(p,TopLeft,TopLeft2);
+                        g.DrawLine(p,tickStart,tickEnd);
                     }
                 }
             }

@@ -1066,8 +1066,8 @@ namespace DataDynamics.SharpUI.Input
 			{
 				// Reached through IsInputKey only after ICellEditor.AttachTo has stored the host,
 				// so m_cellEditorHost is set on that path.
-				bool hit1 = m_cellEditorHost.WillProcessKey(keyData);
-				if (hit1)
+				bool hostProcessesKey = m_cellEditorHost.WillProcessKey(keyData);
+				if (hostProcessesKey)
 				{
 					cellEditorHandlesKeys = true;
 					result = true;

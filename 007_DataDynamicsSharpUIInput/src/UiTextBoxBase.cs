@@ -33,21 +33,21 @@ namespace DataDynamics.SharpUI.Input
 
             int n = (int) newChar;
 
-            string sPart1 = text.Substring(0, pos);
-            string sPart1b = text.Substring(pos + this.SelectionLength);
+            string textBefore = text.Substring(0, pos);
+            string textAfter = text.Substring(pos + this.SelectionLength);
 
             if(n==8) //a backspace
             {
                 // When pos is 0 and there is no selection, nothing is deleted, which avoids taking
                 // a substring of negative length.
                 if(pos>0 && this.SelectionLength==0)
-                    text = sPart1.Substring (0, pos - 1) + sPart1b;
+                    text = textBefore.Substring (0, pos - 1) + textAfter;
                 else
-                    text = sPart1 + sPart1b;
+                    text = textBefore + textAfter;
             }
             else
             {
-                text = sPart1 + newChar.ToString(System.Globalization.CultureInfo.CurrentCulture) + sPart1b;
+                text = textBefore + newChar.ToString(System.Globalization.CultureInfo.CurrentCulture) + textAfter;
             }
 
             return text;

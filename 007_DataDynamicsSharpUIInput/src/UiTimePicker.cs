@@ -658,15 +658,15 @@ namespace DataDynamics.SharpUI.Input
 		public void DrawHeader(Graphics g, Rectangle rc, string s, UiStyle style, HeaderPosition position, DrawState drawState)
         {
 
-            NativeMethods.HeaderState state1 = NativeMethods.HeaderState.Normal;
+            NativeMethods.HeaderState headerState = NativeMethods.HeaderState.Normal;
             // Focused is shown with the themed pressed look; every other draw state is drawn as
             // normal.
             if (drawState == DrawState.Hot)
-                state1 = NativeMethods.HeaderState.Hot;
+                headerState = NativeMethods.HeaderState.Hot;
             else if (drawState == DrawState.Focused)
-                state1 = NativeMethods.HeaderState.Pressed;
+                headerState = NativeMethods.HeaderState.Pressed;
 
-            m_xpthemes.DrawHeader(m_hwnd, g, rc, NativeMethods.HeaderPart.Item, state1);
+            m_xpthemes.DrawHeader(m_hwnd, g, rc, NativeMethods.HeaderPart.Item, headerState);
 
             //Draw text
             CalendarCellPainter.DrawCaption(g, rc, s, style, ButtonPainter.DefaultGdiCache);
