@@ -181,7 +181,7 @@ namespace Barcode
 		{
 			// A handle of zero gives a Graphics for the screen; its HDC is the reference device
 			// for the metafile.
-			Graphics gr = Graphics.FromHwnd((IntPtr)0);//現在アクティブのウィンドウから Graphics の新しいインスタンスを作成
+			Graphics gr = Graphics.FromHwnd(IntPtr.Zero);//現在アクティブのウィンドウから Graphics の新しいインスタンスを作成
 			// With flg false, conversion and sizing are skipped, so the sizes from an earlier
 			// AdjustLayout call are used.
 			if(flg)
@@ -380,7 +380,7 @@ namespace Barcode
 		/// <param name="pos">ポジション</param>
 		protected void DrawCharacter(int x,int y,int spc,char ch,Font font,Placement pos)
 		{
-			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+			Graphics screenGraphics = Graphics.FromHwnd(IntPtr.Zero);
 			// Measures "X"+ch minus "X" to leave out the padding that MeasureString adds on each
 			// side.
 			SizeF sz = screenGraphics.MeasureString("X" + ch.ToString(CultureInfo.CurrentCulture), font);
@@ -416,7 +416,7 @@ namespace Barcode
 			if(mpos == Placement.Right ) x += (width - sz.Width);
 			if(mpos == Placement.Equal ) 
 			{
-				Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+				Graphics screenGraphics = Graphics.FromHwnd(IntPtr.Zero);
 				int slen = msg.Length;
 				// The spare width is shared out per char; an empty string uses 1 to avoid dividing
 				// by zero.
@@ -548,7 +548,7 @@ namespace Barcode
 		/// <returns>グラフィック領域</returns>
 		protected Size MeasureString(string val)
 		{
-			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+			Graphics screenGraphics = Graphics.FromHwnd(IntPtr.Zero);
 			SizeF sz = screenGraphics.MeasureString("X" + val, TextFont);
 			sz.Width -= screenGraphics.MeasureString("X",TextFont).Width;
 			Size retSize = new Size((int)sz.Width,(int)sz.Height);
@@ -574,7 +574,7 @@ namespace Barcode
 		/// <returns>寸法</returns>
 		protected int GetCharSpacing()
 		{
-			Graphics screenGraphics = Graphics.FromHwnd((IntPtr)0);
+			Graphics screenGraphics = Graphics.FromHwnd(IntPtr.Zero);
 			SizeF sz = screenGraphics.MeasureString("X", TextFont);
 			// Half the gap between two measured "X" and one measured "XX" gives the padding on
 			// each side.
