@@ -670,8 +670,7 @@ namespace DataDynamics.SharpUI.Input
 			colorName = colorName.Replace("Color [","");
 			colorName = colorName.Replace("]","");
 
-			string tempStr = colorName;
-			string[] arrRGB = tempStr.Split(new Char[1] {','});
+			string[] arrRGB = colorName.Split(new Char[1] {','});
 			string[] rgbValues = {"","",""};
 			
 			if (arrRGB.GetUpperBound(0) > 0)

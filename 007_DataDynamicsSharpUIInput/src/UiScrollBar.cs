@@ -571,9 +571,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			if (scrollHandler != null)
 			{
-				var obj = new ScrollEventArgs(scrollEventType, Value);
-
-				scrollHandler(this, obj);
+				scrollHandler(this, new ScrollEventArgs(scrollEventType, Value));
 			}
 			OnValueChanged(EventArgs.Empty);
 		}
