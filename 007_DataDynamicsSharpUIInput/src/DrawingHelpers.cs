@@ -164,8 +164,8 @@ namespace DataDynamics.SharpUI.Input
 					SizeF sz = new SizeF(realRect.Size);
 					SizeF fsz = g.MeasureString(s,font,sz,sflags);
 					Rectangle clientRect = ButtonPainter.AlignSizeToText(realRect,Size.Ceiling(fsz),talign);
-					Color clr1 = ButtonPainter.GetEffectiveBackColor(style,control);
-					ControlPaint.DrawFocusRectangle(g,clientRect,clr,clr1);
+					Color backColor = ButtonPainter.GetEffectiveBackColor(style,control);
+					ControlPaint.DrawFocusRectangle(g,clientRect,clr,backColor);
 				}
 				// The brush is only released when drawing succeeds; an exception skips this
 				// release.

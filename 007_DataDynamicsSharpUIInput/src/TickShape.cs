@@ -110,17 +110,17 @@ namespace DataDynamics.SharpUI.Input
             enclosurerect.Inflate(1, 1);
             if (enclosurerect.Contains(point)) return true;
 
-            Point[] pts1, pts2;
+            Point[] firstTriangle, secondTriangle;
 
-            pts1 = new Point[3] { checkCoords[0]
+            firstTriangle = new Point[3] { checkCoords[0]
                         , checkCoords[1], checkCoords[2] };
 
-            if (ButtonPainter.IsPointInTriangle(point, pts1)) return true;
+            if (ButtonPainter.IsPointInTriangle(point, firstTriangle)) return true;
 
-            pts2 = new Point[3] { checkCoords[3]
+            secondTriangle = new Point[3] { checkCoords[3]
                         , checkCoords[4], checkCoords[5] };
 
-            if (ButtonPainter.IsPointInTriangle(point, pts2)) return true;
+            if (ButtonPainter.IsPointInTriangle(point, secondTriangle)) return true;
 
             return false;
         }

@@ -1410,13 +1410,13 @@ namespace DataDynamics.SharpUI.Input
 				CalendarDayCollection.DayCellEnumerator monthDayEnum=painterUnit.GetCellEnumerator();
 				while(monthDayEnum.MoveToNextDay())
 				{
-					CalendarDay day1=monthDayEnum.CurrentDay;
+					CalendarDay calendarDay=monthDayEnum.CurrentDay;
 					// Only Normal cells match. Grey leading and trailing days of a nearby month,
 					// and the cell already Selected, are skipped, so a date matches only inside
 					// its own month block.
-					if(day1.Date == day && day1.Kind == ButtonPart.Normal)
+					if(calendarDay.Date == day && calendarDay.Kind == ButtonPart.Normal)
 					{
-						SelectedCell=day1;
+						SelectedCell=calendarDay;
 						return true;
 					}
 				}
@@ -1692,7 +1692,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// Signed day distance dt1 minus dt2, walking whole years so leap years count. Example: dt1
 		/// 2024-01-02 (day 2), dt2 2023-12-30 (day 364) gives 2-364+365 = 3. When dt1 is the later
-		/// year, each step adds the length of year1 and moves down one year, so year1 walks from
+		/// year, each step adds the length of currentYear and moves down one year, so currentYear walks from
 		/// dt1.Year toward dt2.Year.
 		/// </summary>
 		private int SelectedCellsTotal(DateTime dt1,DateTime dt2)
@@ -1702,19 +1702,19 @@ namespace DataDynamics.SharpUI.Input
 				return timeValue;
 			else
 			{
-				int year1;
-				year1=dt1.Year;
-				while(year1!=dt2.Year)
+				int currentYear;
+				currentYear=dt1.Year;
+				while(currentYear!=dt2.Year)
 				{
 					if(dt1.Year>dt2.Year)
 					{
-						timeValue+=System.DateTime.IsLeapYear(year1)? 366:365;
-						year1--;
+						timeValue+=System.DateTime.IsLeapYear(currentYear)? 366:365;
+						currentYear--;
 					}
 					else
 					{
-						timeValue-=System.DateTime.IsLeapYear(year1)? 366:365;
-						year1++;
+						timeValue-=System.DateTime.IsLeapYear(currentYear)? 366:365;
+						currentYear++;
 					}
 				}
 				return timeValue;
