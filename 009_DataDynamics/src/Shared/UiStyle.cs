@@ -1487,23 +1487,23 @@ namespace DataDynamics.Shared
 		/// adding it to another color. As a simple illustration, you can think of light. Shine a red light and a
 		/// green light on a wall, where they overlap you will get yellow. The same thing applies to styles. </para>
 		/// </remarks>
-		private Color BlendColor(ColorBlending blendingCommand, Color color1, Color color2)
+		private Color BlendColor(ColorBlending blendingCommand, Color baseColor, Color otherColor)
 		{
-			Color rColor = color1;
+			Color blended = baseColor;
 
-			// If colorBlending is off or the base color1 argument is NotToBlendColor
+			// If colorBlending is off or the baseColor argument is NotToBlendColor
 			// style colors are not to be blended.
-			if ((blendingCommand == ColorBlending.None) || (color1 == UiStyle.NotToBlendColor))
-				rColor = color2;
+			if ((blendingCommand == ColorBlending.None) || (baseColor == UiStyle.NotToBlendColor))
+				blended = otherColor;
 			else
 			{
 				// Strictly speaking blend the guy and the background colors
-				byte r = (byte)((color1.R + color2.R) / 2);
-				byte g = (byte)((color1.G + color2.G) / 2);
-				byte b = (byte)((color1.B + color2.B) / 2);
-				rColor = Color.FromArgb(r, g, b);
+				byte r = (byte)((baseColor.R + otherColor.R) / 2);
+				byte g = (byte)((baseColor.G + otherColor.G) / 2);
+				byte b = (byte)((baseColor.B + otherColor.B) / 2);
+				blended = Color.FromArgb(r, g, b);
 			}
-			return rColor;
+			return blended;
 		}
 		#endregion
 
