@@ -449,11 +449,10 @@ namespace DataDynamics.SharpUI.Panels
 						fStyleManager.Disposed -=new EventHandler( OnStyleManagerDisposed);
 
 						UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(OnStyleChanged);
-						foreach (string oldName in new string[] { fStyle.BackgroundStyle.Normal.Name, fStyle.ItemStyle.Normal.Name, fStyle.SelectedItemStyle.Normal.Name, fStyle.ScrollButtonStyle.Normal.Name })
-						{
-							UiStyle oldStyle = fStyleManager[oldName];
-							if (oldStyle != null) oldStyle.Changed -= oldHandler;
-						}
+						fStyleManager.Unsubscribe(fStyle.BackgroundStyle.Normal.Name, oldHandler);
+						fStyleManager.Unsubscribe(fStyle.ItemStyle.Normal.Name, oldHandler);
+						fStyleManager.Unsubscribe(fStyle.SelectedItemStyle.Normal.Name, oldHandler);
+						fStyleManager.Unsubscribe(fStyle.ScrollButtonStyle.Normal.Name, oldHandler);
 					}
 
 					fStyleManager = value;

@@ -275,13 +275,10 @@ namespace DataDynamics.SharpUI.Panels
                             base.StyleManager.FlatStyleChanged -= new EventHandler(this.OnFlatStyleChanged);
                         }
 
-                        // Subscribe only adds the handler to the Changed event of the named style.
                         UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(this.OnStyleChanged);
-                        foreach (string oldName in new string[] { m_styles.BackgroundStyle.Normal.Name, m_styles.GroupStyle.Normal.Name, m_styles.SelectedGroupStyle.Normal.Name })
-                        {
-                            UiStyle oldStyle = base.StyleManager[oldName];
-                            if (oldStyle != null) oldStyle.Changed -= oldHandler;
-                        }
+                        base.StyleManager.Unsubscribe(m_styles.BackgroundStyle.Normal.Name, oldHandler);
+                        base.StyleManager.Unsubscribe(m_styles.GroupStyle.Normal.Name, oldHandler);
+                        base.StyleManager.Unsubscribe(m_styles.SelectedGroupStyle.Normal.Name, oldHandler);
                     }
 
 					base.StyleManager = value; 

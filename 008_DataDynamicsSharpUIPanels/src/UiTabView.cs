@@ -776,11 +776,11 @@ namespace DataDynamics.SharpUI.Panels
 						_styleManager.Disposed -= new EventHandler(this._StyleManagerDisposed);
 
 						UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(_ChangeStyle);
-						foreach (string oldName in new string[] { this.m_Style.BackgroundStyle.Normal.Name, this.m_Style.SelectedTabStyle.Normal.Name, this.m_Style.TabButtonStyle.Normal.Name, this.m_Style.TabPageStyle.Normal.Name, this.m_Style.TabStyle.Normal.Name })
-						{
-							UiStyle oldStyle = _styleManager[oldName];
-							if (oldStyle != null) oldStyle.Changed -= oldHandler;
-						}
+						_styleManager.Unsubscribe(this.m_Style.BackgroundStyle.Normal.Name, oldHandler);
+						_styleManager.Unsubscribe(this.m_Style.SelectedTabStyle.Normal.Name, oldHandler);
+						_styleManager.Unsubscribe(this.m_Style.TabButtonStyle.Normal.Name, oldHandler);
+						_styleManager.Unsubscribe(this.m_Style.TabPageStyle.Normal.Name, oldHandler);
+						_styleManager.Unsubscribe(this.m_Style.TabStyle.Normal.Name, oldHandler);
 					}
 					_styleManager = value;
 					if (_styleManager != null)

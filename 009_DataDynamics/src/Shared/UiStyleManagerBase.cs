@@ -544,6 +544,12 @@ namespace DataDynamics.Shared
 			return Style;
 		}
 
+		public void Unsubscribe(string styleName, UiStyleChangedEventHandler subscriber)
+		{
+			UiStyle Style = this [styleName];
+			if (Style != null) Style.Changed -= subscriber;
+		}
+
         [LocalizedDescription("DESC_STYLEMANBASE_INITSTYLESCOLLECTION")]
         public void InitStylesCollection()
         {
