@@ -531,23 +531,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			return false;
 		}
 
-		private string GenerateUniqueName(string strBase, Band[] bands, int count)
-		{
-			if(strBase == null || strBase.Length == 0)
-				strBase = "band";
-			strBase = strBase.Replace(" ", "_").Replace("-", "_").Replace(".", "_").Replace("/", "_");
-			int i = 1;
-			string strName = strBase + i.ToString();
-			while(this[strName] != null || IsNameInBands(strName, bands, count) ||
-				!myUiTbarManager.IsValidComponentName(strName))
-			{
-				i++;
-				strName = strBase + i.ToString();
-			}
-			return strName;
-		}
-
-		internal string GenerateUniqueName(string strBase)
+		internal string GenerateUniqueName(string strBase, Band[] bands = null, int count = 0)
 		{
 			if(strBase == null || strBase.Length == 0)
 				strBase = "band";
@@ -563,7 +547,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			strBase = strBase.Replace("/", "_");
 
 			string strName = strBase + i.ToString();
-			while(this[strName] != null ||
+			while(this[strName] != null || IsNameInBands(strName, bands, count) ||
 				!myUiTbarManager.IsValidComponentName(strName)
 				)
 			{
