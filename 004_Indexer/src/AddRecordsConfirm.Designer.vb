@@ -182,7 +182,7 @@ Partial Class AddRecordsConfirm
         'TextBoxComments
         '
         Me.TextBoxComments.Font = New System.Drawing.Font("Arial", 8.0!)
-        Me.TextBoxComments.Location = New System.Drawing.Point(36, ((348 + 20) + 10))
+        Me.TextBoxComments.Location = New System.Drawing.Point(36, 190)
         Me.TextBoxComments.Multiline = True
         Me.TextBoxComments.Name = "TextBoxComments"
         Me.TextBoxComments.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
