@@ -34,24 +34,25 @@ Public Class EnhancedFileOps
     ''' <summary>
     ''' The field order must match the native structure, since it is passed ByRef to the shell.
     ''' </summary>
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Unicode)>
     Public Structure SHFILEOPSTRUCT
-        Public hwnd As Integer
+        Public hwnd As IntPtr
         Public wFunc As Integer
         Public pFrom As String
         Public pTo As String
         Public fFlags As Integer
         Public fAnyOperationsAborted As Integer
-        Public hNameMappings As Integer
-        Public lpszProgressTitle As Integer
+        Public hNameMappings As IntPtr
+        Public lpszProgressTitle As IntPtr
     End Structure
 #End Region
 
 #Region "SHFileOperation Declaration"
     ''' <summary>
-    ''' The "A" entry point with a plain Declare marshals strings as ANSI.
+    ''' The "W" entry point with a Unicode Declare marshals strings as Unicode.
     ''' </summary>
-    Private Declare Function SHFileOperation Lib "Shell32.dll" Alias _
-        "SHFileOperationA" (ByRef lpFileOp As SHFILEOPSTRUCT) As Integer
+    Private Declare Unicode Function SHFileOperation Lib "Shell32.dll" Alias _
+        "SHFileOperationW" (ByRef lpFileOp As SHFILEOPSTRUCT) As Integer
 #End Region
 
 #Region "Constructors"
