@@ -43,7 +43,7 @@ Public Class ExpandDocument
         If TextControl1.Length < 400 Then
             UiSlider1.Value = 25
         ElseIf TextControl1.Length < 1500 Then
-            UiSlider1.Value = 150
+            UiSlider1.Value = 75
         ElseIf TextControl1.Length < 5000 Then
             UiSlider1.Value = 100
         ElseIf TextControl1.Length < 10000 Then
