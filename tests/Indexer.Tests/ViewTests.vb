@@ -71,6 +71,19 @@ Public Class ViewTests
     End Sub
 
     <Fact>
+    Public Sub DocumentOfAThousandCharactersOpensAtOneHundredAndFiftyPercent()
+        Using data As New TestData
+            Dim filename As String = Path.Combine(data.Folder, "long.txt")
+            File.WriteAllText(filename, New String("a"c, 1000))
+            Dim view As ExpandDocument = OpenView(Of ExpandDocument)(data, filename, "Expand Document")
+
+            Assert.Equal(100, view.UiSlider1.Maximum)
+            Assert.Equal(" 150 %", view.UiZoomLabel.Text)
+            view.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentSearchAndZoomRowShowsWithinTheView()
         Using data As New TestData
             Dim view As ExpandDocument = OpenView(Of ExpandDocument)(data, data.MakeFile("a.txt", 10), "Expand Document")
