@@ -94,6 +94,24 @@ Public Class DialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AddRecordsCommentsBoxSitsClearOfTheQuestionAndButtons()
+        Using data As New TestData
+            data.ShowWindow()
+            Dim overlapped As New List(Of String)
+            TestData.WhenShown(Of AddRecordsConfirm)(
+                Sub(dialog)
+                    For Each control As Control In New Control() {dialog.GroupBox1, dialog.UiButtonYes, dialog.UiButtonNo}
+                        If dialog.TextBoxComments.Bounds.IntersectsWith(control.Bounds) Then overlapped.Add(control.Name)
+                    Next
+                    dialog.Close()
+                End Sub)
+            data.ClickEntry("Add Records...")
+
+            Assert.Empty(overlapped)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' NewDatabase opens from the File menu on its first page; Next (DialogResult None) leaves it
     ''' open, Cancel closes it.
