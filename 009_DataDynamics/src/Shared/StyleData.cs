@@ -1002,9 +1002,9 @@ namespace DataDynamics.Shared
 		{
 			// Only the high 32 bits are kept. A flag that lives in the low half yields 0 here and
 			// sets nothing.
-			int c = (int)( (ulong)property >> 32 );
-			this.AssignedHigh[c] = true;
-			inheritedHigh[c] = true;
+			int highMask = (int)( (ulong)property >> 32 );
+			this.AssignedHigh[highMask] = true;
+			inheritedHigh[highMask] = true;
 			StyleOwner.NotifyChanged(property);
 		}
 
@@ -1014,8 +1014,8 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public bool IsAssigned(StyleProperties property)
 		{
-			ulong c = (ulong) property;
-			if (c <= 0x80000000UL)
+			ulong value = (ulong) property;
+			if (value <= 0x80000000UL)
 				return IsAssignedLow(property);
 			else
 				return IsAssignedHigh(property);
@@ -1023,20 +1023,20 @@ namespace DataDynamics.Shared
 
 		public bool IsAssignedLow(StyleProperties property)
 		{
-			int c = this.AssignedLow.Data;
-			int e = (int)property;
+			int assigned = this.AssignedLow.Data;
+			int mask = (int)property;
 			// This is true if any bit of the mask is assigned, so a combined mask such as All asks
 			// whether anything at all is set.
-			return ( ( (c & e) == 0 ) ? false : true );
+			return ( ( (assigned & mask) == 0 ) ? false : true );
 		}
 
 		public bool IsAssignedHigh(StyleProperties property)
 		{
-			int c = this.AssignedHigh.Data;
+			int assigned = this.AssignedHigh.Data;
 			// Masks off the low half before shifting, so that only the high half is compared.
 			// Example: 0x0000_0002_0000_0010 becomes 2.
-			int e = (int)( ( (ulong)property & 0xffffffff00000000 ) >> 32);
-			return ( ( (c & e) == 0 ) ? false : true );
+			int mask = (int)( ( (ulong)property & 0xffffffff00000000 ) >> 32);
+			return ( ( (assigned & mask) == 0 ) ? false : true );
 		}
 
 		/// <summary>
@@ -1046,40 +1046,40 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public void ClearProperty(StyleProperties property)
 		{
-			bool c = false;
+			bool changed = false;
 			if (property == StyleProperties.All)
 			{
-				c = (this.AssignedLow.Data != 0 || this.AssignedHigh.Data != 0);
+				changed = (this.AssignedLow.Data != 0 || this.AssignedHigh.Data != 0);
 				ClearAllAssigned();
 				ClearAllInherited();
-				// This walks e = 1, 2, 4, ..., 2^63. After 64 shifts, e overflows to 0 and the
+				// This walks bit = 1, 2, 4, ..., 2^63. After 64 shifts, bit overflows to 0 and the
 				// loop ends. Every single-bit property gets its own ResetProperty call.
-				for (ulong e = 1; e != 0; e <<= 1)
-					ResetProperty( (StyleProperties) e);
+				for (ulong bit = 1; bit != 0; bit <<= 1)
+					ResetProperty( (StyleProperties) bit);
 			}
 			else
 			{
-				ulong g = 0;
-				g = (ulong)property;
-				if (g != 0)
+				ulong value = 0;
+				value = (ulong)property;
+				if (value != 0)
 				{
-					int i = 0;
-					int n = 0;
+					int lowMask = 0;
+					int highMask = 0;
 					// A property may carry bits in both halves. Each nonzero half is cleared in
 					// its own set, and the change flag covers either half.
-					i = (int)( g & 0x00000000ffffffff );
-					n = (int)( ( g & 0xffffffff00000000 ) >> 32 );
-					if (i != 0)
+					lowMask = (int)( value & 0x00000000ffffffff );
+					highMask = (int)( ( value & 0xffffffff00000000 ) >> 32 );
+					if (lowMask != 0)
 					{
-						c = this.AssignedLow[i];
-						this.AssignedLow[i] = false;
-						inheritedLow[i] = false;
+						changed = this.AssignedLow[lowMask];
+						this.AssignedLow[lowMask] = false;
+						inheritedLow[lowMask] = false;
 					}
-					if (n != 0)
+					if (highMask != 0)
 					{
-						c = ( c || this.AssignedHigh [n] );
-						this.AssignedHigh[n] = false;
-						inheritedHigh[n] = false;
+						changed = ( changed || this.AssignedHigh [highMask] );
+						this.AssignedHigh[highMask] = false;
+						inheritedHigh[highMask] = false;
 					}
 					// ResetProperty receives the whole value. Because it matches only exact enum
 					// members, a combined mask unassigns its bits here but leaves their field
@@ -1089,7 +1089,7 @@ namespace DataDynamics.Shared
 			}
 			// The notification carries the value that was passed in. For All, that is the All flag
 			// itself.
-			if (c)
+			if (changed)
 				StyleOwner.NotifyChanged(property);
 		}
 
@@ -1126,8 +1126,8 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public bool IsInherited(StyleProperties prop)
 		{
-			ulong c = (ulong) prop;
-			if (c <= 0x80000000UL)
+			ulong value = (ulong) prop;
+			if (value <= 0x80000000UL)
 				return IsInheritedLow(prop);
 			else
 				return IsInheritedHigh(prop);
@@ -1144,16 +1144,16 @@ namespace DataDynamics.Shared
 
 		public bool IsInheritedLow(StyleProperties property)
 		{
-			int c = this.inheritedLow.Data;
-			int e = (int)property;
-			return ( ( (c & e) != 0 ) && IsAssignedLow(property) );
+			int inherited = this.inheritedLow.Data;
+			int mask = (int)property;
+			return ( ( (inherited & mask) != 0 ) && IsAssignedLow(property) );
 		}
 
 		public bool IsInheritedHigh(StyleProperties property)
 		{
-			int c = this.inheritedHigh.Data;
-			int e = (int)( ( (ulong)property & 0xffffffff00000000 ) >> 32);
-			return ( ( (c & e) != 0 ) && IsAssignedHigh(property) );
+			int inherited = this.inheritedHigh.Data;
+			int mask = (int)( ( (ulong)property & 0xffffffff00000000 ) >> 32);
+			return ( ( (inherited & mask) != 0 ) && IsAssignedHigh(property) );
 		}
 
 		/// <summary>
@@ -1162,14 +1162,14 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public void ClearAllAssigned()
 		{
-			for (int c = 0; c < 32; c++)
+			for (int bit = 0; bit < 32; bit++)
 			{
-				// 1 << c with c from 0 to 31 covers every bit. At c = 31 the mask is int.MinValue,
+				// 1 << bit with bit from 0 to 31 covers all 32. At bit = 31 the mask is int.MinValue,
 				// which BitVector32 accepts as the top bit.
-				this.AssignedLow [1 << c] = false;
-				this.AssignedHigh [1 << c] = false;
-				inheritedLow [1 << c] = false;
-				inheritedHigh [1 << c] = false;
+				this.AssignedLow [1 << bit] = false;
+				this.AssignedHigh [1 << bit] = false;
+				inheritedLow [1 << bit] = false;
+				inheritedHigh [1 << bit] = false;
 			}
 			this.FormatFlags [ColorBlendingSection] = 0;
 			this.FormatFlags [TrimStartSection] = 0;
@@ -1179,10 +1179,10 @@ namespace DataDynamics.Shared
 
 		public void ClearAllInherited()
 		{
-			for (int c = 0; c < 32; c++)
+			for (int bit = 0; bit < 32; bit++)
 			{
-				inheritedLow [1 << c] = false;
-				inheritedHigh [1 << c] = false;
+				inheritedLow [1 << bit] = false;
+				inheritedHigh [1 << bit] = false;
 			}
 		}
 
@@ -1193,10 +1193,10 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public StyleProperties GetInheritedProperties()
 		{
-			ulong c = (uint) inheritedLow.Data;
-			ulong e = (ulong) inheritedHigh.Data;
-			c |= (e << 32) & 0xffffffff00000000;
-			return (StyleProperties) c;
+			ulong combined = (uint) inheritedLow.Data;
+			ulong high = (ulong) inheritedHigh.Data;
+			combined |= (high << 32) & 0xffffffff00000000;
+			return (StyleProperties) combined;
 		}
 
 		/// <summary>
@@ -1205,10 +1205,10 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public void SetAllInherited()
 		{
-			for (int c = 0; c < 32; c++)
+			for (int bit = 0; bit < 32; bit++)
 			{
-				inheritedLow [1 << c] = true;
-				inheritedHigh [1 << c] = true;
+				inheritedLow [1 << bit] = true;
+				inheritedHigh [1 << bit] = true;
 			}
 		}
 
@@ -1220,58 +1220,58 @@ namespace DataDynamics.Shared
 		/// </summary>
 		public object Clone()
 		{
-			StyleData c = new StyleData();
-			c.ForeColor = ForeColor;
-			c.BackColor = BackColor;
-			c.BackAlphaLevel = BackAlphaLevel;
-			c.BackHatchStyle = BackHatchStyle;
-			c.BackFillStyle = BackFillStyle;
-			c.BackCustomBrush = (BackCustomBrush != null) ? BackCustomBrush.Clone() as Brush : null;
-			c.BackGradient = (BackGradient != null) ? BackGradient.Clone() as GradientSettings : null;
-			c.BackImage = BackImage;
-			c.BackImageAlignment = BackImageAlignment;
-			c.ForeImage = ForeImage;
-			c.ForeImageAlignment = ForeImageAlignment;
-			c.FontName = FontName;
-			c.FontBold = FontBold;
-			c.FontGdiCharSet = FontGdiCharSet;
-			c.FontItalic = FontItalic;
-			c.FontStrikeout = FontStrikeout;
-			c.FontUnderline = FontUnderline;
-			c.FontSize = FontSize;
-			c.MarginLeftWidth = MarginLeftWidth;
-			c.MarginTopWidth = MarginTopWidth;
-			c.MarginRightWidth = MarginRightWidth;
-			c.MarginBottomWidth = MarginBottomWidth;
-			c.BorderLeftWidth = BorderLeftWidth;
-			c.BorderTopWidth = BorderTopWidth;
-			c.BorderRightWidth = BorderRightWidth;
-			c.BorderBottomWidth = BorderBottomWidth;
-			c.BorderLeftColor = BorderLeftColor;
-			c.BorderTopColor = BorderTopColor;
-			c.BorderRightColor = BorderRightColor;
-			c.BorderBottomColor = BorderBottomColor;
-			c.BorderLeftStyle = BorderLeftStyle;
-			c.BorderTopStyle = BorderTopStyle;
-			c.BorderRightStyle = BorderRightStyle;
-			c.BorderBottomStyle = BorderBottomStyle;
-			c.RadiusX = RadiusX;
-			c.RadiusY = RadiusY;			
-			c.RoundedCorners = RoundedCorners;
-			c.FormatType = FormatType;
-			c.FormatTextAlignment = FormatTextAlignment;
-			c.FormatTextTrimming = FormatTextTrimming;
-			c.FormatCustom = FormatCustom;
-			c.FormatAlignmentCustom = FormatAlignmentCustom;
-			c.FormatDbNull = FormatDbNull;
-			c.FormatTrueText = FormatTrueText;
-			c.FormatFalseText = FormatFalseText;
-			c.FormatFlags = FormatFlags;
-			c.AssignedLow = AssignedLow;
-			c.AssignedHigh = AssignedHigh;
-			c.inheritedLow = inheritedLow;
-			c.inheritedHigh = inheritedHigh;
-			return c;
+			StyleData clone = new StyleData();
+			clone.ForeColor = ForeColor;
+			clone.BackColor = BackColor;
+			clone.BackAlphaLevel = BackAlphaLevel;
+			clone.BackHatchStyle = BackHatchStyle;
+			clone.BackFillStyle = BackFillStyle;
+			clone.BackCustomBrush = (BackCustomBrush != null) ? BackCustomBrush.Clone() as Brush : null;
+			clone.BackGradient = (BackGradient != null) ? BackGradient.Clone() as GradientSettings : null;
+			clone.BackImage = BackImage;
+			clone.BackImageAlignment = BackImageAlignment;
+			clone.ForeImage = ForeImage;
+			clone.ForeImageAlignment = ForeImageAlignment;
+			clone.FontName = FontName;
+			clone.FontBold = FontBold;
+			clone.FontGdiCharSet = FontGdiCharSet;
+			clone.FontItalic = FontItalic;
+			clone.FontStrikeout = FontStrikeout;
+			clone.FontUnderline = FontUnderline;
+			clone.FontSize = FontSize;
+			clone.MarginLeftWidth = MarginLeftWidth;
+			clone.MarginTopWidth = MarginTopWidth;
+			clone.MarginRightWidth = MarginRightWidth;
+			clone.MarginBottomWidth = MarginBottomWidth;
+			clone.BorderLeftWidth = BorderLeftWidth;
+			clone.BorderTopWidth = BorderTopWidth;
+			clone.BorderRightWidth = BorderRightWidth;
+			clone.BorderBottomWidth = BorderBottomWidth;
+			clone.BorderLeftColor = BorderLeftColor;
+			clone.BorderTopColor = BorderTopColor;
+			clone.BorderRightColor = BorderRightColor;
+			clone.BorderBottomColor = BorderBottomColor;
+			clone.BorderLeftStyle = BorderLeftStyle;
+			clone.BorderTopStyle = BorderTopStyle;
+			clone.BorderRightStyle = BorderRightStyle;
+			clone.BorderBottomStyle = BorderBottomStyle;
+			clone.RadiusX = RadiusX;
+			clone.RadiusY = RadiusY;			
+			clone.RoundedCorners = RoundedCorners;
+			clone.FormatType = FormatType;
+			clone.FormatTextAlignment = FormatTextAlignment;
+			clone.FormatTextTrimming = FormatTextTrimming;
+			clone.FormatCustom = FormatCustom;
+			clone.FormatAlignmentCustom = FormatAlignmentCustom;
+			clone.FormatDbNull = FormatDbNull;
+			clone.FormatTrueText = FormatTrueText;
+			clone.FormatFalseText = FormatFalseText;
+			clone.FormatFlags = FormatFlags;
+			clone.AssignedLow = AssignedLow;
+			clone.AssignedHigh = AssignedHigh;
+			clone.inheritedLow = inheritedLow;
+			clone.inheritedHigh = inheritedHigh;
+			return clone;
 		}
 
 		#endregion
@@ -1287,134 +1287,134 @@ namespace DataDynamics.Shared
 		{
 			if ( IsInheritedLow(StyleProperties.All) || IsInheritedHigh(StyleProperties.All) )
 			{
-				StringBuilder c = new StringBuilder(512);
-				System.IO.StringWriter e = new System.IO.StringWriter(c);
-				UiXmlWriter g = new UiXmlWriter(e);
+				StringBuilder builder = new StringBuilder(512);
+				System.IO.StringWriter stringWriter = new System.IO.StringWriter(builder);
+				UiXmlWriter writer = new UiXmlWriter(stringWriter);
 				// No indentation is written and no namespaces, to keep the output compact.
-				g.Formatting = Formatting.None;
-				g.Namespaces = false;
+				writer.Formatting = Formatting.None;
+				writer.Namespaces = false;
 
-				g.WriteStartElement("Data");
+				writer.WriteStartElement("Data");
 				if (IsInheritedLow(StyleProperties.ForeColor))
-					g.WriteElementColor("FC", ForeColor);
+					writer.WriteElementColor("FC", ForeColor);
 				if (IsInheritedLow(StyleProperties.BackColor))
-					g.WriteElementColor("BC", BackColor);
+					writer.WriteElementColor("BC", BackColor);
 
 				if (IsInheritedLow(StyleProperties.BackAlphaLevel))
-					g.WriteElementInteger("BAL", BackAlphaLevel);
+					writer.WriteElementInteger("BAL", BackAlphaLevel);
 
 				if (IsInheritedLow(StyleProperties.BackFillStyle))
-					g.WriteElementInteger("BFS", (int) BackFillStyle);
+					writer.WriteElementInteger("BFS", (int) BackFillStyle);
 
 				if (IsInheritedLow(StyleProperties.BackHatchStyle))
-					g.WriteElementInteger("BHS", (int) BackHatchStyle);
+					writer.WriteElementInteger("BHS", (int) BackHatchStyle);
 
 				if (IsInheritedHigh(StyleProperties.BackGradientStyle))
-					g.WriteElementInteger("BGS", (int) BackGradient.Gradient);
+					writer.WriteElementInteger("BGS", (int) BackGradient.Gradient);
 				if (IsInheritedHigh(StyleProperties.BackGradientStartColor))
-					g.WriteElementColor("BGSC", BackGradient.FirstColor);
+					writer.WriteElementColor("BGSC", BackGradient.FirstColor);
 				if (IsInheritedHigh(StyleProperties.BackGradientMiddleColor))
-					g.WriteElementColor("BGMC", BackGradient.SecondColor);
+					writer.WriteElementColor("BGMC", BackGradient.SecondColor);
 				if (IsInheritedHigh(StyleProperties.BackGradientEndColor))
-					g.WriteElementColor("BGEC", BackGradient.ThirdColor);
+					writer.WriteElementColor("BGEC", BackGradient.ThirdColor);
 
 				// A null image is skipped even when it is flagged, because there is nothing to
 				// encode.
 				if (BackImage != null && IsInheritedLow(StyleProperties.BackImage))
-					g.WriteElementImage("BI", BackImage);
+					writer.WriteElementImage("BI", BackImage);
 
 				if (IsInheritedLow(StyleProperties.BackImageAlignment))
-					g.WriteElementInteger("BIA", (int) BackImageAlignment);
+					writer.WriteElementInteger("BIA", (int) BackImageAlignment);
 
 				if (ForeImage != null && IsInheritedHigh(StyleProperties.ForeImage))
-					g.WriteElementImage("FI", ForeImage);
+					writer.WriteElementImage("FI", ForeImage);
 
 				if (IsInheritedHigh(StyleProperties.ForeImageAlignment))
-					g.WriteElementInteger("FIA", (int) ForeImageAlignment);
+					writer.WriteElementInteger("FIA", (int) ForeImageAlignment);
 
 				if (IsInheritedLow(StyleProperties.FontName))
-					g.WriteElementString("FntN", FontName);
+					writer.WriteElementString("FntN", FontName);
 				if (IsInheritedLow(StyleProperties.FontSize))
-					g.WriteElementFloat("FntS", FontSize);
+					writer.WriteElementFloat("FntS", FontSize);
 				if (IsInheritedLow(StyleProperties.FontBold))
-					g.WriteElementBool("FntB", FontBold);
+					writer.WriteElementBool("FntB", FontBold);
 				if (IsInheritedLow(StyleProperties.FontItalic))
-					g.WriteElementBool("FntI", FontItalic);
+					writer.WriteElementBool("FntI", FontItalic);
 				if (IsInheritedLow(StyleProperties.FontStrikeout))
-					g.WriteElementBool("FntSt", FontStrikeout);
+					writer.WriteElementBool("FntSt", FontStrikeout);
 				if (IsInheritedLow(StyleProperties.FontUnderline))
-					g.WriteElementBool("FntU", FontUnderline);
+					writer.WriteElementBool("FntU", FontUnderline);
 				if (IsInheritedLow(StyleProperties.FontGdiCharSet))
-					g.WriteElementInteger("FntCS", FontGdiCharSet);
+					writer.WriteElementInteger("FntCS", FontGdiCharSet);
 				if (IsInheritedLow(StyleProperties.MarginLeftWidth))
-					g.WriteElementInteger("MLW", MarginLeftWidth);
+					writer.WriteElementInteger("MLW", MarginLeftWidth);
 				if (IsInheritedLow(StyleProperties.MarginTopWidth))
-					g.WriteElementInteger("MTW", MarginTopWidth);
+					writer.WriteElementInteger("MTW", MarginTopWidth);
 				if (IsInheritedLow(StyleProperties.MarginRightWidth))
-					g.WriteElementInteger("MRW", MarginRightWidth);
+					writer.WriteElementInteger("MRW", MarginRightWidth);
 				if (IsInheritedLow(StyleProperties.MarginBottomWidth))
-					g.WriteElementInteger("MBW", MarginBottomWidth);
+					writer.WriteElementInteger("MBW", MarginBottomWidth);
 				if (IsInheritedLow(StyleProperties.BorderLeftWidth))
-					g.WriteElementInteger("BdLW", BorderLeftWidth);
+					writer.WriteElementInteger("BdLW", BorderLeftWidth);
 				if (IsInheritedLow(StyleProperties.BorderTopWidth))
-					g.WriteElementInteger("BdTW", BorderTopWidth);
+					writer.WriteElementInteger("BdTW", BorderTopWidth);
 				if (IsInheritedLow(StyleProperties.BorderRightWidth))
-					g.WriteElementInteger("BdRW", BorderRightWidth);
+					writer.WriteElementInteger("BdRW", BorderRightWidth);
 				if (IsInheritedLow(StyleProperties.BorderBottomWidth))
-					g.WriteElementInteger("BdBW", BorderBottomWidth);
+					writer.WriteElementInteger("BdBW", BorderBottomWidth);
 				if (IsInheritedLow(StyleProperties.BorderLeftColor))
-					g.WriteElementColor("BdLC", BorderLeftColor);
+					writer.WriteElementColor("BdLC", BorderLeftColor);
 				if (IsInheritedLow(StyleProperties.BorderTopColor))
-					g.WriteElementColor("BdTC", BorderTopColor);
+					writer.WriteElementColor("BdTC", BorderTopColor);
 				if (IsInheritedLow(StyleProperties.BorderRightColor))
-					g.WriteElementColor("BdRC", BorderRightColor);
+					writer.WriteElementColor("BdRC", BorderRightColor);
 				if (IsInheritedLow(StyleProperties.BorderBottomColor))
-					g.WriteElementColor("BdBC", BorderBottomColor);
+					writer.WriteElementColor("BdBC", BorderBottomColor);
 				if (IsInheritedHigh(StyleProperties.BorderLeftStyle))
-					g.WriteElementInteger("BdLS", (int) BorderLeftStyle);
+					writer.WriteElementInteger("BdLS", (int) BorderLeftStyle);
 				if (IsInheritedHigh(StyleProperties.BorderTopStyle))
-					g.WriteElementInteger("BdTS", (int) BorderTopStyle);
+					writer.WriteElementInteger("BdTS", (int) BorderTopStyle);
 				if (IsInheritedHigh(StyleProperties.BorderRightStyle))
-					g.WriteElementInteger("BdRS", (int) BorderRightStyle);
+					writer.WriteElementInteger("BdRS", (int) BorderRightStyle);
 				if (IsInheritedHigh(StyleProperties.BorderBottomStyle))
-					g.WriteElementInteger("BdBS", (int) BorderBottomStyle);
+					writer.WriteElementInteger("BdBS", (int) BorderBottomStyle);
 				if (IsInheritedHigh(StyleProperties.RoundedCorners))
-					g.WriteElementInteger("RndC", (int) RoundedCorners);
+					writer.WriteElementInteger("RndC", (int) RoundedCorners);
 				if (IsInheritedHigh(StyleProperties.RadiusX))
-					g.WriteElementInteger("RadX", RadiusX);
+					writer.WriteElementInteger("RadX", RadiusX);
 				if (IsInheritedHigh(StyleProperties.RadiusY))
-					g.WriteElementInteger("RadY", RadiusY);
+					writer.WriteElementInteger("RadY", RadiusY);
 				if (IsInheritedLow(StyleProperties.FormatType))
-					g.WriteElementInteger("FmtT", (int) FormatType);
+					writer.WriteElementInteger("FmtT", (int) FormatType);
 				// Null strings are skipped. After a reload, such a property is simply unassigned.
 				if (FormatCustom != null && IsInheritedLow(StyleProperties.FormatCustom))
-					g.WriteElementString("FmtC", FormatCustom);
+					writer.WriteElementString("FmtC", FormatCustom);
 				if (IsInheritedHigh(StyleProperties.FormatAlignmentCustom))
-					g.WriteElementShort("FmtAC", FormatAlignmentCustom);
+					writer.WriteElementShort("FmtAC", FormatAlignmentCustom);
 				if (IsInheritedLow(StyleProperties.FormatTextTrimming))
-					g.WriteElementInteger("FmtTT", (int) FormatTextTrimming);
+					writer.WriteElementInteger("FmtTT", (int) FormatTextTrimming);
 				if (IsInheritedLow(StyleProperties.FormatTextAlignment))
-					g.WriteElementInteger("FmtTA", (int) FormatTextAlignment);
+					writer.WriteElementInteger("FmtTA", (int) FormatTextAlignment);
 				if (FormatDbNull != null && IsInheritedHigh(StyleProperties.FormatDbNull))
-					g.WriteElementString("FmtDN", FormatDbNull);
+					writer.WriteElementString("FmtDN", FormatDbNull);
 				if (FormatTrueText != null && IsInheritedHigh(StyleProperties.FormatTrueText))
-					g.WriteElementString("FmtTrT", FormatTrueText);
+					writer.WriteElementString("FmtTrT", FormatTrueText);
 				if (FormatFalseText != null && IsInheritedHigh(StyleProperties.FormatFalseText))
-					g.WriteElementString("FmtFaT", FormatFalseText);
+					writer.WriteElementString("FmtFaT", FormatFalseText);
 				// Section values 0..3 are written as plain integers and read back into the same
 				// 2-bit sections.
 				if (IsInheritedLow(StyleProperties.BackColorBlending))
-					g.WriteElementInteger("BCBl", this.FormatFlags [StyleData.ColorBlendingSection]);
+					writer.WriteElementInteger("BCBl", this.FormatFlags [StyleData.ColorBlendingSection]);
 				if (IsInheritedHigh(StyleProperties.FormatTrimStart))
-					g.WriteElementInteger("FmtTS", this.FormatFlags [StyleData.TrimStartSection]);
+					writer.WriteElementInteger("FmtTS", this.FormatFlags [StyleData.TrimStartSection]);
 				if (IsInheritedHigh(StyleProperties.FormatTrimEnd))
-					g.WriteElementInteger("FmtTE", this.FormatFlags [StyleData.TrimEndSection]);
+					writer.WriteElementInteger("FmtTE", this.FormatFlags [StyleData.TrimEndSection]);
 				if (IsInheritedHigh(StyleProperties.FormatWordWrap))
-					g.WriteElementInteger("FmtWW", this.FormatFlags [StyleData.WordWrapSection]);
-				g.WriteEndElement();
+					writer.WriteElementInteger("FmtWW", this.FormatFlags [StyleData.WordWrapSection]);
+				writer.WriteEndElement();
 
-				g.Flush();
-				return c.ToString();
+				writer.Flush();
+				return builder.ToString();
 			}
 			else
 				return "";
