@@ -2479,7 +2479,7 @@ namespace DataDynamics.SharpUI.Panels
 								// share. Example: nFiller -30 over 3 tabs gives -10 each. The tabs
 								// are re-measured at the narrower width, so text may wrap or be
 								// dropped.
-								int stretchEach = (int) nFiller / nextRowMaxWidth;
+								int stretchEach = nFiller / nextRowMaxWidth;
 
 								for (; k >= 0; k--)
 								{
@@ -2502,7 +2502,7 @@ namespace DataDynamics.SharpUI.Panels
 							}
 							// Integer division: 75 free pixels over 4 tabs gives 18 each. The
 							// remaining 3 px are not used.
-							nFiller = (int) nFiller / nextRowMaxWidth;		// evenly split the unused area
+							nFiller = nFiller / nextRowMaxWidth;		// evenly split the unused area
 						}
 						else
 						{
@@ -2580,7 +2580,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						nextLeftTabX = this.m_rcClose.Width;
 
-						int stretchEach = (int) (nFiller / nextRowMaxWidth);
+						int stretchEach = nFiller / nextRowMaxWidth;
 
 						for (; k >= 0; k--)
 						{
@@ -2601,7 +2601,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						nFiller = this.Width - 5 - nextLeftTabX;
 					}
-					nFiller = (int) (nFiller / nextRowMaxWidth);
+					nFiller = nFiller / nextRowMaxWidth;
 				}
 				else
 				{
@@ -3215,7 +3215,7 @@ namespace DataDynamics.SharpUI.Panels
 
 								tabRowMaxWidth = 0;
 
-								int stretchEach = (int) nFiller / nextRowMaxHeight;
+								int stretchEach = nFiller / nextRowMaxHeight;
 
 								for (; k >= 0; k--)
 								{
@@ -3236,7 +3236,7 @@ namespace DataDynamics.SharpUI.Panels
 
 								nFiller = (this.Height - 5 - nextLeftTabX);
 							}
-							nFiller = (int) nFiller / nextRowMaxHeight;		// evenly split the unused area
+							nFiller = nFiller / nextRowMaxHeight;		// evenly split the unused area
 						}
 						else
 						{
@@ -3308,7 +3308,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						tabRowMaxWidth = 0;
 
-						int stretchEach = (int) (nFiller / nextRowMaxHeight);
+						int stretchEach = nFiller / nextRowMaxHeight;
 
 						for (; k >= 0; k--)
 						{
@@ -3329,7 +3329,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						nFiller = this.Height - 5 - nextLeftTabX;
 					}
-					nFiller = (int) (nFiller / nextRowMaxHeight);
+					nFiller = nFiller / nextRowMaxHeight;
 				}
 				else
 				{
@@ -3860,7 +3860,7 @@ namespace DataDynamics.SharpUI.Panels
 
 								tabRowMaxWidth = 0;
 
-								int stretchEach = (int) nFiller / nextRowMaxHeight;
+								int stretchEach = nFiller / nextRowMaxHeight;
 
 								for (; k >= 0; k--)
 								{
@@ -3881,7 +3881,7 @@ namespace DataDynamics.SharpUI.Panels
 
 								nFiller = (this.Height - 5 - nextLeftTabX);
 							}
-							nFiller = (int) nFiller / nextRowMaxHeight;		// evenly split the unused area
+							nFiller = nFiller / nextRowMaxHeight;		// evenly split the unused area
 						}
 						else
 						{
@@ -3953,7 +3953,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						tabRowMaxWidth = 0;
 
-						int stretchEach = (int) (nFiller / nextRowMaxHeight);
+						int stretchEach = nFiller / nextRowMaxHeight;
 
 						for (; k >= 0; k--)
 						{
@@ -3974,7 +3974,7 @@ namespace DataDynamics.SharpUI.Panels
 
 						nFiller = this.Height - 5 - nextLeftTabX;
 					}
-					nFiller = (int) (nFiller / nextRowMaxHeight);
+					nFiller = nFiller / nextRowMaxHeight;
 				}
 				else
 				{
