@@ -33,14 +33,14 @@ public sealed class ButtonConverter : ExpandableObjectConverter
 
 		if (destinationType == typeof (System.ComponentModel.Design.Serialization.InstanceDescriptor) && value is PanelButton)
 		{
-			var i = (PanelButton) value;
+			var button = (PanelButton) value;
 			var ctor = typeof (PanelButton).GetConstructor(new Type[] {typeof (string), typeof (Font), typeof (Color), typeof (bool), typeof (string), typeof (Color), typeof (object), typeof (Image), typeof (string), typeof (int), typeof (ButtonPosition)});
 
 			// If the constructor signature changes, this lookup returns null and serialization
 			// falls back to the base converter.
 			if (ctor != null)
 			{
-				return new System.ComponentModel.Design.Serialization.InstanceDescriptor(ctor, new object[] {i.Name, i.Font, i.ForeColor, i.Enabled, i.Caption, i.BackColor, i.Tag, i.Image, i.Tooltip, i.Index, i.Position});
+				return new System.ComponentModel.Design.Serialization.InstanceDescriptor(ctor, new object[] {button.Name, button.Font, button.ForeColor, button.Enabled, button.Caption, button.BackColor, button.Tag, button.Image, button.Tooltip, button.Index, button.Position});
 			}
 		}
 
@@ -60,8 +60,8 @@ public class UiPanelDesigner : System.Windows.Forms.Design.ParentControlDesigner
 	{
 		get
 		{
-			var p = (UiPanel) (object)Control;
-			return p.DisplayRectangle.Location;
+			var panel = (UiPanel) Control;
+			return panel.DisplayRectangle.Location;
 		}
 	}
 
