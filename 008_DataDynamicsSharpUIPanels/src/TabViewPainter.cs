@@ -496,28 +496,28 @@ namespace DataDynamics.SharpUI.Panels
             Color backgroundtincture = (style.BackColor == Color.Empty) ? cr : style.BackColor;
             // The clone carries the computed back colour and a fixed 1-pixel solid border, so the
             // selected style itself is not changed.
-            UiStyle sb = style.Clone() as UiStyle;
+            UiStyle styleCopy = style.Clone() as UiStyle;
 
-            sb.BackColor = backgroundtincture;
+            styleCopy.BackColor = backgroundtincture;
             // The clone is painted first as a flat base; then the real style's background and
             // foreground are drawn on top of it.
-            sb.BackOptions.Style = FillStyle.False;
+            styleCopy.BackOptions.Style = FillStyle.False;
 
-            d.DrawBackground(g, sb, rc);
+            d.DrawBackground(g, styleCopy, rc);
             d.DrawBackground(g, style, rc);
             d.DrawForeground(g, style, rc);
 
             // The border colour is always the dark shade of the view's back colour, whatever the
             // style asks for, so every button keeps the same frame as the tabs.
-            sb.Border.Width = 1;
-			sb.Border.Color = ControlPaint.Dark(_tabView.BackColor);
-            sb.Border.Style = Shared.BorderStyle.Solid;
+            styleCopy.Border.Width = 1;
+			styleCopy.Border.Color = ControlPaint.Dark(_tabView.BackColor);
+            styleCopy.Border.Style = Shared.BorderStyle.Solid;
 
-			d.DrawBorders(g, sb, rc);
+			d.DrawBorders(g, styleCopy, rc);
 
 			// Dispose the clone once its border is drawn; the glyph is drawn with the original
 			// style.
-			sb.Dispose();
+			styleCopy.Dispose();
 
             ArrowGlyphs.DrawCloseX(g, rc, darkForeground, style);
         }
@@ -566,22 +566,22 @@ namespace DataDynamics.SharpUI.Panels
 			
             Color darkForeground = style.ForeColor == Color.Empty ? fr : style.ForeColor;                     
             Color backgroundtincture = (style.BackColor == Color.Empty) ? cr : style.BackColor;
-            UiStyle sb = style.Clone() as UiStyle;
+            UiStyle styleCopy = style.Clone() as UiStyle;
 
-            sb.BackColor = backgroundtincture;
-            sb.BackOptions.Style = FillStyle.False;
+            styleCopy.BackColor = backgroundtincture;
+            styleCopy.BackOptions.Style = FillStyle.False;
 
-			d.DrawBackground(g, sb, rc);
+			d.DrawBackground(g, styleCopy, rc);
 			d.DrawBackground(g, style, rc);
             d.DrawForeground(g, style, rc);
 
-			sb.Border.Width = 1;
-            sb.Border.Color = ControlPaint.Dark(_tabView.BackColor);
-			sb.Border.Style = Shared.BorderStyle.Solid;
+			styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = ControlPaint.Dark(_tabView.BackColor);
+			styleCopy.Border.Style = Shared.BorderStyle.Solid;
 
-			d.DrawBorders(g, sb, rc);
+			d.DrawBorders(g, styleCopy, rc);
 
-			sb.Dispose();
+			styleCopy.Dispose();
 
             ArrowGlyphs.DrawLeftArrowWithBar(g, rc, darkForeground, style);
         }
@@ -630,22 +630,22 @@ namespace DataDynamics.SharpUI.Panels
 			
             Color darkForeground = style.ForeColor == Color.Empty ? fr : style.ForeColor;                     
             Color backgroundtincture = (style.BackColor == Color.Empty) ? cr : style.BackColor;
-            UiStyle sb = style.Clone() as UiStyle;
+            UiStyle styleCopy = style.Clone() as UiStyle;
 
-            sb.BackColor = backgroundtincture;
-            sb.BackOptions.Style = FillStyle.False;
+            styleCopy.BackColor = backgroundtincture;
+            styleCopy.BackOptions.Style = FillStyle.False;
 
-			d.DrawBackground(g, sb, rc);
+			d.DrawBackground(g, styleCopy, rc);
 			d.DrawBackground(g, style, rc);
             d.DrawForeground(g, style, rc);
 
-			sb.Border.Width = 1;
-            sb.Border.Color = ControlPaint.Dark(_tabView.BackColor);
-            sb.Border.Style = Shared.BorderStyle.Solid;
+			styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = ControlPaint.Dark(_tabView.BackColor);
+            styleCopy.Border.Style = Shared.BorderStyle.Solid;
 
-			d.DrawBorders(g, sb, rc);
+			d.DrawBorders(g, styleCopy, rc);
 
-			sb.Dispose();
+			styleCopy.Dispose();
 
             ArrowGlyphs.DrawLeftArrow(g, rc, darkForeground, style);
         }
@@ -694,22 +694,22 @@ namespace DataDynamics.SharpUI.Panels
 			
             Color darkForeground = style.ForeColor == Color.Empty ? fr : style.ForeColor;                     
             Color backgroundtincture = (style.BackColor == Color.Empty) ? cr : style.BackColor;
-            UiStyle sb = style.Clone() as UiStyle;
+            UiStyle styleCopy = style.Clone() as UiStyle;
 
-            sb.BackColor = backgroundtincture;
-            sb.BackOptions.Style = FillStyle.False;
+            styleCopy.BackColor = backgroundtincture;
+            styleCopy.BackOptions.Style = FillStyle.False;
 
-			d.DrawBackground(g, sb, rc);
+			d.DrawBackground(g, styleCopy, rc);
 			d.DrawBackground(g, style, rc);
             d.DrawForeground(g, style, rc);
 
-			sb.Border.Width = 1;
-            sb.Border.Color = ControlPaint.Dark(_tabView.BackColor);
-			sb.Border.Style = Shared.BorderStyle.Solid;
+			styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = ControlPaint.Dark(_tabView.BackColor);
+			styleCopy.Border.Style = Shared.BorderStyle.Solid;
 
-			d.DrawBorders(g, sb, rc);
+			d.DrawBorders(g, styleCopy, rc);
 
-			sb.Dispose();
+			styleCopy.Dispose();
 
             ArrowGlyphs.DrawRightArrow(g, rc, darkForeground, style);
         }
@@ -758,22 +758,22 @@ namespace DataDynamics.SharpUI.Panels
 			
             Color darkForeground = style.ForeColor == Color.Empty ? fr : style.ForeColor;                     
             Color backgroundtincture = (style.BackColor == Color.Empty) ? cr : style.BackColor;
-            UiStyle sb = style.Clone() as UiStyle;
+            UiStyle styleCopy = style.Clone() as UiStyle;
 
-            sb.BackColor = backgroundtincture;
-            sb.BackOptions.Style = FillStyle.False;
+            styleCopy.BackColor = backgroundtincture;
+            styleCopy.BackOptions.Style = FillStyle.False;
 
-			d.DrawBackground(g, sb, rc);
+			d.DrawBackground(g, styleCopy, rc);
 			d.DrawBackground(g, style, rc);
             d.DrawForeground(g, style, rc);
 
-			sb.Border.Width = 1;
-            sb.Border.Color = ControlPaint.Dark(_tabView.BackColor);
-			sb.Border.Style = Shared.BorderStyle.Solid;
+			styleCopy.Border.Width = 1;
+            styleCopy.Border.Color = ControlPaint.Dark(_tabView.BackColor);
+			styleCopy.Border.Style = Shared.BorderStyle.Solid;
 
-			d.DrawBorders(g, sb, rc);
+			d.DrawBorders(g, styleCopy, rc);
 
-			sb.Dispose();
+			styleCopy.Dispose();
 
             ArrowGlyphs.DrawRightArrowWithBar(g, rc, darkForeground, style);
         }
