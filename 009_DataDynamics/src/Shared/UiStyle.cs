@@ -381,14 +381,14 @@ namespace DataDynamics.Shared
 				if (Disposed)
 					ThrowDisposedException();
 
-				UiStyle UiStyle;
+				UiStyle resolved;
 
 				// OK, if there is no base UiStyle, just return the clone
 				if (_baseStyle == null)
 				{
 					// With no base style the resolved style is just an independent clone of this
 					// one.
-					UiStyle = (UiStyle)Clone();
+					resolved = (UiStyle)Clone();
 				}
 				else
 				{
@@ -404,21 +404,21 @@ namespace DataDynamics.Shared
 					int count = alist.Count;
 					// Start with the base clone and make a very shallow copy by copying the
 					// the style data.
-					UiStyle = (UiStyle)((UiStyle)alist[count - 1]).Clone();
+					resolved = (UiStyle)((UiStyle)alist[count - 1]).Clone();
 					// BeginUpdate and EndUpdate wrap the merge so one Changed notification with
 					// All is sent at the end instead of one per applied property.
-					UiStyle.BeginUpdate();
+					resolved.BeginUpdate();
 					// Now, start with the child and start going backwards, applying
 					// each style to base (cheap copy)
 					for(int i = count  - 2; i >= 0; i--)
 					{
-						UiStyle.Apply((UiStyle)alist[i]);
+						resolved.Apply((UiStyle)alist[i]);
 					}
-					UiStyle.EndUpdate();
+					resolved.EndUpdate();
 				}
 
 				// Return the resolved style
-				return UiStyle;
+				return resolved;
 			}
 		}
 
@@ -1274,26 +1274,26 @@ namespace DataDynamics.Shared
 			if (Disposed)
 				ThrowDisposedException();
 
-			UiStyle UiStyle = new UiStyle();
+			UiStyle clone = new UiStyle();
 			// The constructor's Reset made a StyleData that is discarded here without Dispose
 			// before the cloned data replaces it; the back pointer is then repointed so the
 			// clone's data reports to the clone.
-			UiStyle.Attributes = Attributes.Clone() as StyleData;
-			UiStyle.Attributes.StyleOwner = UiStyle;
+			clone.Attributes = Attributes.Clone() as StyleData;
+			clone.Attributes.StyleOwner = clone;
 			// The sub-object wrappers are rebuilt so they wrap the clone's own data rather than
 			// the source's.
-			UiStyle.InitSubObjects();
+			clone.InitSubObjects();
 
 			// Copy the style manager reference.
-			UiStyle.OwnerManager = OwnerManager;
+			clone.OwnerManager = OwnerManager;
 
 			// The base reference.
-			UiStyle._baseStyle = _baseStyle;
+			clone._baseStyle = _baseStyle;
 
 			// It's possible for us to clone a style that is doing a update/begin.
 			// Most likely, this would be an error or be done on accident, but
 			// anyway, it should be reset to 0.
-			UiStyle._beginEndUpdateCnt = 0;
+			clone._beginEndUpdateCnt = 0;
 
 			// Checks the tag and tries to ICloneable
 			if (_tag != null)
@@ -1301,11 +1301,11 @@ namespace DataDynamics.Shared
 				// It is cloneable if it supports the ICloneable interface
 				ICloneable cloneable = _tag as ICloneable;
 				if (cloneable != null)
-					UiStyle._tag = cloneable.Clone();
+					clone._tag = cloneable.Clone();
 			}
 
 			// OK, return the new clone UiStyle after all this hard work!
-			return UiStyle;
+			return clone;
 		}
 
 		#endregion
