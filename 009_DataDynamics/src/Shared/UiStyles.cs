@@ -796,8 +796,7 @@ namespace DataDynamics.Shared
 
 		private UiStyle GetByIndex(int index)
 		{
-			UiStyle si = m_styles[index] as UiStyle;
-			return si;
+			return m_styles[index] as UiStyle;
 		}
 
 		private void 			NotifyDestroyStyle(UiStyle style, bool fireEvent)
