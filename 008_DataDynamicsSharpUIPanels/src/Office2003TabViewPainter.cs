@@ -48,8 +48,7 @@ namespace DataDynamics.SharpUI.Panels
 				lum = 240;
 
 			// In this call the third argument, max, is the saturation and lum is the luminance.
-			Color c = ColorHelper.HslToColor(clrHue, lum, max);
-			return c;
+			return ColorHelper.HslToColor(clrHue, lum, max);
 		}
 	#endregion
 
