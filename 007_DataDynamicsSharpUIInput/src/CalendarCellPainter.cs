@@ -13,52 +13,51 @@ namespace DataDynamics.SharpUI.Input
 	class CalendarCellPainter : ICalendarRenderer
 	{
 		#region private
-		private SolidBrush norBrush = null;
-		private SolidBrush upBrush = null;
-		private SolidBrush speBrush = null;
-		private SolidBrush ttlBrush = null;
-		private SolidBrush pwrBrush = null;
-		private SolidBrush pwhBrush = null;
-		private SolidBrush pwcBrush = null;
-		private FontRef norFont = null;
-		private FontRef hlfFont = null;
-		private FontRef speFont = null;
-		private FontRef ttlFont = null;
-		private Font spFont = null;
-		private FontRef todFont = null;
-		private FontRef pwhFont = null;
-		private FontRef pwcFont = null;
+		private SolidBrush normalBrush = null;
+		private SolidBrush focusedBrush = null;
+		private SolidBrush trailingBrush = null;
+		private SolidBrush specialBrush = null;
+		private SolidBrush todayBrush = null;
+		private SolidBrush weekdayCaptionBrush = null;
+		private SolidBrush weekNumberBrush = null;
+		private FontRef normalFontRef = null;
+		private FontRef focusedFontRef = null;
+		private FontRef trailingFontRef = null;
+		private FontRef specialFontRef = null;
+		private Font boldSpecialFont = null;
+		private FontRef todayFontRef = null;
+		private FontRef weekdayCaptionFontRef = null;
+		private FontRef weekNumberFontRef = null;
 		private UiCalendar calendarControl = null;
 		private GDIObjectCache objectCache = null;
 		private StringFormat format= new StringFormat(StringFormatFlags.NoWrap);
 		private CalendarLayout calendarBounds;
-		private ArrayList ss = new ArrayList();
+		private ArrayList cellStyleEntries = new ArrayList();
 
 		/// <summary>
-		/// Each field takes the cache entry for one DateStyles entry; the field names do not match
-		/// the style they hold.
+		/// Each field takes the cache entry for the DateStyles entry it is named after.
 		/// </summary>
 		private void Init()
 		{
-			this.norBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Normal.ResolvedStyle.ForeColor);
-			this.upBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Focused.ResolvedStyle.ForeColor);
-			this.ttlBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Special.ResolvedStyle.ForeColor);
-			this.speBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Trailing.ResolvedStyle.ForeColor);
-			this.pwrBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Today.ResolvedStyle.ForeColor);
-			this.pwcBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.WeekNumber.ResolvedStyle.ForeColor);
-			this.pwhBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.WeekdayCaption.ResolvedStyle.ForeColor);
+			this.normalBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Normal.ResolvedStyle.ForeColor);
+			this.focusedBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Focused.ResolvedStyle.ForeColor);
+			this.specialBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Special.ResolvedStyle.ForeColor);
+			this.trailingBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Trailing.ResolvedStyle.ForeColor);
+			this.todayBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.Today.ResolvedStyle.ForeColor);
+			this.weekNumberBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.WeekNumber.ResolvedStyle.ForeColor);
+			this.weekdayCaptionBrush = objectCache.GetSolidBrush(calendarControl.DateStyles.WeekdayCaption.ResolvedStyle.ForeColor);
 
 			try
 			{
 				// Missing font data is filled from NormalFont, which is the control font here
-				// because norFont is still null at this point.
-				this.norFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Normal.ResolvedStyle.FontData, NormalFont));
-				this.ttlFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Special.ResolvedStyle.FontData, NormalFont));
-				this.hlfFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Focused.ResolvedStyle.FontData, NormalFont));
-				this.speFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Trailing.ResolvedStyle.FontData, NormalFont));
-				this.todFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Today.ResolvedStyle.FontData, NormalFont));
-				this.pwcFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.WeekNumber.ResolvedStyle.FontData, NormalFont));
-				this.pwhFont = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.WeekdayCaption.ResolvedStyle.FontData, NormalFont));
+				// because normalFontRef is still null at this point.
+				this.normalFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Normal.ResolvedStyle.FontData, NormalFont));
+				this.specialFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Special.ResolvedStyle.FontData, NormalFont));
+				this.focusedFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Focused.ResolvedStyle.FontData, NormalFont));
+				this.trailingFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Trailing.ResolvedStyle.FontData, NormalFont));
+				this.todayFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.Today.ResolvedStyle.FontData, NormalFont));
+				this.weekNumberFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.WeekNumber.ResolvedStyle.FontData, NormalFont));
+				this.weekdayCaptionFontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(calendarControl.DateStyles.WeekdayCaption.ResolvedStyle.FontData, NormalFont));
 			}
 			catch( Exception ex )
 			{
@@ -103,7 +102,7 @@ namespace DataDynamics.SharpUI.Input
 					// object.
 					uistyle.Dispose();
 
-					ss.Add(specialStyle);
+					cellStyleEntries.Add(specialStyle);
 				}
 				else
 				{
@@ -119,7 +118,7 @@ namespace DataDynamics.SharpUI.Input
 						specialStyle.fontRef = this.objectCache.GetFont(ButtonPainter.FillFontDataDefaults(uistyle.FontData, NormalFont));
 						uistyle.Dispose();
 
-						ss.Add(specialStyle);
+						cellStyleEntries.Add(specialStyle);
 					}
 				}
 			}
@@ -134,26 +133,26 @@ namespace DataDynamics.SharpUI.Input
 		{
 			try
 			{
-				if (this.norBrush != null) this.objectCache.ReleaseSolidBrush(this.norBrush);
-				if (this.upBrush != null) this.objectCache.ReleaseSolidBrush(this.upBrush);
-				if (this.speBrush != null) this.objectCache.ReleaseSolidBrush(this.speBrush);
-				if (this.ttlBrush != null) this.objectCache.ReleaseSolidBrush(this.ttlBrush);
-				if (this.pwrBrush != null) this.objectCache.ReleaseSolidBrush(this.pwrBrush);
-				if (this.pwcBrush != null) this.objectCache.ReleaseSolidBrush(this.pwcBrush);
-				if (this.pwhBrush != null) this.objectCache.ReleaseSolidBrush(this.pwhBrush);
-				if (this.spFont != null) this.spFont.Dispose();
+				if (this.normalBrush != null) this.objectCache.ReleaseSolidBrush(this.normalBrush);
+				if (this.focusedBrush != null) this.objectCache.ReleaseSolidBrush(this.focusedBrush);
+				if (this.trailingBrush != null) this.objectCache.ReleaseSolidBrush(this.trailingBrush);
+				if (this.specialBrush != null) this.objectCache.ReleaseSolidBrush(this.specialBrush);
+				if (this.todayBrush != null) this.objectCache.ReleaseSolidBrush(this.todayBrush);
+				if (this.weekNumberBrush != null) this.objectCache.ReleaseSolidBrush(this.weekNumberBrush);
+				if (this.weekdayCaptionBrush != null) this.objectCache.ReleaseSolidBrush(this.weekdayCaptionBrush);
+				if (this.boldSpecialFont != null) this.boldSpecialFont.Dispose();
 
-				this.objectCache.ReleaseFont(this.norFont);
-				this.objectCache.ReleaseFont(this.ttlFont);
-				this.objectCache.ReleaseFont(this.hlfFont);
-				this.objectCache.ReleaseFont(this.speFont);
-				this.objectCache.ReleaseFont(this.todFont);
-				this.objectCache.ReleaseFont(this.pwcFont);
-				this.objectCache.ReleaseFont(this.pwhFont);
+				this.objectCache.ReleaseFont(this.normalFontRef);
+				this.objectCache.ReleaseFont(this.specialFontRef);
+				this.objectCache.ReleaseFont(this.focusedFontRef);
+				this.objectCache.ReleaseFont(this.trailingFontRef);
+				this.objectCache.ReleaseFont(this.todayFontRef);
+				this.objectCache.ReleaseFont(this.weekNumberFontRef);
+				this.objectCache.ReleaseFont(this.weekdayCaptionFontRef);
 
 				// Entry brushes are owned here and disposed, while entry fonts go back to the
 				// cache.
-				foreach( CellStyleEntry specialStyle in ss )
+				foreach( CellStyleEntry specialStyle in cellStyleEntries )
 				{
 					if( specialStyle.brush != null ) specialStyle.brush.Dispose();
 					this.objectCache.ReleaseFont(specialStyle.fontRef);
@@ -212,17 +211,17 @@ namespace DataDynamics.SharpUI.Input
 		#endregion
 		#region Get styles for a cell
 		/// <summary>
-		/// Returns the cached entry for this special date index or builds one and adds it to ss.
+		/// Returns the cached entry for this special date index or builds one and adds it to cellStyleEntries.
 		/// </summary>
 		private CellStyleEntry SetRenderingIndex(UiSpecialDate sp, int index)
 		{
-			foreach( CellStyleEntry specialStyle in ss )
+			foreach( CellStyleEntry specialStyle in cellStyleEntries )
 			{
 				if( specialStyle.kind == CellStyleEntry.CellStyleKind.SpecialDate && specialStyle.index == index)
 					return specialStyle;
 			}
 			
-			CellStyleEntry neu = new CellStyleEntry(CellStyleEntry.CellStyleKind.SpecialDate, index);
+			CellStyleEntry entry = new CellStyleEntry(CellStyleEntry.CellStyleKind.SpecialDate, index);
 
 			try
 			{
@@ -231,23 +230,23 @@ namespace DataDynamics.SharpUI.Input
 				if( sp.StyleName.Length > 0 )
 				{
 					UiStyle resolved = this.calendarControl.DateStyles[sp.StyleName].ResolvedStyle;
-					neu.style = this.calendarControl.DateStyles[sp.StyleName];
-					neu.fontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(resolved.FontData, NormalFont));
+					entry.style = this.calendarControl.DateStyles[sp.StyleName];
+					entry.fontRef = objectCache.GetFont(ButtonPainter.FillFontDataDefaults(resolved.FontData, NormalFont));
 					if( resolved.ForeColor != Color.Empty )
-						neu.brush = new SolidBrush(resolved.ForeColor);
+						entry.brush = new SolidBrush(resolved.ForeColor);
 					resolved.Dispose();
 				}
 				else
 				{
-					neu.style= this.calendarControl.DateStyles["Special"];
+					entry.style= this.calendarControl.DateStyles["Special"];
 				}
 			}
 			catch( NullReferenceException )
 			{
-				neu.style= this.calendarControl.DateStyles["Normal"];
+				entry.style= this.calendarControl.DateStyles["Normal"];
 			}
-			ss.Add(neu);
-			return neu;
+			cellStyleEntries.Add(entry);
+			return entry;
 		}
 
 		/// <summary>
@@ -286,7 +285,7 @@ namespace DataDynamics.SharpUI.Input
 				}
 				case ButtonPart.InFocus:
 				{
-					dca.brush= (Brush)this.upBrush;
+					dca.brush= this.focusedBrush;
 					dca.font= this.FocusedFont;
 					dca.style= this.calendarControl.DateStyles["Focused"].ResolvedStyle;
 					return dca;
@@ -389,7 +388,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		private bool CheckIndex(int index, CellStyleEntry.CellStyleKind sst, CellDrawInfo dca)
 		{
-			foreach( CellStyleEntry specialStyle in ss )
+			foreach( CellStyleEntry specialStyle in cellStyleEntries )
 			{					
 				if( specialStyle.kind == sst && specialStyle.index == index)
 				{
@@ -455,9 +454,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.norBrush == null )
+				if( this.normalBrush == null )
 					return SystemBrushes.WindowText;
-				return this.norBrush;
+				return this.normalBrush;
 			}
 		}
 
@@ -465,9 +464,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.ttlBrush == null )
+				if( this.specialBrush == null )
 					return SystemBrushes.WindowText;
-				return this.ttlBrush;
+				return this.specialBrush;
 			}
 		}
 
@@ -475,9 +474,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.speBrush == null )
+				if( this.trailingBrush == null )
 					return SystemBrushes.ControlDark;
-				return this.speBrush;
+				return this.trailingBrush;
 			}
 		}
 
@@ -485,9 +484,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.pwrBrush == null )
+				if( this.todayBrush == null )
 					return SystemBrushes.WindowText;
-				return this.pwrBrush;
+				return this.todayBrush;
 			}
 		}
 
@@ -495,9 +494,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.pwcBrush == null )
+				if( this.weekNumberBrush == null )
 					return SystemBrushes.WindowText;
-				return this.pwcBrush;
+				return this.weekNumberBrush;
 			}
 		}
 
@@ -505,9 +504,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.pwhBrush == null )
+				if( this.weekdayCaptionBrush == null )
 					return SystemBrushes.WindowText;
-				return this.pwhBrush;
+				return this.weekdayCaptionBrush;
 			}
 		}
 
@@ -515,9 +514,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.norFont == null )
+				if( this.normalFontRef == null )
 					return this.calendarControl.Font;
-				return this.norFont.Font;
+				return this.normalFontRef.Font;
 			}
 		}
 
@@ -525,9 +524,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.hlfFont == null )
+				if( this.focusedFontRef == null )
 					return this.calendarControl.Font;
-				return this.hlfFont.Font;
+				return this.focusedFontRef.Font;
 			}
 		}
 
@@ -535,9 +534,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.speFont == null )
+				if( this.trailingFontRef == null )
 					return this.calendarControl.Font;
-				return this.speFont.Font;
+				return this.trailingFontRef.Font;
 			}
 		}
 
@@ -549,13 +548,13 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.ttlFont == null )
+				if( this.specialFontRef == null )
 				{
-					if( this.spFont == null )
-						this.spFont = new Font(NormalFont.FontFamily, NormalFont.SizeInPoints, FontStyle.Bold);
-					return this.spFont;
+					if( this.boldSpecialFont == null )
+						this.boldSpecialFont = new Font(NormalFont.FontFamily, NormalFont.SizeInPoints, FontStyle.Bold);
+					return this.boldSpecialFont;
 				}
-				return this.ttlFont.Font;
+				return this.specialFontRef.Font;
 			}
 		}
 
@@ -563,9 +562,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.todFont == null )
+				if( this.todayFontRef == null )
 					return this.calendarControl.Font;
-				return this.todFont.Font;
+				return this.todayFontRef.Font;
 			}
 		}
 
@@ -573,9 +572,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.pwcFont == null )
+				if( this.weekNumberFontRef == null )
 					return this.calendarControl.Font;
-				return this.pwcFont.Font;
+				return this.weekNumberFontRef.Font;
 			}
 		}
 
@@ -583,9 +582,9 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				if( this.pwhFont == null )
+				if( this.weekdayCaptionFontRef == null )
 					return this.calendarControl.Font;
-				return this.pwhFont.Font;
+				return this.weekdayCaptionFontRef.Font;
 			}
 		}
 		#endregion
