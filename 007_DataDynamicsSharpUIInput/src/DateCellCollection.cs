@@ -10,19 +10,19 @@ namespace DataDynamics.SharpUI.Input
 		private CalendarLayout calendar;
 		private System.DayOfWeek startDayOfWeek = DayOfWeek.Monday;
 
-		internal DateCellCollection(System.DayOfWeek dayOfWeek, CalendarLayout cd)
+		internal DateCellCollection(System.DayOfWeek dayOfWeek, CalendarLayout layout)
 		{
 			this.startDayOfWeek= dayOfWeek;
-			this.calendar= cd;
+			this.calendar= layout;
 		}
 
 		/// <summary>
 		/// Starts empty and holds exactly one page, for the given year and month.
 		/// </summary>
-		internal DateCellCollection(int year, int month, DayOfWeek dayOfWeek, CalendarLayout cd)
+		internal DateCellCollection(int year, int month, DayOfWeek dayOfWeek, CalendarLayout layout)
 		{
 			this.startDayOfWeek= dayOfWeek;
-			this.calendar= cd;
+			this.calendar= layout;
 			Clear();
 			AddMonth(year, month);
 		}

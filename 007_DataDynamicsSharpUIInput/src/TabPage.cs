@@ -274,9 +274,9 @@ namespace DataDynamics.SharpUI.Input
 			private int m_index = -1;
 			private TabPageCollection m_pages;
 
-			public TabPageEnumerator (TabPageCollection ss)
+			public TabPageEnumerator (TabPageCollection pages)
 			{
-				m_pages = ss;
+				m_pages = pages;
 			}
 
 			/// <summary>

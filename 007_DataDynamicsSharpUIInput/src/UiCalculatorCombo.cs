@@ -732,8 +732,8 @@ namespace DataDynamics.SharpUI.Input
 
                 mEditBox.Location = _mEditorPosition;
 
-                UiSimpleControlStyles t = (UiSimpleControlStyles) Styles.DropDownStyles;
-                UiControlStyle dropDownStyles = t == null ? null : t.BackgroundStyle;
+                UiSimpleControlStyles simpleStyles = (UiSimpleControlStyles) Styles.DropDownStyles;
+                UiControlStyle dropDownStyles = simpleStyles == null ? null : simpleStyles.BackgroundStyle;
 
                 // A new calculator window is created on each open, with fresh Change and
                 // Deactivate subscriptions on that instance.
@@ -745,10 +745,10 @@ namespace DataDynamics.SharpUI.Input
                 // The calculator is opened at the size its key layout takes.
                 mCalculatorDropDown.Open(mCalculatorDropDown.Size);
 
-                Color backColor = t == null ? Color.Empty : t.BackgroundStyle.ResolvedNormal.BackColor;
+                Color backColor = simpleStyles == null ? Color.Empty : simpleStyles.BackgroundStyle.ResolvedNormal.BackColor;
                 // An empty or transparent drop-down back colour falls back to the system control
                 // colour, so the calculator window is always filled with an opaque colour.
-                if (t == null || backColor == Color.Empty || ButtonPainter.IsTransparentColor(backColor))
+                if (simpleStyles == null || backColor == Color.Empty || ButtonPainter.IsTransparentColor(backColor))
                 {
                     mCalculatorDropDown.BackColor = SystemColors.Control;
                 }

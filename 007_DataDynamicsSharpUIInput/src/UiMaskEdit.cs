@@ -307,12 +307,12 @@ namespace DataDynamics.SharpUI.Input
                 
 				// clipboard contents in.				
 				string data = null;
-				IDataObject obj;
-				obj = Clipboard.GetDataObject();
+				IDataObject clipboardData;
+				clipboardData = Clipboard.GetDataObject();
 
-				if (obj.GetDataPresent(DataFormats.Text))
+				if (clipboardData.GetDataPresent(DataFormats.Text))
 				{					
-					data = obj.GetData(DataFormats.Text).ToString();
+					data = clipboardData.GetData(DataFormats.Text).ToString();
 					// Clipboard text replaces the whole clip value rather than being inserted at
 					// the caret.
 					if (data != null)

@@ -72,8 +72,8 @@ namespace DataDynamics.SharpUI.Input
 		{
 			if (drawState == DrawState.Hot)
 			{
-				IHeaderRenderer obj = new RaisedHeaderPainter();
-				obj.DrawHeader (g, rc, s, style, position, drawState);
+				IHeaderRenderer raisedPainter = new RaisedHeaderPainter();
+				raisedPainter.DrawHeader (g, rc, s, style, position, drawState);
 			}
 			else
 			{

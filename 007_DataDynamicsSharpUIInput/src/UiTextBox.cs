@@ -1856,13 +1856,13 @@ namespace DataDynamics.SharpUI.Input
 						break;
 					case ControlButtonType.CheckBox:
 					case ControlButtonType.RadioButton:
-						ICheckBoxRenderer cd = (button.ButtonType == ControlButtonType.RadioButton) ?
+						ICheckBoxRenderer checkRenderer = (button.ButtonType == ControlButtonType.RadioButton) ?
 							CheckRadioDrawer : CheckBoxDrawer;
 						// Check and radio glyphs are shifted 2 pixels to the right inside the
 						// button bounds.
 						rect.X += 2;
 						CheckState checkState = (button.Value == 0) ? CheckState.Unchecked : CheckState.Checked;
-						cd.DrawCheckBox(g, rect, style, BackColor, checkState, buttonDrawState);
+						checkRenderer.DrawCheckBox(g, rect, style, BackColor, checkState, buttonDrawState);
 						break;
 				}
 				ButtonPainter.DisposeStyle(style);

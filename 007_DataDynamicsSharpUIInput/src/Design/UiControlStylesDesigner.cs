@@ -115,10 +115,10 @@ namespace DataDynamics.SharpUI.Input.Design
 					ControlStringsProvider mgr = new ControlStringsProvider();
 					
 					m_verbs = new DesignerVerbCollection();
-					DesignerVerb t = new DesignerVerb(mgr.GetLocalizedString("IDS_MNU_CONTROLSTYLES"),
+					DesignerVerb verb = new DesignerVerb(mgr.GetLocalizedString("IDS_MNU_CONTROLSTYLES"),
 						new EventHandler(OnSetStyleAttributes));					
 					
-					m_verbs.Add(t);
+					m_verbs.Add(verb);
 				}
 
 				return m_verbs;
