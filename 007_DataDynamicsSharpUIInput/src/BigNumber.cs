@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Input
 					// prints as "1" + "0005".
 					result = ((Int32)Chunks[j]).ToString("d4", CultureInfo.CurrentCulture) + result;
 				}
-				result = ((Int32)Chunks[(Int32)(Chunks.Count-1)]).ToString(CultureInfo.CurrentCulture) + 
+				result = ((Int32)Chunks[Chunks.Count-1]).ToString(CultureInfo.CurrentCulture) + 
 					result;
 			}
 			if (IsNegative)
@@ -287,7 +287,7 @@ namespace DataDynamics.SharpUI.Input
 			result = new BigNumber();
 			// There is room for lenA + lenB chunks, enough for any product; the unused top chunks
 			// are trimmed further down.
-			result.Chunks = (System.Collections.ArrayList)System.Collections.ArrayList.Repeat(0, lenC);
+			result.Chunks = System.Collections.ArrayList.Repeat(0, lenC);
 
 			Int32 i, j;
 			for (i = 0; i < lenB; i ++)
@@ -699,7 +699,7 @@ namespace DataDynamics.SharpUI.Input
 							index = 1;
 							sum = 0;
 						}
-						sum += ((Int32)(ch-'0'))*index;
+						sum += (ch-'0')*index;
 						index *= 10;
 					}
 					else {
@@ -801,7 +801,7 @@ namespace DataDynamics.SharpUI.Input
 					carry = s/BigNumber.ChunkBase;
 					s %= BigNumber.ChunkBase;
 				}
-				result.Chunks.Add((Int32)s);
+				result.Chunks.Add(s);
 			}
 			return result;
 		}

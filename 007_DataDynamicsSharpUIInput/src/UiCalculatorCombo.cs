@@ -251,7 +251,7 @@ namespace DataDynamics.SharpUI.Input
         ]
         public UiComboBoxStyles Styles
         {
-            get { return (UiComboBoxStyles) BaseStyles; }
+            get { return BaseStyles; }
             set
             {
                 this.BaseStyles = value;

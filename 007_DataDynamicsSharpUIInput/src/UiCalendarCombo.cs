@@ -1077,7 +1077,7 @@ namespace DataDynamics.SharpUI.Input
             }
 
             // Data is passed through Text, so an unparsable value becomes the empty date.
-            Text = ((object)data.V).ToString();
+            Text = data.V.ToString();
         }
 
 		protected override bool WillProcessKey(Keys keyData)

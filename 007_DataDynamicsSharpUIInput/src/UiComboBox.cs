@@ -631,7 +631,7 @@ namespace DataDynamics.SharpUI.Input
         [TypeConverter(typeof(ExpandableObjectConverter))]
 		public UiComboBoxStyles Styles
 		{
-			get { return (UiComboBoxStyles)BaseStyles; }
+			get { return BaseStyles; }
 			set	{ BaseStyles = value; }
 		}
 

@@ -164,7 +164,7 @@ namespace DataDynamics.SharpUI.Input
 			// the earlier buttons already added.
 			for (int item = 0; item < value.Length; item++)
 			{
-				this.Add(((UiControlButton)value[item]));
+				this.Add(value[item]);
 			}
 		}
 
@@ -178,7 +178,7 @@ namespace DataDynamics.SharpUI.Input
 			// handlers while still belonging to the source collection.
 			for (int item = 0; item < value.Count; item++)
 			{
-				this.Add((UiControlButton)value[item]);
+				this.Add(value[item]);
 			}
 		}
 		

@@ -26,7 +26,7 @@ namespace DataDynamics.SharpUI.Input
 		{
             UiListBox listBox = Owner as UiListBox;
 			if (index >= 0 && index < listBox.Items.Count)
-				return ((UiListItem) listBox.Items[index]).GetAccessibilityObject(listBox);
+				return listBox.Items[index].GetAccessibilityObject(listBox);
 			return null;
 		}
 

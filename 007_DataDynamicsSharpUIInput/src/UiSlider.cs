@@ -1481,11 +1481,11 @@ namespace DataDynamics.SharpUI.Input
                 {
                     return new Rectangle(
                        kiPersistWidth, control3DOffset,
-                       thumbWidth, (int)sliceHeight);
+                       thumbWidth, sliceHeight);
                 }
                 return new Rectangle(
                    slideRectangleOffset, control3DOffset,
-                   thumbWidth, (int)sliceHeight);
+                   thumbWidth, sliceHeight);
             }
         }
 

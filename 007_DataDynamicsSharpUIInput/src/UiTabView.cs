@@ -281,7 +281,7 @@ namespace DataDynamics.SharpUI.Input
 			// The first tab added becomes SelectedTab and raises TabChanged.
 			if (m_pages.Count == 1)
 			{
-				this.SelectedTab = (TabPage)m_pages[0];
+				this.SelectedTab = m_pages[0];
 			}
 						
 			Rectangle rr = new Rectangle (m_displayRectangle.Location, new Size (m_displayRectangle.Width, m_displayRectangle.Height + 4));

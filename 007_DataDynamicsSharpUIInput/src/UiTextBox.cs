@@ -1004,7 +1004,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			if (Initializing) return;
 			
-			DrawState drawState = (DrawState)(Enabled ? DrawState.Normal : DrawState.Disabled);
+			DrawState drawState = Enabled ? DrawState.Normal : DrawState.Disabled;
 			if (GetEffectiveFlatStyle() == UiFlatStyle.Flat || GetEffectiveFlatStyle() == UiFlatStyle.Standard || GetEffectiveFlatStyle() == UiFlatStyle.Office2007)
 				drawState = BackgroundDrawState;
 

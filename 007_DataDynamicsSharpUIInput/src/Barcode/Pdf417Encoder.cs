@@ -304,7 +304,7 @@ namespace Barcode {
 				Int32 beginPos = posSymbol;
 				// Runs of bytes with no text attribute must be byte compacted; the text that
 				// follows is absorbed too when byte mode costs less than switching to text.
-				for (; posSymbol < ByteData.Length && CharacterAttributes[(System.Byte)ByteData[posSymbol]] == 0; posSymbol++)
+				for (; posSymbol < ByteData.Length && CharacterAttributes[ByteData[posSymbol]] == 0; posSymbol++)
 					continue;
 				Int32 lenD = posSymbol-beginPos;
 				Int32 lenCode = 0;
@@ -454,7 +454,7 @@ namespace Barcode {
 			for (; posInput < ByteData.Length; )
 			{
 				// The attribute of the character at the current position
-				Byte attr = CharacterAttributes[(System.Byte)ByteData[posInput]];
+				Byte attr = CharacterAttributes[ByteData[posInput]];
 				// Characters covered by the chosen mode
 				Int32 lenPre = 0;
 				Int32 lenPost = 0;
@@ -698,32 +698,32 @@ namespace Barcode {
 			FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*8), imageHeight + rowHeight*Rows);
 			// The start pattern is 17 modules wide; the steps of 9, 2, 2 and 4 skip its bars and
 			// spaces.
-			imageWidth += ((int)ModuleWidth*9);
+			imageWidth += (ModuleWidth*9);
 			FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-			imageWidth += ((int)ModuleWidth*2);
+			imageWidth += (ModuleWidth*2);
 			FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-			imageWidth += ((int)ModuleWidth*2);
+			imageWidth += (ModuleWidth*2);
 			FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-			imageWidth += ((int)ModuleWidth*4);
+			imageWidth += (ModuleWidth*4);
 			//-- Stop pattern
 			if (Style == Options.ExtendedOptions.PatternStyle.Standard)
 			{
 				// This jumps from the end of the start pattern past the two row indicators and the
 				// data to the stop pattern.
-				imageWidth += ((int)ModuleWidth*(17*Columns + 17 + 17));
+				imageWidth += (ModuleWidth*(17*Columns + 17 + 17));
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*7), imageHeight + rowHeight*Rows);
-				imageWidth += ((int)ModuleWidth*8);
+				imageWidth += (ModuleWidth*8);
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-				imageWidth += ((int)ModuleWidth*4);
+				imageWidth += (ModuleWidth*4);
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-				imageWidth += ((int)ModuleWidth*2);
+				imageWidth += (ModuleWidth*2);
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
-				imageWidth += ((int)ModuleWidth*3);
+				imageWidth += (ModuleWidth*3);
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
 			}
 			else
 			{
-				imageWidth += ((int)ModuleWidth*(17*Columns + 17));
+				imageWidth += (ModuleWidth*(17*Columns + 17));
 				FillBox(imageWidth, imageHeight, imageWidth + ApplyScale(ModuleWidth*1), imageHeight + rowHeight*Rows);
 			}
 			Int32 imagePos = 0;

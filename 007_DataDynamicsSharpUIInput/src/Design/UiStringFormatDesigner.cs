@@ -107,7 +107,7 @@ namespace DataDynamics.SharpUI.Input.Design
                     if (uiListBox.SelectedIndex == -1)
                         return value;
                     else
-                        return (object)uiListBox.SelectedValue;
+                        return uiListBox.SelectedValue;
 				}
 			}
 
