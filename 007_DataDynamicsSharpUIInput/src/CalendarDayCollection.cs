@@ -167,21 +167,18 @@ namespace DataDynamics.SharpUI.Input
 
 		public int Add(CalendarDay value)
 		{
-			int i = List.Add(value);
-			return i;
+			return List.Add(value);
 		}
 
 
 		public int AddDay(DateTime day)
 		{
-			int i = Add(new CalendarDay(day));
-			return i;
+			return Add(new CalendarDay(day));
 		}
 
         public int AddDayAt(DateTime day, ButtonPart kind, int left, int top)
 		{
-            int i = Add(new CalendarDay(day, kind, left, top));
-			return i;
+            return Add(new CalendarDay(day, kind, left, top));
 		}
 
 		public void AddRange(CalendarDay[] value)

@@ -63,20 +63,17 @@ namespace DataDynamics.SharpUI.Input
 
 		public int AddCell(CalendarDayCollection value)
 		{
-			int result = List.Add(value);
-			return result;
+			return List.Add(value);
 		}
 
 		public int AddMonth(int year, int month)
 		{
-			int result = AddCell(new CalendarDayCollection(year, month, this.startDayOfWeek, this.calendar));
-			return result;
+			return AddCell(new CalendarDayCollection(year, month, this.startDayOfWeek, this.calendar));
 		}
 
 		public int AddMonthAt(int year, int month, System.Drawing.Point location, bool first, bool last)
 		{
-			int result = AddCell(new CalendarDayCollection(year, month, location, first, last, this.startDayOfWeek, this.calendar));
-			return result;
+			return AddCell(new CalendarDayCollection(year, month, location, first, last, this.startDayOfWeek, this.calendar));
 		}
 
 		/// <summary>

@@ -924,8 +924,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				// A new painter is created on every read. Each one works on this control's engine
 				// instance.
-				ICellEditorPainter painter = new BarCodePainter(this, this._barEngine);
-				return painter;
+				return new BarCodePainter(this, this._barEngine);
 			}
 			set
 			{

@@ -722,8 +722,7 @@ namespace DataDynamics.SharpUI.Input
                 // Every read builds a new painter with the current Normal check style and value
                 // items; a value given to the setter is passed to the base class and never
                 // returned here.
-                ICellEditorPainter painter = new CellEditorPainter(this);
-                return painter;
+                return new CellEditorPainter(this);
             }
             set { base.CellPainter = value; }
         }

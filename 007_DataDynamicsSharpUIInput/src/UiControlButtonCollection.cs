@@ -112,8 +112,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <returns>Return an integer that specifies the position of the UiControlButton in the collection.</returns>
 		public int Add(string key)
 		{
-			int i = Add(new UiControlButton( key ));
-			return i;
+			return Add(new UiControlButton( key ));
 		}
 
 		/// <summary>
@@ -123,8 +122,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <returns>Return an integer that specifies the position of the UiControlButton in the collection.</returns>
 		public int Add(ControlButtonType buttonType)
 		{
-			int i = Add(new UiControlButton(string.Empty, buttonType , ButtonAlignment.Right));
-			return i;
+			return Add(new UiControlButton(string.Empty, buttonType , ButtonAlignment.Right));
 		}
 
 		/// <summary>
@@ -136,8 +134,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <returns>Return an integer that specifies the position of the UiControlButton in the collection.</returns>
 		public int Add(string key, ControlButtonType buttonType, ButtonAlignment buttonAlignment)
 		{
-			int i = Add(new UiControlButton(key, buttonType, buttonAlignment));
-			return i;
+			return Add(new UiControlButton(key, buttonType, buttonAlignment));
 		}
 
 		/// <summary>
@@ -150,8 +147,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <returns>Return an integer that specifies the position of the UiControlButton in the collection.</returns>
 		public int Add(string key, ControlButtonType buttonType, ButtonAlignment buttonAlignment, System.Windows.Forms.Keys shortcutKey)
 		{
-			int i = Add(new UiControlButton(key, buttonType, buttonAlignment, 0, shortcutKey, System.Windows.Forms.Cursors.Default ));
-			return i;
+			return Add(new UiControlButton(key, buttonType, buttonAlignment, 0, shortcutKey, System.Windows.Forms.Cursors.Default ));
 		}
 
 		/// <summary>

@@ -333,8 +333,7 @@ namespace DataDynamics.SharpUI.Input {
 				UiStyle commonStyle = DesignTimeStyle;
 				ImageAlignment imageAlign = (commonStyle == null ? ImageAlignment.TopLeft : commonStyle.ImageAlignment );
 				ButtonPainter.DisposeStyle(commonStyle);
-				Rectangle rect = ButtonPainter.AlignSizeToImage(clientRect, this.PictureSize, imageAlign, RightToLeft);
-				return rect;
+				return ButtonPainter.AlignSizeToImage(clientRect, this.PictureSize, imageAlign, RightToLeft);
 			}
 		}
 

@@ -58,8 +58,7 @@ namespace DataDynamics.SharpUI.Input
                 UiListBox listBox = Owner as UiListBox;
 				// Parent coordinates are mapped to screen coordinates, so this needs the list box
 				// to have a parent.
-				Rectangle bounds = listBox.Parent.RectangleToScreen(listBox.Bounds);
-				return bounds;
+				return listBox.Parent.RectangleToScreen(listBox.Bounds);
 			}
 		}
 		
@@ -98,8 +97,7 @@ namespace DataDynamics.SharpUI.Input
                         break;
                     }
                 }
-                Rectangle bounds = listbox.RectangleToScreen(listbox.GetItemBounds(index, listbox.ClientRectangle));
-                return bounds;
+                return listbox.RectangleToScreen(listbox.GetItemBounds(index, listbox.ClientRectangle));
             }
         }
 

@@ -641,9 +641,7 @@ namespace DataDynamics.SharpUI.Input
 					throw new System.ArgumentNullException();
 				try
 				{
-					int returnValue = items.Add(value);
-
-					return returnValue;
+					return items.Add(value);
 				}
 				catch (Exception ex)
 				{

@@ -789,8 +789,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				// One past the last editable slot, so the caret can sit after the final input
 				// character.
-				int retVal = MR.FindRegionEnd() + 1;
-				return retVal;
+				return MR.FindRegionEnd() + 1;
 			}
 		}
 
@@ -798,8 +797,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			get
 			{
-				int retVal = MR.FindRegionStart();
-				return retVal;
+				return MR.FindRegionStart();
 			}
 		}
 

@@ -658,8 +658,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				// A new painter is returned on every get; the painter keeps its own cached
 				// renderer.
-				ICellEditorPainter painter = new EditorCellPainter(this);
-				return painter;
+				return new EditorCellPainter(this);
 			}
 			set { base.CellPainter = value; }
 		}

@@ -149,8 +149,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		public int Add(DateTime date)
 		{
-			int i = Add(new UiSpecialDate(date));
-			return i;
+			return Add(new UiSpecialDate(date));
 		}
 
 		/// <summary>
@@ -158,8 +157,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		public int Add(DateTime date,SpecialDateFrequency frequency)
 		{
-			int i = Add(new UiSpecialDate(date,frequency));
-			return i;
+			return Add(new UiSpecialDate(date,frequency));
 		}
 
 		/// <summary>
@@ -167,8 +165,7 @@ namespace DataDynamics.SharpUI.Input
 		/// </summary>
 		public int Add(DateTime date,SpecialDateFrequency frequency,string styleName)
 		{
-			int i = Add(new UiSpecialDate(date,frequency,styleName));
-			return i;
+			return Add(new UiSpecialDate(date,frequency,styleName));
 		}
 
 		/// <summary>

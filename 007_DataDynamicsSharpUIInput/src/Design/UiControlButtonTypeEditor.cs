@@ -87,9 +87,7 @@ namespace DataDynamics.SharpUI.Input.Design
 
 		protected override object CreateInstance(Type type)
 		{
-			object obj = base.CreateInstance(type);
-
-			return obj;
+			return base.CreateInstance(type);
 		}
 
 		#endregion
