@@ -385,12 +385,12 @@ namespace DataDynamics.SharpUI.Input
 		public class DayCellEnumerator : IEnumerator
 		{
 			private IEnumerator enumerator;
-			private IEnumerable m;
+			private IEnumerable days;
 
 			public DayCellEnumerator(CalendarDayCollection mappings)
 			{
-				m = mappings;
-				enumerator = m.GetEnumerator();
+				days = mappings;
+				enumerator = days.GetEnumerator();
 			}
 
 			public CalendarDay CurrentDay

@@ -130,8 +130,6 @@ namespace Base
 
 namespace Barcode
 {
-	using d = System.Diagnostics.Debug;
-
 	#region IMetafileSurface
 
 	internal interface IMetafileSurface
