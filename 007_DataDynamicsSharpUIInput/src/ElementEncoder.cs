@@ -48,14 +48,14 @@ namespace DataDynamics.SharpUI.Input
 		/// Each digit gives an index from 0 to 3 and a bar flag: 0-3 are spaces, 4 and 5 both give
 		/// index 0 as a bar, and 6-8 give bars 1-3.
 		/// </summary>
-		public bool EncodeDigits(string data505)
+		public bool EncodeDigits(string digits)
 		{
 			int index = 0;
 			int bar   = 0;
 
-			for (int i=0; i<data505.Length; i++)
+			for (int i=0; i<digits.Length; i++)
 			{
-				char ch = data505[i];
+				char ch = digits[i];
 				switch (ch)
 				{
 					case '0': case '1': case '2': case '3':
@@ -85,17 +85,17 @@ namespace DataDynamics.SharpUI.Input
 			return true;
 		}
 
-		public bool EncodeAlternating(string data93)
+		public bool EncodeAlternating(string widths)
 		{
 			int	index = 0;
 			// The bar/space phase carries on from the current element count: an even count starts
 			// with a bar.
 			int	bar = ( ( ( elements.Count & 1 ) != 0 ) ? 0 : 1 );
 
-			for( int i = 0; i < data93.Length; i ++ )
+			for( int i = 0; i < widths.Length; i ++ )
 			{
-				char ch = data93[i];
-				switch( data93[i] )
+				char ch = widths[i];
+				switch( widths[i] )
 				{
 					case '1': case '2': case '3': case '4':
 						// Digits 1-4 are stored as widths 0-3.
@@ -118,14 +118,14 @@ namespace DataDynamics.SharpUI.Input
 			return true;
 		}
 
-		public bool EncodeBits(string dataS2)
+		public bool EncodeBits(string bits)
 		{
-			for( int i = 0; i < dataS2.Length; i ++)
+			for( int i = 0; i < bits.Length; i ++)
 			{
 				Element bcl = new Element();
 				bcl.Kind = ElementKind.Binary;
 
-				char ch = dataS2[i];
+				char ch = bits[i];
 				switch( ch )
 				{
 					case '0':
@@ -142,14 +142,14 @@ namespace DataDynamics.SharpUI.Input
 			}
 			return true;
 		}
-		public bool EncodeBase4(string dataS4)
+		public bool EncodeBase4(string base4Digits)
 		{
-			for(int i = 0; i < dataS4.Length; i++ )
+			for(int i = 0; i < base4Digits.Length; i++ )
 			{
 				Element bcl = new Element();
 				bcl.Kind = ElementKind.Base4;
 
-				char ch = dataS4[i];
+				char ch = base4Digits[i];
 				switch( ch )
 				{
 					case '0': case '1': case '2': case '3':

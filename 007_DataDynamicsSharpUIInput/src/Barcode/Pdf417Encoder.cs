@@ -309,26 +309,26 @@ namespace Barcode {
 				Int32 lenD = posSymbol-beginPos;
 				Int32 lenCode = 0;
 				Int32 lenCodeAll = MeasureText(posSymbol, mode, ref lenCode);
-				Int32 lenCodeAll_ = lenD + lenCode;
+				Int32 allBytesCost = lenD + lenCode;
 				// Six bytes pack into five codewords and the leftover bytes take one codeword
 				// each; 13 bytes give 2*5 + 1 = 11.
-				lenCodeAll_ = lenCodeAll_/(6)*5 + (lenCodeAll_%(6));
+				allBytesCost = allBytesCost/(6)*5 + (allBytesCost%(6));
 				if (mode_lenD != ByteLatch)
-					lenCodeAll_++;
-				Int32 len1 = lenD;
+					allBytesCost++;
+				Int32 switchCost = lenD;
 				// A single byte in text mode can use a one-character shift, which costs 2
 				// codewords, before text resumes.
 				if (lenD == 1 && mode == TextLatch)
 				{
-					len1 = 2 + lenCodeAll;
+					switchCost = 2 + lenCodeAll;
 				}
 				else
 				{
 					// 9999 makes sure the loop stops when no text follows.
-					len1 = len1/(6)*5 + (len1%(6)) + ((lenCode == 0)?9999: lenCodeAll + 1);
+					switchCost = switchCost/(6)*5 + (switchCost%(6)) + ((lenCode == 0)?9999: lenCodeAll + 1);
 				}
 				len = len + lenD;
-				if (len1 < lenCodeAll_ || lenCode == 0)
+				if (switchCost < allBytesCost || lenCode == 0)
 					break;
 				else {
 					len = len + lenCode;
