@@ -56,10 +56,10 @@ namespace DataDynamics.SharpUI.Input
 			// keep their own colors and do not follow the state.
 			if(style.BackOptions.Style == DataDynamics.Shared.FillStyle.Single && null == style.BackOptions.Image)
 			{
-				DataDynamics.Shared.UiStyle temp = style.Clone() as DataDynamics.Shared.UiStyle;
-				temp.BackColor = backColor;
-				draw.DrawBackground(g, temp, rc);
-				((DataDynamics.Shared.DisposableObject)temp).Dispose();
+				DataDynamics.Shared.UiStyle backStyle = style.Clone() as DataDynamics.Shared.UiStyle;
+				backStyle.BackColor = backColor;
+				draw.DrawBackground(g, backStyle, rc);
+				((DataDynamics.Shared.DisposableObject)backStyle).Dispose();
 			}
 			else
 			{

@@ -767,10 +767,10 @@ namespace DataDynamics.SharpUI.Input
                 }
             }
 
-            public CellEditorPainter(UiCheckBox chackBox)
+            public CellEditorPainter(UiCheckBox checkBox)
             {
-                this.m_CheckStyle = chackBox.Styles.CheckBoxStyle.Normal;
-                this.m_ValueItems = chackBox.ValueItems;
+                this.m_CheckStyle = checkBox.Styles.CheckBoxStyle.Normal;
+                this.m_ValueItems = checkBox.ValueItems;
                 if (this.m_ValueItems != null)
                     this.m_DrawingHelper = new Drawing(new GDIObjectCache());
             }
