@@ -1,11 +1,11 @@
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' Wraps the shell's SHFileOperation. cTitle is the source path for every operation, and
+''' Wraps the shell's SHFileOperation. cSourcePath is the source path for every operation, and
 ''' hSendingWindow is the owner of any shell dialog.
 ''' </summary>
 Public Class EnhancedFileOps
-    Private cTitle As String
+    Private cSourcePath As String
     Private hSendingWindow As IntPtr
 
 #Region "Private Constants"
@@ -57,18 +57,18 @@ Public Class EnhancedFileOps
 
 #Region "Constructors"
     Public Sub New(ByVal cFilename As String)
-        cTitle = cFilename
+        cSourcePath = cFilename
     End Sub
 
     Public Sub New(ByVal cFilename As String, ByVal hWnd As IntPtr)
-        cTitle = cFilename
+        cSourcePath = cFilename
         hSendingWindow = hWnd
     End Sub
 #End Region
 
 #Region "Recycle Bin Methods"
     Public Function SendToRecycleBin() As Boolean
-        Return Me.DeleteItem(Me.cTitle, False)
+        Return Me.DeleteItem(Me.cSourcePath, False)
     End Function
 
     Private Function DeleteItem(ByVal cItem As String, ByVal PermanentDelete As Boolean) As Boolean
@@ -115,7 +115,7 @@ fExit:
         With uCopy
             .hwnd = Me.hSendingWindow
             .wFunc = FO_COPY
-            .pFrom = Me.cTitle & Chr(0)
+            .pFrom = Me.cSourcePath & Chr(0)
 
             ' An empty destination leaves pTo unset.
             If Len(cDestination) > 0 Then
@@ -148,7 +148,7 @@ fExit:
         With uMove
             .hwnd = Me.hSendingWindow
             .wFunc = FO_MOVE
-            .pFrom = Me.cTitle & Chr(0)
+            .pFrom = Me.cSourcePath & Chr(0)
 
             If Len(cDestination) > 0 Then
                 .pTo = cDestination & Chr(0)
