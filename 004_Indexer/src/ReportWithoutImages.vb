@@ -107,7 +107,7 @@ Public Class ReportWithoutImages
     ''' <summary>
     ''' Set once when the report is created, and CInt rounds the converted value to a whole number.
     ''' </summary>
-    Private m_intCentiToTwips As Integer = CInt(CentimetersToPoints(1))
+    Private m_intCentiToPoints As Integer = CInt(CentimetersToPoints(1))
     Dim m_intCounterX As Integer
 
     ''' <summary>
