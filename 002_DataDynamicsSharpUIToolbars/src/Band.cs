@@ -1053,7 +1053,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 // The band and each tool become elements named after their Name, so those names
                 // must be valid XML element names or CreateElement throws.
                 XmlElement bandNode = doc.CreateElement(this.Name);
-                ((XmlNode)doc.DocumentElement).AppendChild(bandNode);
+                doc.DocumentElement.AppendChild(bandNode);
                 this.SaveXml(bandNode, doc);
 
                 XmlElement toolsNode = doc.CreateElement("Tools");
@@ -1070,7 +1070,7 @@ namespace DataDynamics.SharpUI.Toolbars
                     toolsNode.AppendChild(toolNode);
                 }
 
-                ((XmlNode)doc.DocumentElement).AppendChild(toolsNode);
+                doc.DocumentElement.AppendChild(toolsNode);
 
                 doc.Save(memStream);
             }

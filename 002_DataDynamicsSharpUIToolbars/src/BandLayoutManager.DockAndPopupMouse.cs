@@ -647,7 +647,7 @@ namespace DataDynamics.SharpUI.Toolbars
             if (hostControl.FindForm () != null)
               hostControl.FindForm ().RemoveOwnedForm (sff);
             toolbarManager.OwnedPopupForms.Remove (sff);
-            ((Component)sff).Dispose ();
+            sff.Dispose ();
             sff = null;
           }
 
@@ -838,7 +838,7 @@ namespace DataDynamics.SharpUI.Toolbars
               if (TempRowIndex == -1)
                 TempRowIndex = 0;
 
-              DockableBand orgBand = draggedBand as DockableBand;
+              DockableBand orgBand = draggedBand;
               dock.AddBandToRow (orgBand, TempRowIndex, TempDockFromTopOrRight);
             }
           }

@@ -16,8 +16,8 @@ namespace DataDynamics.SharpUI.Toolbars
             // In design mode or while customizing, keys are ignored unless a visible popup menu or
             // popup toolbar is the active band.
             if ((IsDesignTime || IsCustomizing) &&
-                !(null != popupMenu && popupMenu.Visible && activeBand == (object) popupMenu) &&
-                !(null != popupToolbar && popupToolbar.Visible && activeBand == (object)popupToolbar))
+                !(null != popupMenu && popupMenu.Visible && activeBand == popupMenu) &&
+                !(null != popupToolbar && popupToolbar.Visible && activeBand == popupToolbar))
             {
                 return returnValue;
             }

@@ -958,14 +958,14 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		private void CreateDefaultEventHandler()
 		{
-			System.ComponentModel.Design.ISelectionService selectionService = ((System.IServiceProvider) toolbarManager.Site).GetService(typeof(System.ComponentModel.Design.ISelectionService)) as System.ComponentModel.Design.ISelectionService;
+			System.ComponentModel.Design.ISelectionService selectionService = toolbarManager.Site.GetService(typeof(System.ComponentModel.Design.ISelectionService)) as System.ComponentModel.Design.ISelectionService;
 			if ( selectionService.SelectionCount == 1 )
 			{
 				object comp = selectionService.PrimarySelection;
 				if ( !( comp is Component ) )
 					return;
-				System.ComponentModel.Design.IEventBindingService esb = (System.ComponentModel.Design.IEventBindingService) ((System.IServiceProvider) toolbarManager.Site).GetService (typeof(System.ComponentModel.Design.IEventBindingService));
-				System.ComponentModel.Design.IDesignerHost dhost = (System.ComponentModel.Design.IDesignerHost) ((System.IServiceProvider) toolbarManager.Site).GetService(typeof(System.ComponentModel.Design.IDesignerHost));
+				System.ComponentModel.Design.IEventBindingService esb = (System.ComponentModel.Design.IEventBindingService) toolbarManager.Site.GetService (typeof(System.ComponentModel.Design.IEventBindingService));
+				System.ComponentModel.Design.IDesignerHost dhost = (System.ComponentModel.Design.IDesignerHost) toolbarManager.Site.GetService(typeof(System.ComponentModel.Design.IDesignerHost));
 				System.ComponentModel.Design.DesignerTransaction trans = null;
 				EventDescriptor ed = null;
 				PropertyDescriptor prop = null;

@@ -296,7 +296,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if( iCurrentTool == -1 )
 						iCurrentTool = iFirstTool;
-					Tool t = (Tool)bSearchDropdown.Tools[ iFirstTool ];
+					Tool t = bSearchDropdown.Tools[ iFirstTool ];
 					if( t.Visible == true && t.InternalVisibleTool == true && t.ToolAccelerator.Length > 0 && t.ToolAccelerator.ToUpper()[ 0 ] == iKeyCode )
 					{
 						if( t.ToolHasSubBand == true )

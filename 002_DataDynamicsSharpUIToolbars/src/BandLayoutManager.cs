@@ -40,7 +40,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.openDelayTimer.Interval = SystemInformation.DoubleClickTime;
 			this.openDelayTimer.Tick += new EventHandler(this.HandleToolOpenTick);
 			// Slightly shorter than the double-click time. Example: 500 ms gives 475 ms.
-			this.dropdownTimer.Interval = Convert.ToInt32((double)SystemInformation.DoubleClickTime * 0.95);
+			this.dropdownTimer.Interval = Convert.ToInt32(SystemInformation.DoubleClickTime * 0.95);
 			this.dropdownTimer.Tick += new EventHandler(this.HandleDropdownTick);
 			this.scrollTimer.Interval = 100;
 			this.scrollTimer.Tick += new EventHandler(this.HandleScrollTick);

@@ -119,7 +119,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int iBandCount = this.Count;
 					for (int i = 0; i < iBandCount; i ++)
 					{
-						Band bnd = (Band)this[i];
+						Band bnd = this[i];
 						if (bnd.Visible == true)
 							iWidth += bnd.Size.Width;
 					}
@@ -129,7 +129,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int iBandCount = this.Count;
 					for (int i = 0; i < iBandCount; i ++)
 					{
-						Band bnd = (Band)this[i];
+						Band bnd = this[i];
 						if (bnd.Visible == true)
 							iWidth += bnd.Size.Height;
 					}
@@ -769,7 +769,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				// the front.
 				DockableBand lastOriginalBand = (DockableBand)this[0];
 
-				DockableBand lastFloatingBand = Owner.DockHost.BandDockManager.GrabbedBand as DockableBand;
+				DockableBand lastFloatingBand = Owner.DockHost.BandDockManager.GrabbedBand;
 				
 				if (lastFloatingBand != null)
 				{

@@ -81,7 +81,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// The copy constructor rebuilds the derived images at once rather than sharing the source
 		/// tool's cached bitmaps.
 		/// </summary>
-		internal ButtonTool(ButtonTool button, Band band, string name ) : base ((Tool)button, band, name )
+		internal ButtonTool(ButtonTool button, Band band, string name ) : base (button, band, name )
 		{
 			RefreshImages();
 		}

@@ -653,7 +653,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								// Thickness is the text line height or the icon's extent across
 								// the channel, whichever is larger. A window with neither adds 0.
 								if (tw.Text != null && tw.Text.Length > 0)
-									w += ((int) textHeight);
+									w += textHeight;
 
 								if (tw.Image != null)
 								{

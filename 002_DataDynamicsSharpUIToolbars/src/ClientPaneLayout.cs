@@ -353,7 +353,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 0; i < iCount; i++)
 			{
-				Pane pOld = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pOld = owner.ToolbarManager.Panes[i];
 				if (pOld != null)
 				{
 					if (pOld.IdentityId == pNew.IdentityId)
@@ -1474,7 +1474,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 0; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				PaneSplits psrSplitData = pPane.SavedSplitData;
 				if (pPane.Width > 0)
 				{
@@ -1506,7 +1506,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// so ignore the first one.
 			for (int i = 1; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				if (false == pPane.Pinned)
 					continue;
 				if (pPane.Width <= 0)
@@ -1813,7 +1813,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 1; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				if (pPane.PaneState != PaneStates.Docked)
 					continue;
 				if (PinAreaTypes.Bottom != pPane.PinArea)
@@ -1831,7 +1831,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 1; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				if (pPane.PaneState != PaneStates.Docked)
 					continue;
 				if (PinAreaTypes.Top != pPane.PinArea)
@@ -1849,7 +1849,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 1; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				if (pPane.PaneState != PaneStates.Docked)
 					continue;
 				if (PinAreaTypes.Right != pPane.PinArea)
@@ -1867,7 +1867,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 1; i < iCount; i++)
 			{
-				Pane pPane = owner.ToolbarManager.Panes[i] as Pane;
+				Pane pPane = owner.ToolbarManager.Panes[i];
 				if (pPane.PaneState != PaneStates.Docked)
 					continue;
 				if (PinAreaTypes.Left != pPane.PinArea)
@@ -2664,7 +2664,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				!owner.ToolbarManager.DesignTimeMode);
 			if (iPaneCount >= 1)
 			{
-				pInit = owner.ToolbarManager.Panes[0] as Pane;
+				pInit = owner.ToolbarManager.Panes[0];
 				if (!pInit.IsDisposed && !pInit.Disposing)
 				{
 					// With only the client pane, it sits at the origin. In MDI mode the parent
@@ -2717,7 +2717,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iCount;
 			for (iCount = 1; iCount < iPaneCount; iCount++)
 			{
-				Pane pane = owner.ToolbarManager.Panes[iCount] as Pane;
+				Pane pane = owner.ToolbarManager.Panes[iCount];
 				if (pane != null)
 				{
 					if (pane.IsDisposed || pane.Disposing)
@@ -2872,13 +2872,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			float num = iNewHeight;
 			if (iNewHeight == 0)
 			{
-				num = (float)iOldHeight;
+				num = iOldHeight;
 			}
 			else
 			{
 				if (iOldHeight != 0)
 				{
-					num /= (float)iOldHeight;
+					num /= iOldHeight;
 				}
 			}
 			if (num == 0)
@@ -3128,7 +3128,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iPaneCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = 0; i < iPaneCount; i++)
 			{
-				pnTemp = owner.ToolbarManager.Panes[i] as Pane;
+				pnTemp = owner.ToolbarManager.Panes[i];
 				if (false == pnTemp.Floating)
 				{
 					if (pnTemp.Bounds.Contains(owner.HostControl.PointToClient(point)))
@@ -3150,7 +3150,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int iPaneCount = owner.ToolbarManager.Panes.PaneCount;
 			for (int i = iPaneCount - 1; i >= 0; i--)
 			{
-				pnTemp = owner.ToolbarManager.Panes[i] as Pane;
+				pnTemp = owner.ToolbarManager.Panes[i];
 				if (false == pnTemp.Floating)
 					continue;
 				if (pnTemp.FloatToolWindow.Bounds.Contains(point))
@@ -3356,7 +3356,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (iPaneToPaneHit = owner.ToolbarManager.Panes.PaneCount - 1;
 				iPaneToPaneHit >= 0; iPaneToPaneHit--)
 			{
-				pnToPaneHit = owner.ToolbarManager.Panes[iPaneToPaneHit] as Pane;
+				pnToPaneHit = owner.ToolbarManager.Panes[iPaneToPaneHit];
 				if (pnToPaneHit.Floating)
 				{
 					rcFloat = pnToPaneHit.FloatToolWindow.Bounds;
@@ -3375,7 +3375,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				ptMouse = Point.Empty;
 				for (iPane = owner.ToolbarManager.Panes.PaneCount - 1; iPane >= 0; iPane--)
 				{
-					pnToPaneHit = owner.ToolbarManager.Panes[iPane] as Pane;
+					pnToPaneHit = owner.ToolbarManager.Panes[iPane];
 					// Only panes in a docked, on-screen state count. Floating, dragging, hidden
 					// and auto-hidden panes are skipped.
 					if ((PaneStates.Floating != pnToPaneHit.PaneState) &&
@@ -3717,7 +3717,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (iIndex >= PaneCount || iIndex < 0)
 				return null;
-			return owner.ToolbarManager.Panes[iIndex] as Pane;
+			return owner.ToolbarManager.Panes[iIndex];
 		}
 
 		internal Pane GetPaneById(int iIdentity)

@@ -223,9 +223,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// </summary>
 		internal static Color AdjustBrightness(Color crIn, int iIncrement)
 		{
-			int iR = (int)crIn.R + iIncrement;
-			int iG = (int)crIn.G + iIncrement;
-			int iB = (int)crIn.B + iIncrement;
+			int iR = crIn.R + iIncrement;
+			int iG = crIn.G + iIncrement;
+			int iB = crIn.B + iIncrement;
 			if (iR > 255)
 			{
 				iR = 255;

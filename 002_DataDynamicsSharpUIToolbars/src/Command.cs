@@ -786,7 +786,7 @@ namespace DataDynamics.SharpUI.Toolbars
                 // 0xfff ends the command. An unknown tag is skipped without reading a value, so an
                 // unknown tag that carries a value leaves the reader misaligned.
                 short iType = brIn.ReadInt16();
-                if (iType == (short)0xfff)
+                if (iType == 0xfff)
                 {
                     break;
                 }
@@ -883,10 +883,10 @@ namespace DataDynamics.SharpUI.Toolbars
                     // 0xfff, then the closing 0xfff.
                     case 0xa0d:
                         iType = brIn.ReadInt16();
-                        while (iType != (short)0xfff)
+                        while (iType != 0xfff)
                         {
                             ShortcutKey shortcutKey = new ShortcutKey();
-                            while (iType != (short)0xfff)
+                            while (iType != 0xfff)
                             {
                                 switch (iType)
                                 {
@@ -903,7 +903,7 @@ namespace DataDynamics.SharpUI.Toolbars
                                         break;
 
                                     case 0x504:
-                                        shortcutKey.KeyStrokes = (string)brIn.ReadString();
+                                        shortcutKey.KeyStrokes = brIn.ReadString();
                                         break;
 
                                     // Inside a shortcut, 0x108 holds the key's text. It reuses the

@@ -125,7 +125,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			try
 			{
-				((ICollection)List).CopyTo(values, index);
+				List.CopyTo(values, index);
 			}
 			catch (Exception e)
 			{

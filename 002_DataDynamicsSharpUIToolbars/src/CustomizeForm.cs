@@ -1398,8 +1398,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				return;
 			// Releasing capture here lets the popup menu take the mouse.
 			btnModifySelection.Capture = false;
-			PopupMenu menu = (PopupMenu)toolbarManager.BandDockManager.BuildToolMenu();
-			if (toolbarManager.RaiseCustomizeMenuShow((Band)menu))
+			PopupMenu menu = toolbarManager.BandDockManager.BuildToolMenu();
+			if (toolbarManager.RaiseCustomizeMenuShow(menu))
 			{
 				System.Drawing.Point pt = btnModifySelection.Location;
 				pt.Y = btnModifySelection.Bottom;

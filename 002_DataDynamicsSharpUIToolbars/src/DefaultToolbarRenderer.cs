@@ -549,7 +549,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							g.RotateTransform(270);
 							// With icons shown, the shift is shortened by 17 and the start moves
 							// by 10 more, accounting for the room taken above the caption.
-							g.TranslateTransform((float) -(textBounds.Height - 17), 0);
+							g.TranslateTransform(-(textBounds.Height - 17), 0);
 							g.DrawString(caption, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -(textBounds.Top + 10), textBounds.Left, s);
 							// ResetTransform clears every transform, so later drawing on this
 							// Graphics runs without any transform.
@@ -558,7 +558,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						else
 						{
 							g.RotateTransform(270);
-							g.TranslateTransform((float) -(textBounds.Height), 0);
+							g.TranslateTransform(-(textBounds.Height), 0);
 							g.DrawString(caption, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), textBounds.Top*-1, textBounds.Left, s);
 							g.ResetTransform();
 						}
@@ -566,7 +566,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					else
 					{
 						g.RotateTransform(270);
-						g.TranslateTransform((float) -(textBounds.Height), 0);
+						g.TranslateTransform(-(textBounds.Height), 0);
 						g.DrawString(caption, pane.PaneManager.ToolbarManager.Font, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), textBounds.Top*-1, textBounds.Left, s);
 						g.ResetTransform();
 					}
@@ -883,14 +883,14 @@ namespace DataDynamics.SharpUI.Toolbars
 						if(showIcons)
 						{
 							g.RotateTransform(270);
-							g.TranslateTransform((float) -(textBounds.Height - 17), 0);
+							g.TranslateTransform(-(textBounds.Height - 17), 0);
 							g.DrawString(caption, bbb, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), -(textBounds.Top + 10), textBounds.Left, s);
 							g.ResetTransform();
 						}
 						else
 						{
 							g.RotateTransform(270);
-							g.TranslateTransform((float) -(textBounds.Height), 0);
+							g.TranslateTransform(-(textBounds.Height), 0);
 							g.DrawString(caption, bbb, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), textBounds.Top*-1, textBounds.Left, s);
 							g.ResetTransform();
 						}
@@ -898,7 +898,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					else
 					{
 						g.RotateTransform(270);
-						g.TranslateTransform((float) -(textBounds.Height), 0);
+						g.TranslateTransform(-(textBounds.Height), 0);
 						g.DrawString(caption, bbb, new SolidBrush(pane.PaneManager.ToolbarManager.TextColor), textBounds.Top*-1, textBounds.Left, s);
 						g.ResetTransform();
 					}

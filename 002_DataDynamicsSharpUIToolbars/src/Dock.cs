@@ -1588,9 +1588,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				// The grab offset is rescaled from the docked length to the floating length so the
 				// cursor keeps its relative spot on the bar. Example: offset 50 on display 200
 				// with actual 100 gives 25.
-				decimal z = (decimal)draggingBand.GrabBandOffset;
-				decimal adjusted = (decimal)draggingBand.LengthHorizActual;
-				decimal floatWidth = (decimal)draggingBand.LengthHorizDisplay;
+				decimal z = draggingBand.GrabBandOffset;
+				decimal adjusted = draggingBand.LengthHorizActual;
+				decimal floatWidth = draggingBand.LengthHorizDisplay;
 
 				z = z/floatWidth * adjusted;
 				draggingBand.GrabBandOffset = Convert.ToInt32(z);

@@ -1739,7 +1739,7 @@ namespace DataDynamics.SharpUI.Toolbars
 								// The window is disposed on hide, so showing the band again always
 								// creates a new one.
 								loForm.Close();
-								((Component)loForm).Dispose();
+								loForm.Dispose();
 
 								loForm = null;
 							}
@@ -1823,7 +1823,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (form != null)
 				{
 					form.ManualResize();
-					((Control)form).Invalidate();
+					form.Invalidate();
 				}
 			}
 			else
@@ -1831,7 +1831,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = UiToolbarManager.BandDockManager.GetDock(myCurrentDockingArea);
 				if (dock != null)
 				{
-					((Control)dock).Invalidate(BandArea);
+					dock.Invalidate(BandArea);
 				}
 			}
 		}
@@ -2401,7 +2401,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 			foreach (Tool loTool in Tools)
 			{
-				if (loTool.Visible && loTool.InternalVisibleTool && (int)loTool.InvokeHitTest(pt) != 0)
+				if (loTool.Visible && loTool.InternalVisibleTool && loTool.InvokeHitTest(pt) != 0)
 				{
 					toolReturn = loTool;
 					return BandHitTestValues.Tool;
@@ -2513,7 +2513,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					//repaint the union of the previous and the current area
 					Region loPaintRegion = new Region(PreviousBandArea);
 					loPaintRegion.Union(BandArea);
-					((Control)RowLocation.Owner.DesignatedTargetDock).Invalidate(loPaintRegion);
+					RowLocation.Owner.DesignatedTargetDock.Invalidate(loPaintRegion);
 				}
 			}
 		}
@@ -3282,7 +3282,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							liPos += loDock.DockedBands[i].Tools.Count + 1;
 						}
 
-						((System.Windows.Forms.Control.ControlAccessibleObject)((Control)loDock).AccessibilityObject).NotifyClients(
+						((System.Windows.Forms.Control.ControlAccessibleObject)loDock.AccessibilityObject).NotifyClients(
 							events, liPos + Tools.Count);
 					}
 				}

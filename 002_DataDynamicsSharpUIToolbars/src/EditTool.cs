@@ -980,7 +980,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				ContainerControl cc = null;
 				if (ownerBand is DockableBand)
 				{
-					cc = (ContainerControl)oManager.BandDockManager.FindFloatingForm(ownerBand);
+					cc = oManager.BandDockManager.FindFloatingForm(ownerBand);
 				}
 				else
 				{
@@ -1517,9 +1517,9 @@ namespace DataDynamics.SharpUI.Toolbars
 									}
 									else if (((DockableBand)band).DockingArea == DockAreaTypes.Floating)
 									{
-										if ((Form)manager.BandDockManager.FindFloatingForm(band) != null)
+										if (manager.BandDockManager.FindFloatingForm(band) != null)
 										{
-											pt = ((Form)manager.BandDockManager.FindFloatingForm(band)).PointToClient(ptEditMouse);
+											pt = manager.BandDockManager.FindFloatingForm(band).PointToClient(ptEditMouse);
 										}
 									}
 									else

@@ -31,7 +31,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		public void CopyImageListsTo(ImageList[] values, int nIndex)
 		{
-			((ICollection)this.List).CopyTo(values, nIndex);
+			List.CopyTo(values, nIndex);
 		}
 
 		public int IndexOfImageList(ImageList value)

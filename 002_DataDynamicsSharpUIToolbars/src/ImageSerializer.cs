@@ -565,25 +565,25 @@ namespace DataDynamics.SharpUI.Toolbars
 				int arr = 0;
 				while (arr < 256)
 				{
-					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = 255;
+					ImageSerializer.HexImageCodec.hexValues[(byte)arr] = 255;
 					arr = arr + 1;
 				}
 				arr = 48;
 				while (arr <= 57)
 				{
-					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 48;
+					ImageSerializer.HexImageCodec.hexValues[(byte)arr] = arr - 48;
 					arr = arr + 1;
 				}
 				arr = 97;
 				while (arr <= 102)
 				{
-					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 97 + 10;
+					ImageSerializer.HexImageCodec.hexValues[(byte)arr] = arr - 97 + 10;
 					arr = arr + 1;
 				}
 				arr = 65;
 				while (arr <= 70)
 				{
-					ImageSerializer.HexImageCodec.hexValues[(int)((byte)arr)] = arr - 65 + 10;
+					ImageSerializer.HexImageCodec.hexValues[(byte)arr] = arr - 65 + 10;
 					arr = arr + 1;
 				}
 			}

@@ -516,7 +516,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Picks the first tool when nothing has been clicked yet. This needs at least one
 			// tool; callers reach this path only when toolItems.Count is not 0.
 			if(null == this.currentTool)
-				this.currentTool = (Tool)toolItems[0];
+				this.currentTool = toolItems[0];
 
 			// In MRU mode the button shows the last clicked entry; otherwise it shows this tool's
 			// own text and image.
@@ -827,7 +827,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							Tool tool;
 							for(int i=0;i<cnt;i++)
 							{
-								tool = (Tool)toolItems[i];
+								tool = toolItems[i];
 								if(tool.Visible && tool.InternalVisibleTool)
 								{
 									tool.InvokeSetPopupWidth(graphics, width);
@@ -909,7 +909,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							Tool tool;
 							for(int i=0;i<cnt;i++)
 							{
-								tool = (Tool)toolItems[i];
+								tool = toolItems[i];
 								int textWidth =	tool.InvokeGetTextWidth(graphics);
 								if(textWidth > width)
 									width = textWidth;
@@ -1376,7 +1376,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			Tool tool;
 			for(int i = 0; i < cnt;i++)
 			{
-				tool = (Tool)toolItems[i];
+				tool = toolItems[i];
 				switch(DisplayMode)
 				{
 					case ListToolDisplayTypes.Inline:
@@ -1597,7 +1597,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             if (this.currentTool is null)
 			{
-				currentTool = toolItems[0] as Tool;
+				currentTool = toolItems[0];
 				return true;
 			}
 
@@ -1609,7 +1609,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(index >= toolItems.Count - 1)
 				return false;
 
-			currentTool = toolItems[index+1] as Tool;
+			currentTool = toolItems[index+1];
 			return true;
 
 		}
@@ -1623,7 +1623,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
             if (this.currentTool is null)
 			{
-				currentTool = toolItems[toolItems.Count - 1] as Tool;
+				currentTool = toolItems[toolItems.Count - 1];
 				return true;
 			}
 
@@ -1634,7 +1634,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if(index > toolItems.Count - 1)
 				return false;
 
-			currentTool = toolItems[index-1] as Tool;
+			currentTool = toolItems[index-1];
 			return true;
 
 		}

@@ -85,7 +85,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// <param name="bnd">Parent Band.</param>
 		/// <param name="name">The unique Tool name.</param>
 		internal MdiListTool(MdiListTool mdi, Band bnd, string name)
-			: base((ListTool)mdi, bnd, name)
+			: base(mdi, bnd, name)
 		{
 		}
 
@@ -514,7 +514,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						int senderIndex = this.toolItems.IndexOf((Tool)sender);
 						if ((senderIndex >= 0) && (senderIndex<listItems.Count))
 						{
-							ListItem cf = (ListItem)this.listItems[senderIndex];
+							ListItem cf = this.listItems[senderIndex];
 							// Search out Mdi ChildWindow.
 							foreach (ToolWindow tw in mdiTabControl.ToolWindows)
 							{
@@ -544,7 +544,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int senderIndex = this.toolItems.IndexOf((Tool)sender);
 					if ((senderIndex >= 0) && (senderIndex<listItems.Count))
 					{
-						ListItem wm = (ListItem)this.listItems[senderIndex];
+						ListItem wm = this.listItems[senderIndex];
 						foreach (Form checkForm in this.ownerMdiForm.MdiChildren)
 						{
 							if ((ListItem)windowHandleListItemMap[checkForm.Handle] == wm)

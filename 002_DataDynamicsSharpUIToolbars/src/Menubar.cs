@@ -102,7 +102,7 @@ namespace DataDynamics.SharpUI.Toolbars
                
                 for (int intIndex=0;intIndex<intCount;intIndex++)
 				{
-					tool = (Tool)this.Tools[intIndex];
+					tool = this.Tools[intIndex];
 					if ( tool != null && tool.Visible )
 					{
 						if ( tool.FloatWrapRow != intRown && !intFirst )
@@ -135,7 +135,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int intCount = this.Tools.Count;
                     for (int intIndex=0;intIndex<intCount;intIndex++)
 					{
-						tool = (Tool)this.Tools[intIndex];
+						tool = this.Tools[intIndex];
 						if ( tool != null && tool.Visible && tool.InternalVisibleTool )
 						{
 							if ( tool.DockedWrapRow != intRown && !intFirst )
@@ -162,7 +162,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					int intCount = this.Tools.Count;
 					for ( int intIndex=0;intIndex<intCount;intIndex++ )
 					{
-						tool=(Tool)this.Tools[intIndex];
+						tool=this.Tools[intIndex];
 						if ( tool != null && tool.Visible && tool.InternalVisibleTool )
 						{
 							if ( tool.DockedWrapRow != intRown && !intFirst )
@@ -322,9 +322,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						rect.Height = intToolBorderHeight + intVertToolGap;
 
 						if ( this.UiToolbarManager.LargeIcons )
-							rect.Height += ((Image)Dock.LeftArrowLargeImage).Height;
+							rect.Height += Dock.LeftArrowLargeImage.Height;
 						else
-							rect.Height += ((Image)Dock.LeftArrowImage).Height;
+							rect.Height += Dock.LeftArrowImage.Height;
 
 						rect.Width = this.HeightHorizDisplay - 
 							2 * intToolBorderWidth - 2 * this.ToolsVSpacing;
@@ -637,9 +637,9 @@ namespace DataDynamics.SharpUI.Toolbars
 						rect.Width = intToolBorderHeight + intVertToolGap;
 
 						if ( this.UiToolbarManager.LargeIcons )
-							rect.Width += ((Image)Dock.DownArrowLargeImage).Width;
+							rect.Width += Dock.DownArrowLargeImage.Width;
 						else
-							rect.Width += ((Image)Dock.DownArrowImage).Width;
+							rect.Width += Dock.DownArrowImage.Width;
 
 						rect.Height = this.HeightHorizDisplay - 
 							2 * intToolBorderWidth - 2 * this.ToolsVSpacing;
@@ -1445,7 +1445,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					// set the locations on the tools
 					for ( int intIndex=0;intIndex<intToolCount;intIndex++ )
 					{
-						tool=(Tool)this.Tools[intIndex];
+						tool=this.Tools[intIndex];
 						if ( tool != null && tool.Visible && tool.InternalVisibleTool )
 						{
 							// has a flexible tool been placed in this band yet?

@@ -43,14 +43,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			else if(msg.Msg == WM_NCACTIVATE)
 			{
 				// A nonzero WParam means the host is being shown as active.
-				bool active = ((IntPtr) msg.WParam).ToInt32() != 0;
+				bool active = msg.WParam.ToInt32() != 0;
 				if(!active)
 				{
 					// Deactivation
 					if(dockWinMgr != null)
 					{
 						if(dockWinMgr.ActivePane != null)
-							((System.Windows.Forms.Control)dockWinMgr.ActivePane).Invalidate();
+							dockWinMgr.ActivePane.Invalidate();
 						dockWinMgr.rebuildPending = false;
 					}
 					if(layoutManager != null && !layoutManager.isInitialized)
@@ -68,7 +68,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// A zero WParam means this application is losing activation, so floating bands are
 				// hidden.
-				if(((IntPtr) msg.WParam).ToInt32() == 0)
+				if(msg.WParam.ToInt32() == 0)
 				{
 					layoutManager.HideFloatingBands();
 				}
@@ -149,7 +149,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// Only the low word of WParam names the child event. Just the three button-down
 				// events are acted on.
-				int flags = ((IntPtr) msg.WParam).ToInt32() & 0xFFFF;
+				int flags = msg.WParam.ToInt32() & 0xFFFF;
 				switch(flags)
 				{
 					case WM_LBUTTONDOWN:
@@ -158,7 +158,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// The low word of LParam holds X. When its sign bit is set, X is turned
 						// into a negative number before use.
-						int x = (((IntPtr) msg.LParam).ToInt32() & 0xFFFF);
+						int x = (msg.LParam.ToInt32() & 0xFFFF);
 						if((x & 0x8000) > 0)
 						{
 							x = x ^ 0xFFFF;
@@ -166,7 +166,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 						// Y is the high word. The arithmetic shift of the whole int carries its
 						// sign into the result.
-						int y = (((IntPtr) msg.LParam).ToInt32() >> 16);
+						int y = (msg.LParam.ToInt32() >> 16);
 						System.Drawing.Point nccXYPos = System.Drawing.Point.Empty;
 						nccXYPos.X = x;
 						nccXYPos.Y = y;

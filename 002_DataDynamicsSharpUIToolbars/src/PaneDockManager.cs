@@ -915,7 +915,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					if(!(activePane is TabbedPane) && activePane.SelectedToolWindow != null &&
 						activePane.SelectedToolWindow.HostedControl != null)
 					{
-						((Control)activePane.SelectedToolWindow.HostedControl).Focus();
+						activePane.SelectedToolWindow.HostedControl.Focus();
 					}
 					if(ToolbarManager.EzMdiContainer)
 						RefreshEzMdiPaneState();
@@ -955,7 +955,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			TabbedPane dckpane = null;
 			for(int i = 0; i < count; i++)
 			{
-				Control cn = (Control)pcPane[0].Controls[i];
+				Control cn = pcPane[0].Controls[i];
 				if(cn is TabbedPane)
 					dckpane = (TabbedPane)cn;
 			}
@@ -1753,15 +1753,15 @@ namespace DataDynamics.SharpUI.Toolbars
 				if(paneLayout != null)
 				{
 					if(bCommit)
-						paneLayout.DockPane(((Pane)paneLayout.GetPaneAt(0)).Name, objDir, ref paneNew, false, bCommit);
+						paneLayout.DockPane(paneLayout.GetPaneAt(0).Name, objDir, ref paneNew, false, bCommit);
 					else
-						paneLayout.SplitPaneRect(((Pane)paneLayout.GetPaneAt(0)).Name, objDir, ref paneNew, false, ref rcNoCommitPane);
+						paneLayout.SplitPaneRect(paneLayout.GetPaneAt(0).Name, objDir, ref paneNew, false, ref rcNoCommitPane);
 				}
 			}
 			else
 			{
 				if(paneSplit == null)
-					paneSplit = (Pane)paneLayout.GetPaneAt(0);
+					paneSplit = paneLayout.GetPaneAt(0);
 				DockSlot objDir = DockSlot.Top;
 				switch(smPane)
 				{
@@ -2111,7 +2111,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = ((Control)objTable[i].Pane).Right;
+								int sng = objTable[i].Pane.Right;
 								if(sngRight < 0 || sng > sngRight)
 									sngRight = sng;
 							}
@@ -2161,7 +2161,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						{				
 							if(objTable[i].Pane.IdentityId > 0 || objTable[i].SplitId > 3 || paneNew.PinArea == PinAreaTypes.Top || paneNew.PinArea == PinAreaTypes.Bottom)
 							{
-								int sng = ((Control)objTable[i].Pane).Right;
+								int sng = objTable[i].Pane.Right;
 								if(sngRight < 0 || sng > sngRight)
 									sngRight = sng;
 							}
@@ -4266,7 +4266,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				desktopChildren = new DesktopChildren(this.HostControl.FindForm().Handle);
 				// Opacity is a fraction that is scaled to an alpha byte. For example, 0.5 gives
 				// 128.
-				alphaDockColor = Color.FromArgb(Convert.ToInt32((double)255 * ToolbarManager.ToolWindowOptions.AlphaDockOpacity), ToolbarManager.ToolWindowOptions.AlphaDockColor);
+				alphaDockColor = Color.FromArgb(Convert.ToInt32(255 * ToolbarManager.ToolWindowOptions.AlphaDockOpacity), ToolbarManager.ToolWindowOptions.AlphaDockColor);
 			}
 			int j = dockStickers.Count;
 			DockArrow objPinBoard;
@@ -4345,7 +4345,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					desktopCapture = new CaptureDesktop();
 					desktopSnapshot = desktopCapture.CaptureScreen();
 					desktopChildren = new DesktopChildren(this.HostControl.FindForm().Handle);
-					alphaDockColor = Color.FromArgb(Convert.ToInt32((double)255 * ToolbarManager.ToolWindowOptions.AlphaDockOpacity), ToolbarManager.ToolWindowOptions.AlphaDockColor);
+					alphaDockColor = Color.FromArgb(Convert.ToInt32(255 * ToolbarManager.ToolWindowOptions.AlphaDockOpacity), ToolbarManager.ToolWindowOptions.AlphaDockColor);
 				}
 				desktopOverlay.Draw(dragFrame, alphaDockColor);
 				
@@ -5226,7 +5226,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					if(draggedPane.SelectedToolWindow == null && draggedPane.ToolWindows.Count > 0)
 					{
-						draggedPane.SelectedToolWindow = (ToolWindow)draggedPane.ToolWindows[0];
+						draggedPane.SelectedToolWindow = draggedPane.ToolWindows[0];
 						draggedPane.SelectedToolWindow.NotifyLocationChanged();
 						draggedPane.SelectedToolWindow.NotifyResize();
 					}

@@ -31,7 +31,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// LinearGradientBrush throws on a zero-width or zero-height rectangle, so nothing is
 			// drawn while either size is empty.
-			if (((Control)pane).ClientSize.IsEmpty)
+			if (pane.ClientSize.IsEmpty)
 				return;
 
 			if (pane.PaneManager.HostControl.ClientSize.IsEmpty)
@@ -50,7 +50,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				backBlend.Positions = new float[2] { 0.0f, 1.0f };
 				backBrush.Blend = backBlend;
 			}
-			g.FillRectangle(backBrush, ((Control)pane).ClientRectangle);
+			g.FillRectangle(backBrush, pane.ClientRectangle);
 		}
 
 		/// <summary>

@@ -223,7 +223,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// hide tools of low priority until the remaining ones fit
 				int totalWidth = Margins.Left + ToolsHSpacing + Margins.Right;
-				ToolCollection shownTools = new ToolCollection(this.UiToolbarManager, (Band)null);
+				ToolCollection shownTools = new ToolCollection(this.UiToolbarManager, null);
 
 				for (int i = 0; i < Count; i++)
 				{

@@ -528,7 +528,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 			// manager returns, before sizing runs against that parent.
 			if (this.Parent == null && PaneManager != null && PaneManager.Layout != null && PaneManager.Layout.Panes != null)
 			{
-				this.Parent = (Control)PaneManager.Layout.Panes.FindPaneByIdentity(0);
+				this.Parent = PaneManager.Layout.Panes.FindPaneByIdentity(0);
 			}
 
 			// Cleared on every layout. Only tabs that are cut off at this layout turn the arrows

@@ -427,7 +427,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else
 			{
-				bwOut.Write((int)-1);		// Band index
+				bwOut.Write(-1);		// Band index
 				bwOut.Write(new string(new char[0]));
 			}
 
@@ -535,7 +535,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// Create the xml node container
 				XmlElement		imageNd			= layoutDoc.CreateElement("Image");
-				elm.AppendChild(imageNd as XmlNode);
+				elm.AppendChild(imageNd);
 
 				// Write the image
 				System.IO.MemoryStream	ms		= new System.IO.MemoryStream();
@@ -2324,7 +2324,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				format.FormatFlags				= StringFormatFlags.MeasureTrailingSpaces;
 			// The text is drawn without the '&', and the underline is drawn separately when
 			// separatorWidth is positive.
-			g.DrawString(textWithoutAccelerator, fn, pn.Brush, (float)pt.X, (float)pt.Y, format);
+			g.DrawString(textWithoutAccelerator, fn, pn.Brush, pt.X, pt.Y, format);
 
 			if (separatorWidth > 0)
 			{

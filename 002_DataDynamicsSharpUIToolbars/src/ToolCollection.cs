@@ -98,7 +98,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			int count = this.Count;
 			for(int i = 0; i < count; i++)
 			{
-				result = (Tool)this[i];
+				result = this[i];
 
 				if (result.Name == name)
 					return result;
@@ -123,7 +123,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			try
 			{
-				((ICollection)this.List).CopyTo((Array)values, index);
+				List.CopyTo(values, index);
 			}
 			catch (Exception exc)
 			{

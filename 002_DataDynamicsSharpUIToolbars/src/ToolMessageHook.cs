@@ -23,7 +23,7 @@ namespace DataDynamics.SharpUI.Toolbars
             }
 			if (msg.Msg == 0x100) // kb messages
 			{
-				int key = ((IntPtr)msg.WParam).ToInt32();
+				int key = msg.WParam.ToInt32();
 				bool process = false;
 				foreach (int t in forwardedKeys)
 				{

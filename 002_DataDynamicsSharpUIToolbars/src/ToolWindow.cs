@@ -863,49 +863,49 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (!usageOnly)
 			{
-				bwOut.Write((Int16)flag_toolwindow_visible);
+				bwOut.Write(flag_toolwindow_visible);
 				bwOut.Write(__visible);
-				bwOut.Write((Int16)flag_toolwindow_allowhide);
+				bwOut.Write(flag_toolwindow_allowhide);
 				bwOut.Write(__allowHide);
-				bwOut.Write((Int16)flag_toolwindow_selected);
+				bwOut.Write(flag_toolwindow_selected);
 				bwOut.Write(__selectedToolWindow);
-				bwOut.Write((Int16)flag_toolwindow_pinned);
+				bwOut.Write(flag_toolwindow_pinned);
 				bwOut.Write(Pinned);
-				bwOut.Write((Int16)flag_toolwindow_floating);
+				bwOut.Write(flag_toolwindow_floating);
 				bwOut.Write(Floating);
-				bwOut.Write((Int16)flag_toolwindow_canfloat);
+				bwOut.Write(flag_toolwindow_canfloat);
 				bwOut.Write(AllowFloat);
-				bwOut.Write((Int16)flag_toolwindow_pinlocation);
+				bwOut.Write(flag_toolwindow_pinlocation);
 				bwOut.Write((Int32)PinArea);
-				bwOut.Write((Int16)flag_toolwindow_identity);
+				bwOut.Write(flag_toolwindow_identity);
 				bwOut.Write(m_identity);
-				bwOut.Write((Int16)flag_toolwindow_size_dockwidthheight);
+				bwOut.Write(flag_toolwindow_size_dockwidthheight);
 				bwOut.Write(__dockedSize.Width);
 				bwOut.Write(__dockedSize.Height);
-				bwOut.Write((Int16)flag_toolwindow_size_floatingwidthheight);
+				bwOut.Write(flag_toolwindow_size_floatingwidthheight);
 				bwOut.Write(FloatingSize.Width);
 				bwOut.Write(FloatingSize.Height);
-				bwOut.Write((Int16)flag_toolwindow_size_floatingXY);
+				bwOut.Write(flag_toolwindow_size_floatingXY);
 				bwOut.Write(FloatLocation.X);
 				bwOut.Write(FloatLocation.Y);
-				bwOut.Write((Int16)flag_toolwindow_size_widthheightminimum);
+				bwOut.Write(flag_toolwindow_size_widthheightminimum);
 				bwOut.Write(__minimumSize.Width);
 				bwOut.Write(__minimumSize.Height);
-				bwOut.Write((Int16)flag_toolwindow_pinnedto);
-				bwOut.Write((Int32)__canDock);
+				bwOut.Write(flag_toolwindow_pinnedto);
+				bwOut.Write(__canDock);
 				// Null text and null names are written as empty strings, because
 				// BinaryWriter.Write(string) cannot write null.
-				bwOut.Write((Int16)flag_toolwindow_caption);
+				bwOut.Write(flag_toolwindow_caption);
 				if (__text != null)
 					bwOut.Write(__text);
 				else
 					bwOut.Write(new string(new char[0]));
-				bwOut.Write((Int16)flag_toolwindow_name);
+				bwOut.Write(flag_toolwindow_name);
 				if (m_name != null)
 					bwOut.Write(m_name);
 				else
 					bwOut.Write(new string(new char[0]));
-				bwOut.Write((Int16)flag_toolwindow_image);
+				bwOut.Write(flag_toolwindow_image);
 				Image tmpImage = Image;
 				// An image with no size is saved as having no image.
 				if ((tmpImage == null) || tmpImage.Size.IsEmpty)
@@ -914,9 +914,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					bwOut.Write(true);
 					BinaryFormatter bimgFormatter = new BinaryFormatter();
-					bimgFormatter.Serialize(bwOut.BaseStream, (System.Object)(tmpImage));
+					bimgFormatter.Serialize(bwOut.BaseStream, tmpImage);
 				}
-				bwOut.Write((Int16)flag_toolwindow_control);
+				bwOut.Write(flag_toolwindow_control);
 				if ((m_hostedControl != null) && (m_hostedControl.Name != null) && m_hostedControl.Name.Length > 0)
 					bwOut.Write(m_hostedControl.Name);
 				else
@@ -927,9 +927,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			// even for usage-only saves.
 			ResolveDockLayout();
 
-			bwOut.Write((Int16)flag_toolwindow_tabbed);
+			bwOut.Write(flag_toolwindow_tabbed);
 			bwOut.Write(__tabbed);
-			bwOut.Write((Int16)flag_toolwindow_dock_direction);
+			bwOut.Write(flag_toolwindow_dock_direction);
 			bwOut.Write((Int32)__direction);
 
 
@@ -944,7 +944,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					eStr += ",";
 				eStr += (int)__edges[i];
 			}
-			bwOut.Write((Int16)flag_toolwindow_dock_edges);
+			bwOut.Write(flag_toolwindow_dock_edges);
 			if (eStr != null && eStr.Length > 0)
 				bwOut.Write(eStr);
 			else
@@ -964,13 +964,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				else
 					eStr += __baseToolWindows[i].Name;
 			}
-			bwOut.Write((Int16)flag_toolwindow_dock_toolwindows);
+			bwOut.Write(flag_toolwindow_dock_toolwindows);
 			if (eStr != null && eStr.Length > 0)
 				bwOut.Write(eStr);
 			else
 				bwOut.Write(new string(new char[0]));
 			// tw tail
-			bwOut.Write((Int16)flag_toolwindow_end);
+			bwOut.Write(flag_toolwindow_end);
 		}
 
 		internal void SaveLayoutXml(XmlElement elm, XmlDocument layoutDoc, bool usageOnly)

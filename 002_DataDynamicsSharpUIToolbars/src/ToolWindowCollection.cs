@@ -77,7 +77,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 
         public void CopyTo(ToolWindow[] values, int index) {
             try {
-                ((ICollection)List).CopyTo(values, index);
+                List.CopyTo(values, index);
             } catch (Exception ex) {
                 throw ex;
             }

@@ -294,11 +294,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					btnLoc.Height = minimumHeight + minimumWidth;
 					if ( this.UiToolbarManager.LargeIcons )
 					{
-						btnLoc.Height += ((Image)Dock.LeftArrowLargeImage).Height;
+						btnLoc.Height += Dock.LeftArrowLargeImage.Height;
 					}
 					else
 					{
-						btnLoc.Height += ((Image)Dock.LeftArrowImage).Height;
+						btnLoc.Height += Dock.LeftArrowImage.Height;
 					}
 					btnLoc.Width = this.HeightHorizDisplay - 2 * shadowWidth - 2 * this.ToolsVSpacing;
 					btnLoc.Width -= this.Margins.Left + this.Margins.Right;
@@ -440,11 +440,11 @@ namespace DataDynamics.SharpUI.Toolbars
 					btnLoc.Width = minimumHeight + minimumWidth;
 					if ( this.UiToolbarManager.LargeIcons )
 					{
-						btnLoc.Width += ((Image)Dock.DownArrowLargeImage).Width;
+						btnLoc.Width += Dock.DownArrowLargeImage.Width;
 					}
 					else
 					{
-						btnLoc.Width += ((Image)Dock.DownArrowImage).Width;
+						btnLoc.Width += Dock.DownArrowImage.Width;
 					}
 					btnLoc.Height = this.HeightHorizDisplay - 2 * shadowWidth - 2 * this.ToolsVSpacing;
 					btnLoc.Height -= this.Margins.Bottom + this.Margins.Top;

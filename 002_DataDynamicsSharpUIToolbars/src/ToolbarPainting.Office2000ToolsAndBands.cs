@@ -73,7 +73,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					face[1].X = rectangle.Right;
 					face[1].Y = rectangle.Bottom;
 					face[2].X = rectangle.Left;
-					face[2].Y = rectangle.Top + (int)(rectangle.Height / 2);
+					face[2].Y = rectangle.Top + rectangle.Height / 2;
 					// The points are moved by +1,+1 for the shadow and then back by -1,-1, so the
 					// second fill at the end lands on the original outline.
 					if (bDisabled)
@@ -95,7 +95,7 @@ namespace DataDynamics.SharpUI.Toolbars
 					face[1].X = rectangle.Left;
 					face[1].Y = rectangle.Bottom;
 					face[2].X = rectangle.Right;
-					face[2].Y = rectangle.Top + (int)(rectangle.Height / 2);
+					face[2].Y = rectangle.Top + rectangle.Height / 2;
 					if (bDisabled)
 					{
 						face[0].Offset(1,1);

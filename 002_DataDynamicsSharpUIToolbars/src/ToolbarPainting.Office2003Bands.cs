@@ -659,7 +659,7 @@ namespace DataDynamics.SharpUI.Toolbars
                             // The parent is cast to Form without a null check, so setting bit 8
                             // assumes the manager sits on a form.
                             Form mdiForm = ab.Parent as Form;
-                            Form cf = (Form)mdiForm.ActiveMdiChild;
+                            Form cf = mdiForm.ActiveMdiChild;
                             if (cf != null && cf.Icon != null)
                             {
                                 // The icon is requested at 16x16 so a multi-size child icon gives

@@ -459,8 +459,8 @@ namespace DataDynamics.SharpUI.Toolbars
 							// The wrap arrow is placed two thirds across and a quarter down the
 							// spare space, above the down arrow which sits centred and low at 1 /
 							// 1.3 of the spare height.
-							imageRect.X = moreToolsRect.X + (int)Convert.ToInt32((moreToolsRect.Width - bm.Width) / 1.5);
-							imageRect.Y = moreToolsRect.Y + (int)Convert.ToInt32((moreToolsRect.Height -bm.Height) / 4);
+							imageRect.X = moreToolsRect.X + Convert.ToInt32((moreToolsRect.Width - bm.Width) / 1.5);
+							imageRect.Y = moreToolsRect.Y + Convert.ToInt32((moreToolsRect.Height -bm.Height) / 4);
 							imageRect.Size = bm.Size;
 
 							theGraphics.DrawImageUnscaled(bm, imageRect);
@@ -473,8 +473,8 @@ namespace DataDynamics.SharpUI.Toolbars
 						else
 							bitmap = Dock.DownArrowImage;
 
-						imageRect.X = moreToolsRect.X + (int)Convert.ToInt32( (moreToolsRect.Width - bitmap.Width) / 2);
-						imageRect.Y = moreToolsRect.Y + (int)Convert.ToInt32( (moreToolsRect.Height -bitmap.Height) / 1.3);
+						imageRect.X = moreToolsRect.X + Convert.ToInt32( (moreToolsRect.Width - bitmap.Width) / 2);
+						imageRect.Y = moreToolsRect.Y + Convert.ToInt32( (moreToolsRect.Height -bitmap.Height) / 1.3);
 						imageRect.Size = bitmap.Size;
 
 						theGraphics.DrawImageUnscaled(bitmap, imageRect);
@@ -497,7 +497,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							// For vertical bands the wrap arrow is right aligned with a 4 pixel
 							// margin while the left arrow starts 4 pixels from the left.
 							imageRect.X = moreToolsRect.Right - (bm.Width + 4);
-							imageRect.Y = moreToolsRect.Y + (int)Convert.ToInt32((moreToolsRect.Height - bm.Height) / 1.5);
+							imageRect.Y = moreToolsRect.Y + Convert.ToInt32((moreToolsRect.Height - bm.Height) / 1.5);
 							imageRect.Size = bm.Size;
 
 							theGraphics.DrawImageUnscaled(bm, imageRect);
@@ -511,7 +511,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							bitmap = Dock.LeftArrowImage;
 
 						imageRect.X = moreToolsRect.X + 4;
-						imageRect.Y = moreToolsRect.Y + (int)Convert.ToInt32((moreToolsRect.Height - bitmap.Height) / 2);
+						imageRect.Y = moreToolsRect.Y + Convert.ToInt32((moreToolsRect.Height - bitmap.Height) / 2);
 						imageRect.Size = bitmap.Size;
 
 						theGraphics.DrawImageUnscaled(bitmap, imageRect);

@@ -721,7 +721,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				// Paints the text of the edit box's TextBox. The casts assume the tool is an
 				// EditTool. An empty text draws nothing.
-				string text = ((System.Windows.Forms.Control)((EditTool)control).TextBoxControl).Text;
+				string text = ((EditTool)control).TextBoxControl.Text;
 				if (text.Length > 0)
 				{
 					StringFormat format = new StringFormat(StringFormat.GenericTypographic);
@@ -737,11 +737,11 @@ namespace DataDynamics.SharpUI.Toolbars
 						if ((!ab.CustomizeMode && !ab.DesignTimeMode || control.ParentBand.suppressLayout)
 							&& control.State != ToolState.Customize)
 						{
-							theGraphics.DrawString(text, ((System.Windows.Forms.Control)((EditTool)control).TextBoxControl).Font, new SolidBrush(((System.Windows.Forms.Control)((EditTool)control).TextBoxControl).ForeColor), rectangle, format);
+							theGraphics.DrawString(text, ((EditTool)control).TextBoxControl.Font, new SolidBrush(((EditTool)control).TextBoxControl.ForeColor), rectangle, format);
 							return;
 						}
 					}
-					theGraphics.DrawString(text, ((System.Windows.Forms.Control)((EditTool)control).TextBoxControl).Font, new SolidBrush(((System.Windows.Forms.Control)((EditTool)control).TextBoxControl).ForeColor), rectangle, format);
+					theGraphics.DrawString(text, ((EditTool)control).TextBoxControl.Font, new SolidBrush(((EditTool)control).TextBoxControl.ForeColor), rectangle, format);
 				}
 			}
 			#endregion

@@ -1500,7 +1500,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
    // One extra slot is kept for "[none]". Example: 2 categories give 3 root nodes.
    TreeNode[] result = new TreeNode[cnt + 1];
-   result[0] = (TreeNode)new CategoryTreeNode("[none]", noneResult);
+   result[0] = new CategoryTreeNode("[none]", noneResult);
 
    for (int i = 0;i < cnt;i++)
    {
@@ -1517,7 +1517,7 @@ namespace DataDynamics.SharpUI.Toolbars
      subResult[j] = TreeNodeFromCommand(cmd, false, ShowSubCommands);
     }
 
-    result[i + 1] = (TreeNode)new CategoryTreeNode(category, subResult);
+    result[i + 1] = new CategoryTreeNode(category, subResult);
    }
 
    return result;
@@ -2740,9 +2740,9 @@ namespace DataDynamics.SharpUI.Toolbars
     // Child nodes are built only for a sub band that has tools. The sub band is still bound to the
     // node either way, so FindAllDepthText can find it by name.
     if (tool.SubBand != null && tool.SubBand.Tools.Count > 0)
-     results[i] = new ToolTreeNode(tool,(Band)tool.SubBand,ToolBandTree(tool.SubBand));
+     results[i] = new ToolTreeNode(tool,tool.SubBand,ToolBandTree(tool.SubBand));
     else
-     results[i] = new ToolTreeNode(tool, (Band)tool.SubBand);
+     results[i] = new ToolTreeNode(tool, tool.SubBand);
 
     int imageIndex = -1;
 
@@ -2830,7 +2830,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
      this.tvBands.BeginUpdate();
 
-     TreeNode[] results = ((System.Windows.Forms.TreeNode[])(BandTree(bands)));
+     TreeNode[] results = BandTree(bands);
      if (this.tvBands.Nodes.Count > 0)
      {
       // Roots are paired with results by index, so this assumes both have the same count and order
@@ -2901,7 +2901,7 @@ namespace DataDynamics.SharpUI.Toolbars
       if (node != null)
       {
        // A fresh node set is built for each copy, because one TreeNode cannot sit in two places.
-       TreeNode[] results = (TreeNode[])(ToolBandTree(coll.OwnerBand));
+       TreeNode[] results = ToolBandTree(coll.OwnerBand);
 
        ArrayList foundNodeNames = new ArrayList();
        RecordExpandedCategories(node.Nodes, foundNodeNames);
@@ -3165,8 +3165,8 @@ namespace DataDynamics.SharpUI.Toolbars
       if (((CommandTreeNode)node).IsSubCommand)
       {
        //findRef.
-       Command parentCommand = ((CommandTreeNode)(node.Parent)).WrappedCommand as Command;
-       coll = (parentCommand as PopupCommand).Commands as CommandCollection;
+       Command parentCommand = ((CommandTreeNode)(node.Parent)).WrappedCommand;
+       coll = (parentCommand as PopupCommand).Commands;
       }
       else
       {

@@ -1693,7 +1693,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			bool saveDifference = (options & LayoutOptions.Differential) != 0;
 
 			// start with our header
-			binWriter.Write((short)CBinaryLayoutTag);
+			binWriter.Write(CBinaryLayoutTag);
 
 			// A differential save holds only the usage changes: header, change tag, records and
 			// end tag. Nothing else is written.
