@@ -67,16 +67,16 @@ namespace DataDynamics.SharpUI.Toolbars
 
         public override AccessibleObject HitTest(int x, int y)
         {
-            Point g = Point.Empty;
-            g.X = x;
-            g.Y = y;
+            Point pt = Point.Empty;
+            pt.X = x;
+            pt.Y = y;
 
             // HitTest receives screen coordinates; they are converted into the band's own
             // coordinates here before the band is asked which tool lies under the point.
-            g = band.UiToolbarManager.BandDockManager.GetPopupPoint(g, band);
+            pt = band.UiToolbarManager.BandDockManager.GetPopupPoint(pt, band);
 
             Tool t = null;
-            band.HitTestInternal(g, ref t);
+            band.HitTestInternal(pt, ref t);
 
             if (t != null)
             {
@@ -159,16 +159,16 @@ namespace DataDynamics.SharpUI.Toolbars
 
         public override AccessibleObject HitTest(int x, int y)
         {
-            Point g = Point.Empty;
-            g.X = x;
-            g.Y = y;
+            Point pt = Point.Empty;
+            pt.X = x;
+            pt.Y = y;
 
             // Same conversion as for popup bands but through a different manager method, since a
             // docked band sits in a different host than a popup form.
-            g = band.UiToolbarManager.BandDockManager.GetDockableBandPoint(g, band);
+            pt = band.UiToolbarManager.BandDockManager.GetDockableBandPoint(pt, band);
 
             Tool t = null;
-            band.HitTestInternal(g, ref t);
+            band.HitTestInternal(pt, ref t);
 
             if (t != null)
             {

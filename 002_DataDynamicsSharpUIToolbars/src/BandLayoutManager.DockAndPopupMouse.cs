@@ -1293,10 +1293,10 @@ namespace DataDynamics.SharpUI.Toolbars
         i = ToolbarManager.Bands.Count - 1;
       while (i != index)
       {
-        Band c = ToolbarManager.Bands[i];
+        Band candidate = ToolbarManager.Bands[i];
         // Hidden, disabled, empty and popup bands are skipped.
-        if (c != null && c.Visible && c.Enabled && c.Tools.Count > 0 && !(c is PopupBand))
-          return c;
+        if (candidate != null && candidate.Visible && candidate.Enabled && candidate.Tools.Count > 0 && !(candidate is PopupBand))
+          return candidate;
 
         i--;
         if (i < 0)
@@ -1327,9 +1327,9 @@ namespace DataDynamics.SharpUI.Toolbars
         i = 0;
       while (i != index)
       {
-        Band c = ToolbarManager.Bands[i];
-        if (c != null && c.Visible && c.Enabled && c.Tools.Count > 0 && !(c is PopupBand))
-          return c;
+        Band candidate = ToolbarManager.Bands[i];
+        if (candidate != null && candidate.Visible && candidate.Enabled && candidate.Tools.Count > 0 && !(candidate is PopupBand))
+          return candidate;
 
         if ((++i) >= ToolbarManager.Bands.Count)
           i = 0;

@@ -79,18 +79,18 @@ namespace DataDynamics.SharpUI.Toolbars
 						bbandok = true;
 					else
 					{
-						Band Ban2 = null;
+						Band ownerChainBand = null;
 						if (activeTool.ParentBand.OwnerTool != null)
-							Ban2 = activeTool.ParentBand.OwnerTool.ParentBand;
-						while (Ban2 != null)
+							ownerChainBand = activeTool.ParentBand.OwnerTool.ParentBand;
+						while (ownerChainBand != null)
 						{
-							if (Ban2 == band)
+							if (ownerChainBand == band)
 							{
 								bbandok = true;
 								break;
 							}
-							else if (Ban2.OwnerTool != null)
-								Ban2 = Ban2.OwnerTool.ParentBand;
+							else if (ownerChainBand.OwnerTool != null)
+								ownerChainBand = ownerChainBand.OwnerTool.ParentBand;
 							else
 								break;
 						}

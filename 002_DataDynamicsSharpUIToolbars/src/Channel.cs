@@ -578,20 +578,20 @@ namespace DataDynamics.SharpUI.Toolbars
 			tw = null;
 
 			int iPanesCount=PinnedPanes.PaneCount;
-			Pane pPane00;
+			Pane pPaneCurrent;
 			int iWindowsCount=0;
 
 			for(int iPanes=0; iPanes < iPanesCount; iPanes++)
 			{
-				pPane00=PinnedPanes[iPanes];
-				iWindowsCount=pPane00.ToolWindows.Count;
+				pPaneCurrent=PinnedPanes[iPanes];
+				iWindowsCount=pPaneCurrent.ToolWindows.Count;
 
 				for(int iTabs=0; iTabs < iWindowsCount; iTabs++)
 				{					
-					tw=pPane00.ToolWindows[iTabs];
+					tw=pPaneCurrent.ToolWindows[iTabs];
 					if(iCounter == iIndex)
 					{
-						pPane=pPane00;
+						pPane=pPaneCurrent;
 						return;
 					}
 					iCounter++;

@@ -50,7 +50,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			this.CollectionChanged = collection.CollectionChanged;
 		}
 
-		internal ToolCollection Clone2()
+		internal ToolCollection Clone()
 		{
 			return new ToolCollection(this);
 		}

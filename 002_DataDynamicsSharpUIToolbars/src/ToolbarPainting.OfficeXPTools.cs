@@ -785,30 +785,30 @@ System.Windows.Forms.ControlPaint.DrawBorder(theGraphics, rectangle, manager.Pop
 System.Drawing.Rectangle _rcParent = System.Drawing.Rectangle.Empty;
 System.Drawing.Rectangle _rcPopup = System.Drawing.Rectangle.Empty;
 
-System.Drawing.Point _loc;
-System.Drawing.Point _loc2;
+System.Drawing.Point _ownerAreaLocation;
+System.Drawing.Point _ownerLocation;
 if (band.OwnerTool != null)
 {
 // Each of these owner kinds uses its own area and its own coordinate conversion. The result has to
 // be in the same coordinates as the popup form bounds for the intersection below to mean anything.
 if (band.OwnerTool is AddRemoveButtonsTool)
 {
-_loc = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.BorderArea.Location, (PopupBand)band.OwnerTool.ParentBand);
-_rcPopup.Location = _loc;
+_ownerAreaLocation = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.BorderArea.Location, (PopupBand)band.OwnerTool.ParentBand);
+_rcPopup.Location = _ownerAreaLocation;
 _rcPopup.Size = band.OwnerTool.BorderArea.Size;
 }
 else
 {
-_loc2 = System.Drawing.Point.Empty;
+_ownerLocation = System.Drawing.Point.Empty;
 if (band.OwnerTool.ParentBand is DockableBand)
 {
-_loc2 = manager.BandDockManager.GetDockedBandLocation(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
+_ownerLocation = manager.BandDockManager.GetDockedBandLocation(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
 }
 else
 {
-_loc2 = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
+_ownerLocation = manager.BandDockManager.GetPopupBandLocation(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
 }
-_rcPopup.Location = _loc2;
+_rcPopup.Location = _ownerLocation;
 _rcPopup.Size = band.OwnerTool.Size;
 }
 }
@@ -821,11 +821,11 @@ _rcPopup = manager.ToolForm.Bounds;
 PopupForm _pForm = manager.BandDockManager.FindPopupForm(band);
 
 System.Drawing.Rectangle _rcForm;
-System.Drawing.Point _loc3;
-int _borderCount;
-System.Drawing.Point _loc4;
-int _borderCount2;
-System.Drawing.Point _loc5;
+System.Drawing.Point _jointStart;
+int _rowBorderCount;
+System.Drawing.Point _rowJointEnd;
+int _columnBorderCount;
+System.Drawing.Point _columnJointEnd;
 // The owner rectangle is kept before the intersection, because the edge tests below compare the
 // owner's full extent with the form, not the clipped overlap.
 _rcParent = _rcPopup;
@@ -835,29 +835,29 @@ if (_pForm != null && _rcParent.IsEmpty == false)
 {
 _rcForm = _pForm.Bounds;
 _rcPopup.Intersect(_rcForm);
-_loc3 = _pForm.PointToClient(_rcPopup.Location);
+_jointStart = _pForm.PointToClient(_rcPopup.Location);
 
 // A one-pixel-high overlap means the popup opened above or below the owner and only a horizontal
 // border row is shared. The line is drawn in the band back color to open that row.
 if (_rcPopup.Height == 1)
 {
-_borderCount = 1;
+_rowBorderCount = 1;
 // When the owner starts inside the popup's left edge, the popup's own left border column must
 // stay, so the line starts one pixel later and is one pixel shorter.
 if (_rcParent.Left >= _rcForm.Left)
 {
-_borderCount++;
-_loc3.X += 1;
+_rowBorderCount++;
+_jointStart.X += 1;
 }
 
-if (_rcParent.Right <= _rcForm.Right) _borderCount++;
+if (_rcParent.Right <= _rcForm.Right) _rowBorderCount++;
 
-_loc4 = System.Drawing.Point.Empty;
+_rowJointEnd = System.Drawing.Point.Empty;
 // Example: an overlap 40 wide with the owner inside the popup on both sides gives a count of 3, so
 // the line runs from x+1 to x+38 and keeps both corner pixels of the frame.
-_loc4.X = _loc3.X + _rcPopup.Width - _borderCount;
-_loc4.Y = _loc3.Y;
-theGraphics.DrawLine(new System.Drawing.Pen(manager.BackColor, 1), _loc3, _loc4);
+_rowJointEnd.X = _jointStart.X + _rcPopup.Width - _rowBorderCount;
+_rowJointEnd.Y = _jointStart.Y;
+theGraphics.DrawLine(new System.Drawing.Pen(manager.BackColor, 1), _jointStart, _rowJointEnd);
 return;
 }
 
@@ -865,19 +865,19 @@ return;
 // on the vertical axis instead.
 if (_rcPopup.Width == 1)
 {
-_borderCount2 = 1;
+_columnBorderCount = 1;
 if (_rcParent.Top >= _rcForm.Top)
 {
-_borderCount2++;
-_loc3.Y += 1;
+_columnBorderCount++;
+_jointStart.Y += 1;
 }
 
-if (_rcParent.Bottom <= _rcForm.Bottom) _borderCount2++;
+if (_rcParent.Bottom <= _rcForm.Bottom) _columnBorderCount++;
 
-_loc5 = System.Drawing.Point.Empty;
-_loc5.X = _loc3.X;
-_loc5.Y = _loc3.Y + _rcPopup.Height - _borderCount2;
-theGraphics.DrawLine(new System.Drawing.Pen(manager.BackColor, 1), _loc3, _loc5);
+_columnJointEnd = System.Drawing.Point.Empty;
+_columnJointEnd.X = _jointStart.X;
+_columnJointEnd.Y = _jointStart.Y + _rcPopup.Height - _columnBorderCount;
+theGraphics.DrawLine(new System.Drawing.Pen(manager.BackColor, 1), _jointStart, _columnJointEnd);
 return;
 }
 }
