@@ -105,24 +105,24 @@ namespace DataDynamics.SharpUI.Toolbars
 			ToolCollection parentTools = mbParent.Tools;
 			while (childTools.Count > 0)
 			{
-				bool flag = false;
+				bool mergedAny = false;
 				int count = parentTools.Count;
 				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
 					if (parentTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						insertIndex = i;
 					}
 				}
-				flag = false;
+				mergedAny = false;
 				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
 					if (childTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						// insertIndex grows with each insert, so child tools of one level keep their own
 						// relative order. With no parent tool at or below the level, insertIndex stays 0
 						// and the first insert lands at index 1.
@@ -146,7 +146,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 					}
 				}
-				if (flag)
+				if (mergedAny)
 				{
 					// Inserted tools leave the child list so later passes do not add them again.
 					// Walking backwards keeps the unvisited indices stable while removing.
@@ -242,24 +242,24 @@ namespace DataDynamics.SharpUI.Toolbars
 			ToolCollection parentTools = mbParent.Tools;
 			while (childTools.Count > 0)
 			{
-				bool flag = false;
+				bool mergedAny = false;
 				int count = parentTools.Count;
 				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
 					if (parentTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						insertIndex = i;
 					}
 				}
-				flag = false;
+				mergedAny = false;
 				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
 					if (childTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						if (++insertIndex >= mbParent.Tools.Count)
 						{
 							mbParent.Tools.Add(childTools[i]);
@@ -278,7 +278,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 					}
 				}
-				if (flag)
+				if (mergedAny)
 				{
 					Tool tool = null;
 					for (int i = count - 1; i >= 0; i--)
@@ -385,24 +385,24 @@ namespace DataDynamics.SharpUI.Toolbars
 			ToolCollection parentTools = mbParent.Tools;
 			while (childTools.Count > 0)
 			{
-				bool flag = false;
+				bool mergedAny = false;
 				int count = parentTools.Count;
 				int insertIndex = 0;
 				for (int i = 0; i < count; i++)
 				{
 					if (parentTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						insertIndex = i;
 					}
 				}
-				flag = false;
+				mergedAny = false;
 				count = childTools.Count;
 				for (int i = 0; i < count; i++)
 				{
 					if (childTools[i].MergeOrder <= level)
 					{
-						flag = true;
+						mergedAny = true;
 						if (++insertIndex >= mbParent.Tools.Count)
 						{
 							mbParent.Tools.Add(childTools[i]);
@@ -428,7 +428,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						}
 					}
 				}
-				if (flag)
+				if (mergedAny)
 				{
 					for (int i = count - 1; i >= 0; i--)
 					{
@@ -550,36 +550,36 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal void OnSystemCommandClick(object sender, EventArgs e)
 		{
-			string text = null;
+			string commandName = null;
 			if (sender is Command)
 			{
-				text = ((Command)sender).Name;
+				commandName = ((Command)sender).Name;
 			}
 			else if (sender is Tool && ((Tool)sender).Command != null)
 			{
-				text = ((Tool)sender).Command.Name;
+				commandName = ((Tool)sender).Command.Name;
 			}
-			if (text == null)
+			if (commandName == null)
 			{
 				return;
 			}
-			string a;
+			string internedName;
 			// These names must match the Command.Name values set in ShowSystemMenu. A sender with
 			// no command name is ignored.
-			if ((a = text) != null)
+			if ((internedName = commandName) != null)
 			{
-				a = String.IsInterned(a);
-				if (a == "DDCommand_Close")
+				internedName = String.IsInterned(internedName);
+				if (internedName == "DDCommand_Close")
 				{
 					this.CloseActiveMdiChild();
 					return;
 				}
-				if (a == "DDCommand_Minimize")
+				if (internedName == "DDCommand_Minimize")
 				{
 					this.MaximizeActiveMdiChild();
 					return;
 				}
-				if (!(a == "DDCommand_Restore"))
+				if (!(internedName == "DDCommand_Restore"))
 				{
 					return;
 				}
@@ -707,9 +707,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// This is worked out before HideOpenPopups, while activeBand still reflects
 					// the open popup.
-					bool flag = this.activeBand == this.popupMenu || this.activeBand == this.popupToolbar;
+					bool popupActive = this.activeBand == this.popupMenu || this.activeBand == this.popupToolbar;
 					this.HideOpenPopups();
-					if (flag && this.activeTool != null && this.activeTool.ParentBand != null && this.activeTool.ParentBand is PopupBand)
+					if (popupActive && this.activeTool != null && this.activeTool.ParentBand != null && this.activeTool.ParentBand is PopupBand)
 					{
 						// Returning here skips the reset of DropdownTool, DockedBand and menuState
 						// below.
@@ -783,12 +783,12 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal void HideOpenPopups()
 		{
-			bool flag = true;
-			while (flag)
+			bool hidOne = true;
+			while (hidOne)
 			{
 				// The scan restarts after each hide instead of continuing. Each pass hides one
 				// visible popup band, and the loop ends when a full pass finds none.
-				flag = false;
+				hidOne = false;
 				int i = this.toolbarManager.Bands.Count;
 				for (int j = 0; j < i; j++)
 				{
@@ -803,7 +803,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							tool.State = ToolState.Normal;
 						}
 						band.Visible = false;
-						flag = true;
+						hidOne = true;
 						break;
 					}
 				}
@@ -919,21 +919,21 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Focus falls back in order: the saved control, then a visible customization form,
 			// then the next tab stop in the host. If none of these works, focus is cleared with a
 			// null window handle.
-			bool flag = false;
+			bool focused = false;
 			if (this.lastHostControl != null && !this.lastHostControl.IsDisposed && !this.lastHostControl.Disposing)
 			{
-				flag = this.lastHostControl.Focus();
+				focused = this.lastHostControl.Focus();
 			}
-			if (!flag)
+			if (!focused)
 			{
 				if (this.toolbarManager.CustomizationForm != null && this.toolbarManager.CustomizationForm.Visible)
 				{
 					this.toolbarManager.CustomizationForm.Focus();
 				}
-				else if (this.hostControl != null && !flag)
+				else if (this.hostControl != null && !focused)
 				{
-					flag = this.hostControl.SelectNextControl(this.hostControl, true, false, true, true);
-					if (!flag)
+					focused = this.hostControl.SelectNextControl(this.hostControl, true, false, true, true);
+					if (!focused)
 					{
 						User32.SetFocus(IntPtr.Zero);
 					}
@@ -944,10 +944,10 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		internal Point GetDockedBandLocation(Point pt, DockableBand band)
 		{
-			Point empty = Point.Empty;
+			Point location = Point.Empty;
 			if (band == null)
 			{
-				return empty;
+				return location;
 			}
 			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
@@ -960,8 +960,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				FloatingWindow floatingWindow = this.FindFloatingForm(band);
 				if (floatingWindow != null)
 				{
-					empty.X = floatingWindow.Location.X + floatingWindow.BandOffset.X + pt.X;
-					empty.Y = floatingWindow.Location.Y + floatingWindow.BandOffset.Y + pt.Y;
+					location.X = floatingWindow.Location.X + floatingWindow.BandOffset.X + pt.X;
+					location.Y = floatingWindow.Location.Y + floatingWindow.BandOffset.Y + pt.Y;
 				}
 				break;
 			}
@@ -973,22 +973,21 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = this.GetDock(band.DockingArea);
 				if (dock != null)
 				{
-					empty.X = dock.Location.X + pt.X + point.X;
-					empty.Y = dock.Location.Y + pt.Y + point.Y;
+					location.X = dock.Location.X + pt.X + point.X;
+					location.Y = dock.Location.Y + pt.Y + point.Y;
 				}
 				break;
 			}
 			}
-			return empty;
+			return location;
 		}
 		internal Point GetPopupBandLocation(Point pt, PopupBand band)
 		{
-			Point empty = Point.Empty;
+			Point location = Point.Empty;
 			if (band == null)
 			{
-				return empty;
+				return location;
 			}
-			int num = (this.hostControl.Width - this.hostControl.ClientSize.Width) / 2;
 			Point point;
 			if (this.hostControl.Parent == null)
 			{
@@ -1022,17 +1021,17 @@ namespace DataDynamics.SharpUI.Toolbars
 			PopupForm popupForm = this.FindPopupForm(band);
 			if (popupForm != null)
 			{
-				empty.X = popupForm.Location.X + pt.X;
-				empty.Y = popupForm.Location.Y + pt.Y;
+				location.X = popupForm.Location.X + pt.X;
+				location.Y = popupForm.Location.Y + pt.Y;
 			}
-			return empty;
+			return location;
 		}
 		internal Point GetDockedBandOffset(Point pt, DockableBand band)
 		{
-			Point empty = Point.Empty;
+			Point location = Point.Empty;
 			if (band == null)
 			{
-				return empty;
+				return location;
 			}
 			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
@@ -1044,8 +1043,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Converts pt into host-relative coordinates by removing the host's client
 					// origin on screen.
-					empty.X = pt.X + floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X;
-					empty.Y = pt.Y + floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y;
+					location.X = pt.X + floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X;
+					location.Y = pt.Y + floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y;
 				}
 				break;
 			}
@@ -1057,36 +1056,36 @@ namespace DataDynamics.SharpUI.Toolbars
 				Dock dock = this.GetDock(band.DockingArea);
 				if (dock != null)
 				{
-					empty.X = pt.X + dock.Location.X;
-					empty.Y = pt.Y + dock.Location.Y;
+					location.X = pt.X + dock.Location.X;
+					location.Y = pt.Y + dock.Location.Y;
 				}
 				break;
 			}
 			}
-			return empty;
+			return location;
 		}
 		internal Point GetPopupBandOffset(Point pt, PopupBand band)
 		{
-			Point empty = Point.Empty;
+			Point location = Point.Empty;
 			if (band == null)
 			{
-				return empty;
+				return location;
 			}
 			Point point = this.hostControl.PointToScreen(Point.Empty);
 			PopupForm popupForm = this.FindPopupForm(band);
 			if (popupForm != null)
 			{
-				empty.X = pt.X + popupForm.Location.X - point.X;
-				empty.Y = pt.Y + popupForm.Location.Y - point.Y;
+				location.X = pt.X + popupForm.Location.X - point.X;
+				location.Y = pt.Y + popupForm.Location.Y - point.Y;
 			}
-			return empty;
+			return location;
 		}
 		internal Point GetDockedBandReverseOffset(Point pt, DockableBand band)
 		{
-			Point empty = Point.Empty;
+			Point location = Point.Empty;
 			if (band == null)
 			{
-				return empty;
+				return location;
 			}
 			Point point = this.hostControl.PointToScreen(Point.Empty);
 			switch (band.DockingArea)
@@ -1099,8 +1098,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					// This is the exact inverse of the floating case in GetDockedBandOffset.
 					// Example: window X 300, band offset X 3, host client origin X 108; an offset
 					// of 10 becomes 10+303-108 = 205, and 205 reverses to 205-303+108 = 10.
-					empty.X = pt.X - (floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X);
-					empty.Y = pt.Y - (floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y);
+					location.X = pt.X - (floatingWindow.Location.X + floatingWindow.BandOffset.X - point.X);
+					location.Y = pt.Y - (floatingWindow.Location.Y + floatingWindow.BandOffset.Y - point.Y);
 				}
 				break;
 			}
@@ -1113,13 +1112,13 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (dock != null)
 				{
 					// Subtracting the dock location undoes the docked case of GetDockedBandOffset.
-					empty.X = pt.X - dock.Location.X;
-					empty.Y = pt.Y - dock.Location.Y;
+					location.X = pt.X - dock.Location.X;
+					location.Y = pt.Y - dock.Location.Y;
 				}
 				break;
 			}
 			}
-			return empty;
+			return location;
 		}
 	}
 }

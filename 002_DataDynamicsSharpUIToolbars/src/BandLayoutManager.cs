@@ -342,18 +342,18 @@ namespace DataDynamics.SharpUI.Toolbars
 				Band band = bands[i];
 				if (band != null)
 				{
-					bool flag = band is DockableBand;
+					bool isDockable = band is DockableBand;
 					band.UiToolbarManager = this.toolbarManager;
 					// Non-dockable bands are handled even when not visible. Dockable ones only
 					// when visible.
-					if (!flag || band.Visible)
+					if (!isDockable || band.Visible)
 					{
 						// While RedrawPending is set (it mirrors the host form's IsMdiChild),
 						// menubars are not placed in this host. With MergeToolbars on, toolbars
 						// are left out as well.
 						if (!this.RedrawPending || (!(band is Menubar) && (!this.toolbarManager.MergeToolbars || !(band is Toolbar))))
 						{
-							if (flag)
+							if (isDockable)
 							{
 								// A row of -1 means no row was chosen, and the band is appended to
 								// its area.
@@ -376,7 +376,7 @@ namespace DataDynamics.SharpUI.Toolbars
 							band.NeedsInvalidate = true;
 							band.NeedsLocationSet = true;
 							band.RecalcAllTools();
-							if (!flag)
+							if (!isDockable)
 							{
 								band.Refresh();
 							}
@@ -1185,8 +1185,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			for (int j = 0; j < bandCount; j++)
 			{
 				Band band = bands[j];
-				bool flag = band is DockableBand;
-				if (flag && (band as DockableBand).DockingArea != DockAreaTypes.Floating && band.Visible)
+				bool isDockable = band is DockableBand;
+				if (isDockable && (band as DockableBand).DockingArea != DockAreaTypes.Floating && band.Visible)
 				{
 					Dock dock = this.GetDock((band as DockableBand).DockingArea);
 					if (dock != null)

@@ -2869,19 +2869,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (iNewHeight == 0)
 				iNewHeight = 1;
 
-			float num = iNewHeight;
+			float flScale = iNewHeight;
 			if (iNewHeight == 0)
 			{
-				num = iOldHeight;
+				flScale = iOldHeight;
 			}
 			else
 			{
 				if (iOldHeight != 0)
 				{
-					num /= iOldHeight;
+					flScale /= iOldHeight;
 				}
 			}
-			if (num == 0)
+			if (flScale == 0)
 				return;
 			RectangleF flRect = pane.RectPercent;
 			if (pane.PinArea == PinAreaTypes.Left ||
@@ -2961,9 +2961,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			if (iOldWidth == 0)
 				return;
-			float num = iNewWidth;
-			num /= iOldWidth;
-			if (num == 0)
+			float flScale = iNewWidth;
+			flScale /= iOldWidth;
+			if (flScale == 0)
 				return;
 			RectangleF flRect = pane.RectPercent;
 			if (pane.PinArea == PinAreaTypes.Top ||

@@ -69,10 +69,10 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			// Alpha is dropped. Example: R=0x40, G=0x80, B=0xFF gives 0x40 + 0x8000 + 0xFF0000 =
 			// 16744512.
-			int num = color.R;
-			num += color.G << 8;
-			num += color.B << 16;
-			return num;
+			int rgb = color.R;
+			rgb += color.G << 8;
+			rgb += color.B << 16;
+			return rgb;
 		}
 
 		/// <summary>
@@ -625,13 +625,13 @@ namespace DataDynamics.SharpUI.Toolbars
 					ImageSerializer.HexImageCodec.tableInitialized = true;
 				}
 				MemoryStream memoryStream = new MemoryStream();
-				int num = 0;
+				int position = 0;
 				int length = buffer.Length;
-				while (num < length)
+				while (position < length)
 				{
 					// The cast keeps only the low 8 bits of the character, so non-ASCII characters
 					// are looked up by their low byte.
-					byte charCode = (byte)buffer[num];
+					byte charCode = (byte)buffer[position];
 					byte value = (byte)ImageSerializer.HexImageCodec.hexValues[charCode];
 					// Any other non-hex character ends decoding quietly and keeps the bytes read
 					// so far.
@@ -641,15 +641,15 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							break;
 						}
-						num++;
+						position++;
 					}
 					else
 					{
 						// The first digit is the high nibble and the second the low one. Example:
 						// "3F" gives 0x30 + 0xF = 63.
 						value = (byte)(value << 4);
-						num++;
-						charCode = (byte)buffer[num];
+						position++;
+						charCode = (byte)buffer[position];
 						int lowNibble = ImageSerializer.HexImageCodec.hexValues[charCode];
 						// A bad second digit rejects the whole string, unlike a bad first digit.
 						if (lowNibble == 255)
@@ -660,7 +660,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							value = (byte)(value + lowNibble);
 							memoryStream.WriteByte(value);
-							num++;
+							position++;
 						}
 					}
 				}
@@ -681,12 +681,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// The type is the second character of the header, read as a digit. Only 3
 						// loads an image; 0, 1, 2 and any other value give null.
-						int num = str[1] - 48;
-						if (num == 0)
+						int imageType = str[1] - 48;
+						if (imageType == 0)
 						{
 							image = null;
 						}
-						else if (num != 1 && num != 2 && num == 3)
+						else if (imageType != 1 && imageType != 2 && imageType == 3)
 						{
 							image = System.Drawing.Image.FromStream(stream);
 						}
@@ -1189,8 +1189,8 @@ namespace DataDynamics.SharpUI.Toolbars
 				if (font.Style != FontStyle.Regular)
 				{
 					xmlAttribute = elm.OwnerDocument.CreateAttribute("FontStyle");
-					int num = (int)font.Style;
-					xmlAttribute.Value = num.ToString();
+					int style = (int)font.Style;
+					xmlAttribute.Value = style.ToString();
 					elm.Attributes.Append(xmlAttribute);
 				}
 			}
@@ -1202,7 +1202,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			public static bool TryGetFont(XmlNode controlNode, ref Font font)
 			{
 				XmlNode xmlNode = controlNode.Attributes.GetNamedItem("Font");
-				bool flag = false;
+				bool found = false;
 				if (xmlNode != null)
 				{
 					string value = xmlNode.Value;
@@ -1214,10 +1214,10 @@ namespace DataDynamics.SharpUI.Toolbars
 						// A style stored as text that is not an integer throws FormatException.
 						FontStyle fontStyle = (xmlNode != null ? (FontStyle)int.Parse(xmlNode.Value) : FontStyle.Regular);
 						font = new Font(value, single, fontStyle);
-						flag = true;
+						found = true;
 					}
 				}
-				return flag;
+				return found;
 			}
 
 			/// <summary>
@@ -1245,19 +1245,19 @@ namespace DataDynamics.SharpUI.Toolbars
 			public static bool TryGetString(XmlNode node, string attribName, ref string val)
 			{
 				node = node.Attributes.GetNamedItem(attribName);
-				bool flag = false;
+				bool found = false;
 				if (node != null)
 				{
 					val = node.Value;
-					flag = true;
+					found = true;
 				}
-				return flag;
+				return found;
 			}
 
 			public static bool TryGetBool(XmlNode node, string attribName, ref bool val)
 			{
 				node = node.Attributes.GetNamedItem(attribName);
-				bool flag = false;
+				bool found = false;
 				if (node != null)
 				{
 					// Text other than "true" or "false" must be an integer, where any nonzero
@@ -1277,46 +1277,46 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						val = true;
 					}
-					flag = true;
+					found = true;
 				}
-				return flag;
+				return found;
 			}
 
 			public static bool TryGetInt(XmlNode node, string attribName, ref int val)
 			{
 				node = node.Attributes.GetNamedItem(attribName);
-				bool flag = false;
+				bool found = false;
 				if (node != null)
 				{
 					// Parse throws on malformed text. Only a missing attribute gives false.
 					val = int.Parse(node.Value);
-					flag = true;
+					found = true;
 				}
-				return flag;
+				return found;
 			}
 
 			public static bool TryGetFloat(XmlNode node, string attribName, ref float val)
 			{
 				node = node.Attributes.GetNamedItem(attribName);
-				bool flag = false;
+				bool found = false;
 				if (node != null)
 				{
 					val = float.Parse(node.Value);
-					flag = true;
+					found = true;
 				}
-				return flag;
+				return found;
 			}
 
 			public static bool TryGetDouble(XmlNode node, string attribName, ref double val)
 			{
 				node = node.Attributes.GetNamedItem(attribName);
-				bool flag = false;
+				bool found = false;
 				if (node != null)
 				{
 					val = double.Parse(node.Value);
-					flag = true;
+					found = true;
 				}
-				return flag;
+				return found;
 			}
 		}
 

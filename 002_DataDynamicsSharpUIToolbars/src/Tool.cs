@@ -331,14 +331,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "DockWrapRow", ref dockWrapRowIndex);
 			ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "AdaptiveUICounter", ref adaptiveUICounter);
 			ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "MenuMergeOrder", ref mergeOrder);
-			// num is reused for both enum attributes. Each enum is assigned only when its own
+			// enumValue is reused for both enum attributes. Each enum is assigned only when its own
 			// attribute parses.
-			int num = 0;
-			if (ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "DisplayStyle", ref num))
-				captionStyleValue = (ToolCaptionStyles)num;
+			int enumValue = 0;
+			if (ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "DisplayStyle", ref enumValue))
+				captionStyleValue = (ToolCaptionStyles)enumValue;
 
-			if (ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "MenuMergeType", ref num))
-				mergeType = (MergeTypes)num;
+			if (ImageSerializer.XmlAttributeHelper.TryGetInt(elm, "MenuMergeType", ref enumValue))
+				mergeType = (MergeTypes)enumValue;
 
 			ImageSerializer.XmlAttributeHelper.TryGetString(elm, "Name", ref toolName);
 
@@ -1426,13 +1426,13 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				strName										= strBase;
 				BandCollection			bands				= ownerBand.BandsLocation;
-				int						num					= 1;
+				int						suffix					= 1;
 				// Numbering starts at 1 and takes the first free suffix among all bands: with
 				// tool1 and tool2 taken, the result is "tool3". It is null when the band has no
 				// band collection.
-				while (bands.FindTool(strName + num.ToString()) != null)
-					num++;
-				strName										+= num.ToString();
+				while (bands.FindTool(strName + suffix.ToString()) != null)
+					suffix++;
+				strName										+= suffix.ToString();
 			}
 			return strName;
 		}
