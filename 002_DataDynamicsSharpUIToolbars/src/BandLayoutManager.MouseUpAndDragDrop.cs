@@ -941,12 +941,12 @@ namespace DataDynamics.SharpUI.Toolbars
 				return null;
 
 			//construct the object
-			object obj = ci.Invoke(new object[] {tool, band, name});
+			object instance = ci.Invoke(new object[] {tool, band, name});
 
-			if(!(obj is Tool))
+			if(!(instance is Tool))
 				return null;
 
-			tool = (Tool) obj;
+			tool = (Tool) instance;
 
 			return tool;
 		}

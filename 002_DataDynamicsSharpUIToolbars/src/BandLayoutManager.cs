@@ -639,11 +639,11 @@ namespace DataDynamics.SharpUI.Toolbars
 			// Lookup order is an existing control by name, then a design component, and only then
 			// a new dock.
 			Control control = this.toolbarManager.FindControlByName(strName);
-			object obj = null;
+			object component = null;
 			Dock dock;
 			if (control == null)
 			{
-				obj = this.toolbarManager.FindDesignComponent(strName);
+				component = this.toolbarManager.FindDesignComponent(strName);
 			}
 			if (control != null && control is Dock)
 			{
@@ -651,9 +651,9 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 			else
 			{
-				if (obj != null && obj is Dock)
+				if (component != null && component is Dock)
 				{
-					dock = (obj as Dock);
+					dock = (component as Dock);
 				}
 				else
 				{
@@ -661,8 +661,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// At design time the dock is created through the designer so it is a named
 						// component of the form.
-						obj = this.toolbarManager.CreateNamedDesignComponent(typeof(Dock), strName);
-						dock = (obj as Dock);
+						component = this.toolbarManager.CreateNamedDesignComponent(typeof(Dock), strName);
+						dock = (component as Dock);
 						if (this.hostControl != null)
 						{
 							this.hostControl.Controls.Add(dock);

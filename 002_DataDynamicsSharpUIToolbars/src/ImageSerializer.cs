@@ -1205,15 +1205,15 @@ namespace DataDynamics.SharpUI.Toolbars
 				bool found = false;
 				if (xmlNode != null)
 				{
-					string value = xmlNode.Value;
+					string fontName = xmlNode.Value;
 					xmlNode = controlNode.Attributes.GetNamedItem("FontSize");
 					if (xmlNode != null)
 					{
-						float single = Convert.ToSingle(xmlNode.Value);
+						float fontSize = Convert.ToSingle(xmlNode.Value);
 						xmlNode = controlNode.Attributes.GetNamedItem("FontStyle");
 						// A style stored as text that is not an integer throws FormatException.
 						FontStyle fontStyle = (xmlNode != null ? (FontStyle)int.Parse(xmlNode.Value) : FontStyle.Regular);
-						font = new Font(value, single, fontStyle);
+						font = new Font(fontName, fontSize, fontStyle);
 						found = true;
 					}
 				}
@@ -1235,8 +1235,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						// The text is encoded as UTF-8 in this step, so characters outside ASCII
 						// survive when the bytes are decoded as UTF-8.
-						byte[] numArray = Encoding.UTF8.GetBytes(xmlCDataSection.Data);
-						str = new string(Encoding.UTF8.GetChars(numArray));
+						byte[] utf8Bytes = Encoding.UTF8.GetBytes(xmlCDataSection.Data);
+						str = new string(Encoding.UTF8.GetChars(utf8Bytes));
 					}
 				}
 				return str;

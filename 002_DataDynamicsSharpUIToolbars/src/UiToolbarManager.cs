@@ -2308,12 +2308,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						continue;
 					}
-					object obj = ctor.Invoke(new object[]{});
-					if (!(obj is Command))
+					object instance = ctor.Invoke(new object[]{});
+					if (!(instance is Command))
 					{
 						continue;
 					}
-					c = (Command)obj;
+					c = (Command)instance;
 					if(c == null)
 					{
 						continue;
@@ -2417,12 +2417,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					{
 						continue;
 					}
-					object obj = ctor.Invoke(new object[]{});
-					if (!(obj is Band))
+					object instance = ctor.Invoke(new object[]{});
+					if (!(instance is Band))
 					{
 						continue;
 					}
-					b = (Band)obj;
+					b = (Band)instance;
 					if (b == null)
 					{
 						continue;
@@ -2553,12 +2553,12 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							continue;
 						}
-						object obj = ctor.Invoke(new object[]{});
-						if (!(obj is Tool))
+						object instance = ctor.Invoke(new object[]{});
+						if (!(instance is Tool))
 						{
 							continue;
 						}
-						t = (Tool)obj;
+						t = (Tool)instance;
 						if (t == null)
 						{
 							continue;
@@ -3088,12 +3088,12 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							continue;
 						}
-						object obj = ctor.Invoke(new object[]{});
-						if (!(obj is Command))
+						object instance = ctor.Invoke(new object[]{});
+						if (!(instance is Command))
 						{
 							continue;
 						}
-						tempTool = (Command)obj;
+						tempTool = (Command)instance;
 						if(tempTool == null)
 						{
 							continue;
@@ -3191,12 +3191,12 @@ namespace DataDynamics.SharpUI.Toolbars
 						{
 							continue;
 						}
-						object obj = ctor.Invoke(new object[]{});
-						if (!(obj is Tool))
+						object instance = ctor.Invoke(new object[]{});
+						if (!(instance is Tool))
 						{
 							continue;
 						}
-						tempTool = (Tool)obj;
+						tempTool = (Tool)instance;
 						if(tempTool == null)
 						{
 							continue;
@@ -3318,12 +3318,12 @@ namespace DataDynamics.SharpUI.Toolbars
 							{
 								continue;
 							}
-							object obj = ctor.Invoke(new object[]{});
-							if (!(obj is Band))
+							object instance = ctor.Invoke(new object[]{});
+							if (!(instance is Band))
 							{
 								continue;
 							}
-							b = (Band)obj;
+							b = (Band)instance;
 							if(b == null)
 							{
 								continue;

@@ -83,9 +83,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				case ToolbarFeature.logical:
 				{
-					bool flag = false;
-					ImageSerializer.XmlAttributeHelper.TryGetBool(element, "PropertyValue", ref flag);
-					this.propertyValue = flag;
+					bool boolValue = false;
+					ImageSerializer.XmlAttributeHelper.TryGetBool(element, "PropertyValue", ref boolValue);
+					this.propertyValue = boolValue;
 					return;
 				}
 				case ToolbarFeature.dot_net_object:
