@@ -985,7 +985,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		public bool DesignTimeWndProc(ref Message msg)
 		{
 			// WM_LBUTTONDOWN
-			if (msg.Msg == 0x0201)
+			if (msg.Msg == NativeConstants.WmLButtonDown)
 			{
 				// The low word of LParam is x. With its high bit set it is turned into a negative
 				// value, because a captured mouse can report points left of the client area.
@@ -1004,7 +1004,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			// WM_MOUSEMOVE
-			if (msg.Msg == 0x0200)
+			if (msg.Msg == NativeConstants.WmMouseMove)
 			{
 				int x = msg.LParam.ToInt32() & 0xffff;
 				if ((x&0x8000) > 0)
@@ -1019,7 +1019,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			// WM_LBUTTONUP
-			if (msg.Msg == 0x0202)
+			if (msg.Msg == NativeConstants.WmLButtonUp)
 			{
 				int x = msg.LParam.ToInt32() & 0xffff;
 				if ((x&0x8000) > 0)
@@ -1034,14 +1034,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 
 			// WM_MOUSELEAVE
-			if (msg.Msg == 0x02A3)
+			if (msg.Msg == NativeConstants.WmMouseLeave)
 			{
 				PaneManager.OnChannelEnter(EventArgs.Empty, this);
 				return true;
 			}
 
 			// WM_MOUSEHOVER
-			if (msg.Msg == 0x02A1)
+			if (msg.Msg == NativeConstants.WmMouseHover)
 			{
 				Cursor = Cursors.Default;
 			}

@@ -233,7 +233,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				}
 			}
 			
-			if (msg.Msg == 0x0021) // WM_MOUSEACTIVATE
+			if (msg.Msg == NativeConstants.WmMouseActivate)
 			{
 				// 3 activates the window and discards the click, so a click that only activates
 				// the form does not also act on it.
@@ -248,7 +248,7 @@ namespace DataDynamics.SharpUI.Toolbars {
 				return;
 			}
 
-			if (msg.Msg == 0x00a1)	//WM_NCLBUTTONDOWN:
+			if (msg.Msg == NativeConstants.WmNcLButtonDown)
 			{
 				// 2 is the caption hit test (on Mono the close box's too, which is left to close).
 				// Except in the WindowsXP style, the manager runs the drag instead of the normal
@@ -266,13 +266,13 @@ namespace DataDynamics.SharpUI.Toolbars {
 			}
 
 			// Right-clicks on the frame are swallowed, so the system menu never opens.
-			if (msg.Msg == 0x00a4)	//WM_NCRBUTTONDOWN
+			if (msg.Msg == NativeConstants.WmNcRButtonDown)
 			{
 				msg.Result = (IntPtr)0;
 				return;
 			}
 
-			if (msg.Msg == 0x00a5)	//WM_NCRBUTTONDBLCLK:
+			if (msg.Msg == NativeConstants.WmNcRButtonUp)
 			{
 				ShowWindow();
 				msg.Result = (IntPtr)0;
