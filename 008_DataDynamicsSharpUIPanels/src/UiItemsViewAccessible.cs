@@ -34,9 +34,9 @@ namespace DataDynamics.SharpUI.Panels
             get
             {
                 UiItemsView view = Owner as UiItemsView;
-                // A single-selection view reports itself as a plain client area; any other
+                // A view without selection reports itself as a plain client area; any other
                 // selection type reports a list.
-                if (view.SelectionType == SelectionType.Single)
+                if (view.SelectionType == SelectionType.None)
                     return AccessibleRole.Client;
                 return AccessibleRole.List;
             }

@@ -66,6 +66,17 @@ namespace DataDynamics.SharpUI.Panels.Tests
 		}
 
 		[Fact]
+		public void AViewWithSelectionReportsAListRoleAndOneWithoutAClientRole()
+		{
+			using (Form form = new Form())
+			{
+				Assert.Equal(AccessibleRole.List, ShowItems(form, SelectionType.Single, 1).AccessibilityObject.Role);
+				Assert.Equal(AccessibleRole.List, ShowItems(form, SelectionType.Multiple, 1).AccessibilityObject.Role);
+				Assert.Equal(AccessibleRole.Client, ShowItems(form, SelectionType.None, 1).AccessibilityObject.Role);
+			}
+		}
+
+		[Fact]
 		public void UpAndDownOnAnEmptyMultipleSelectionViewSelectNothing()
 		{
 			using (Form form = new Form())
