@@ -185,6 +185,38 @@ namespace DataDynamics.Tests
 			}
 		}
 
+		[Fact]
+		public void PastedSiblingTakesTheParentAsBaseAndPastedChildTheClickedNode()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			using (UiStylesTreeCtrl tree = CreateTree(manager.Styles))
+			{
+				tree.CmdCopyNode(Find(tree.Nodes, "Hot.Heading"));
+				tree.CmdPasteAsSibling(Find(tree.Nodes, "Hot.Button"));
+				tree.CmdPasteAsChild(Find(tree.Nodes, "Hot.Button"));
+
+				Assert.Same(manager["Hot"], manager["Hot.Heading - 1"].BaseStyle);
+				Assert.NotNull(Find(Find(tree.Nodes, "Hot").Nodes, "Hot.Heading - 1"));
+				Assert.Same(manager["Hot.Button"], manager["Hot.Heading - 2"].BaseStyle);
+			}
+		}
+
+		[Fact]
+		public void PastedSiblingInTheFlatViewGetsNoBaseStyle()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			using (UiStylesTreeCtrl tree = CreateTree(manager.Styles))
+			{
+				tree.Type = UiStylesTreeCtrl.DisplayType.Flat;
+				tree.Rebuild();
+				tree.CmdCopyNode(Find(tree.Nodes, "Hot.Heading"));
+				tree.CmdPasteAsSibling(Find(tree.Nodes, "Hot.Button"));
+
+				Assert.True(manager.Contains("Hot.Heading - 1"));
+				Assert.Null(manager["Hot.Heading - 1"].BaseStyle);
+			}
+		}
+
 		#endregion
 	}
 }

@@ -1008,10 +1008,9 @@ namespace DataDynamics.Shared.Design
 						tvNode = TreeCtrl.AddNode(TreeCtrl.Nodes, parent, hierNode);
 						if (tvNode != null && CurrentNode != null)
 						{
-							// The base style comes from the node the paste was invoked on, not
-							// from the parent argument. For a sibling paste, this makes the
-							// clicked node the base even though the new node sits beside it.
-							IuiStyleHierarchyNode hierParentNode = TreeCtrl.GetTaggedHierarchyNode(CurrentNode);
+							// The base style comes from the parent the node was added under; with
+							// no parent (root, or the flat view) no base style is set.
+							IuiStyleHierarchyNode hierParentNode = TreeCtrl.GetTaggedHierarchyNode(parent);
 							if (hierParentNode != null)
 								hierNode.Style.BaseStyle = hierParentNode.Style;
 							if (TreeCtrl.Styles != null) TreeCtrl.Styles.Add(hierNode.Style);
