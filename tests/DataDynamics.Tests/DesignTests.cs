@@ -133,6 +133,17 @@ namespace DataDynamics.Tests
 		}
 
 		[Fact]
+		public void EditControlTextSetBeforeItIsCreatedReadsBack()
+		{
+			using (UiEditCtrl edit = new UiEditCtrl())
+			{
+				Assert.Equal("", edit.Text);
+				edit.Text = "Yes";
+				Assert.Equal("Yes", edit.Text);
+			}
+		}
+
+		[Fact]
 		public void PickingAValueInADropDownWritesItIntoTheStyle()
 		{
 			using (Form host = new Form())

@@ -39,7 +39,7 @@ namespace DataDynamics.Shared.Design
 			{
 				if(m_editCtrl == null)
 				{
-					return "";
+					return (m_strText != null) ? m_strText : "";
 				}
 				else
 				{
@@ -79,7 +79,7 @@ namespace DataDynamics.Shared.Design
 		protected override void OnCreateControl()
 		{
 			base.OnCreateControl ();
-			// The box is created here, so until then the Text getter returns "".
+			// The box is created here, so until then the Text getter returns the pending m_strText.
 			System.Windows.Forms.Control ctrl = CrateControl();
 			Controls.Add(ctrl);
 		}
