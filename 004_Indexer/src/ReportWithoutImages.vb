@@ -176,18 +176,19 @@ Public Class ReportWithoutImages
         reader = command.ExecuteReader(False)
 
 
-        'Get the first row that contains the mpg file name
-        reader.Read()
+        'Get the first row that contains the mpg file name; with none, the detail stays empty
+        If reader.Read() Then
 
-        ' Columns are read by position, so these indexes must follow the SELECT list order:
-        ' Filename, UserFieldA, UserFieldB, UserFieldC, Year.
-        Filename.Text = reader.GetString(0)
-        ' The caption from NGet follows the value after a space, so "3" with caption "Discs"
-        ' prints "3 Discs".
-        UserFieldA.Text = reader.GetString(1) + " " + NGet("UserFieldA", "Caption")
-        UserFieldB.Text = reader.GetString(2) + " " + NGet("UserFieldB", "Caption")
-        UserFieldC.Text = reader.GetString(3) + " " + NGet("UserFieldC", "Caption")
-        Year.Text = reader.GetString(4)
+            ' Columns are read by position, so these indexes must follow the SELECT list order:
+            ' Filename, UserFieldA, UserFieldB, UserFieldC, Year.
+            Filename.Text = reader.GetString(0)
+            ' The caption from NGet follows the value after a space, so "3" with caption "Discs"
+            ' prints "3 Discs".
+            UserFieldA.Text = reader.GetString(1) + " " + NGet("UserFieldA", "Caption")
+            UserFieldB.Text = reader.GetString(2) + " " + NGet("UserFieldB", "Caption")
+            UserFieldC.Text = reader.GetString(3) + " " + NGet("UserFieldC", "Caption")
+            Year.Text = reader.GetString(4)
+        End If
 
         ' The reader is closed and disposed before its command, and each detail pass creates and
         ' frees its own command.

@@ -6,11 +6,12 @@ Public Class ReportTests
 
     ''' <summary>
     ''' Runs the report from the main window, closing the title dialog and, where no printer is set up,
-    ''' the report's warning about it.
+    ''' the report's warning about it; beforeReport runs once the record is selected.
     ''' </summary>
-    Private Shared Function Run(ByVal data As TestData, ByVal id As String) As ReportWithoutImages
+    Private Shared Function Run(ByVal data As TestData, ByVal id As String, Optional ByVal beforeReport As Action = Nothing) As ReportWithoutImages
         data.ShowWindow()
         data.SelectRecord(id)
+        If beforeReport IsNot Nothing Then beforeReport()
         Dim titleShown As Boolean
         Using timer As New Timer With {.Interval = 50}
             AddHandler timer.Tick, Sub()
@@ -49,6 +50,21 @@ Public Class ReportTests
         Using data As New TestData
             Dim id As String = data.AddRecord(data.MakeFile("O'Brien.mpg", 10), "", "2001")
             Assert.Equal("2001", Run(data, id).Year.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARecordGoneFromTheDatabaseLeavesTheDetailEmpty()
+        Using data As New TestData
+            CurrentSettings = New IndexSettings With {.UserFieldInUse = "Discs;Boxes;Shelves"}
+            Dim id As String = data.AddRecord(data.MakeFile("gone.mpg", 10), "Gone", "1999", "", "3")
+            Dim p As New Collection
+            p.Add(id, "@RecordID")
+            ' Another user of the shared database removes the record once it is chosen.
+            Dim report As ReportWithoutImages = Run(data, id, Sub() ExecuteNonQuery("delete from dataentry where recordid = @RecordID", p))
+
+            Assert.Equal("Collection", report.TitleLabel.Text)
+            Assert.True(report.Filename.Text = "" AndAlso report.UserFieldA.Text = "" AndAlso report.Year.Text = "")
         End Using
     End Sub
 
