@@ -276,9 +276,8 @@ namespace DataDynamics.SharpUI.Input {
 				{
 					UiStyle commonStyle = this.DesignTimeStyle;
 					ImageAlignment backImageAlign = (commonStyle == null ? ImageAlignment.TopLeft : commonStyle.ImageAlignment);
-					// The style is dereferenced without a null check on both branches, so a null
-					// DesignTimeStyle throws here.
-					if((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0)
+					// With no style there are no rounded corners to keep the text clear of.
+					if(commonStyle != null && ((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0))
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;
@@ -301,7 +300,7 @@ namespace DataDynamics.SharpUI.Input {
 				else
 				{
 					UiStyle commonStyle = this.DesignTimeStyle;
-					if((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0)
+					if(commonStyle != null && ((commonStyle.Corners.RoundedCorners & RoundedCornerFlags.TopLeft)>0 || (commonStyle.Corners.RoundedCorners & RoundedCornerFlags.BottomLeft)>0))
 					{
 						textRect.Width -= commonStyle.Corners.RadiusX;
 						textRect.X += commonStyle.Corners.RadiusX;

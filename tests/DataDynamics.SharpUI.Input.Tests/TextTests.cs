@@ -155,5 +155,31 @@ namespace DataDynamics.SharpUI.Input.Tests
 				form.Close();
 			}
 		}
+
+		/// <summary>
+		/// The base control with a button has no styles of its own: its editor area is then the
+		/// content area less a pixel's frame.
+		/// </summary>
+		[Fact]
+		public void ControlWithButtonAndNoStylesPlacesItsEditorInItsContentArea()
+		{
+			BareControlWithButton control = new BareControlWithButton();
+			Form form = Ui.Show(control);
+			try
+			{
+				Rectangle editor = control.Editor;
+				Assert.False(editor.IsEmpty);
+				Assert.True(control.ClientRectangle.Contains(editor));
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		private class BareControlWithButton : UiControlWithButtonBase
+		{
+			public Rectangle Editor { get { return EditorRectangle; } }
+		}
 	}
 }
