@@ -571,21 +571,22 @@ namespace DataDynamics.SharpUI.Input
 				switch(e.ListChangedType)
 				{
 					// Removes the deleted row first, then moves each higher index down by one.
-					// With checked {2, 5} and row 3 deleted, the set becomes {2, 4}.
+					// With checked {2, 5} and row 3 deleted, the set becomes {2, 4}. A deleted
+					// row's index comes in NewIndex; OldIndex is -1.
 					case ListChangedType.ItemDeleted:
-						if(itemsChecked.Contains(e.OldIndex))
-							itemsChecked.Remove(e.OldIndex);
+						if(itemsChecked.Contains(e.NewIndex))
+							itemsChecked.Remove(e.NewIndex);
 
 						// Decrement the values in the itemsChecked that are 
 						// above the deleted index, as their index have moved.						
 						for (int i = 0; i < itemsChecked.Count; i++)
 						{							
 							int itemChecked=(int)itemsChecked[i];
-							if(e.OldIndex<itemChecked)
+							if(e.NewIndex<itemChecked)
 								itemsChecked[i]=itemChecked-1;
 						}
 
-						OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Remove,e.OldIndex));
+						OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Remove,e.NewIndex));
 						break;
 					// Only indices strictly above NewIndex are moved, so a checked row at exactly
 					// NewIndex keeps its index. With checked {2, 5} and a row added at 2, the set

@@ -1,4 +1,6 @@
 using System;
+using System.Collections.Generic;
+using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Input;
@@ -383,6 +385,40 @@ namespace DataDynamics.SharpUI.Input.Tests
 			{
 				form.Close();
 			}
+		}
+
+		/// <summary>
+		/// A combo bound to a list keeps each check mark on its row when rows of the list go.
+		/// </summary>
+		[Fact]
+		public void BoundComboKeepsItsCheckMarksOnTheirRows()
+		{
+			BindingList<string> rows = new BindingList<string>(new List<string> { "a", "b", "c", "d" });
+			UiComboBox combo = new UiComboBox();
+			combo.DropDownStyle = ComboBoxStyle.DropDownList;
+			combo.DropDownView = ListBoxView.CheckBoxList;
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.DataSource = rows;
+				combo.SetChecked(1, true);
+				combo.SetChecked(3, true);
+				// "c" goes: "b" and "d" stay checked, now at 1 and 2.
+				rows.RemoveAt(2);
+				Assert.Equal(new bool[] { false, true, true }, Checks(combo));
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		private static bool[] Checks(UiComboBox combo)
+		{
+			bool[] checks = new bool[combo.Items.Count];
+			for (int i = 0; i < checks.Length; i++)
+				checks[i] = combo.GetChecked(i);
+			return checks;
 		}
 
 		/// <summary>
