@@ -588,16 +588,16 @@ namespace DataDynamics.SharpUI.Input
 
 						OnCollectionChanged(new UiListItemCollectionChangedEventArgs(UiCollectionChangedAction.Remove,e.NewIndex));
 						break;
-					// Only indices strictly above NewIndex are moved, so a checked row at exactly
-					// NewIndex keeps its index. With checked {2, 5} and a row added at 2, the set
-					// becomes {2, 6}.
+					// Indices at or above NewIndex are moved, so a checked row at exactly NewIndex
+					// moves down with its row. With checked {2, 5} and a row added at 2, the set
+					// becomes {3, 6}.
 					case ListChangedType.ItemAdded:
 						// Increment the values in the itemsChecked that are 
-						// above the added index, as their index have moved.
+						// at or above the added index, as their index have moved.
 						for (int i = 0; i < itemsChecked.Count; i++)
 						{							
 							int itemChecked=(int)itemsChecked[i];
-							if(e.NewIndex<itemChecked)
+							if(e.NewIndex<=itemChecked)
 								itemsChecked[i]=itemChecked+1;
 						}
 

@@ -388,7 +388,7 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		/// <summary>
-		/// A combo bound to a list keeps each check mark on its row when rows of the list go.
+		/// A combo bound to a list keeps each check mark on its row when rows of the list go or come.
 		/// </summary>
 		[Fact]
 		public void BoundComboKeepsItsCheckMarksOnTheirRows()
@@ -406,6 +406,9 @@ namespace DataDynamics.SharpUI.Input.Tests
 				// "c" goes: "b" and "d" stay checked, now at 1 and 2.
 				rows.RemoveAt(2);
 				Assert.Equal(new bool[] { false, true, true }, Checks(combo));
+				// "x" comes in before "b": "b" and "d" stay checked, now at 2 and 3.
+				rows.Insert(1, "x");
+				Assert.Equal(new bool[] { false, false, true, true }, Checks(combo));
 			}
 			finally
 			{
