@@ -1692,7 +1692,7 @@ namespace DataDynamics.SharpUI.Input
 		/// <summary>
 		/// Signed day distance dt1 minus dt2, walking whole years so leap years count. Example: dt1
 		/// 2024-01-02 (day 2), dt2 2023-12-30 (day 364) gives 2-364+365 = 3. When dt1 is the later
-		/// year, each step adds the length of currentYear and moves down one year, so currentYear walks from
+		/// year, each step adds the length of the year below currentYear and moves down one year, so currentYear walks from
 		/// dt1.Year toward dt2.Year.
 		/// </summary>
 		private int SelectedCellsTotal(DateTime dt1,DateTime dt2)
@@ -1708,7 +1708,7 @@ namespace DataDynamics.SharpUI.Input
 				{
 					if(dt1.Year>dt2.Year)
 					{
-						timeValue+=System.DateTime.IsLeapYear(currentYear)? 366:365;
+						timeValue+=System.DateTime.IsLeapYear(currentYear-1)? 366:365;
 						currentYear--;
 					}
 					else

@@ -79,6 +79,28 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// A range from the end of 2023 into leap year 2024 counts the days of 2023 between.
+		/// </summary>
+		[Fact]
+		public void CalendarRangeEndsOnTheDayGivenAcrossTheTurnOfALeapYear()
+		{
+			UiCalendar calendar = new UiCalendar();
+			Form form = Ui.Show(calendar);
+			try
+			{
+				calendar.Value = new DateTime(2023, 12, 30);
+				calendar.SelectionStart = new DateTime(2023, 12, 30);
+				calendar.SelectionEnd = new DateTime(2024, 1, 2);
+				Assert.Equal(new DateTime(2023, 12, 30), calendar.SelectionStart);
+				Assert.Equal(new DateTime(2024, 1, 2), calendar.SelectionEnd);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void CalendarComboStepsItsDateAndTakesTheDayClickedInItsDropDown()
 		{
