@@ -64,9 +64,9 @@ namespace DataDynamics.SharpUI.Input
             // Unchecked takes the image from BackOptions and every other state takes style.Image,
             // so Checked and Indeterminate share one picture.
             Image image = checkState == CheckState.Unchecked ? style.BackOptions.Image : style.Image;
-            // Unchecked shows TrueText and every other state shows FalseText; the pairing is as
-            // the style defines it.
-            string text = checkState == CheckState.Unchecked ? style.TextFormat.TrueText : style.TextFormat.FalseText;
+            // Unchecked shows FalseText and every other state shows TrueText, as the check box
+            // caption pairs them.
+            string text = checkState == CheckState.Unchecked ? style.TextFormat.FalseText : style.TextFormat.TrueText;
 
             if (image != null)
             {

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
+using DataDynamics.Shared;
 using DataDynamics.SharpUI.Input;
 using Xunit;
 
@@ -70,6 +71,45 @@ namespace DataDynamics.SharpUI.Input.Tests
 			{
 				form.Close();
 			}
+		}
+
+		/// <summary>
+		/// A drawn check box whose style has a true text and no false text shows the text when
+		/// checked and the plain box when unchecked.
+		/// </summary>
+		[Fact]
+		public void CheckBoxShowsItsTrueTextOnlyWhenChecked()
+		{
+			UiCheckBox plain = new UiCheckBox();
+			UiCheckBox texted = new UiCheckBox();
+			plain.FlatStyle = texted.FlatStyle = UiFlatStyle.Office2007;
+			texted.Styles.CheckBoxStyle.Normal.TextFormat.TrueText = "X";
+			Form form = Ui.Show(new UiButton(), plain, texted);
+			try
+			{
+				Cursor.Position = new Point(Screen.PrimaryScreen.Bounds.Right - 1, Screen.PrimaryScreen.Bounds.Bottom - 1);
+				Assert.True(SameLook(plain, texted));
+				plain.Checked = texted.Checked = true;
+				Ui.Pump();
+				Assert.False(SameLook(plain, texted));
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
+		private static bool SameLook(Control first, Control second)
+		{
+			using (Bitmap a = Ui.Snapshot(first))
+			using (Bitmap b = Ui.Snapshot(second))
+			{
+				for (int x = 0; x < a.Width; x++)
+					for (int y = 0; y < a.Height; y++)
+						if (a.GetPixel(x, y) != b.GetPixel(x, y))
+							return false;
+			}
+			return true;
 		}
 
 		[Fact]
