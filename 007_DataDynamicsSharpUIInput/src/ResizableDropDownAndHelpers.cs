@@ -463,9 +463,9 @@ internal class ResizableDropDown : DropDownWindowBase
 	{
 		if (this.ResizeTimer != null)
 		{
-			// Disabling the timer stops a pending tick from capturing the mouse for a disposed
+			// Disposing the timer stops a pending tick from capturing the mouse for a disposed
 			// window.
-			this.ResizeTimer.Enabled = false;
+			this.ResizeTimer.Dispose();
 			this.ResizeTimer = null;
 		}
 		base.Capture = false;
@@ -489,10 +489,10 @@ internal class ResizableDropDown : DropDownWindowBase
 	{
 		try
 		{
-			// Disabling the timer on the first tick makes it fire only once. It is the ticking
+			// Disposing the timer on the first tick makes it fire only once. It is the ticking
 			// timer itself: a second click may have started another in its place, and closing
 			// the window clears the field.
-			((Forms.Timer)timeObject).Enabled = false;
+			((Forms.Timer)timeObject).Dispose();
 			// Taking capture during teardown would act on a window that is going away.
 			if (this.Disposing)
 				return;

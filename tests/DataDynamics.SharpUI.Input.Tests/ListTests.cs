@@ -271,6 +271,44 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// Two releases inside the picture drop-down within 250 ms start two timers that take the
+		/// mouse again: each fires once and is then disposed.
+		/// </summary>
+		[Fact]
+		public void PictureDropDownFiresEachCaptureTimerOnceAndDisposesIt()
+		{
+			UiPictureCombo combo = new UiPictureCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				Form popup = (Form)Application.OpenForms[Application.OpenForms.Count - 1];
+				Point inside = new Point(popup.ClientSize.Width / 2, 5);
+				Cursor.Position = popup.PointToScreen(inside);
+				int ticks = 0;
+				int disposed = 0;
+				for (int i = 0; i < 2; i++)
+				{
+					Ui.Call(popup, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, inside.X, inside.Y, 0));
+					Timer timer = (Timer)Ui.Field(popup, "ResizeTimer");
+					timer.Tick += delegate { ticks++; };
+					timer.Disposed += delegate { disposed++; };
+				}
+				DateTime until = DateTime.Now.AddMilliseconds(1000);
+				while (DateTime.Now < until)
+					Application.DoEvents();
+				Assert.Equal(2, ticks);
+				Assert.Equal(2, disposed);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void CalculatorComboWorksOutTheSumStartedInItsBox()
 		{
