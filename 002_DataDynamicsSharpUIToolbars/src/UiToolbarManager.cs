@@ -2288,6 +2288,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			while(index < elementCount)
 			{	
 				Command c = commands.FindByName(nameList[index].ToString());
+				index++;
 				string tName = binReader.ReadString();
 				// add the item
 				if(c == null)
@@ -2297,10 +2298,12 @@ namespace DataDynamics.SharpUI.Toolbars
 						continue;
 					}
 					// Only Command subclasses with a public parameterless constructor can be
-					// recreated. Any other saved type is skipped.
+					// recreated. Any other saved type is skipped, its data read into a plain
+					// Command, which reads all that a type outside this library can save.
 					Type t = Type.GetType(tName);
 					if (t == null || !typeof(Command).IsAssignableFrom(t))
 					{
+						new Command().Load(binReader);
 						continue;
 					}
 					ConstructorInfo ctor = t.GetConstructor(new Type[]{});
@@ -2347,7 +2350,6 @@ namespace DataDynamics.SharpUI.Toolbars
 					// command exists in our collection already
 					c.Load(binReader);
 				}
-				index++;
 			}
 
 			// finish with our footer

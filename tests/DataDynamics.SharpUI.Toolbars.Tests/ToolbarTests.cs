@@ -391,6 +391,27 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal("Ctrl+O", manager.Commands["cmdOpen"].Shortcuts[0].DisplayText);
 			Assert.Equal("cmdOpen", manager.Bands["standard"].Tools[0].Command.Name);
 		}
+
+		/// <summary>A type of the program's own, which the layout names but the library cannot find.</summary>
+		private class OwnCommand : Command { }
+
+		[Fact]
+		public void LayoutWithACommandOfTheProgramsOwnTypeLoadsTheOthers()
+		{
+			manager.Commands.Add(new OwnCommand { Name = "cmdOwn" });
+			Command open = NewCommand("cmdOpen", "Open");
+			Show();
+			MemoryStream saved = new MemoryStream();
+			manager.SaveLayout(saved, FileFormat.Binary, LayoutOptions.Commands);
+			manager.Commands.Remove(manager.Commands["cmdOwn"]);
+			open.Enabled = false;
+
+			saved.Position = 0;
+			manager.LoadLayout(saved, FileFormat.Binary, LayoutOptions.Commands);
+
+			Assert.True(manager.Commands["cmdOpen"].Enabled);
+		}
+
 			[Fact]
 		public void FloatedToolbarGetsItsOwnWindowAndDocksBack()
 		{
