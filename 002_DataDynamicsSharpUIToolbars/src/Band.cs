@@ -642,6 +642,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 							if (currnetTool == null)
 							{
+								SkipToolBinary(binReader);
 								continue;
 							}
 
@@ -659,6 +660,10 @@ namespace DataDynamics.SharpUI.Toolbars
 								this.tools.Insert(nLocationIndex, currnetTool);
 							}
 							currnetTool.LoadBinary(binReader);
+						}
+						else
+						{
+							SkipToolBinary(binReader);
 						}
 					}
 				}
@@ -687,6 +692,18 @@ namespace DataDynamics.SharpUI.Toolbars
 					currnetTool.LoadBinary(binReader);
 				}
             }
+        }
+
+        /// <summary>
+        /// Reads past the location index, band key and data of a tool that is not created, so the
+        /// next tool is read from its own start. The data is read into a plain ButtonTool, which
+        /// reads all that a tool without tags of its own saves.
+        /// </summary>
+        internal static void SkipToolBinary(BinaryReader binReader)
+        {
+            binReader.ReadInt32();
+            binReader.ReadString();
+            new ButtonTool().LoadBinary(binReader);
         }
 
         /// <summary>

@@ -2553,6 +2553,7 @@ namespace DataDynamics.SharpUI.Toolbars
 						ConstructorInfo ctor = type.GetConstructor(new Type[]{});
 						if (ctor == null)
 						{
+							Band.SkipToolBinary(binReader);
 							continue;
 						}
 						object instance = ctor.Invoke(new object[]{});
@@ -2603,6 +2604,10 @@ namespace DataDynamics.SharpUI.Toolbars
 								}
 							}
 						}
+					}
+					else
+					{
+						Band.SkipToolBinary(binReader);
 					}
 				}
 				else

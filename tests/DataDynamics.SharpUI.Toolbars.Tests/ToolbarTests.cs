@@ -392,8 +392,9 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal("cmdOpen", manager.Bands["standard"].Tools[0].Command.Name);
 		}
 
-		/// <summary>A type of the program's own, which the layout names but the library cannot find.</summary>
+		/// <summary>Types of the program's own, which the layout names but the library cannot find.</summary>
 		private class OwnCommand : Command { }
+		private class OwnTool : ButtonTool { }
 
 		[Fact]
 		public void LayoutWithACommandOfTheProgramsOwnTypeLoadsTheOthers()
@@ -410,6 +411,23 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			manager.LoadLayout(saved, FileFormat.Binary, LayoutOptions.Commands);
 
 			Assert.True(manager.Commands["cmdOpen"].Enabled);
+		}
+
+		[Fact]
+		public void LayoutWithAToolOfTheProgramsOwnTypeLoadsTheOthers()
+		{
+			OwnTool own = new OwnTool();
+			own.Name = "own";
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, own, open);
+			MemoryStream saved = new MemoryStream();
+			bar.Save(saved, FileFormat.Binary);
+			bar.Tools.Remove(own);
+			open.Visible = false;
+
+			bar.Load(new MemoryStream(saved.ToArray()), FileFormat.Binary);
+
+			Assert.True(open.Visible);
 		}
 
 			[Fact]
