@@ -2402,6 +2402,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			while(i < elementCount)
 			{			
 				b = Bands.FindBandByName(nameList[i].ToString());
+				i++;
 				string bType = binReader.ReadString();
 
 				if(b == null)
@@ -2412,6 +2413,9 @@ namespace DataDynamics.SharpUI.Toolbars
 					Type t = Type.GetType(bType);
 					if(t == null || !typeof(Band).IsAssignableFrom(t))
 					{
+						// Skipped, with its data read into a Toolbar, which reads all that a band
+						// derived from DockableBand without tags of its own saves.
+						new Toolbar().LoadBinaryInternal(binReader);
 						continue;
 					}
 					ConstructorInfo ctor = t.GetConstructor(new Type[]{});
@@ -2455,8 +2459,7 @@ namespace DataDynamics.SharpUI.Toolbars
 				}
 				// Records the band's name as it is after loading or renaming, so the final removal
 				// pass keeps it.
-				nameList[i] = b.Name;
-				i++;
+				nameList[i - 1] = b.Name;
 			}
 
 			// next we have to load the Tools part of the layout

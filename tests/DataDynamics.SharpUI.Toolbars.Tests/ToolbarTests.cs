@@ -395,6 +395,10 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		/// <summary>Types of the program's own, which the layout names but the library cannot find.</summary>
 		private class OwnCommand : Command { }
 		private class OwnTool : ButtonTool { }
+		private class OwnBand : DockableBand
+		{
+			protected override void DrawTools(Graphics g, Rectangle rcDrawLoc, bool horizontal) { }
+		}
 
 		[Fact]
 		public void LayoutWithACommandOfTheProgramsOwnTypeLoadsTheOthers()
@@ -427,6 +431,31 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 
 			bar.Load(new MemoryStream(saved.ToArray()), FileFormat.Binary);
 
+			Assert.True(open.Visible);
+		}
+
+		[Fact]
+		public void LayoutWithABandAndAToolOfTheProgramsOwnTypesLoadsTheOthers()
+		{
+			OwnBand own = new OwnBand();
+			own.Name = "own";
+			manager.Bands.Add(own);
+			OwnTool ownTool = new OwnTool();
+			ownTool.Name = "ownTool";
+			ButtonTool open = NewButton("open", NewCommand("cmdOpen", "Open"));
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, ownTool, open);
+			Show();
+			MemoryStream saved = new MemoryStream();
+			manager.SaveLayout(saved, FileFormat.Binary, LayoutOptions.Tools);
+			manager.Bands.Remove(own);
+			bar.Tools.Remove(ownTool);
+			bar.DockingArea = DockAreaTypes.Left;
+			open.Visible = false;
+
+			saved.Position = 0;
+			manager.LoadLayout(saved, FileFormat.Binary, LayoutOptions.Tools);
+
+			Assert.Equal(DockAreaTypes.Top, ((DockableBand)manager.Bands["standard"]).DockingArea);
 			Assert.True(open.Visible);
 		}
 
