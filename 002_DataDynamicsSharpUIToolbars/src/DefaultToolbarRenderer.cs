@@ -24,7 +24,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			// cannot take a zero-sized rectangle.
 			if(pane.ClientSize.IsEmpty)
 				return;
-			if(pane.PaneManager.HostControl.ClientSize.IsEmpty)
+			if(pane.PaneManager.HostControl.ClientSize.Width == 0 || pane.PaneManager.HostControl.ClientSize.Height == 0)
 				return;
 
 			// The gradient spans the host control's whole client area rather than the pane, so
@@ -917,7 +917,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 		public void DrawEzMdiButtonArea(Graphics g, Pane pane, Rectangle area)
 		{
-			if(pane.PaneManager.HostControl.ClientSize.IsEmpty)
+			if(pane.PaneManager.HostControl.ClientSize.Width == 0 || pane.PaneManager.HostControl.ClientSize.Height == 0)
 				return;
 			LinearGradientBrush background = new LinearGradientBrush(pane.PaneManager.HostControl.ClientRectangle, colors.TitleEdgeColor, colors.HoverBackColor, LinearGradientMode.Horizontal);
 
@@ -935,7 +935,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			// The gradient spans the manager's parent client area, so every channel strip shows a
 			// slice of one shared shade.
-			if(toolbarManager.Parent.ClientSize.IsEmpty)
+			if(toolbarManager.Parent.ClientSize.Width == 0 || toolbarManager.Parent.ClientSize.Height == 0)
 				return;
 			LinearGradientBrush background = new LinearGradientBrush(toolbarManager.Parent.ClientRectangle, colors.TitleEdgeColor, colors.HoverBackColor, LinearGradientMode.Horizontal);
 

@@ -34,7 +34,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			if (pane.ClientSize.IsEmpty)
 				return;
 
-			if (pane.PaneManager.HostControl.ClientSize.IsEmpty)
+			if (pane.PaneManager.HostControl.ClientSize.Width == 0 || pane.PaneManager.HostControl.ClientSize.Height == 0)
 			{
 				return;
 			}

@@ -533,6 +533,28 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Theory]
+		[InlineData(TabStyles.Office2003)]
+		[InlineData(TabStyles.VisualStudio2005)]
+		public void PaneBackgroundDrawsWhileTheManagersPanelHasNoWidth(TabStyles style)
+		{
+			Panel panel = new Panel();
+			panel.Size = form.ClientSize;
+			form.Controls.Add(panel);
+			manager.Parent = panel;
+			manager.ToolWindowOptions.Tabs.Style = style;
+			ToolWindow left = Window("left");
+			left.Dock(DockDirections.Left, Edges.Left);
+			Show();
+			panel.Width = 0;
+
+			using (Bitmap picture = new Bitmap(10, 10))
+			using (Graphics g = Graphics.FromImage(picture))
+			{
+				Docking.tabPainter.DrawBackground(g, left.ToolWindowContainer);
+			}
+		}
+
+		[Theory]
 		[InlineData(FileFormat.Xml)]
 		[InlineData(FileFormat.Binary)]
 		public void SavedLayoutLoadsBackTheSame(FileFormat format)
