@@ -220,7 +220,7 @@ namespace DataDynamics.SharpUI.Toolbars
 
 		#region Properties
 
-		internal int Height 
+		public int Height 
 		{ 
 			get 
 			{
@@ -233,7 +233,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		} // Height
 
 
-		internal int Width 
+		public int Width 
 		{ 
 			get 
 			{
@@ -246,7 +246,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		} // Width
 
 
-		internal int IdentityId  
+		public int IdentityId  
 		{
 			get 
 			{
@@ -262,7 +262,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// <summary>
 		/// The Panes ids relative to this pane.
 		/// </summary>
-		internal int[] PaneIDsRelative 
+		public int[] PaneIDsRelative 
 		{ 
 			get 
 			{
@@ -278,7 +278,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		/// <summary>
 		/// Locations of the related panes.
 		/// </summary>
-		internal ToolbarGripStyle[] PaneRelativeLocations 
+		public ToolbarGripStyle[] PaneRelativeLocations 
 		{
 			get 
 			{
@@ -291,7 +291,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 				
 
-		internal PaneStates PaneState 
+		public PaneStates PaneState 
 		{
 			get 
 			{
@@ -303,7 +303,7 @@ namespace DataDynamics.SharpUI.Toolbars
 			}
 		}
 
-		internal bool RelativeAdd 
+		public bool RelativeAdd 
 		{ 
 			get 
 			{
@@ -316,7 +316,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		} // RelativeAdd
 
 
-		internal int SplitPaneID 
+		public int SplitPaneID 
 		{ 
 			get 
 			{
@@ -329,7 +329,7 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 
-		internal ToolDragState SplitMethod 
+		public ToolDragState SplitMethod 
 		{ 
 			get 
 			{

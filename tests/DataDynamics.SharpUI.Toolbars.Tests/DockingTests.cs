@@ -1,4 +1,5 @@
 using System;
+using System.ComponentModel;
 using System.Drawing;
 using System.IO;
 using System.Windows.Forms;
@@ -552,6 +553,18 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			{
 				Docking.tabPainter.DrawBackground(g, left.ToolWindowContainer);
 			}
+		}
+
+		[Fact]
+		public void PaneSplitsShowTheirFieldsInThePropertyGrid()
+		{
+			PaneSplits splits = new PaneSplits(120, 80, new int[0], new ToolbarGripStyle[0], PaneStates.Docked, false, 0, ToolDragState.Top, 7);
+
+			PropertyDescriptorCollection fields = TypeDescriptor.GetConverter(splits).GetProperties(splits);
+
+			Assert.Equal(9, fields.Count);
+			Assert.Equal(7, fields[0].GetValue(splits));
+			Assert.Equal(120, fields["Height"].GetValue(splits));
 		}
 
 		[Theory]
