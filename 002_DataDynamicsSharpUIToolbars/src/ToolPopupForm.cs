@@ -77,7 +77,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		protected override void Dispose(bool disposing)
 		{
             // The shadow windows belong to the manager and are shared by popups, so only their
-            // entries in the list are removed, never the windows themselves.
+            // entries in the list and this popup's handlers on them are removed, never the windows
+            // themselves.
             if (disposing && this.m_uiToolbarManager != null)
             {
 				if (this.m_uiToolbarManager.OwnedPopupForms.Contains(this.m_uiToolbarManager.ToolShadowRight))
@@ -86,6 +87,8 @@ namespace DataDynamics.SharpUI.Toolbars
 					this.m_uiToolbarManager.OwnedPopupForms.Remove(this.m_uiToolbarManager.ToolShadowBottom);
                 if (this.m_uiToolbarManager.OwnedPopupForms.Contains(this))
 					this.m_uiToolbarManager.OwnedPopupForms.Remove(this);
+				this.m_uiToolbarManager.ToolShadowRight.Resize -= new EventHandler(this.m_uiToolbarManager_ToolShadowRight_Resize);
+				this.m_uiToolbarManager.ToolShadowBottom.Resize -= new EventHandler(this.m_uiToolbarManager_ToolShadowBottom_Resize);
 
                 this.m_uiToolbarManager = null;
             }

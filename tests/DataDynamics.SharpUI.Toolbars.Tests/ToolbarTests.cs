@@ -898,6 +898,18 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void PopupShowsItsShadowsAfterAnEarlierPopupWasDisposed()
+		{
+			manager.ToolbarStyle = ToolbarStyles.Office2003;
+			Show();
+			manager.ToolForm.Dispose();
+
+			manager.ToolForm.Size = new Size(100, 50);
+
+			Assert.Equal(new Size(98, 4), manager.ToolShadowBottom.Size);
+		}
+
+		[Fact]
 		public void BandsAddedTogetherWithoutNamesGetNamesOfTheirOwn()
 		{
 			Show();
