@@ -131,12 +131,6 @@ namespace DataDynamics.SharpUI.Toolbars
 			{
 				throw(e);
 			}
-            // Copying out does not change the list, but this still raises the change event under
-            // the same rule as Add.
-            if (_uiBar==null || _uiBar.AutoRedraw)
-            {
-                RaiseCollectionChanged();
-            }		 
 		}							
 
 		/// <summary>

@@ -910,6 +910,19 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void CommandsCopiedOutRaiseNoChange()
+		{
+			NewCommand("cmdOpen", "Open");
+			Show();
+			int changes = 0;
+			manager.Commands.CollectionChanged += delegate { changes++; };
+
+			manager.Commands.CopyTo(new Command[1], 0);
+
+			Assert.Equal(0, changes);
+		}
+
+		[Fact]
 		public void BandsAddedTogetherWithoutNamesGetNamesOfTheirOwn()
 		{
 			Show();
