@@ -846,9 +846,12 @@ namespace DataDynamics.SharpUI.Toolbars
                     Rectangle ownerRect = Rectangle.Empty;
                     if (band.OwnerTool != null)
                     {
-                        // The owner area is placed at the current mouse position and given the
-                        // owner tool's size, not its real bounds.
-                        ownerRect.Location = Control.MousePosition;
+                        // The owner area is the owner tool's location mapped from its band to the
+                        // screen, with the tool's size.
+                        if (band.OwnerTool.ParentBand is DockableBand)
+                            ownerRect.Location = ab.BandDockManager.GetDockedBandLocation(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
+                        else
+                            ownerRect.Location = ab.BandDockManager.GetPopupBandLocation(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
                         ownerRect.Size = band.OwnerTool.Size;
                     }
                     else

@@ -100,10 +100,12 @@ namespace DataDynamics.SharpUI.Toolbars
 					Rectangle controlRect = Rectangle.Empty;
 					if (band.OwnerTool != null)
 					{
-						// The owner's screen position is taken from the mouse pointer, so the
-						// erased edge follows where the click happened rather than the tool's
-						// stored location.
-						controlRect.Location = Control.MousePosition;
+						// The owner's screen position is the tool's location mapped from its band
+						// to the screen.
+						if (band.OwnerTool.ParentBand is DockableBand)
+							controlRect.Location = toolbarManager.BandDockManager.GetDockedBandLocation(band.OwnerTool.Location, (DockableBand)band.OwnerTool.ParentBand);
+						else
+							controlRect.Location = toolbarManager.BandDockManager.GetPopupBandLocation(band.OwnerTool.Location, (PopupBand)band.OwnerTool.ParentBand);
 						controlRect.Size = band.OwnerTool.Size;
 					}
 					else if (toolbarManager.ToolForm != null && toolbarManager.ToolForm.Visible)

@@ -340,6 +340,40 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void PopupToolbarOpensJoinedToTheToolThatOpenedIt()
+		{
+			PopupToolbar palette = new PopupToolbar();
+			palette.Name = "palette";
+			palette.Tools.Add(NewButton("red", NewCommand("cmdRed", "Red")));
+			manager.Bands.Add(palette);
+			PopupTool colors = new PopupTool();
+			colors.Name = "colors";
+			colors.Command = NewCommand("cmdColors", "Colors");
+			colors.SubBand = palette;
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, colors);
+			manager.ToolbarStyle = ToolbarStyles.OfficeXP;
+			Show();
+			Color edge = Color.Empty;
+
+			// The popup's top edge, where it meets the wider tool above it, is drawn in the back
+			// colour, not the border colour.
+			WhileMenuRuns(OnScreen(bar, colors), palette,
+				delegate
+				{
+					PopupForm popup = manager.BandDockManager.FindPopupForm(palette);
+					using (Bitmap picture = new Bitmap(popup.Width, popup.Height))
+					{
+						popup.DrawToBitmap(picture, new Rectangle(Point.Empty, picture.Size));
+						edge = picture.GetPixel(popup.Width / 2, 0);
+					}
+				},
+				delegate { XInput.SendKey(0xFF1B); });
+			XInput.Release(XInput.Outside);
+
+			Assert.Equal(manager.BackColor.ToArgb(), edge.ToArgb());
+		}
+
+		[Fact]
 		public void ShortcutKeyRunsItsCommand()
 		{
 			Command refresh = NewCommand("cmdRefresh", "Refresh");
