@@ -1286,9 +1286,10 @@ namespace DataDynamics.SharpUI.Toolbars
                 {
                     Rectangle rcParent = this.moreToolsArea;
 
-                    // The spare height runs from the end of the last placed tool to the top of the
-                    // options area. That area is at the bottom edge even when it is empty.
-                    int diff = (rcParent.Y - (rcToolbar.Top + vInset));
+                    // The spare height runs from the end of the last placed tool to where the
+                    // options area sits above the grip, also when customizing is off and the area
+                    // is left unplaced.
+                    int diff = ((rcToolbar.Bottom - (this.SizerArea.Height + rcParent.Height + this.Margins.Bottom)) - (rcToolbar.Top + vInset));
 
                     if (diff != 0)
                     {

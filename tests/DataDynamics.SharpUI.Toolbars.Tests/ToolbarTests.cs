@@ -957,6 +957,26 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void SpringToolFillsAStatusbarDockedAtTheSideWithoutCustomizing()
+		{
+			manager.AllowCustomize = false;
+			StaticTool spring = new StaticTool();
+			spring.Name = "spring";
+			spring.Text = "Ready";
+			spring.AutoSize = AutoSizeTypes.Spring;
+			Statusbar status = new Statusbar();
+			status.Name = "status";
+			status.Tools.Add(spring);
+			manager.Bands.Add(status);
+			status.DockingArea = DockAreaTypes.Left;
+			status.Stretch = true;
+			Show();
+
+			// The spring takes the spare length of the stretched bar, beyond its own text.
+			Assert.True(spring.BorderArea.Height > spring.Size.Height, spring.BorderArea.Height + " against " + spring.Size.Height);
+		}
+
+		[Fact]
 		public void BandsAddedTogetherWithoutNamesGetNamesOfTheirOwn()
 		{
 			Show();
