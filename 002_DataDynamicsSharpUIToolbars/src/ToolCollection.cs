@@ -297,9 +297,9 @@ namespace DataDynamics.SharpUI.Toolbars
 				// objectName1, objectName2, etc.
 				this.EnsureUniqueName(ref strBase, strType);
 
-				// No empty-string guard here, so an empty result from GenerateUniqueName does
-				// replace the name.
-				if (strBase != value.Name)
+				// As in Add, an empty result from GenerateUniqueName (no manager reachable) is
+				// ignored so an existing name is never wiped.
+				if (strBase != value.Name && null != strBase && strBase.Length > 0)
 					value.Name = strBase;
 
 				value.InternalBand = band;

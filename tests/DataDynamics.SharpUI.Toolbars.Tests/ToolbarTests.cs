@@ -977,6 +977,18 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void ToolInsertedIntoABandWithoutAManagerKeepsItsName()
+		{
+			Toolbar bar = new Toolbar();
+			ButtonTool open = new ButtonTool();
+			open.Name = "open";
+
+			bar.Tools.Insert(0, open);
+
+			Assert.Equal("open", open.Name);
+		}
+
+		[Fact]
 		public void BandsAddedTogetherWithoutNamesGetNamesOfTheirOwn()
 		{
 			Show();
