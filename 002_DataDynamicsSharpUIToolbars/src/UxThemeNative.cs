@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 namespace DataDynamics.SharpUI.Toolbars
 {
 	/// <summary>
-	/// P/Invoke declarations for uxtheme.dll. Theme handles are passed as int here, not IntPtr.
+	/// P/Invoke declarations for uxtheme.dll. Theme handles are pointer-sized, so they are IntPtr.
 	/// </summary>
 	internal class UxThemeNative
 	{
@@ -28,19 +28,19 @@ namespace DataDynamics.SharpUI.Toolbars
 		[DllImport("uxtheme.dll")]
 		internal static extern int IsThemeActive();
 		[DllImport("uxtheme.dll")]
-		internal static extern int OpenThemeData(IntPtr handle, [MarshalAs(UnmanagedType.LPTStr)] string classList);
+		internal static extern IntPtr OpenThemeData(IntPtr handle, [MarshalAs(UnmanagedType.LPTStr)] string classList);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint CloseThemeData(int hTheme);
+		internal static extern uint CloseThemeData(IntPtr hTheme);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint DrawThemeBackground(int hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect rect, ref NativeRect clipRect);
+		internal static extern uint DrawThemeBackground(IntPtr hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect rect, ref NativeRect clipRect);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint DrawThemeEdge(int hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect destRect, uint edge, uint flags, ref NativeRect contentRect);
+		internal static extern uint DrawThemeEdge(IntPtr hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect destRect, uint edge, uint flags, ref NativeRect contentRect);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint GetThemeBackgroundContentRect(int hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect boundingRect, ref NativeRect contentRect);
+		internal static extern uint GetThemeBackgroundContentRect(IntPtr hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect boundingRect, ref NativeRect contentRect);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint DrawThemeIcon(int hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect rect, IntPtr hIml, int imageIndex);
+		internal static extern uint DrawThemeIcon(IntPtr hTheme, IntPtr hDC, int partId, int stateId, ref NativeRect rect, IntPtr hIml, int imageIndex);
 		[DllImport("uxtheme.dll")]
-		internal static extern uint DrawThemeText(int hTheme, IntPtr hDC, int partId, int stateId, [MarshalAs(UnmanagedType.LPTStr)] string text, int charCount, uint textFlags, uint textFlags2, ref NativeRect rect);
+		internal static extern uint DrawThemeText(IntPtr hTheme, IntPtr hDC, int partId, int stateId, [MarshalAs(UnmanagedType.LPTStr)] string text, int charCount, uint textFlags, uint textFlags2, ref NativeRect rect);
 		[DllImport("uxtheme.dll")]
 		internal static extern uint DrawThemeParentBackground(IntPtr hWnd, IntPtr hDC, ref NativeRect rect);
 		[DllImport("uxtheme.dll", CharSet = CharSet.Unicode)]
