@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using DataDynamics.Shared;
 using DataDynamics.Shared.Design;
@@ -214,6 +215,38 @@ namespace DataDynamics.Tests
 
 				Assert.True(manager.Contains("Hot.Heading - 1"));
 				Assert.Null(manager["Hot.Heading - 1"].BaseStyle);
+			}
+		}
+
+		[Fact]
+		public void MenuOpenedByMouseAfterTheAppsKeyActsOnTheClickedNode()
+		{
+			using (UiStyleManager manager = new UiStyleManager())
+			using (Form host = new Form())
+			{
+				UiStylesTreeCtrl tree = CreateTree(manager.Styles);
+				tree.Dock = DockStyle.Fill;
+				host.Controls.Add(tree);
+				host.Show();
+				tree.ExpandAll();
+				Application.DoEvents();
+				BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
+				MethodInfo popup = typeof(Menu).Assembly.GetType("System.Windows.Forms.ContextMenu").GetMethod("OnPopup", flags);
+
+				// The menu is opened once with the Apps key on the selected node.
+				tree.SelectedNode = Find(tree.Nodes, "Normal.Button");
+				typeof(UiStylesTreeCtrl).GetMethod("ProcessCmdKey", flags).Invoke(tree, new object[] { new Message(), Keys.Apps });
+				popup.Invoke(tree.ContextMenu, new object[] { EventArgs.Empty });
+
+				// Then a right-click on Hot opens it again and Reset is picked.
+				Rectangle hot = Find(tree.Nodes, "Hot").Bounds;
+				typeof(TreeView).GetMethod("OnMouseDown", flags).Invoke(tree, new object[] { new MouseEventArgs(MouseButtons.Right, 1, hot.X + 2, hot.Y + hot.Height / 2, 0) });
+				popup.Invoke(tree.ContextMenu, new object[] { EventArgs.Empty });
+				tree.ContextMenu.MenuItems[0].PerformClick();
+
+				Assert.Equal(StyleProperties.None, manager["Hot"].ChangedProperties);
+				Assert.Equal(BorderStyle.ThreeDOutset, manager["Normal.Button"].Border.Style);
+				host.Close();
 			}
 		}
 

@@ -283,8 +283,10 @@ namespace DataDynamics.Shared.Design
 		protected override void OnMouseDown(MouseEventArgs e)
 		{
 			// The context node is cleared on every press, so a menu opened over empty space never
-			// acts on an earlier node.
+			// acts on an earlier node; the Apps key flag too, so a menu opened by the mouse takes
+			// the clicked node, not the selected one.
 			m_contextNode = null;
+			m_isShortcutKeyPressed = false;
 			m_dragDropDestinationNode = null;
 			m_lastMouseDownNode = base.GetNodeAt(e.X, e.Y);
 			base.OnMouseDown(e);
