@@ -382,9 +382,6 @@ namespace DataDynamics.Shared
 				catch (Exception ex)
 				{
 					MessageBox.Show(ex.Message, m_StringTable.GetString("IDS_STYLE_EDITOR_SAVEFILE_ERR_CAPTION"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-					// Unexpected errors are shown and then rethrown; "throw ex" resets the stack
-					// trace.
-					throw ex;
 				}
 			}
 		}
@@ -445,7 +442,6 @@ namespace DataDynamics.Shared
 				catch (Exception ex)
 				{
 					MessageBox.Show(ex.Message, m_StringTable.GetString("IDS_STYLE_EDITOR_OPENFILE_ERR_CAPTION"), MessageBoxButtons.OK, MessageBoxIcon.Error);
-					throw ex;
 				}
 			}
 		}

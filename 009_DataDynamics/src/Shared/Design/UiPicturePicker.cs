@@ -150,11 +150,10 @@ namespace DataDynamics.Shared.Design
 					}
 					catch(Exception ex)
 					{
-						// Any other load error is shown and then thrown again, which skips the
-						// Picked and close steps below.
+						// Any other load error, such as a file that holds no image, is shown and
+						// swallowed the same way.
 						MessageBox.Show(ex.Message, res.GetString("IDS_STYLE_EDITOR_OPENFILE_ERR_CAPTION"),
 							MessageBoxButtons.OK, MessageBoxIcon.Error);
-						throw ex;
 					}
 				}
 			}
