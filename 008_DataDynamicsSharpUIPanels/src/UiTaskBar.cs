@@ -275,6 +275,14 @@ namespace DataDynamics.SharpUI.Panels
 						base.StyleManager.StylesLoaded -= new EventHandler(OnStyleLoaded);
 						base.StyleManager.FlatStyleChanged -= new EventHandler(OnFlatStyleChanged);
 					
+						base.StyleManager.Unsubscribe("TaskBar.Group.Normal", new UiStyleChangedEventHandler(OnStyleChanged));
+						UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(OnBoundStyleChanged);
+						base.StyleManager.Unsubscribe(m_tkStyle.BackgroundStyle.Normal.Name, oldHandler);
+						base.StyleManager.Unsubscribe(m_tkStyle.GroupStyle.Normal.Name, oldHandler);
+						base.StyleManager.Unsubscribe(m_tkStyle.SelectedGroupStyle.Normal.Name, oldHandler);
+						base.StyleManager.Unsubscribe(m_tkStyle.SelectedSpecialGroupStyle.Normal.Name, oldHandler);
+						base.StyleManager.Unsubscribe(m_tkStyle.SpecialGroupStyle.Normal.Name, oldHandler);
+						base.StyleManager.Unsubscribe(m_tkStyle.TaskBarButtonStyle.Normal.Name, oldHandler);
 					}
 					base.StyleManager = value;
 					

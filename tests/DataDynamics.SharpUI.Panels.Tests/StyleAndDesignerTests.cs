@@ -40,6 +40,27 @@ namespace DataDynamics.SharpUI.Panels.Tests
 		}
 
 		[Fact]
+		public void ATaskBarStopsFollowingTheStylesOfAManagerItNoLongerHas()
+		{
+			using (UiStyleManager first = new UiStyleManager())
+			using (UiStyleManager second = new UiStyleManager())
+			{
+				UiStyle firstGroup = new UiStyle();
+				first.Add(firstGroup, "TaskBar.Group.Normal");
+				UiStyle secondGroup = new UiStyle();
+				second.Add(secondGroup, "TaskBar.Group.Normal");
+				UiTaskBar taskBar = new UiTaskBar();
+				taskBar.StyleManager = first;
+				taskBar.StyleManager = second;
+				taskBar.Dispose();
+
+				// A replaced manager and the one cleared by Dispose no longer reach the task bar.
+				firstGroup.ForeColor = Color.Red;
+				secondGroup.ForeColor = Color.Red;
+			}
+		}
+
+		[Fact]
 		public void AStyleSetKeepsItsChangedValuesWhenSavedAndLoaded()
 		{
 			using (UiTabView tabView = new UiTabView())
