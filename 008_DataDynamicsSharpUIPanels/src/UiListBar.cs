@@ -273,12 +273,12 @@ namespace DataDynamics.SharpUI.Panels
                             base.StyleManager.Styles.StyleDisposing -= new UiStyleEventHandler(this.OnPanelStylesDisposed);
                             base.StyleManager.StylesLoaded -= new EventHandler(this.OnStylesLoaded);
                             base.StyleManager.FlatStyleChanged -= new EventHandler(this.OnFlatStyleChanged);
-                        }
 
-                        UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(this.OnStyleChanged);
-                        base.StyleManager.Unsubscribe(m_styles.BackgroundStyle.Normal.Name, oldHandler);
-                        base.StyleManager.Unsubscribe(m_styles.GroupStyle.Normal.Name, oldHandler);
-                        base.StyleManager.Unsubscribe(m_styles.SelectedGroupStyle.Normal.Name, oldHandler);
+                            UiStyleChangedEventHandler oldHandler = new UiStyleChangedEventHandler(this.OnStyleChanged);
+                            base.StyleManager.Unsubscribe(m_styles.BackgroundStyle.Normal.Name, oldHandler);
+                            base.StyleManager.Unsubscribe(m_styles.GroupStyle.Normal.Name, oldHandler);
+                            base.StyleManager.Unsubscribe(m_styles.SelectedGroupStyle.Normal.Name, oldHandler);
+                        }
                     }
 
 					base.StyleManager = value; 

@@ -61,6 +61,18 @@ namespace DataDynamics.SharpUI.Panels.Tests
 		}
 
 		[Fact]
+		public void AListBarLetsGoOfItsStyleManagerWhenTheManagerIsDisposed()
+		{
+			using (UiListBar listBar = new UiListBar())
+			{
+				UiStyleManager styleManager = new UiStyleManager();
+				listBar.StyleManager = styleManager;
+				styleManager.Dispose();
+				Assert.Null(listBar.StyleManager);
+			}
+		}
+
+		[Fact]
 		public void AStyleSetKeepsItsChangedValuesWhenSavedAndLoaded()
 		{
 			using (UiTabView tabView = new UiTabView())
