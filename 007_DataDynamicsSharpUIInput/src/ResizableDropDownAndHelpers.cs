@@ -351,6 +351,10 @@ internal class ResizableDropDown : DropDownWindowBase
 		{
 			this.CurrentResize = ResizeDirection.None;
 			base.Capture        = false;
+			// A timer still pending from an earlier inside click would take the capture for the
+			// closed window.
+			if (this.ResizeTimer != null)
+				this.ResizeTimer.Dispose();
 			this.ResizeTimer    = null;
 
 			OnCloseWindow(EventArgs.Empty);

@@ -309,6 +309,40 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// A release outside the picture drop-down closes it: the timer an inside release started
+		/// just before never fires for the closed window.
+		/// </summary>
+		[Fact]
+		public void PictureDropDownClosedByAnOutsideReleaseStopsItsPendingCaptureTimer()
+		{
+			UiPictureCombo combo = new UiPictureCombo();
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.OpenDropDown();
+				Ui.Pump();
+				Form popup = (Form)Application.OpenForms[Application.OpenForms.Count - 1];
+				Point inside = new Point(popup.ClientSize.Width / 2, 5);
+				Cursor.Position = popup.PointToScreen(inside);
+				Ui.Call(popup, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, inside.X, inside.Y, 0));
+				int ticks = 0;
+				((Timer)Ui.Field(popup, "ResizeTimer")).Tick += delegate { ticks++; };
+				Cursor.Position = popup.PointToScreen(new Point(popup.Width + 50, popup.Height + 50));
+				Ui.Call(popup, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, popup.Width + 50, popup.Height + 50, 0));
+				Assert.False(combo.IsDropDownOpened);
+				DateTime until = DateTime.Now.AddMilliseconds(600);
+				while (DateTime.Now < until)
+					Application.DoEvents();
+				Assert.Equal(0, ticks);
+			}
+			finally
+			{
+				combo.CloseDropDown();
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void CalculatorComboWorksOutTheSumStartedInItsBox()
 		{
