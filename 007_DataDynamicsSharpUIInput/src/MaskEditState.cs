@@ -222,6 +222,21 @@ namespace DataDynamics.SharpUI.Input
 		}
 
 		/// <summary>
+		/// The characters entered in the positions from start up to, not including, end, without
+		/// the literals and the empty positions.
+		/// </summary>
+		public string GetClipText(int start, int end)
+		{
+			StringBuilder sb = new StringBuilder();
+			for (int i = Math.Max(start, 0); i < end && i < characters.Length; i++)
+			{
+				if (IsInput(i) && characters[i] != '\0')
+					sb.Append(characters[i]);
+			}
+			return sb.ToString();
+		}
+
+		/// <summary>
 		/// Whether every input position holds a character.
 		/// </summary>
 		public bool IsMaskFull

@@ -283,8 +283,8 @@ namespace DataDynamics.SharpUI.Input
 			}
 			else
 			{
-				// Else copy the selection to the clipboard.
-				Clipboard.SetDataObject(MR.ClipText);
+				// Else copy the characters entered in the selection to the clipboard.
+				Clipboard.SetDataObject(MR.GetClipText(this.SelectionStart, this.SelectionStart + this.SelectionLength));
 			}
 		}
 

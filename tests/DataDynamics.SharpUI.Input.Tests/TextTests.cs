@@ -70,6 +70,35 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// Without literals, copy and cut take only the characters entered in the selection.
+		/// </summary>
+		[Fact]
+		public void MaskCopiesAndCutsOnlyTheSelectedCharacters()
+		{
+			UiTextBox box = new UiTextBox();
+			box.Mask = ">??-##";
+			Form form = Ui.Show(box);
+			try
+			{
+				TextBox inner = (TextBox)box.Controls[0];
+				inner.Focus();
+				Ui.Pump();
+				Ui.Type(inner, "ab23");
+				inner.Select(3, 2);
+				box.Copy();
+				Assert.Equal("23", Clipboard.GetText());
+				inner.Select(0, 3);
+				box.Cut();
+				Assert.Equal("AB", Clipboard.GetText());
+				Assert.Equal("23", box.Value);
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void ComboBoxSelectsByKeysAndFromItsDropDownList()
 		{
