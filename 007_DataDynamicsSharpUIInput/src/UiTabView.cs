@@ -93,7 +93,13 @@ namespace DataDynamics.SharpUI.Input
 		public TabPageCollection Tabs
 		{
 			get {return m_pages;}
-			set {m_pages = value;}
+			set
+			{
+				// The first tab added to the new collection is selected, as in the old one.
+				m_pages.TabAdded -= new EventHandler(m_pages_TabAdded);
+				m_pages = value;
+				m_pages.TabAdded += new EventHandler(m_pages_TabAdded);
+			}
 		}
 
 		[Browsable(false)]

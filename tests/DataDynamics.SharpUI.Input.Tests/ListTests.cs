@@ -162,6 +162,20 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		/// <summary>
+		/// A tab view given a new collection of tabs selects the first tab added to it.
+		/// </summary>
+		[Fact]
+		public void TabViewSelectsTheFirstTabAddedToANewCollection()
+		{
+			using (UiTabView tabs = new UiTabView())
+			{
+				tabs.Tabs = new TabPageCollection();
+				tabs.Tabs.AddPage("Custom");
+				Assert.Same(tabs.Tabs[0], tabs.SelectedTab);
+			}
+		}
+
+		/// <summary>
 		/// Tab in a drop-down of one panel (no tabs) goes on as a dialog key; Cancel in the color
 		/// dialog picks no color.
 		/// </summary>
