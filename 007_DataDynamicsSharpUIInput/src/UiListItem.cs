@@ -24,6 +24,11 @@ namespace DataDynamics.SharpUI.Input
 	]
 	public class UiListItem
 	{
+		/// <summary>
+		/// The subscribers, the accessible object and the image list belong to the list the item
+		/// is shown in and are not serialized; a deserialized item has none of them.
+		/// </summary>
+		[NonSerialized]
 		private EventHandler onItemChecked;
 		private Image image;
 		/// <summary>
@@ -37,8 +42,10 @@ namespace DataDynamics.SharpUI.Input
 		private object itemData = null;
 		[NonSerialized]
 		private bool isChecked=false;
+		[NonSerialized]
 		private AccessibleObject accessibleObject;
 		private int imageIndex=-1;
+		[NonSerialized]
 		private ImageList imageList=null;
 
 		public UiListItem()

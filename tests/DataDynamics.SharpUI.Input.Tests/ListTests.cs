@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using DataDynamics.SharpUI.Input;
 using DataDynamics.SharpUI.Toolbars.Tests;
@@ -60,6 +61,23 @@ namespace DataDynamics.SharpUI.Input.Tests
 			{
 				form.Close();
 			}
+		}
+
+		/// <summary>
+		/// An item shown with an image list serializes without it, keeping its own values.
+		/// </summary>
+		[Fact]
+		public void ListItemWithAnImageListSerializesItsOwnValues()
+		{
+			UiListItem item = new UiListItem("Item 01", null, 2);
+			item.ImageList = new ImageList();
+			System.IO.MemoryStream stream = new System.IO.MemoryStream();
+			BinaryFormatter formatter = new BinaryFormatter();
+			formatter.Serialize(stream, item);
+			stream.Position = 0;
+			UiListItem copy = (UiListItem)formatter.Deserialize(stream);
+			Assert.Equal("Item 01", copy.Text);
+			Assert.Equal(2, copy.ImageIndex);
 		}
 
 		/// <summary>
