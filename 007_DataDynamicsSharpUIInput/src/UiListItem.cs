@@ -1197,17 +1197,16 @@ namespace DataDynamics.SharpUI.Input
 		#region FindString
 		/// <summary>
 		/// Wraps around: searches from startIndex+1 to the end, then from 0 back to startIndex.
-		/// startIndex of -1 starts at item 0; a startIndex on the last item is moved to 0, so the
-		/// search then begins at item 1. With Count 5 and startIndex 2, items 3, 4, 0, 1, 2 are
-		/// tried in that order.
+		/// startIndex of -1 starts at item 0; a startIndex on the last item is moved to -1, so the
+		/// search then begins at item 0 too. With Count 5 and startIndex 2, items 3, 4, 0, 1, 2
+		/// are tried in that order.
 		/// </summary>
 		internal int FindString(string s, int startIndex, bool exact) 
 		{
 			if (startIndex== Count-1)
-				startIndex=0;
+				startIndex=-1;
 
-			// Any startIndex at or past Count-1 returns -1, so a list with one item or none never
-			// matches.
+			// A startIndex past the last item, or an empty list, returns -1.
 			if (s == null || startIndex < -1 || startIndex >= Count - 1) 
 			{
 				return -1;

@@ -144,6 +144,34 @@ namespace DataDynamics.SharpUI.Input.Tests
 			}
 		}
 
+		/// <summary>
+		/// A letter typed on the last item goes round to the first item with that initial; a list
+		/// of one item finds it.
+		/// </summary>
+		[Fact]
+		public void ComboBoxSearchFromTheLastItemStartsAtTheFirst()
+		{
+			UiComboBox combo = new UiComboBox();
+			combo.DropDownStyle = ComboBoxStyle.DropDownList;
+			combo.Items.Add("Archive");
+			combo.Items.Add("Append");
+			combo.Items.Add("Copy");
+			Form form = Ui.Show(combo);
+			try
+			{
+				combo.SelectedIndex = 2;
+				Ui.Call(combo, "OnKeyPress", new KeyPressEventArgs('a'));
+				Assert.Equal(0, combo.SelectedIndex);
+				combo.Items.RemoveAt(2);
+				combo.Items.RemoveAt(1);
+				Assert.Equal(0, combo.FindStringExact("archive", 0));
+			}
+			finally
+			{
+				form.Close();
+			}
+		}
+
 		[Fact]
 		public void BoundComboBoxLetsItsListBecomeEmpty()
 		{
