@@ -1349,7 +1349,7 @@ namespace DataDynamics.SharpUI.Input
 		{
 			try 
 			{
-				info.AssemblyName = "SharpUI.Input";
+				info.AssemblyName = GetType().Assembly.FullName;
 				for (int i = 0; i < Count; i++) 
 				{
 					info.AddValue(i.ToString(CultureInfo.InvariantCulture), this[i]);

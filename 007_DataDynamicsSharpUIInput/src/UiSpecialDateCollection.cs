@@ -277,7 +277,7 @@ namespace DataDynamics.SharpUI.Input
 		void ISerializable.GetObjectData(SerializationInfo info, StreamingContext context)
 		{
 			// Fixes the assembly name recorded for the serialized collection.
-			info.AssemblyName = "SharpUI.Input";
+			info.AssemblyName = GetType().Assembly.FullName;
 			for(int i=0;i<Count;i++)
 			{
 				info.AddValue(i.ToString(CultureInfo.InvariantCulture),this[i]);

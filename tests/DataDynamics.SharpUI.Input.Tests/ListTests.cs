@@ -81,6 +81,22 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		/// <summary>
+		/// A list box's items read back from the stream they were serialized to.
+		/// </summary>
+		[Fact]
+		public void ListBoxItemsReadBackFromTheirSerializedStream()
+		{
+			UiListBox list = new UiListBox();
+			list.Items.Add(new UiListItem("Item 01"));
+			System.IO.MemoryStream stream = new System.IO.MemoryStream();
+			BinaryFormatter formatter = new BinaryFormatter();
+			formatter.Serialize(stream, list.Items);
+			stream.Position = 0;
+			UiListItemCollection copy = (UiListItemCollection)formatter.Deserialize(stream);
+			Assert.Equal("Item 01", copy[0].Text);
+		}
+
+		/// <summary>
 		/// A drop-down closes on a press outside it and on a second press on its arrow: the list
 		/// learns of it through its mouse capture, the calculator through its deactivation.
 		/// </summary>
