@@ -36,9 +36,8 @@ namespace DataDynamics.SharpUI.Toolbars
 		}
 
 		/// <summary>
-		/// Clone constructor. It copies the settings and items from toolArray. The copied items
-		/// keep their Tag tools, so the clone's OnItemsChanged reuses those same tool objects
-		/// rather than building new ones.
+		/// Clone constructor. It copies the settings and items from toolArray. Each item is copied
+		/// without its Tag tool, so the clone's OnItemsChanged builds tools of its own.
 		/// </summary>
 		internal ListTool(ListTool toolArray, Band band, string name)
 			: base(toolArray, band, name)
@@ -55,7 +54,8 @@ namespace DataDynamics.SharpUI.Toolbars
 			mruDisplayed = toolArray.mruDisplayed;
 			InternalBand = band;
 			Items.Clear();
-			Items.AddRange(toolArray.Items.ToArray());
+			foreach (ListItem item in toolArray.Items)
+				Items.Add(new ListItem(item.Text, item.Image));
 			if (DisplayMode == ListToolDisplayTypes.Inline)
 				CalcCustomizedSize(null);
 			else

@@ -232,6 +232,25 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.EndsWith("Shared", list.Tools[1].Text);
 		}
 
+		/// <summary>
+		/// A cloned list tool shows its items with buttons of its own, so its clicks reach it and
+		/// the original keeps its buttons.
+		/// </summary>
+		[Fact]
+		public void ClonedListToolHasButtonsOfItsOwn()
+		{
+			ListTool list = new ListTool();
+			list.Name = "recent";
+			list.Items.Add(new ListItem("Open", null));
+			NewToolbar("standard", DockAreaTypes.Top, 0, list);
+			Show();
+
+			ListTool clone = (ListTool)list.Clone();
+
+			Assert.Equal(1, clone.Tools.Count);
+			Assert.NotSame(list.Tools[0], clone.Tools[0]);
+		}
+
 		[Fact]
 		public void MdiListListsANewChildFormAfterACloseWasCancelled()
 		{
