@@ -314,6 +314,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		{
 			VisualTheme.Initialize();
 			colorManager.ApplyToolbarStyle(this);
+			// Without a Parent there are no docks or panes to refresh yet.
+			if(BandDockManager == null)
+				return;
 			BandDockManager.RefreshBands();
 			// Dereferences dockManager directly. The line above has already forced BandDockManager
 			// to build it, so this needs Parent to be set.

@@ -642,6 +642,15 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void ManagerWithoutAParentTakesASystemColourChange()
+		{
+			using (UiToolbarManager unplaced = new UiToolbarManager())
+			{
+				unplaced.OnUserPreferenceChanged(null, new Microsoft.Win32.UserPreferenceChangedEventArgs(Microsoft.Win32.UserPreferenceCategory.Color));
+			}
+		}
+
+		[Fact]
 		public void CustomizeDialogHidesAToolbarUncheckedInItsList()
 		{
 			Toolbar standard = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
