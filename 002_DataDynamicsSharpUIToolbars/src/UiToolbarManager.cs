@@ -2702,6 +2702,11 @@ namespace DataDynamics.SharpUI.Toolbars
 						AddDesignComponent(t, t.Name);
 					}
 				}
+				else
+				{
+					// An existing window is moved to its saved index, not listed twice.
+					toolWindows.Remove(t);
+				}
 
 				if(i >= 0 && i < toolWindows.Count)
 				{

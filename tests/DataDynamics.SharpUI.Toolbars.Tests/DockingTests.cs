@@ -593,5 +593,21 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.False(right.Floating);
 			Assert.Equal(new Rectangle(DockArea.Right - rightWidth, DockArea.Top, rightWidth, DockArea.Height), right.ToolWindowContainer.Bounds);
 		}
+
+		[Fact]
+		public void BinaryLayoutLoadedOverItsWindowsListsEachOnce()
+		{
+			ToolWindow left = Window("left"), right = Window("right");
+			left.Dock(DockDirections.Left, Edges.Left);
+			right.Dock(DockDirections.Right, Edges.Right);
+			Show();
+			MemoryStream saved = new MemoryStream();
+			manager.SaveLayout(saved, FileFormat.Binary);
+
+			saved.Position = 0;
+			manager.LoadLayout(saved, FileFormat.Binary);
+
+			Assert.Equal(2, manager.ToolWindows.Count);
+		}
 	}
 }
