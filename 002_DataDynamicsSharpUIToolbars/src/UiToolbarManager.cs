@@ -3479,12 +3479,12 @@ namespace DataDynamics.SharpUI.Toolbars
 				{
 					// Take care of index change for the Toolwindow, keep collection the same as the 
 					// saved one.
-					if (toolWindows[i].Pane!=null)
+					if (t.Pane!=null)
 					{
-						toolWindows[i].Pane.Remove(toolWindows[i]);
-						if(toolWindows[i].Pane.FloatToolWindow != null)
+						t.Pane.Remove(t);
+						if(t.Pane.FloatToolWindow != null)
 						{
-							toolWindows[i].Pane.FloatToolWindow.Hide();
+							t.Pane.FloatToolWindow.Hide();
 						}
 					}
 					toolWindows.Remove(t);
