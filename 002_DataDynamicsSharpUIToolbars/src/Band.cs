@@ -1109,10 +1109,6 @@ namespace DataDynamics.SharpUI.Toolbars
                 fs = System.IO.File.Create(filename);
                 memStream.WriteTo(fs);
             }
-            catch (System.IO.IOException)
-            {
-
-            }
             finally
             {
                 if (fs != null)

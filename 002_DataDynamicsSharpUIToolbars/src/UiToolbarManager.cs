@@ -1593,16 +1593,14 @@ namespace DataDynamics.SharpUI.Toolbars
 			// data
 			FileStream fs = null;
 			
-			// File.Create truncates the target. An IOException while writing is swallowed, so the
-			// caller gets no signal that the save failed.
+			// File.Create truncates the target. An IOException while writing reaches the caller,
+			// as it does from the Stream overloads.
 			try 
 			{
 				fs = File.Create(filename);
 
 				ms.WriteTo(fs);
 			}
-			catch(IOException )
-			{}
 			finally
 			{
 				if(fs != null)

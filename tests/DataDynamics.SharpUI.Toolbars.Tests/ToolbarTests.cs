@@ -445,6 +445,15 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 			Assert.Equal("cmdOpen", manager.Bands["standard"].Tools[0].Command.Name);
 		}
 
+		[Fact]
+		public void LayoutSavedToAFileThatCannotBeWrittenReportsTheError()
+		{
+			NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			string file = Path.Combine(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()), "layout.xml");
+
+			Assert.ThrowsAny<IOException>(delegate { manager.SaveLayout(file, FileFormat.Xml); });
+		}
+
 		/// <summary>Types of the program's own, which the layout names but the library cannot find.</summary>
 		private class OwnCommand : Command { }
 		private class OwnTool : ButtonTool { }
