@@ -1539,7 +1539,9 @@ namespace DataDynamics.SharpUI.Toolbars
 		#region SaveLayout wrappers.
 
         public void SaveLayout(string filename)
-        {}
+        {
+            SaveLayout(filename, FileFormat.Xml, LayoutOptions.Tools);
+        }
 
         /// <summary>
 		/// Saves the layout in UiToolbarManager to a file in Xml format.

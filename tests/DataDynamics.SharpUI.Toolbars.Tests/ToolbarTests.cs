@@ -446,6 +446,20 @@ namespace DataDynamics.SharpUI.Toolbars.Tests
 		}
 
 		[Fact]
+		public void LayoutSavedToAFileByNameLoadsBack()
+		{
+			Toolbar bar = NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
+			string file = Path.GetTempFileName();
+			manager.SaveLayout(file);
+			bar.DockingArea = DockAreaTypes.Left;
+
+			manager.LoadLayout(file, FileFormat.Xml);
+			File.Delete(file);
+
+			Assert.Equal(DockAreaTypes.Top, bar.DockingArea);
+		}
+
+		[Fact]
 		public void LayoutSavedToAFileThatCannotBeWrittenReportsTheError()
 		{
 			NewToolbar("standard", DockAreaTypes.Top, 0, NewButton("open", NewCommand("cmdOpen", "Open")));
