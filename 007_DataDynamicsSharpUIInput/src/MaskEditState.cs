@@ -181,13 +181,7 @@ namespace DataDynamics.SharpUI.Input
 			{
 				if (!IsMaskSet)
 					return plainText;
-				StringBuilder sb = new StringBuilder();
-				for (int i = 0; i < characters.Length; i++)
-				{
-					if (IsInput(i) && characters[i] != '\0')
-						sb.Append(characters[i]);
-				}
-				return sb.ToString();
+				return GetClipText(0, characters.Length);
 			}
 			set
 			{
