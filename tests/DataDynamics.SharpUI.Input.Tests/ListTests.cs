@@ -64,36 +64,23 @@ namespace DataDynamics.SharpUI.Input.Tests
 		}
 
 		/// <summary>
-		/// An item shown with an image list serializes without it, keeping its own values.
-		/// </summary>
-		[Fact]
-		public void ListItemWithAnImageListSerializesItsOwnValues()
-		{
-			UiListItem item = new UiListItem("Item 01", null, 2);
-			item.ImageList = new ImageList();
-			System.IO.MemoryStream stream = new System.IO.MemoryStream();
-			BinaryFormatter formatter = new BinaryFormatter();
-			formatter.Serialize(stream, item);
-			stream.Position = 0;
-			UiListItem copy = (UiListItem)formatter.Deserialize(stream);
-			Assert.Equal("Item 01", copy.Text);
-			Assert.Equal(2, copy.ImageIndex);
-		}
-
-		/// <summary>
-		/// A list box's items read back from the stream they were serialized to.
+		/// A list box's items, one shown with an image list, read back from the stream they were
+		/// serialized to, with their own values and without the image list.
 		/// </summary>
 		[Fact]
 		public void ListBoxItemsReadBackFromTheirSerializedStream()
 		{
 			UiListBox list = new UiListBox();
-			list.Items.Add(new UiListItem("Item 01"));
+			UiListItem item = new UiListItem("Item 01", null, 2);
+			list.Items.Add(item);
+			item.ImageList = new ImageList();
 			System.IO.MemoryStream stream = new System.IO.MemoryStream();
 			BinaryFormatter formatter = new BinaryFormatter();
 			formatter.Serialize(stream, list.Items);
 			stream.Position = 0;
 			UiListItemCollection copy = (UiListItemCollection)formatter.Deserialize(stream);
 			Assert.Equal("Item 01", copy[0].Text);
+			Assert.Equal(2, copy[0].ImageIndex);
 		}
 
 		/// <summary>
@@ -321,10 +308,11 @@ namespace DataDynamics.SharpUI.Input.Tests
 
 		/// <summary>
 		/// Two releases inside the picture drop-down within 250 ms start two timers that take the
-		/// mouse again: each fires once and is then disposed.
+		/// mouse again: each fires once and is then disposed. A timer still pending when the
+		/// drop-down closes never fires.
 		/// </summary>
 		[Fact]
-		public void PictureDropDownFiresEachCaptureTimerOnceAndDisposesIt()
+		public void PictureDropDownFiresEachCaptureTimerOnceAndNoneAfterItCloses()
 		{
 			UiPictureCombo combo = new UiPictureCombo();
 			Form form = Ui.Show(combo);
@@ -349,40 +337,18 @@ namespace DataDynamics.SharpUI.Input.Tests
 					Application.DoEvents();
 				Assert.Equal(2, ticks);
 				Assert.Equal(2, disposed);
-			}
-			finally
-			{
-				combo.CloseDropDown();
-				form.Close();
-			}
-		}
 
-		/// <summary>
-		/// A release outside the picture drop-down closes it: the timer an inside release started
-		/// just before never fires for the closed window.
-		/// </summary>
-		[Fact]
-		public void PictureDropDownClosedByAnOutsideReleaseStopsItsPendingCaptureTimer()
-		{
-			UiPictureCombo combo = new UiPictureCombo();
-			Form form = Ui.Show(combo);
-			try
-			{
-				combo.OpenDropDown();
-				Ui.Pump();
-				Form popup = (Form)Application.OpenForms[Application.OpenForms.Count - 1];
-				Point inside = new Point(popup.ClientSize.Width / 2, 5);
-				Cursor.Position = popup.PointToScreen(inside);
+				// A release outside closes it: the timer an inside release started just before
+				// never fires for the closed window.
 				Ui.Call(popup, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, inside.X, inside.Y, 0));
-				int ticks = 0;
 				((Timer)Ui.Field(popup, "ResizeTimer")).Tick += delegate { ticks++; };
 				Cursor.Position = popup.PointToScreen(new Point(popup.Width + 50, popup.Height + 50));
 				Ui.Call(popup, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, popup.Width + 50, popup.Height + 50, 0));
 				Assert.False(combo.IsDropDownOpened);
-				DateTime until = DateTime.Now.AddMilliseconds(600);
+				until = DateTime.Now.AddMilliseconds(600);
 				while (DateTime.Now < until)
 					Application.DoEvents();
-				Assert.Equal(0, ticks);
+				Assert.Equal(2, ticks);
 			}
 			finally
 			{
